@@ -1,0 +1,55 @@
+Partial Class IDCardForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents V_TSL As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator10 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents BMV_TSL As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator11 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SNR_TSL As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents HFD_TSL As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+    Friend WithEvents TargetStar_TB As System.Windows.Forms.TextBox
+    Friend WithEvents RightMouseClickPopUp_CMS As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents TargetStar_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RefStar_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CheckStar_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CompStar_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SetAperture_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetGap_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SetAnnulus_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents IdentifyIcons_Pnl As System.Windows.Forms.Panel
+    Friend WithEvents TargetStar_Delete_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents TargetStar_Blink_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents CompStar_Delete_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents CompStar_Blink_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents CheckStar_Delete_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents CheckStar_Blink_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents RefStar_Delete_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents RefStar_Blink_PB As System.Windows.Forms.PictureBox
+    Friend WithEvents CloneIDCard_Btn As System.Windows.Forms.Button
+    Friend WithEvents Zoom_TS As System.Windows.Forms.ToolStrip
+    Friend WithEvents Rotate0_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RotateP90_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents RotateM90_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Rotate180_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Negative_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Header_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Solve_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Catalog_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents Abort_TSB As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CopyName_TSMI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CompStar_Enabled_CB As CheckBox
+    Friend WithEvents RefStar_Enabled_CB As CheckBox
+    Friend WithEvents AAVSOChartFOV_TB As TextBox
+    Friend WithEvents Label14 As Label
+    Friend WithEvents CompStar_Edit_PB As PictureBox
+    Friend WithEvents CheckStar_Edit_PB As PictureBox
+    Friend WithEvents RefStar_Edit_PB As PictureBox
+    Friend WithEvents TargetStarBmV_GB As GroupBox
+    Friend WithEvents Label16 As Label
+    Friend WithEvents Label15 As Label
+    Friend WithEvents TargetStarBmV_TB As TextBox
+End Class

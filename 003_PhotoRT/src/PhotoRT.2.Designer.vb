@@ -1,0 +1,52 @@
+Partial Class PhotoRT
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents MenuStrip1 As MenuStrip
+    Friend WithEvents File_TSMI As ToolStripMenuItem
+    Friend WithEvents OpenFile_TSMI As ToolStripMenuItem
+    Friend WithEvents IDCard_TSMI As ToolStripMenuItem
+    Friend WithEvents New_TSMI As ToolStripMenuItem
+    Friend WithEvents Open_TSMI As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As ToolStripSeparator
+    Friend WithEvents Import_TSMI As ToolStripMenuItem
+    Friend WithEvents Export_TSMI As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator3 As ToolStripSeparator
+    Friend WithEvents Settings_TSMI As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As ToolStripSeparator
+    Friend WithEvents Exit_TSMI As ToolStripMenuItem
+    Friend WithEvents MRUFileList_TSMI As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As ToolStripSeparator
+    Friend WithEvents Help_TSMI As ToolStripMenuItem
+    Friend WithEvents Tools_TSMI As ToolStripMenuItem
+    Friend WithEvents ImportTorvirenPhotometryDatabase_TSMI As ToolStripMenuItem
+    Friend WithEvents ApertureViewer_TSMI As ToolStripMenuItem
+    Friend WithEvents PhotometricEngine_TSMI As ToolStripMenuItem
+    Friend WithEvents JulianDayCalculator_TSMI As ToolStripMenuItem
+    Friend WithEvents EphemerisCalculatorTSMI As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As ToolStripSeparator
+    Friend WithEvents IDCardsFOV_TSMI As ToolStripMenuItem
+    Friend WithEvents UserGuidelocalToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents UserGuideinternetToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As ToolStripSeparator
+    Friend WithEvents PhotoRTWebsiteToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents RegisterOnlineToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ShowHWFPToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator8 As ToolStripSeparator
+    Friend WithEvents AboutPhotoRTToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Window_TSMI As ToolStripMenuItem
+    Friend WithEvents CloseAllToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents Calibration_TSMI As ToolStripMenuItem
+    Friend WithEvents ImageMath_TSMI As ToolStripMenuItem
+    Friend WithEvents CalibrateFiles_TSMI As ToolStripMenuItem
+    Friend WithEvents SaveFITSFileAsToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FITSHeaderEditorToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator9 As ToolStripSeparator
+    Friend WithEvents SettingsToolStripMenuItem1 As ToolStripMenuItem
+    Friend WithEvents RightMouseClickPopUp_CMS As ContextMenuStrip
+    Friend WithEvents ToolStripSeparator12 As ToolStripSeparator
+    Friend WithEvents RightClick_CopyImageToClipboard As ToolStripMenuItem
+    Friend WithEvents RightClick_CopyImageToPngFile As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator11 As ToolStripSeparator
+    Friend WithEvents RightClick_FullView As ToolStripMenuItem
+End Class
