@@ -105,6 +105,7 @@ Public Class CalibrateFilesForm
                 Me.Logger.Terminate()
             Catch ex As Exception
             End Try
+            PhotoRT.CalibrateFilesFormVisible = False
             Me.Dispose()
             PhotoRT.PM.WriteMemoryToFile(False)
             Base.CollectMemory()

@@ -480,7 +480,7 @@ Module CalibrationBase
 
             Else
                 Select Case CustomCalibrationMethod
-                    Case PersistentMemory.eCustomCalibrationMethod.cFlat
+                    Case PersistentMemory.eCustomCalibrationMethod.cFlatCorrectionOnly
                         LongCalibStatus = "Custom calibration: Flat field correction only"
                         CalibratedImage.SetImage(MyFitsRawImage.Image, True, True)
 

@@ -41,7 +41,6 @@ Public Class CalibrationGroupSelectorForm
     Private Sub Form_Close(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         Try
             Base.WaitCursor(False)
-            My.Forms.PhotoRT.CalibrateFilesFormVisible = False
             If IsSomething(ParentPhotometryForm) Then
                 ParentPhotometryForm.CalibrationGroupSelectorVisible = False
             Else

@@ -156,7 +156,7 @@ Public Class DiscoverVariablesForm
     '   ********************************************************************************************
     '
     Public WithEvents mDiscoverBGW As BackgroundWorker
-    Private Sub DiscoverStart_Btn_Click(sender As Object, e As EventArgs)
+    Private Sub DiscoverStart_Btn_Click(sender As Object, e As EventArgs) Handles Discover_Btn.Click
         Try
             If ScienceImagesFolder_TB.Text = "" Then
                 PhotoRT.WriteStatus(Me, "You have to select a folder with Science images before starting the Discover variables process", False, 1)

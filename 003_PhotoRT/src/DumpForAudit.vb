@@ -35,7 +35,7 @@ Public Class DumpForAudit
     ' <outDir>/sciBgSub_full.csv   (optional)
     ' ─────────────────────────────────────────────────────────────────────────
     Public Shared Sub Dump(outDir As String,
-                           result As PhotoRT.ZogyPipeline.PipelineResult,
+                           result As ZogyPipeline.PipelineResult,
                            refBgSub As Double(,),
                            sciBgSub As Double(,),
                            sigmaReference As Double,

@@ -107,13 +107,13 @@ Partial Public Class ImageMathForm
             AdvancedFolder_Normalize_CB.Checked = PhotoRT.PM.Calibration.AdvancedFolderNormalize
             AdvancedFolder_Stack_CB.Checked = PhotoRT.PM.Calibration.AdvancedFolderStack
             AdvancedFolder_RemoveHotPixels_CB.Checked = PhotoRT.PM.Calibration.AdvancedFolderRemoveHotPixels
-            ' Sigma controls are enabled only for the Mean operator. This recomputes the disable
-            ' above from the restored operator, so it must come after the SelectedIndex
+            ' Sigma controls are enabled only for the Sigma Mean operator. This recomputes the
+            ' disable above from the restored operator, so it must come after the SelectedIndex
             ' assignments.
-            AdvancedFolder_SigmaLabel1_Lbl.Enabled = (AdvancedFolder_MathOperator_CB.SelectedIndex = eMathOperator.cMean)
+            AdvancedFolder_SigmaLabel1_Lbl.Enabled = (AdvancedFolder_MathOperator_CB.SelectedIndex = eMathOperator.cSigmaMean)
             AdvancedFolder_SigmaLabel2_Lbl.Enabled = AdvancedFolder_SigmaLabel1_Lbl.Enabled
             AdvancedFolder_SigmaValue_TB.Enabled = AdvancedFolder_SigmaLabel1_Lbl.Enabled
-            Sigma1_Lbl.Enabled = (MathMethod_CB.SelectedIndex = eMathOperator.cMean)
+            Sigma1_Lbl.Enabled = (MathMethod_CB.SelectedIndex = eMathOperator.cSigmaMean)
             Sigma2_Lbl.Enabled = Sigma1_Lbl.Enabled
             SigmaValue_TB.Enabled = Sigma1_Lbl.Enabled
             AdvancedFolder_CombinedFileName_TB.Text = PhotoRT.PM.Calibration.AdvancedFolderCombinedFileName

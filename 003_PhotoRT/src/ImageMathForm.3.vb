@@ -129,7 +129,7 @@ Partial Public Class ImageMathForm
             Dim FITSfile1 As New FITSImage(Image1_TB.Text)
             Dim FITSfile2 As New FITSImage(Image2_TB.Text)
 
-            Dim ImagesOpt As New FitsFile
+            Dim ImagesOpt As New FitsFile(False)
             WaitCursor(True)
             ImagesOpt.LoadFile(Image1_TB.Text, , , True)
             ' The start time and exposure come from the first image only. Expo starts at 0 if

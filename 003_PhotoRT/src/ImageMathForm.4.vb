@@ -89,7 +89,7 @@ Partial Public Class ImageMathForm
                 Path &= "_Normalized.fit"
                 For i As Integer = 0 To SelectedFiles_LB.Items.Count - 1
 
-                    If MathMethod_CB.SelectedItem = "Average" Then '"Average"
+                    If MathMethod_CB.SelectedItem = "Mean" Then '"Mean"
                         MathImages(i).SetImage((MathImages(i) / MathImages(i).Mean), True, True)
                     ElseIf MathMethod_CB.SelectedItem = "Median" Then '"Median"
                         ' With Median selected, each image is divided by its own median, so every
@@ -236,10 +236,10 @@ Partial Public Class ImageMathForm
                 ' temp file that then replaces the original. Any failure here is swallowed and the
                 ' file from FitsImage_WriteImage stays as written.
                 If CStr(MyFITSImage.Header.GetKeyValue("BITPIX")) = -64 Then
-                    CSharpFits.FitsBitpixOptimizer.RepackToMinimalBitpix(Path,
+                    FitsBitpixOptimizer.RepackToMinimalBitpix(Path,
                         TempFile,
                         True,
-                        CSharpFits.FitsBitpixOptimizer.FitsFloatDowncastPolicy.RelativeTolerance,
+                        FitsBitpixOptimizer.FitsFloatDowncastPolicy.RelativeTolerance,
                         1.0E-06, Nothing, Nothing)
 
                     File.Copy(TempFile, Path, True)

@@ -2,7 +2,6 @@ Imports System.Numerics
 Imports FitsImageDecomposer
 Imports FitsImageDecomposer.FitsImageDecomposition
 Imports MyFITS
-Imports Accord
 Imports Accord.MachineLearning
 
 Partial Public Class ImageMathForm

@@ -339,7 +339,7 @@ Public Class Zogy
             ' The forward transform uses the negative exponent and the inverse the positive one.
             ' No scaling happens here; IFFT2D divides afterwards.
             Dim ang As Double = (2.0 * Math.PI / length) * If(inverse, 1.0, -1.0)
-            Dim wLen As New Complex(Cos(ang), Sin(ang))
+            Dim wLen As New Complex(Math.Cos(ang), Math.Sin(ang))
             For i As Integer = 0 To n - 1 Step length
                 Dim w As Complex = Complex.One
                 For kk As Integer = 0 To length \ 2 - 1
