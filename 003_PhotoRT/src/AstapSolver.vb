@@ -232,6 +232,21 @@ Public Class AstapSolver
     End Function
 
     ''' <summary>
+    ''' Moves the star .csv ASTAP wrote beside the image into the memory folder, replacing an older
+    ''' one, where LoadExtractedStars reads it. A missing .csv is left to LoadExtractedStars.
+    ''' </summary>
+    Private Sub MoveCSVfileToWCSfolder(FitsFilePath As String)
+        Try
+            Dim MemoryFolder As String = Base.GetMemoryFolderFromFileName(FitsFilePath)
+            Dim CsvFilePath As String = MemoryFolder + "\" + Base.RemoveFileExtension(Base.ExtractFileNameFromPath(FitsFilePath)) + ".csv"
+            Directory.CreateDirectory(MemoryFolder)
+            If File.Exists(CsvFilePath) Then File.Delete(CsvFilePath)
+            File.Move(Base.ReplaceFileExtension(FitsFilePath, ".csv"), CsvFilePath)
+        Catch ex As Exception
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Path.GetExtension keeps the leading period, e.g. foo.ini gives .ini. Any error stops the
     ''' loop and is swallowed, so files after the failing one stay unmoved.
     ''' </summary>

@@ -79,7 +79,7 @@ Public MustInherit Class AstrometricSolverBase
         End If
         ParentFitsFile = mParentFitsFile
         ExtractedStarsLoaded = False
-        ParentFitsImage = ParentFitsImage
+        ParentFitsImage = mParentFitsFile.MyFitsImage
         ' Init's result is Connect's result. The base Connect returns False, so Init succeeds
         ' only in a class that overrides Connect.
         Return Connect()
@@ -175,9 +175,9 @@ Public MustInherit Class AstrometricSolverBase
             Dim foo1 As Boolean
             ' Photometry modes not listed here leave foo1 False, so the method returns False.
             Select Case ParentFitsFile.PhotometryMode
-                Case ePhotometryMode.NoPhotometry
+                Case ePhotometryMode.SingleFile
                     foo1 = True
-                Case ePhotometryMode.CatalogPhotometry, ePhotometryMode.NonSidArePhotometry
+                Case ePhotometryMode.MultiFile, ePhotometryMode.DiscoverVariables
                     foo1 = ParentFitsFile.BuildListOfMatchedStars(PM)
             End Select
 
@@ -208,7 +208,7 @@ Public MustInherit Class AstrometricSolverBase
             Next
             Dim foo1 As Boolean
             Select Case ParentFitsFile.PhotometryMode
-                Case ePhotometryMode.NoPhotometry
+                Case ePhotometryMode.SingleFile
                     foo1 = ParentFitsFile.BuildListOfMatchedStars(PM)
                 Case Else
                     foo1 = True

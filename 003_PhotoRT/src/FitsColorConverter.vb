@@ -1172,17 +1172,17 @@ Public Class FitsColorConverter
                                                     Dim rowData As Array
                                                     rowData = DirectCast(redChannel_tmp.GetValue(y), Array)
                                                     For x = 0 To width - 1
-                                                        ' GetValue returns Object, and the subtraction
+                                                        ' GetValue returns Object, and the multiplication
                                                         ' relies on late binding to convert it to a number.
-                                                        mTrueColorFitsImageDataR(x, y) = (rowData.GetValue(x) - newBZero) * newBScale
+                                                        mTrueColorFitsImageDataR(x, y) = rowData.GetValue(x) * newBScale + newBZero
                                                     Next
                                                     rowData = DirectCast(greenChannel_tmp.GetValue(y), Array)
                                                     For x = 0 To width - 1
-                                                        mTrueColorFitsImageDataG(x, y) = (rowData.GetValue(x) - newBZero) * newBScale
+                                                        mTrueColorFitsImageDataG(x, y) = rowData.GetValue(x) * newBScale + newBZero
                                                     Next
                                                     rowData = DirectCast(blueChannel_tmp.GetValue(y), Array)
                                                     For x = 0 To width - 1
-                                                        mTrueColorFitsImageDataB(x, y) = (rowData.GetValue(x) - newBZero) * newBScale
+                                                        mTrueColorFitsImageDataB(x, y) = rowData.GetValue(x) * newBScale + newBZero
                                                     Next
                                                 End Sub)
                     Else

@@ -946,6 +946,23 @@ Validate3naxes:
   End Sub
 
   ''' <summary>
+  ''' Makes the solver chosen in the settings (indices as in SolverNameFromSolverIndex) and
+  ''' initializes it for this file. Init returns False when the solver cannot connect.
+  ''' </summary>
+  Private Function SelectAndInitSolverToUse() As Boolean
+    Select Case PM.MainLevel.SelectedSolverIndex
+      Case 0 : Solver = New AstapSolver(PM)
+      Case 1 : Solver = New PinPoint32bitSolver(PM)
+      Case 2 : Solver = New PinPoint64bitSolver(PM)
+      Case 3 : Solver = New WCSAutoSolver(PM)
+      Case 4 : Solver = New PlateSolve3Solver(PM)
+      Case 5 : Solver = New AstrometryNetSolver_ansvr(PM)
+      Case Else : Return False
+    End Select
+    Return Solver.Init(Me)
+  End Function
+
+  ''' <summary>
   ''' Obtains a WCS solution and an extracted-star list. It tries, in order, stored .wcs/.exs2
   ''' results, then the header WCS when solving is skipped, then the solver itself. On failure it
   ''' returns False with SolveError set.

@@ -59,6 +59,36 @@ Public Class FitsFile3naxes
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' Writes the three colour planes of the input file as one greyscale image under the output
+    ''' path, with the input's header cards but NAXIS3. Returns False when any step fails.
+    ''' </summary>
+    Public Function ConvertFile() As Boolean
+        SyncLock _kernelLock
+            Try
+                Dim mFits As New nom.tam.fits.Fits(inputFitsPath)
+                Dim mImageHDU As nom.tam.fits.ImageHDU = CType(mFits.GetHDU(0), nom.tam.fits.ImageHDU)
+                Dim mHeader As nom.tam.fits.Header = mImageHDU.Header
+                Dim GrayArray As Double(,) = ConvertToGrayscale(CType(mImageHDU.Kernel, Array), mHeader.GetDoubleValue("BSCALE", 1.0), mHeader.GetDoubleValue("BZERO", 0.0))
+                mFits.Close()
+                If IsNothing(GrayArray) Then Return False
+                Dim mNewFitsImage As New FITSImage(outputFitsPath, GrayArray, False, True)
+                For Each entry As DictionaryEntry In mHeader
+                    Dim headerCard As nom.tam.fits.HeaderCard = CType(entry.Value, nom.tam.fits.HeaderCard)
+                    If headerCard.Key.ToUpper() = "NAXIS" Then
+                        mNewFitsImage.Header.SetKey("NAXIS", "2", "", True, -1)
+                    ElseIf headerCard.Key.ToUpper() <> "NAXIS3" Then
+                        mNewFitsImage.Header.SetKey(headerCard.Key, If(headerCard.Value, ""), Left(If(headerCard.Comment, ""), 48), True, -1)
+                    End If
+                Next
+                FitsImage_WriteImage(PhotoRT.PM, mNewFitsImage, 0, Nothing)
+                Return True
+            Catch ex As Exception
+                Return False
+            End Try
+        End SyncLock
+    End Function
 #End Region
 
 #Region "Not complete"

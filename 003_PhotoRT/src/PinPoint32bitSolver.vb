@@ -211,7 +211,7 @@ Public Class PinPoint32bitSolver
                 StartInfo.Arguments &= """" & PM.MainLevel.UCAC4ReferencePath & """" & " " & ImageScaleArcSec().ToString() & " "
                 StartInfo.Arguments &= MaxSolveTime.ToString() & " " & MaxNbrStars.ToString() & " " & SNR.ToString() & " " & CatalogMaxMag.ToString() & " "
                 Dim Photometry As Boolean = False
-                If Not (ParentFitsFile.PhotometryMode = FitsFile.PhotometryModeEnum.NoPhotometry) Then Photometry = True
+                If Not (ParentFitsFile.PhotometryMode = FitsFile.ePhotometryMode.SingleFile) Then Photometry = True
                 StartInfo.Arguments &= Photometry.ToString()
                 StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 SolvingCompleted = False
@@ -327,7 +327,7 @@ Public Class PinPoint32bitSolver
                 StartInfo.Arguments &= """" & PM.MainLevel.UCAC4ReferencePath & """" & " " & ImageScaleArcSec().ToString() & " "
                 StartInfo.Arguments &= MaxSolveTime.ToString() & " " & MaxNbrStars.ToString() & " " & SNR.ToString() & " " & CatalogMaxMag.ToString() & " "
                 Dim Photometry As Boolean = False
-                If Not (ParentFitsFile.PhotometryMode = FitsFile.PhotometryModeEnum.NoPhotometry) Then Photometry = True
+                If Not (ParentFitsFile.PhotometryMode = FitsFile.ePhotometryMode.SingleFile) Then Photometry = True
                 StartInfo.Arguments &= Photometry.ToString()
                 StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 SolvingCompleted = False

@@ -263,7 +263,7 @@ Public Class UCAC4DownloadFormNew
 
         Try
 
-            For Each dir In DirectoriesToList
+            For Each dir As String In DirectoriesToList
 
                 ' The trims stop a doubled slash from appearing, e.g. server + "/" + "UCAC4/u4b/".
                 Dim uri = String.Concat(ftpServer.TrimEnd("/"c), "/", dir.TrimStart("/"c))

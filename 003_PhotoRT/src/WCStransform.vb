@@ -167,8 +167,9 @@ Public Class WCStransform
             ' reach zero 90 degrees away, so only positions within that distance project sensibly.
             Dim xsi = Math.Cos(Y) * Math.Sin(X - Xo) / (Math.Cos(Yo) * Math.Cos(Y) * Math.Cos(X - Xo) + Math.Sin(Yo) * Math.Sin(Y))
             Dim eta = (Math.Cos(Yo) * Math.Sin(Y) - Math.Cos(Y) * Math.Sin(Yo) * Math.Cos(X - Xo)) / (Math.Sin(Yo) * Math.Sin(Y) + Math.Cos(Yo) * Math.Cos(Y) * Math.Cos(X - Xo))
-            X_Pix = CDMatrixInv(0, 0) * xsi + CDMatrixInv(1, 0) * eta + WCSheader.CRPIX1
-            Y_Pix = CDMatrixInv(0, 1) * xsi + CDMatrixInv(1, 1) * eta + WCSheader.CRPIX2
+            ' xsi and eta are radians and the CD matrix works in degrees.
+            X_Pix = (CDMatrixInv(0, 0) * xsi + CDMatrixInv(1, 0) * eta) * 180 / Math.PI + WCSheader.CRPIX1
+            Y_Pix = (CDMatrixInv(0, 1) * xsi + CDMatrixInv(1, 1) * eta) * 180 / Math.PI + WCSheader.CRPIX2
 
         End If
 

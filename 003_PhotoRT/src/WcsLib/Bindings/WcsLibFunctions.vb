@@ -62,7 +62,7 @@ Public Class WcsLibFunctions
     '     int stat[]             // O: Status return value status for each coordinate. 
     <DllImport(wcsLibDll, EntryPoint:="wcsp2s", CallingConvention:=CallingConvention.Cdecl)>
     Public Shared Function wcsp2s(
-            wcs As WcsLibStructures.wcsprm,
+            ByRef wcs As WcsLibStructures.wcsprm,
             ncoord As Integer,
             nelem As Integer,
             pixcrd() As Double,  'array of [x=sample and y=line]
