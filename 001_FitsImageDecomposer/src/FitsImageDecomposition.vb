@@ -73,8 +73,8 @@ Public Module FitsImageDecomposition
             Dim regionCount As Integer = 0
             ' The inclusive bounds add one more tile for the remainder, and the Math.Min below
             ' trims it to the image edge.
-            For rIndex As Integer = 0 To totalRows \ _BgMetrics.RegionSize
-                For cIndex As Integer = 0 To totalCols \ _BgMetrics.RegionSize
+            For rIndex As Integer = 0 To (totalRows - 1) \ _BgMetrics.RegionSize
+                For cIndex As Integer = 0 To (totalCols - 1) \ _BgMetrics.RegionSize
 
                     Dim rowStart = rIndex * _BgMetrics.RegionSize
                     Dim rowEndIndex = Math.Min(rowStart + _BgMetrics.RegionSize - 1, totalRows - 1)
@@ -879,6 +879,30 @@ Public Module FitsImageDecomposition
             Dim maxCol As Integer = pixels.Max(Function(p) p.Col)
 
             Return New BoundingBox(minRow, minCol, maxRow, maxCol)
+        End Function
+
+        ''' <summary>
+        ''' Widens the detection box by a background margin, subtracts the annulus median and marks
+        ''' as aperture the pixels reached from the peak, downhill, above the annulus threshold.
+        ''' </summary>
+        Public Function PreprocessObjectFluxSamples(centroid As ObjectCentroid) As FluxCutouts
+            Dim _cutout = GetObjectOriginalFluxCutout(centroid)
+            Dim bbox = centroid.DetectionBox
+            _cutout.BackgroundPixelsAroundApertureBox = 2
+            Dim m = _cutout.BackgroundPixelsAroundApertureBox
+            Dim exBox = New WithinBoundary(RowsCount, ColsCount).CustomArea(bbox.Top - m, bbox.Left - m, bbox.Bottom + m, bbox.Right + m)
+            _cutout.BoundingBoxExpandedBackground = exBox
+            Dim bg As Double = centroid.Annulus.MedianFlux
+            Dim subtracted(exBox.Bottom - exBox.Top, exBox.Right - exBox.Left) As Double
+            For row = exBox.Top To exBox.Bottom
+                For col = exBox.Left To exBox.Right
+                    subtracted(row - exBox.Top, col - exBox.Left) = _fluxMatrix(row, col) - bg
+                Next
+            Next
+            _cutout.BgSubtractedFlux = subtracted
+            _cutout.SignificanceMask = CalculateSignificanceMaskExcludeUpwardSlopes(subtracted, centroid.PeakFlux.Row - exBox.Top,
+                                                                                    centroid.PeakFlux.Col - exBox.Left, centroid.Annulus.Threshold() - bg)
+            Return _cutout
         End Function
 
         Private Function GetObjectOriginalFluxCutout(centroid As ObjectCentroid) As FluxCutouts

@@ -535,13 +535,13 @@ Public Module ObjectDetectionStructures
         ''' <returns>Zero based identifier for the containing grid cell.</returns>
         Private Function GetSquareRegionNumber(x As Integer, y As Integer) As Integer
 
-            ' Clamp x inside the image horizontal span
+            ' Clamp x inside the image vertical span
             If x < 0 Then x = 0
-            If x >= Cols Then x = Cols - 1
+            If x >= Rows Then x = Rows - 1
 
-            ' Clamp y inside the image vertical span
+            ' Clamp y inside the image horizontal span
             If y < 0 Then y = 0
-            If y >= Rows Then y = Rows - 1
+            If y >= Cols Then y = Cols - 1
 
             ' Compute integer division results so that small offsets still land within the right grid cell.
             Dim regionX = x \ RegionSize
