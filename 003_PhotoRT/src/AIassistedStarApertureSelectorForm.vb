@@ -25,7 +25,7 @@ Public Class AIassistedStarApertureSelectorForm
     Private ModerateStarsBin As aBin
     Private BrightStarsBin As aBin
     Private VeryBrightStarsBin As aBin
-    ' Extend the ZentatiaStar class to include maxSNRvalue and maxSNRradius
+    ' Extend the PhoransoStar class to include maxSNRvalue and maxSNRradius
 
     Private Sub Form_Loading(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
@@ -364,7 +364,7 @@ Public Class AIassistedStarApertureSelectorForm
     ''' search.
     ''' </summary>
     Public Class ExtZentatiaStar
-        Inherits FitsFile.ZentatiaStar
+        Inherits FitsFile.PhoransoStar
         Public maxSNRvalue As Double
         Public maxSNRradius As Double
     End Class
@@ -489,7 +489,7 @@ Public Class AIassistedStarApertureSelectorForm
 
 
         Public Sub CalculateMaxSNRs()
-            Dim BrightestNeighBour As FitsFile.ZentatiaStar
+            Dim BrightestNeighBour As FitsFile.PhoransoStar
             Try
                 Dim index As Integer = 0
                 Dim reportsteps As Integer = 10
@@ -545,7 +545,7 @@ Public Class AIassistedStarApertureSelectorForm
         ''' and SNR in aStar. False means the measurement itself failed.
         ''' </summary>
         Private Function CalculateSNR(ByRef aStar As ExtZentatiaStar,
-                                      ExtractedStar As FitsFile.ZentatiaStar,
+                                      ExtractedStar As FitsFile.PhoransoStar,
                                       ParentFitsFile As FitsFile,
                                       startRadius As Double,
                                       endRadius As Double,

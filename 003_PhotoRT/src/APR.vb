@@ -698,12 +698,12 @@ Public Class APR
                         Dim STv As PhotometricStar = mTargetStar.ListOfRefStars.Item(0) 'Ref star V
                         '-------------------------------------------------------------------------------------------{VMAG
                         If CatalogMagForFilter(STv, mPhotometryGlobalResult.Filter, RefStarMagV) = False Or RefStarMagV = 0 Then
-                            WaitCursor()
+                            WaitCursor(False)
                             ErrorMessage = mTargetStar.TargetName & ": Ref star " & mPhotometryGlobalResult.Filter & " band not found. Check FILTER mapping in Photometry settings"
                             Return False
                         End If
                         If InvalidDouble(RefStarMagV) Then
-                            WaitCursor()
+                            WaitCursor(False)
                             ErrorMessage = mTargetStar.TargetName & ": Ref star " & mPhotometryGlobalResult.Filter & " band not found. Check FILTER mapping in Photometry settings"
                             Return False
                         End If
@@ -742,7 +742,7 @@ Public Class APR
                             '-------------------------------------------------------------------------------------------{VMAG
                             CatalogMagForFilter(STv, mPhotometryGlobalResult.Filter, RefStarMagV)
                             If RefStarMagV = 0 Then
-                                WaitCursor()
+                                WaitCursor(False)
                                 ErrorMessage = mTargetStar.TargetName & ": Ref star " & mPhotometryGlobalResult.Filter & " band not found. Check FILTER mapping in Photometry settings"
                                 Return False
                             End If
@@ -778,13 +778,13 @@ Public Class APR
                         Dim CatMag As Double
                         ' A catalog magnitude of exactly 0 is treated as a missing band.
                         If CatalogMagForFilter(STv, mPhotometryGlobalResult.Filter, CatMag) = False Or CatMag = 0 Then
-                            WaitCursor()
+                            WaitCursor(False)
                             ErrorMessage = mTargetStar.TargetName & ": Ref star " & mPhotometryGlobalResult.Filter & " band not found. Check FILTER mapping in Photometry settings"
                             Return False
                         End If
                         Dim ExoInstrumentalMag As Double
                         If ExtinctionInstrMagForFilter(STv, mPhotometryGlobalResult, ExoInstrumentalMag) = False Then
-                            WaitCursor()
+                            WaitCursor(False)
                             Return False
                         End If
                         ' BaseMag is accumulated with +=, so it must be 0 on entry to the Mean and
@@ -811,13 +811,13 @@ Public Class APR
                         '-------------------------------------------------------------------------------------------{VMAG
                         Dim CatMag As Double
                         If CatalogMagForFilter(STv, mPhotometryGlobalResult.Filter, CatMag) = False Or CatMag = 0 Then
-                            WaitCursor()
+                            WaitCursor(False)
                             ErrorMessage = mTargetStar.TargetName & ": Ref star " & mPhotometryGlobalResult.Filter & " band not found. Check FILTER mapping in Photometry settings"
                             Return False
                         End If
                         Dim ExoInstrumentalMag As Double
                         If ExtinctionInstrMagForFilter(STv, mPhotometryGlobalResult, ExoInstrumentalMag) = False Then
-                            WaitCursor()
+                            WaitCursor(False)
                             Return False
                         End If
                         mTargetStar.TargetStar.ApertureResults.Item(0).BaseMag += (CatMag - ExoInstrumentalMag) * Weight
@@ -1034,7 +1034,7 @@ Public Class APR
             Else
                 ErrorMessage = ex.Message
             End If
-            WaitCursor()
+            WaitCursor(False)
             Return False
         End Try
     End Function
@@ -1058,7 +1058,7 @@ Public Class APR
             Dim PhotRes As New PhotometryResult
             PhotRes.InstrMag = InstrumentalMag(mStar.ApertureResults.Item(0).Intensity)
             If Not ExtinctionInstrMagForFilter(mStar, mPhotometryGlobalResult, PhotRes.ExoInstrMag) Then
-                WaitCursor()
+                WaitCursor(False)
                 Return False
             End If
             ' BaseMag is the zero point, so the measured magnitude is the extinction-corrected
@@ -1077,7 +1077,7 @@ Public Class APR
             End If
 
             If Not CatalogMagForFilter(mStar, mPhotometryGlobalResult.Filter, PhotRes.StdMag) Then
-                WaitCursor()
+                WaitCursor(False)
                 Return False
             End If
 
@@ -1091,7 +1091,7 @@ Public Class APR
             Else
                 ErrorMessage = ex.Message
             End If
-            WaitCursor()
+            WaitCursor(False)
             Return False
         End Try
     End Function
@@ -1106,7 +1106,7 @@ Public Class APR
             Dim ReferenceStar As PhotometricStar = mTargetStar.ListOfRefStars.Item(0)
             Dim ReferenceStarMag As Double
             If Not CatalogMagForFilter(ReferenceStar, mPhotometryGlobalResult.Filter, ReferenceStarMag) Then
-                WaitCursor()
+                WaitCursor(False)
                 Return False
             End If
 
@@ -1137,7 +1137,7 @@ Public Class APR
             Else
                 ErrorMessage = ex.Message
             End If
-            WaitCursor()
+            WaitCursor(False)
             Return False
         End Try
     End Function

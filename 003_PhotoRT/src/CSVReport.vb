@@ -13,7 +13,7 @@ Public Class CSVReport
     Dim mGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW
     Dim ReportsBGW As BackgroundWorker
     Dim TransformedMagsReport As Boolean = False
-    Public Overrides Function GenerateReport(ByVal mStarReport As PhotoRT.ReportingEngine.TargetStarReport, ByVal ReportType As String, ByVal Logger As PhotoRT.Logger, ByVal pGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW, ByVal mCreateReportsBGW As BackgroundWorker, ByVal e As DoWorkEventArgs, Optional ByVal NbrReports As Integer = 0) As Boolean
+    Public Overrides Function GenerateReport(ByVal mStarReport As ReportingEngine.TargetStarReport, ByVal ReportType As String, ByVal Logger As Logger, ByVal pGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW, ByVal mCreateReportsBGW As BackgroundWorker, ByVal e As DoWorkEventArgs, Optional ByVal NbrReports As Integer = 0) As Boolean
         Dim ReportWriter As StreamWriter
         Try
             ' Every exit path resets the wait cursor, so any new return path must do the same.
@@ -71,7 +71,7 @@ Public Class CSVReport
         End Try
     End Function
 
-    Public Overrides Function WriteHeader(mStarReport As PhotoRT.ReportingEngine.TargetStarReport, ReportWriter As StreamWriter, Logger As Logger) As Boolean
+    Public Overrides Function WriteHeader(mStarReport As ReportingEngine.TargetStarReport, ReportWriter As StreamWriter, Logger As Logger) As Boolean
         Try
             Dim l As String = "Filename" & CSVDelimiter
             l = l + "Target star" & CSVDelimiter
@@ -185,7 +185,7 @@ Public Class CSVReport
 
     End Function
 
-    Public Overrides Function WriteObsLines(mStarReport As PhotoRT.ReportingEngine.TargetStarReport, ReportWriter As StreamWriter, Logger As Logger, mGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW, mCreateReportsBGW As BackgroundWorker, e As DoWorkEventArgs) As Boolean
+    Public Overrides Function WriteObsLines(mStarReport As ReportingEngine.TargetStarReport, ReportWriter As StreamWriter, Logger As Logger, mGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW, mCreateReportsBGW As BackgroundWorker, e As DoWorkEventArgs) As Boolean
         Try
             Dim l As String = ""
             Dim TimeFormatString As String = BuildTimeFormatString(mGlobalVars.PM)

@@ -597,7 +597,7 @@ Partial Public Class ExcelReport
             Dim LineArray(Nrows - 1, Ncols - 1) As Object
             For iRow As Integer = 0 To Nrows - 1
                 For iCol As Integer = 0 To Ncols - 1
-                    LineArray(iRow, iCol) = DataList.Item(iRow).Item(iCol)
+                    LineArray(iRow, iCol) = DataList.Item(iRow)(iCol)
                 Next
             Next
             ' The target range must have exactly the same shape as LineArray. It starts at

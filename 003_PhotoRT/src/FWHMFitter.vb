@@ -284,7 +284,7 @@ Public Class FWHMfitter
     Private Function CalculateStandardDeviationDouble(ByVal values As List(Of Double)) As Double
         Dim ave As Double = values.Average()
         Dim NewSum As Double = 0
-        For Each val In values
+        For Each val As Double In values
             NewSum += ((val - ave) ^ 2)
         Next
         ' Sample deviation with n - 1; a one-element list gives 0/0, so NaN rather than an

@@ -502,8 +502,8 @@ Public Class OptimalStarApertureSelectorForm
             If OptimumFound Then
                 'Plot optimal radius cross-hairs:
                 OptimalSNRradius = MinMax
-                SNRplot.Plot.Add.VerticalLine(MinMax, color:=ScottPlot.Colors.Purple, lineStyle:=ScottPlot.LinePattern.Solid)
-                SNRplot.Plot.Add.HorizontalLine(MinMaxSNR, color:=ScottPlot.Colors.Purple, lineStyle:=ScottPlot.LinePattern.Solid)
+                SNRplot.Plot.Add.VerticalLine(MinMax, color:=ScottPlot.Colors.Purple, pattern:=ScottPlot.LinePattern.Solid)
+                SNRplot.Plot.Add.HorizontalLine(MinMaxSNR, color:=ScottPlot.Colors.Purple, pattern:=ScottPlot.LinePattern.Solid)
                 SNRstring = $"{MinMax:F1}"
                 Dim Vmax As ScottPlot.AxisLimits = SNRplot.Plot.Axes.GetLimits()
                 SNRplot.Plot.Add.Text(SNRstring, x:=MinMax + 0.1, y:=MinMaxSNR * 0.9)
@@ -653,7 +653,7 @@ Public Class OptimalStarApertureSelectorForm
             Dim noneffective As ScottPlot.Plottables.Rectangle = CoGplot.Plot.Add.Rectangle(NoneffectiveZoneX, maxRadius, 0, 1.1)
             noneffective.FillStyle.Color = ScottPlot.Colors.Yellow.WithAlpha(0.2)
             noneffective.LineStyle.Width = 0
-            CoGplot.Plot.Add.VerticalLine(OptimalSNRradius, color:=ScottPlot.Colors.Purple, lineStyle:=ScottPlot.LinePattern.Solid)
+            CoGplot.Plot.Add.VerticalLine(OptimalSNRradius, color:=ScottPlot.Colors.Purple, pattern:=ScottPlot.LinePattern.Solid)
             Dim SNRstring As String = $"{OptimalSNRradius:F1}"
             CoGplot.Plot.Add.Text(SNRstring, x:=OptimalSNRradius + 0.1, y:=1)
             CoGplot.Plot.Legend.ManualItems.Clear()
@@ -796,11 +796,11 @@ Public Class OptimalStarApertureSelectorForm
                 ' crossing, labelled FWHM.
                 Dim FWHM As Double = currentX - (currentX - prevX) * alpha
 
-                StarProfileplot.Plot.Add.HorizontalLine(halfMaxY, color:=ScottPlot.Colors.Orange, lineStyle:=ScottPlot.LinePattern.Solid)
-                StarProfileplot.Plot.Add.VerticalLine(FWHM, color:=ScottPlot.Colors.Orange, lineStyle:=ScottPlot.LinePattern.Solid)
+                StarProfileplot.Plot.Add.HorizontalLine(halfMaxY, color:=ScottPlot.Colors.Orange, pattern:=ScottPlot.LinePattern.Solid)
+                StarProfileplot.Plot.Add.VerticalLine(FWHM, color:=ScottPlot.Colors.Orange, pattern:=ScottPlot.LinePattern.Solid)
                 Dim FWHMstring As String = $"{FWHM:F1}"
                 StarProfileplot.Plot.Add.Text(FWHMstring, x:=FWHM + 0.1, y:=Accord.Math.Matrix.Max(yValues) * 0.1)
-                StarProfileplot.Plot.Add.VerticalLine(OptimalSNRradius, color:=ScottPlot.Colors.Purple, lineStyle:=ScottPlot.LinePattern.Solid)
+                StarProfileplot.Plot.Add.VerticalLine(OptimalSNRradius, color:=ScottPlot.Colors.Purple, pattern:=ScottPlot.LinePattern.Solid)
                 Dim SNRstring As String = $"{OptimalSNRradius:F1}"
                 StarProfileplot.Plot.Add.Text(SNRstring, x:=OptimalSNRradius + 0.1, y:=Accord.Math.Matrix.Max(yValues))
                 StarProfileplot.Plot.Legend.ManualItems.Clear()

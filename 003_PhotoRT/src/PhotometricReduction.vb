@@ -148,7 +148,7 @@ Public Class PhotometricReduction
 
             ' Each stage needs the previous one: solving needs the loaded image, extraction
             ' follows a successful solve, and the RA/Dec of extracted stars needs the solution.
-            Dim success = mFitsFile.Solve
+            Dim success = mFitsFile.Solve(Nothing)
             If UserAborted Then Return False
             If success Then
                 If mFitsFile.SolvingSkipped Then

@@ -155,6 +155,8 @@ Partial Public Class PhotometryForm
                     If IsNothing(mCreateReportsBGW) Then mCreateReportsBGW = New BackgroundWorker
                     mCreateReportsBGW.WorkerReportsProgress = True
                     mCreateReportsBGW.WorkerSupportsCancellation = True
+                    ' The trial flag is read here, on the window's thread.
+                    e.UserState.TrialMode = PhotoRT.TM
                     mCreateReportsBGW.RunWorkerAsync(e.UserState)
 
 
@@ -422,6 +424,173 @@ Partial Public Class PhotometryForm
         Catch ex As Exception
         End Try
     End Function
+
+    ''' <summary>
+    ''' Calibrates (when set) and runs photometry on every science image under ScienceFolder, one
+    ''' subfolder at a time, then watches the folder for new images in live mode. Runs on the
+    ''' photometry worker, or directly from the command line, where no worker exists and the
+    ''' reports are written at the end.
+    ''' </summary>
+    Public Function CalibrateSolvePhotometryImages(ScienceFolder As String, pGlobalVars As VariablesToBePassedToPhotometryBGW, ByRef AbortedByUser As Boolean, Verbose As Boolean, ErrorsOnly As Boolean) As Boolean
+        Try
+            mGlobalVars = pGlobalVars
+            mListOfSuccessfullyProcessedImages = New List(Of ImageDescriptor)
+            mListOfFailedImages = New List(Of ImageDescriptor)
+            FSWatcherFileList = New List(Of String)
+            FSWatcherProcessedFilesList = New List(Of String)
+            If IsNothing(mLCBroker) Then mLCBroker = New LightCurveBroker
+            ReportGenerator.Init(Logger)
+            PhotometricReducer = New PhotometricReduction(Logger)
+            PhotometricReducer.PhotometryBGW = mPhotometryBGW
+            PhotometricReducer.ReportGenerator = ReportGenerator
+            PhotometricReducer.BatchMode = mGlobalVars.BatchMode
+            PhotometryBgwReportProgress(PhotometryRecipient.EnableAbortBtn, "")
+
+            If mGlobalVars.CalibrateScienceImagesCB Then
+                CreateSubFolders(ScienceFolder, mGlobalVars)
+                PhotometryBgwReportProgress(PhotometryRecipient.Status_TB, "Calibrating science images...")
+                CalibrateScienceImages(ScienceFolder, Verbose)
+            End If
+
+            Dim SubFolders As List(Of String) = GetSubFoldersWithScienceImages(ScienceFolder, mGlobalVars)
+            Dim NbrOK, NbrFailed As Integer
+            Dim NbrToDo As Integer = CountFilesWithExtensions(SubFolders, {".fit", ".fits", ".fts"})
+            For Each SubFolder In SubFolders
+                CalibSubFolderName = If(mGlobalVars.CalibrateScienceImagesCB, SubFolder & "\" & mGlobalVars.CalibratedImagesSubfolderTB, SubFolder)
+                LastProcessedSubFolder = SubFolder
+                ReportGenerator.Init(Logger)
+                PhotometryBgwReportProgress(PhotometryRecipient.Status_TB, "Photometry of folder " & SubFolder)
+                For Each ScienceFile In CalibrationBase.GetFitsFilesInFolder(SubFolder)
+                    If UserAbortedPhotometry() Then AbortedByUser = True : Return False
+                    Dim FileName As String = If(mGlobalVars.CalibrateScienceImagesCB, ScienceImageNameToCalibratedImageName(ScienceFile, mGlobalVars.CalibratedImagesSubfolderTB), ScienceFile)
+                    PhotometryOnImage(FileName, NbrOK, NbrFailed, NbrToDo, Verbose, ErrorsOnly)
+                Next
+                ReportGenerator.WriteReportingMemoryToFile(CalibSubFolderName, mGlobalVars.PM, Not mGlobalVars.CalibrateScienceImagesCB)
+            Next
+
+            If mGlobalVars.LiveModeCB Then
+                PhotometryBgwReportProgress(PhotometryRecipient.Status_TB, "Waiting for new images in " & ScienceFolder)
+                mFSWatcher.Path = ScienceFolder
+                mFSWatcher.IncludeSubdirectories = True
+                AddHandler mFSWatcher.Created, AddressOf OnFSWatcherFileCreated
+                mFSWatcher.EnableRaisingEvents = True
+                Dim LastImageTime As DateTime = Now
+                Do Until If(mGlobalVars.PM.MainLevel.LiveModeStopTimeChecked, Now > mGlobalVars.PM.MainLevel.LiveModeStopDateTime, (Now - LastImageTime).TotalMinutes > mGlobalVars.LiveModeWaitDurationUD)
+                    If UserAbortedPhotometry() Then AbortedByUser = True : Exit Do
+                    If FSWatcherFileList.Count = 0 Then
+                        Wait(2, True)
+                        Continue Do
+                    End If
+                    ' The image may still be being written when the watcher reports it.
+                    Wait(2, True)
+                    Dim ScienceFile As String = FSWatcherFileList(0)
+                    FSWatcherFileList.RemoveAt(0)
+                    FSWatcherProcessedFilesList.Add(ScienceFile)
+                    LastImageTime = Now
+                    Dim SubFolder As String = ExtractPathFromFileName(ScienceFile)
+                    If mGlobalVars.CalibrateScienceImagesCB Then
+                        CreateSubFolders(SubFolder, mGlobalVars)
+                        CalibrateScienceImages(SubFolder, Verbose)
+                        ScienceFile = ScienceImageNameToCalibratedImageName(ScienceFile, mGlobalVars.CalibratedImagesSubfolderTB)
+                    End If
+                    If CalibSubFolderName <> ExtractPathFromFileName(ScienceFile) Then
+                        If IsSomething(CalibSubFolderName) Then ReportGenerator.WriteReportingMemoryToFile(CalibSubFolderName, mGlobalVars.PM, Not mGlobalVars.CalibrateScienceImagesCB)
+                        CalibSubFolderName = ExtractPathFromFileName(ScienceFile)
+                        LastProcessedSubFolder = SubFolder
+                        ReportGenerator.Init(Logger)
+                    End If
+                    PhotometryOnImage(ScienceFile, NbrOK, NbrFailed, NbrToDo, Verbose, ErrorsOnly)
+                Loop
+                mFSWatcher.EnableRaisingEvents = False
+                RemoveHandler mFSWatcher.Created, AddressOf OnFSWatcherFileCreated
+                ReportGenerator.WriteReportingMemoryToFile(CalibSubFolderName, mGlobalVars.PM, Not mGlobalVars.CalibrateScienceImagesCB)
+                If AbortedByUser Then Return False
+            End If
+
+            PhotometryBgwReportProgress(PhotometryRecipient.Status_TB, "Photometry finished")
+            Logger.Log(Logger.LogType.ProgressM, "Photometry finished: " & NbrOK & " images succeeded, " & NbrFailed & " failed", Nothing)
+            If Verbose Then PrintMessageToStdOut("Photometry finished: " & NbrOK & " images succeeded, " & NbrFailed & " failed")
+
+            ' The live run and the command line end with the reports; a static run leaves them to
+            ' the Create Reports button.
+            If mGlobalVars.LiveModeCB OrElse mGlobalVars.BatchMode Then
+                Dim mReportsVars As New VariablesToBePassedToCreateReportsBGW
+                mReportsVars.FoldersTB = LastProcessedSubFolder
+                mReportsVars.ReportsSubfolderTB = mGlobalVars.ReportsSubfolderTB
+                mReportsVars.PM = mGlobalVars.PM
+                mReportsVars.BatchMode = mGlobalVars.BatchMode
+                mReportsVars.CleanMemory = mGlobalVars.CleanMemoryCB
+                If mGlobalVars.BatchMode Then
+                    mReportsVars.TrialMode = PhotoRT.TM
+                    mCreateReportsBGW = New BackgroundWorker
+                    CreateReports(mCreateReportsBGW, New DoWorkEventArgs(mReportsVars))
+                Else
+                    PhotometryBgwReportProgress(PhotometryRecipient.GenerateReports, mReportsVars)
+                End If
+            End If
+            Return True
+        Catch ex As Exception
+            Logger.Log(Logger.LogType.ErrorM, "Unexpected error in CalibrateSolvePhotometryImages: " & ex.Message, Nothing)
+            If Verbose Then PrintMessageToStdOut("ERROR: " & ex.Message)
+            Return False
+        End Try
+    End Function
+
+    Private Function UserAbortedPhotometry() As Boolean
+        Return Aborted OrElse PhotometricReducer.UserAborted OrElse (IsSomething(mPhotometryBGW) AndAlso mPhotometryBGW.CancellationPending)
+    End Function
+
+    ''' <summary>
+    ''' Calibrates the not yet calibrated science images under Folder with the photometry run's
+    ''' calibration group; the photometry solves the calibrated images itself.
+    ''' </summary>
+    Private Sub CalibrateScienceImages(Folder As String, Verbose As Boolean)
+        Dim CalibrateVariables As New CalibrateFilesForm.VariablesToBePassedToBGW
+        CalibrateVariables.RawImagesFolderTBText = Folder
+        CalibrateVariables.CalibratedFilesFolderName = mGlobalVars.CalibratedImagesSubfolderTB
+        CalibrateVariables.MasterFilesFolderName = mGlobalVars.MasterFilesSubfolderTB
+        CalibrateVariables.CalibrationGroupName = mGlobalVars.CalibGroupNameTB
+        CalibrateVariables.CalibrationGroupFolder = mGlobalVars.DocumentsFolder & "\CalibrationGroups"
+        CalibrateVariables.PM = mGlobalVars.PM
+        CalibrateVariables.CalibrationMethod = mGlobalVars.CalibrationMethod
+        CalibrateVariables.CustomCalibrationMethod = mGlobalVars.CustomCalibrationMethod
+        CalibrateVariables.TempDocumentsFolder = mGlobalVars.TempDocumentsFolder
+        CalibrateVariables.BatchMode = mGlobalVars.BatchMode
+        CalibrateVariables.PhotometryMode = mGlobalVars.PhotometryMode
+        ImageCalibrator = New ImageCalibration(Folder, Logger)
+        ImageCalibrator.CalibratedFilesFolderName = CalibrateVariables.CalibratedFilesFolderName
+        ImageCalibrator.MasterFilesFolderName = CalibrateVariables.MasterFilesFolderName
+        ImageCalibrator.ParentCalibrateFilesForm = CalibrateVariables.ParentCalibrateFilesForm
+        ImageCalibrator.CalibrateImages(Nothing, Nothing, False, CalibrateVariables, Verbose)
+    End Sub
+
+    ''' <summary>
+    ''' Runs photometry on one image unless the reporting memory already settles it, and reports
+    ''' the outcome and the running counts.
+    ''' </summary>
+    Private Sub PhotometryOnImage(FileName As String, ByRef NbrOK As Integer, ByRef NbrFailed As Integer, ByRef NbrToDo As Integer, Verbose As Boolean, ErrorsOnly As Boolean)
+        Dim ShortFileName As String = ExtractFileNameFromPath(FileName)
+        Dim PhotometrySucceeded As Boolean
+        Dim MyMessage As String
+        ' Report lines keep the full path of the image, so the memory is searched with it.
+        If SolvedFileHasPhotometry(FileName, FileName, CalibSubFolderName, mGlobalVars, PhotometrySucceeded) Then
+            MyMessage = ShortFileName & ": photometry " & If(PhotometrySucceeded, "succeeded", "failed") & " (from memory)"
+        Else
+            TimeKeeper.Photometry_Start()
+            If mGlobalVars.ShowFitsWindowCB Then PhotometryBgwReportProgress(PhotometryRecipient.FitsWindow, New FitsWindowProgressData With {.MyString = FileName, .myPM = mGlobalVars.PM})
+            PhotometrySucceeded = PhotometricReducer.FindTargetStarsAndPerformPhotometry(FileName, mGlobalVars, mGlobalVars.BatchMode)
+            TimeKeeper.Photometry_Stop()
+            If Not PhotometrySucceeded Then ReportGeneratorMarkFailedImage(FileName)
+            If PhotometrySucceeded AndAlso mGlobalVars.ShowFitsWindowCB Then PhotometryBgwReportProgress(PhotometryRecipient.FitsWindow, New FitsWindowProgressData With {.MyString = "", .myPM = mGlobalVars.PM, .MyPhotometricReducer = PhotometricReducer})
+            MyMessage = ShortFileName & ": photometry " & If(PhotometrySucceeded, "succeeded", "failed")
+        End If
+        If PhotometrySucceeded Then NbrOK += 1 Else NbrFailed += 1
+        If NbrToDo > 0 Then NbrToDo -= 1
+        Logger.Log(If(PhotometrySucceeded, Logger.LogType.ProgressM, Logger.LogType.ErrorM), MyMessage, Nothing)
+        If Verbose AndAlso Not (ErrorsOnly AndAlso PhotometrySucceeded) Then PrintMessageToStdOut(MyMessage)
+        PhotometryBgwReportProgress(PhotometryRecipient.Status_TB, MyMessage)
+        PhotometryBgwReportProgress(PhotometryRecipient.Progress_GB, New NbrImagesProcessed(NbrOK, NbrFailed, NbrToDo))
+    End Sub
 
 	Private Sub CreateSubFolders(FolderName As String, mGlobalVars As VariablesToBePassedToPhotometryBGW)
 		Dim ListOfSubFolders As New List(Of String)

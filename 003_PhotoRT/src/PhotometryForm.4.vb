@@ -360,12 +360,12 @@ Partial Public Class PhotometryForm
         Try
             If Me.Aborted Then Exit Sub
             Select Case e.ProgressPercentage
-                Case CreateReportsRecipient.PhotoRT
+                Case CreateReportsRecipient.Status_TB
                     ' UserState is late-bound here and must be a String.
                     PhotoRT.WriteStatus(Me, e.UserState, False, 1)
                     ' This status text resets the pending-images counter.
                     If e.UserState.contains("all reports created") Then Me.ImagesToBeProcessed_TB.Text = "0"
-                Case CreateReportsRecipient.MsgBox
+                Case CreateReportsRecipient.Message_MSB
                     If PhotoRT.BatchMode Then
                     Else
                         ' Message boxes are suppressed in batch mode so the run never waits on
@@ -393,6 +393,7 @@ Partial Public Class PhotometryForm
         mVarsToBePassedToBGW.ReportsSubfolderTB = Me.ReportsFolder_TB.Text
         mVarsToBePassedToBGW.BatchMode = PhotoRT.BatchMode
         mVarsToBePassedToBGW.TrialMode = PhotoRT.TM
+        mVarsToBePassedToBGW.CleanMemory = CleanMemory_CB.Checked
 
     End Sub
 

@@ -70,7 +70,7 @@ Partial Public Class PhotometryForm
     Public PhotometrySelectorFormVisible As Boolean
     Public ObsWinFormPreviousTop As Integer
     Public ObsWinFormPreviousLeft As Integer
-    Private TimeKeeper As TimeKeeper
+    Private TimeKeeper As New TimeKeeper
 
     Public LastProcessedSubFolder As String
 
@@ -82,7 +82,7 @@ Partial Public Class PhotometryForm
     Private mDiscoverVariables As DetectVariables
 
     'Photometry background worker
-    Private WithEvents mPhotometryBGW As ComponentModel.BackgroundWorker
+    Friend WithEvents mPhotometryBGW As ComponentModel.BackgroundWorker
     'Photometry background worker related things
     Private mFitsFilePath As String
     Private mGlobalVars As VariablesToBePassedToPhotometryBGW

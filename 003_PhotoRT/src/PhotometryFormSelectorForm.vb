@@ -164,7 +164,7 @@ Public Class PhotometryFormSelectorForm
             If IsSomething(ParentPhotometryForm.mPhotometryBGW) AndAlso
                ParentPhotometryForm.mPhotometryBGW.IsBusy AndAlso
                ListBox1.SelectedItems.Count >= 10 Then
-                Dim result = MsgBox("We recommend to limit the amount of light curves to max 10 when Photometry calculations are ongoing. Do you still want to proceed?", MsgBoxStyle.YesNo, "Zentatia " & ConvertZentatiaProductVersionToAutoUpdaterVersion())
+                Dim result = MsgBox("We recommend to limit the amount of light curves to max 10 when Photometry calculations are ongoing. Do you still want to proceed?", MsgBoxStyle.YesNo, "Zentatia " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
                 If (result = vbNo) Then
                     Return
                 End If

@@ -1384,7 +1384,7 @@ Public Class TransformationCoefficients
                 Dim tempSublist As New List(Of ColorImage)
                 Dim allFiltersMeetCondition As Boolean = True
 
-                For Each filter In filterCounts
+                For Each filter As KeyValuePair(Of Char, Integer) In filterCounts
 
                     Dim currentFilter As Char = filter.Key
                     Dim currentRepeatCount As Integer = filter.Value
