@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports APR
+Imports PhotoRT.APR
 
 ''' <summary>
 ''' Lists the ID cards matching the parent form's solved image. Active and inactive cards are shown

@@ -542,7 +542,7 @@ Partial Public Class IDCardForm
 	Private Sub ShowCatalogStarToolTip(CatStar As FitsFile.PhoransoStar, x As Integer, y As Integer)
 		Try
 			If ApertureToolFormVisible Then Exit Sub			'	ApertureTool is active. Must not be intrusive
-			If My.Forms.PhotoRT.PM.MainLevel.SelectedCallOutType = eCallOutTypes.ManualSelection Then Exit Sub	'	Do not disturb manual selection process
+			If My.Forms.PhotoRT.PM.MainLevel.SelectedCallOutType = IDCardSettingsForm.CallOutType.None Then Exit Sub	'	Callouts are turned off
 			Dim AAVSOCompStar As FitsFile.PhoransoStar
 			' When a catalog star matches a shown AAVSO comp star, the AAVSO tooltip is shown
 			' instead.

@@ -19,7 +19,7 @@ Partial Public Class IDCardForm
 #Region "Tooltips and balloons"
 
     ''' <summary>
-    ''' Builds the catalog-star card. It shows fewer rows in MAG_ONLY mode, and rows that depend on
+    ''' Builds the catalog-star card. It shows fewer rows in Small callout mode, and rows that depend on
     ''' the catalog for UCAC4 or APASS DR10. Any exception is swallowed, and then no tooltip is
     ''' shown.
     ''' </summary>
@@ -88,8 +88,8 @@ Partial Public Class IDCardForm
                 Case "UCAC4"
                     NAME1 = "UCAC4 " + CatStar.PCS.Id
                     NAME1 = UCAC4NameConverter(NAME1)
-                    ' The 2MASS id is shown only outside MAG_ONLY mode.
-                    If (PhotoRT.PM.MainLevel.SelectedCallOutType <> CalloutType.MAG_ONLY) Then
+                    ' The 2MASS id is shown only outside Small callout mode.
+                    If (PhotoRT.PM.MainLevel.SelectedCallOutType <> IDCardSettingsForm.CallOutType.Small) Then
                         NAME1 += vbCrLf + "2MASS " + CatStar.PCS.TwoMassId.ToString()
                     End If
                 Case "APASS DR10"
@@ -101,7 +101,7 @@ Partial Public Class IDCardForm
             NAME1 = AddLine(NAME1, "B mag", Bmag)
             NAME1 = AddLine(NAME1, "V mag", Vmag)
 
-            If PhotoRT.PM.MainLevel.SelectedCallOutType = CalloutType.MAG_ONLY Then
+            If PhotoRT.PM.MainLevel.SelectedCallOutType = IDCardSettingsForm.CallOutType.Small Then
                 NAME1 = AddLine(NAME1, "B-V", ReplaceNaNWithDashes(AddTrailingZeroesFrac(Math.Round(CatStar.PCS.Bmag - CatStar.PCS.Vmag, Precision), Precision)))
                 StarToolTip.Show(NAME1, x, y, Image_PB)
             Else
@@ -166,7 +166,7 @@ Partial Public Class IDCardForm
     End Sub
 
     ''' <summary>
-    ''' Builds the comparison-star card. MAG_ONLY mode shows B-V, B, V and any valid R and I.
+    ''' Builds the comparison-star card. Small callout mode shows B-V, B, V and any valid R and I.
     ''' Otherwise every band present is shown with its error.
     ''' </summary>
     Private Sub ShowAAVSOCompStarToolTip(ByVal CompStar As FitsFile.PhoransoStar, ByVal x As Integer, ByVal y As Integer)
@@ -184,7 +184,7 @@ Partial Public Class IDCardForm
             NAME1 = AddLine(NAME1, "J2000.0", RA + "  " + DEC)
 
             Dim Mags As Boolean
-            If PhotoRT.PM.MainLevel.SelectedCallOutType = CalloutType.MAG_ONLY Then
+            If PhotoRT.PM.MainLevel.SelectedCallOutType = IDCardSettingsForm.CallOutType.Small Then
                 Mags = True
             End If
 
@@ -408,10 +408,10 @@ Partial Public Class IDCardForm
         Try
 
             ' No variable-star card is shown while the aperture tool is visible or in
-            ' VAR_STARSONLY mode.
+            ' None callout mode.
             If ApertureToolFormVisible = True Then Exit Sub
 
-            If PhotoRT.PM.MainLevel.SelectedCallOutType = CalloutType.VAR_STARSONLY Then Exit Sub
+            If PhotoRT.PM.MainLevel.SelectedCallOutType = IDCardSettingsForm.CallOutType.None Then Exit Sub
 
             ' Variables whose listed maximum magnitude is numerically above the VSXMaxMag limit
             ' get no card.
@@ -448,7 +448,7 @@ Partial Public Class IDCardForm
             End If
 
             ' Only the "&lt;" entity is turned back into "<". Other entities are left as they are.
-            VariableStarLabel = Replace(VariableStarLabel, "&lt;", "<", 1, -1, CompareMethod.Text)
+            VariableStarLabel = Replace(VariableStarLabel, "&lt;", "<", 1, -1, Microsoft.VisualBasic.CompareMethod.Text)
 
             StarToolTip.Show(VariableStarLabel, x, y, Image_PB)
         Catch ex As Exception

@@ -559,8 +559,8 @@ Partial Public Class IDCardForm
     ' Report the progress of a long drag marker
     Public Sub ReportProgress(ProgrVal As String)
         Try        ' Tell the user what is going on
-            ' Progress text is shown only in Normal photometry mode.
-            If FitsFile.PhotometryMode <> FitsImageData.PhoransoMode.Normal Then Exit Sub
+            ' Progress text is shown only in SingleFile photometry mode.
+            If FitsFile.PhotometryMode <> FitsFile.ePhotometryMode.SingleFile Then Exit Sub
             ZoomToolStrip_Progress_TB.Text = ProgrVal
             ' Refresh repaints at once, so the text appears even while the UI thread stays busy.
             Zoom_TS.Refresh()

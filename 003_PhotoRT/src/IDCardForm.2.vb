@@ -21,7 +21,7 @@ Partial Public Class IDCardForm
     Private PngFile As New PngFile
     Public ShowingPngFile As Boolean = False
     Public FitsHeaderFormVisible As Boolean = False
-    Private WCS As New WCStransform(New WCStransform.iWCSheader, debugFlag:=False)
+    Private WCS As New WCStransform(New WCStransform.iWCSheader, PhotoRT.PM.MainLevel.WcslibSupported)
 
     'Variable Star Markers
     Private VarStarColor As Color = Color.Yellow

@@ -359,8 +359,8 @@ Partial Public Class IDCardForm
             ElseIf Me.ShowingPngFile Then
                 'If the target is found in the AAVSO chart, load the min/max mag and the variability type
                 Dim RAd, DEd As Double
-                Dim MinMax, VarType, Period, RA, DEC As String
-                Dim Success As Boolean = GetCoordFromAAVSO(Me.TargetStar_TB.Text, RAd, DEd, MinMax, VarType, Period, RA, DEC, False)
+                Dim MinMax, VarType, Period As String
+                Dim Success As Boolean = GetCoordFromAAVSO(Me.TargetStar_TB.Text, RAd, DEd, MinMax, VarType, Period, "", False)
                 If Success Then
                     IDCard.VariabilityType = VarType
                     IDCard.Period = Period

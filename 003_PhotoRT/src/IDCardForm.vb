@@ -22,10 +22,6 @@ Partial Public Class IDCardForm
     ' ------ Form Header is the area with variable star information.
     Public mFitsHeaderForm As FitsHeaderForm
     ' ------ From here on we define those variables, objects or functions that involve only this FORM.
-    ''' <summary>
-    ''' The colons join three separate declarations on one line, each with its own As clause.
-    ''' </summary>
-    Private VarStarColor As System.Drawing.Color : Private VarStarNoIDColorWhiteBkg As System.Drawing.Color : Private VarStarNoIDColorBlackBkg As System.Drawing.Color
     Private FitsImage_VarStarsGraphics As Graphics
 
     ' ------ AAVSOCompStarSelectorForm is the graphical user interface that manages the Selection (that is the turning on/off the display) of AAVSO Comp Stars as well as other AAVSO related information.
@@ -85,38 +81,6 @@ Partial Public Class IDCardForm
     ''' </summary>
     Public Shared OwnerOfSyncedTransientCursor As IDCardForm
 
-    ''' <summary>
-    ''' With no explicit values, the members number from 0 in declaration order: Initialized = 0,
-    ''' Loading = 1, Error = 2, Loaded = 3, LoadedAndIDCardMatched = 4,
-    ''' LoadedAndIDCardMatchedAtLeastOneFieldChanged = 5, LoadedAndIDCardAreAtOddsOverChangedFields
-    ''' = 6. Inserting or reordering members shifts these numbers for any code that compares or
-    ''' stores them as integers. Error is bracketed because it is a VB keyword.
-    ''' </summary>
-    Public Enum eFormStatus As Integer
-
-        ' ------ During Initialization (that happens before Loading), the form contains a phantom FitsFile.
-        Initialized
-
-        ' ------ During Loading, the Form is Replacing the phantom FitsFile with a loaded object read from disk.
-        Loading
-
-        ' ------ When loading cannot find either the Image.fts or the Ref_IDCard.xml, or both, the Form has no knowledge of anything. Typical Error is selecting a wrong directory.
-        [Error]
-
-        ' ------ Once the FITS/PNG file has been read without issues and its content verified, the Form contains a full fledged FITS file.
-        Loaded
-
-        ' ------ Once the FITS/PNG file has been read and its content verified, as well as loading a IDCard fully matching the corresponding FITS/PNG image, the Form contains a full fledged FITS File and a corresponding IDCard. This is the only state in which the program can be exited cleanly.
-        LoadedAndIDCardMatched
-
-        ' ------ Once the FITS/PNG file has been read and its content verified, as well as loading a IDCard fully matching the corresponding FITS/PNG image, BUT without saving, the Form is allowed to be only minimized. Attempting to close the Form's maximize/minimize button or forcing a Form close is banned.
-        LoadedAndIDCardMatchedAtLeastOneFieldChanged
-
-        ' ------ Once the FITS/PNG and the IDCard have been modified, but fail to reach an agreement upon what Star Identifier fields to change, the Form loses its Loaded status and enters the Closing Ban Status. The form cannot be minimized or even not be modified. 
-        ' Once an agreement between FITS/PNG files has been reached, the Form regains the Loaded status.
-        LoadedAndIDCardAreAtOddsOverChangedFields
-
-    End Enum
 
     ' ------ End of Variable and Object declarations
 

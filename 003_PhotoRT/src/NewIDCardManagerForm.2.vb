@@ -175,7 +175,7 @@ Partial Public Class NewIDCardManagerForm
                                          ' inside the text box's own key handling.
                                          searchTextBox.Owner.BeginInvoke(
                                            DirectCast(Sub()
-                                                          SearchAndPositionGridOnTarget(SearchTerm)
+                                                          SearchFunction(SearchTerm)
                                                       End Sub, MethodInvoker))
                                          ' Suppressing the key stops Enter from reaching the text
                                          ' box as input.
@@ -189,7 +189,7 @@ Partial Public Class NewIDCardManagerForm
                                    Dim SearchTerm As String = searchTextBox.Text.Trim
                                    searchTextBox.Owner.BeginInvoke(
                                               DirectCast(Sub()
-                                                             SearchAndPositionGridOnTarget(SearchTerm)
+                                                             SearchFunction(SearchTerm)
                                                          End Sub, MethodInvoker))
                                End Sub
 

@@ -1,6 +1,6 @@
 Option Compare Text
 
-Imports APR
+Imports PhotoRT.APR
 
 Partial Public Class NewIDCardManagerForm
     Inherits Form

@@ -6,7 +6,6 @@ Imports MyFITS
 Imports System.IO
 Imports System.Security.Cryptography
 Imports FluentFTP
-Imports ScottPlot
 Imports ScottPlot.Colormaps
 Imports SkiaSharp
 Imports SkiaSharp.HarfBuzz

@@ -82,10 +82,8 @@ Partial Public Class NewIDCardManagerForm
             Dim lfovRoll = My.Forms.PhotoRT.PM.IDCard.RaDePosition_FOVroll
             Dim sourceList = TryCast(bs.DataSource, IEnumerable(Of IDCard))
             If sourceList Is Nothing Then Exit Sub
-            ' Declination is passed before right ascension, both for the reference position and
-            ' for the card's AuthDec, AuthRA.
             Dim filteredList = (From card In sourceList
-                                Where IDCard.IsRaDeInFOV(lDE, lRA, lfovWidth, lfovHeight, lfovRoll, card.AuthDec, card.AuthRA)).ToList()
+                                Where IsStarInFOV(card.TargetStar.RAd, card.TargetStar.DEd, lRA, lDE, lfovWidth, lfovHeight, lfovRoll)).ToList()
             UpdateBindings(filteredList)
         Catch ex As Exception
         End Try
@@ -110,7 +108,7 @@ Partial Public Class NewIDCardManagerForm
             ' Smaller magnitudes are brighter. With an input of 10, a card with MaxMagnitude 9.8
             ' is kept and one at exactly 10.0 is dropped.
             Dim filteredList = (From card In sourceList
-                                Where card.MaxMagnitude < lMaxMag).ToList()
+                                Where GetMaxMag(card) < lMaxMag).ToList()
             UpdateBindings(filteredList)
         Catch ex As Exception
         End Try
@@ -131,7 +129,7 @@ Partial Public Class NewIDCardManagerForm
             ' Strict comparison: with an input of 12, MinMagnitude 12.0 is dropped and 12.1 is
             ' kept.
             Dim filteredList = (From card In sourceList
-                                Where card.MinMagnitude > lMinMag).ToList()
+                                Where GetMinMag(card) > lMinMag).ToList()
             UpdateBindings(filteredList)
         Catch ex As Exception
         End Try
@@ -152,7 +150,7 @@ Partial Public Class NewIDCardManagerForm
             ' Strict comparison, so a card whose amplitude equals the entered value is excluded.
             ' The same holds for the larger-than filter.
             Dim filteredList = (From card In sourceList
-                                Where card.Amplitude < lMaxAmp).ToList()
+                                Where GetAmplitude(card) < lMaxAmp).ToList()
             UpdateBindings(filteredList)
         Catch ex As Exception
         End Try
@@ -171,7 +169,7 @@ Partial Public Class NewIDCardManagerForm
                 Exit Sub
             End If
             Dim filteredList = (From card In sourceList
-                                Where card.Amplitude > lMinAmp).ToList()
+                                Where GetAmplitude(card) > lMinAmp).ToList()
             UpdateBindings(filteredList)
         Catch ex As Exception
         End Try
@@ -225,7 +223,7 @@ Partial Public Class NewIDCardManagerForm
                 Exit Sub
             End If
             Dim filteredList = (From card In sourceList
-                                Where card.AuthStarConstellation = lstrConstAbbrev).ToList()
+                                Where GetConstName(card) = lstrConstAbbrev).ToList()
             UpdateBindings(filteredList)
         Catch ex As Exception
         End Try
@@ -286,7 +284,7 @@ Partial Public Class NewIDCardManagerForm
             ' bound cards are sorted.
             Dim sortedList = sourceList.OrderBy(Function(card)
                                                     ' This is the key selector function
-                                                    Return IDCard.DistanceBetween(lDE, lRA, card.AuthDec, card.AuthRA)
+                                                    Return AngularSeparation(lRA, lDE, card.TargetStar.RAd, card.TargetStar.DEd)
                                                 End Function).ToList()
             UpdateBindings(sortedList)
         Catch ex As Exception
