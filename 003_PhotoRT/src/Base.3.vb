@@ -653,7 +653,7 @@ Partial Public Module Base
     ''' HH, Mi and SS are folded into the day as fractions; for example, 18:00:00 adds 0.75.
     ''' </summary>
     Public Function Jd(ByVal YYYY As Short, ByVal MM As Short,
-       ByVal dd As Double, ByVal HH As Short, ByVal Mi As Short, ByVal SS As Double) As Double
+       ByVal dd As Double, Optional ByVal HH As Short = 0, Optional ByVal Mi As Short = 0, Optional ByVal SS As Double = 0) As Double
 
         Dim mYYYY, mMM As Short
         Dim mA, mC, mD As Integer

@@ -4,7 +4,6 @@ Imports System.Globalization
 Imports ASCOM
 Imports System.IO.Compression
 Imports System.Runtime.InteropServices
-Imports Accord
 Imports System.Net.Http
 Imports System.Text
 
@@ -297,7 +296,7 @@ Partial Public Module Base
         Dim pattern As String = " {2,}" ' This pattern matches two or more spaces
         Dim replacement As String = " " ' Replace with a single space
 
-        Dim result As String = Text.RegularExpressions.Regex.Replace(MyStr, pattern, replacement)
+        Dim result As String = System.Text.RegularExpressions.Regex.Replace(MyStr, pattern, replacement)
         Return result
     End Function
 
@@ -636,7 +635,7 @@ Partial Public Module Base
                 ' InStr does a case-insensitive substring match, so "excel" also matches any
                 ' process whose name contains it. An exception from one Kill ends the loop for all
                 ' remaining processes.
-                If InStr(myProc.ProcessName.ToUpper, ProcName.ToUpper, CompareMethod.Text) Then
+                If InStr(myProc.ProcessName.ToUpper, ProcName.ToUpper, Microsoft.VisualBasic.CompareMethod.Text) Then
                     myProc.Kill()
                     If JustOnce Then Exit For   ' In case of multiple instances, only get one of them
                 End If
@@ -651,7 +650,7 @@ Partial Public Module Base
             Dim KillProc As New LowLevelProcessKiller
             Dim myProc As System.Diagnostics.Process
             For Each myProc In System.Diagnostics.Process.GetProcesses
-                If InStr(myProc.ProcessName.ToUpper, ProcName.ToUpper, CompareMethod.Text) Then
+                If InStr(myProc.ProcessName.ToUpper, ProcName.ToUpper, Microsoft.VisualBasic.CompareMethod.Text) Then
                     Dim parentProcessId As Integer = GetParentProcessId(myProc.Id)
                     ' A process whose parent cannot be read (result -1) is treated as owned and is
                     ' killed too.

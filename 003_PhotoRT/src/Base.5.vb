@@ -15,7 +15,6 @@ Imports AstroNET
 
 Partial Public Module Base
 
-    Private Const WM_VSCROLL As Int32 = &H115
 
     Public Function WebSiteIsUp(URL As String, Optional ByVal NbrRetries As Integer = 1) As Boolean
         ' With SkipInternetTests enabled, every site is reported as up without any request.
@@ -151,7 +150,7 @@ Partial Public Module Base
             imgConverted.InvertColors(True)
             ' The caller's reference is replaced by a new Bitmap built before the FastBitmap is
             ' disposed. The bitmap passed in is not disposed here.
-            imgSource = New Bitmap(image:=imgConverted.BaseBitmap())
+            imgSource = New Bitmap(imgConverted.BaseBitmap())
             imgConverted.Dispose()
             Return True
         Catch ex As Exception

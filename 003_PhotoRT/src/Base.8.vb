@@ -6,7 +6,6 @@ Imports NativeMethods
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement
 Imports System.Runtime.CompilerServices
 Imports System.Xml.Serialization
-Imports ScottPlot
 Imports Newtonsoft.Json
 
 Imports System.Runtime.InteropServices
@@ -221,15 +220,6 @@ Partial Public Module Base
 		' and cannot catch errors from the delay.
 		Await WaitAsyncInt(seconds)
 	End Sub
-
-	Public Enum eWindowPlacementMethod
-		''' <summary>
-		''' Numbering starts at 1, so the default value 0 matches no placement.
-		''' </summary>
-		cTopRightPlacement = 1
-		cTopLeftPlacement = 2
-		cCenteredPlacement = 3
-	End Enum
 
 
 #Region "Initialize and validate some user variables"

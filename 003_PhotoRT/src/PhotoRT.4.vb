@@ -28,8 +28,8 @@ Partial Public Class PhotoRT
         CheckIfElevationRequired()
         CheckIfDebugLogFileIsNeeded()
 
-        DebugLogger.DebugLog_Init()
-        DebugLogger.DebugLog_Add(GMN("MainForm_Load"), "in")
+        DebugLog_Init()
+        DebugLog_Add(GMN("MainForm_Load"), "in")
 
         CLI.Init()
 
@@ -123,11 +123,11 @@ Partial Public Class PhotoRT
 
         ' A failure is only logged; startup continues.
         If Not CheckCorrectOperationOfKDTree() Then
-            DebugLogger.DebugLog_Add("issue with KDTree DLL", "")
+            DebugLog_Add("issue with KDTree DLL", "")
         End If
 
         DebugStuff()
-        DebugLogger.DebugLog_Add(GMN("MainForm_Load"), "out")
+        DebugLog_Add(GMN("MainForm_Load"), "out")
 
         ' The command line runs only after the full initialization above, and the application then
         ' exits.
@@ -405,12 +405,10 @@ Partial Public Class PhotoRT
             Try
                 Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-EN")
 
-                With AutoUpdater
-                    ' Version needs a "major.minor[.build[.revision]]" string; a malformed value
-                    ' throws and the update check is skipped without a message.
-                    .InstalledVersion = New Version(ConvertPhoransoProductVersionToAutoUpdaterVersion)
-                    .Start("https://www.astrosoftware.example/Phoranso/PhoransoAutoUpdater.XML")
-                End With
+                ' Version needs a "major.minor[.build[.revision]]" string; a malformed value
+                ' throws and the update check is skipped without a message.
+                AutoUpdater.InstalledVersion = New Version(ConvertPhoransoProductVersionToAutoUpdaterVersion)
+                AutoUpdater.Start("https://www.astrosoftware.example/Phoranso/PhoransoAutoUpdater.XML")
             Catch
             End Try
 

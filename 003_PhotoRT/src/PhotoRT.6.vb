@@ -575,7 +575,7 @@ Partial Public Class PhotoRT
                 PhotometryFormToBeUsedToPlot.mLCBroker = TempLSBroker
                 SelectorForm.Initialize_From_ListOfTargetStars(PhotometryFormToBeUsedToPlot)
                 ' Save latest open path
-                PM.MainLevel.LatestOpenPath = IO.Path.GetDirectoryName(PathName)
+                PM.MainLevel.LatestOpenPath = System.IO.Path.GetDirectoryName(PathName)
                 PM.WriteMemoryToFile(False)
             End If
         Catch e2 As Exception
@@ -868,8 +868,6 @@ Partial Public Class PhotoRT
 
         End Try
     End Sub
-
-    Private WithEvents mForm As Form
 
     Private Sub ShowLicenseInformationMenuItem_Click(sender As Object, e As EventArgs) Handles ShowHWFPToolStripMenuItem.Click
 
