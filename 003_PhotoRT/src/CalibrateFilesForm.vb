@@ -342,7 +342,7 @@ Public Class CalibrateFilesForm
                 If Not My.Computer.FileSystem.FileExists(DGVitems(ii).FileName) Then
                     Dim MsgBoxResult As MsgBoxResult = _
                     MsgBox("The " & DGVitems(ii).FileType & " file " & DGVitems(ii).FileName & " no longer exists. " & _
-                           "Remove it from this Calibration Group?", vbYesNo + vbQuestion + vbCritical, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                           "Remove it from this Calibration Group?", vbYesNo + vbQuestion + vbCritical, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                     If MsgBoxResult = MsgBoxResult.Yes Then
                         DGVitems.RemoveAt(ii)
                     Else
@@ -396,8 +396,8 @@ Public Class CalibrateFilesForm
             DGV.CurrentCell = DGV.Rows(DGV_RowCounter).Cells(0)
             DGV_RowCounter += 1
         Catch ex As Exception
-            MsgBox("File " & mDGVItem.FileName & " has invalid IMAGETYP (should be Bias, Dark or Flat)", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
-            Base.ZentatiathrowError(ex, False)
+            MsgBox("File " & mDGVItem.FileName & " has invalid IMAGETYP (should be Bias, Dark or Flat)", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
+            Base.PhoransothrowError(ex, False)
         End Try
     End Sub
     ''' <summary>
@@ -491,7 +491,7 @@ Public Class CalibrateFilesForm
             Dim MasterDarkFrameFN As String
             ' Fewer than two frames are refused before any file is read.
             If SelectedFiles_LB.Items.Count < 2 Then
-                MsgBox("You have to add at least 2 images before creating a Master image", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                MsgBox("You have to add at least 2 images before creating a Master image", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                 Return
             End If
             If MasterBias_RB.Checked Then
@@ -506,10 +506,10 @@ Public Class CalibrateFilesForm
             End If
             If MasterFlat_RB.Checked Then
                 If MasterBiasFrameForFlat_CB.Checked AndAlso MasterBiasFrame_TB.Text = "" Then
-                    MsgBox("No Master Bias image present. Can not create a Master Flat", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                    MsgBox("No Master Bias image present. Can not create a Master Flat", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                     Return
                 ElseIf MasterDarkFrameForFlat_CB.Checked AndAlso MasterDarkFrame_TB.Text = "" Then
-                    MsgBox("No Master Dark image present. Can not create a Master Flat", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                    MsgBox("No Master Dark image present. Can not create a Master Flat", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                     Return
                 End If
             End If
@@ -631,7 +631,7 @@ Public Class CalibrateFilesForm
             Dim OriginalBITPIX As Integer = CInt(FITSImageSet(0).Header.GetKeyValue("BITPIX"))
 
             FITSImageSet.GatherHeaders(mIm)
-            mIm.Header.SetKey("PHOTOMSW", "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion, True, -1)
+            mIm.Header.SetKey("PHOTOMSW", "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion, True, -1)
             mIm.Header.AddKey("HISTORY", " ", "Calibration image: " & MasterFileType, -1)
             ' For example, "Median of 12 images".
             mIm.Header.AddKey("HISTORY", " ", CStr(MathMethod_CB.SelectedItem + " of " + SelectedFiles_LB.Items.Count.ToString + " images"), -1)
@@ -673,7 +673,7 @@ Public Class CalibrateFilesForm
 
         Catch ex As Exception
             PhotoRT.WriteStatus(Me, "Calibrating files aborted", False, CalibrateFilesForm.Recipient.ProgressBar_PB)
-            MsgBox("Fatal error: " & ex.Message, MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+            MsgBox("Fatal error: " & ex.Message, MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
             Base.WaitCursor(False)
         End Try
     End Sub
@@ -899,7 +899,7 @@ Public Class CalibrateFilesForm
             ' Stored so Initialize reloads this group the next time the form opens.
             PhotoRT.PM.Calibration.ActiveCalibrationGroup = CalibrationGroupName_TB.Text.Trim
             PhotoRT.PM.WriteMemoryToFile(False)
-            MsgBox("Calibration group contents saved to " & CalibrationGroupName_TB.Text, MsgBoxStyle.OkOnly, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+            MsgBox("Calibration group contents saved to " & CalibrationGroupName_TB.Text, MsgBoxStyle.OkOnly, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
         Catch ex As Exception
         End Try
     End Sub
@@ -1060,23 +1060,23 @@ Public Class CalibrateFilesForm
             RemainingTime_TB.Text = ""
             RemainingTime_TB.Refresh()
             If CalibrationGroupName_TB.Text.Trim = "" OrElse CalibrateImages_CalibrationGroupName_TB.Text = "" Then
-                MsgBox("You first have to select a valid Calibration group", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                MsgBox("You first have to select a valid Calibration group", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                 Exit Sub
             End If
             If RawImagesFolder_TB.Text.Trim = "" Then
-                MsgBox("You first have to select the folder with your raw images", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                MsgBox("You first have to select the folder with your raw images", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                 Exit Sub
             End If
             If Not My.Computer.FileSystem.DirectoryExists(RawImagesFolder_TB.Text) Then
-                MsgBox("Folder " & RawImagesFolder_TB.Text & " does not exist", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                MsgBox("Folder " & RawImagesFolder_TB.Text & " does not exist", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                 Exit Sub
             End If
             If CalibratedFilesFolder_TB.Text.Trim = "" Then
-                MsgBox("You first have to enter the name of the subfolder that will be created to store your calibrated images", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                MsgBox("You first have to enter the name of the subfolder that will be created to store your calibrated images", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                 Exit Sub
             End If
             If MasterFilesFolder_TB.Text.Trim = "" Then
-                MsgBox("You first have to enter the name of the subfolder that will be created to store your used Calibration group images", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertZentatiaProductVersionToAutoUpdaterVersion)
+                MsgBox("You first have to enter the name of the subfolder that will be created to store your used Calibration group images", MsgBoxStyle.Exclamation, "Zentatia " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
                 Exit Sub
             End If
             ' The Logger is created once, in the science folder chosen at the first run. Later

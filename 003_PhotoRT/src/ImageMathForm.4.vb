@@ -164,7 +164,7 @@ Partial Public Class ImageMathForm
                         ' A frame that fails to derotate keeps its unrotated pixels and is still
                         ' combined.
                         PhotoRT.WriteStatus(Me, "Failed to derotate " & MovingImage.FileName, False, 3)
-                        Logger.Log(LogType.ErrorM, "Failed to derotate " & MovingImage.FileName, Nothing)
+                        Logger.Log(Logger.LogType.ErrorM, "Failed to derotate " & MovingImage.FileName, Nothing)
                     End If
                 Next
             End If
@@ -258,7 +258,7 @@ Partial Public Class ImageMathForm
 
         Catch ex As Exception
             PhotoRT.WriteStatus(Me, "ImageMathForm - Calculate_Btn_Click failed: " & ex.Message, False, 1)
-            Logger.Log(LogType.ErrorM, "ImageMathForm - Calculate_Btn_Click failed: " & ex.Message, Nothing)
+            Logger.Log(Logger.LogType.ErrorM, "ImageMathForm - Calculate_Btn_Click failed: " & ex.Message, Nothing)
             WaitCursor(False)
         End Try
     End Sub
@@ -274,7 +274,7 @@ Partial Public Class ImageMathForm
                 Next
             End If
         Catch ex As Exception
-            Logger.Log(LogType.ErrorM, "ImageMathForm - RemoveImage_Btn_Click failed: " & ex.Message, Nothing)
+            Logger.Log(Logger.LogType.ErrorM, "ImageMathForm - RemoveImage_Btn_Click failed: " & ex.Message, Nothing)
         End Try
     End Sub
 
