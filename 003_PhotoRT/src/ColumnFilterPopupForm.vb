@@ -71,7 +71,7 @@ Public Class ColumnFilterPopupForm
         panelContent.Controls.Add(cbSelectAll)
 
         ' === Add scrollable checkboxes ===
-        For Each val In AvailableValues
+        For Each val As String In AvailableValues
             ' Under Option Compare Text, Nothing and empty strings both equal "", so blank values
             ' get no checkbox.
             If val <> "" Then

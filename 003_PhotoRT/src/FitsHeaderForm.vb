@@ -239,7 +239,7 @@ Public Class FitsHeaderForm
             DGV.CurrentCell = DGV.Rows(DGV_RowCounter).Cells(0)
             DGV_RowCounter += 1
         Catch ex As Exception
-            ZentatiathrowError(ex, False)
+            PhoransothrowError(ex, False)
         End Try
     End Sub
 

@@ -534,6 +534,17 @@ Alus:
         End If
     End Sub
 
+    Private Sub EC_FO_I_TB_TextChanged(sender As Object, e As EventArgs) Handles EC_FO_I_TB.Leave
+        Dim Val As Double
+        If Double.TryParse(sender.Text, Val) Then
+            EC_FO_I_TB.Text = Val.ToString
+            My.Forms.PhotoRT.PM.CorrectionCoef.EC_FO_I = Val
+            My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+        Else
+            EC_FO_I_TB.Text = "0.0"
+        End If
+    End Sub
+
     Private Sub Settings_EC_Clear_Btn_Click(sender As Object, e As EventArgs) Handles Settings_EC_Clear_Btn.Click
         EC_FO_U_TB.Text = "0.0"
         EC_FO_B_TB.Text = "0.0"
@@ -569,6 +580,189 @@ Alus:
 
     End Sub
 
+
+#End Region
+
+#Region "Correction Settings - Second order extinction and transformation coefficients"
+
+    Private Sub EC_SecondOrderCoef_Initialize()
+        For Each Box As TextBox In {EC_SO_U_TB, EC_SO_B_TB, EC_SO_V_TB, EC_SO_R_TB, EC_SO_I_TB}
+            Box.Text = CorrectionCoefField(Box).GetValue(My.Forms.PhotoRT.PM.CorrectionCoef).ToString
+        Next
+    End Sub
+
+    Private Sub TransformationCoefficients_Initialize()
+        For Each Box As TextBox In TransformationCoefficientBoxes()
+            Box.Text = CorrectionCoefField(Box).GetValue(My.Forms.PhotoRT.PM.CorrectionCoef).ToString
+        Next
+    End Sub
+
+    Private Function TransformationCoefficientBoxes() As TextBox()
+        Return {TC_Tub_TB, TC_Tuv_TB, TC_Tur_TB, TC_Tui_TB, TC_Tbv_TB, TC_Tbr_TB, TC_Tbi_TB, TC_Tvr_TB, TC_Tri_TB, TC_Tvi_TB,
+                TC_Tu_ub_TB, TC_Tu_uv_TB, TC_Tu_ur_TB, TC_Tu_ui_TB, TC_Tb_ub_TB, TC_Tb_bv_TB, TC_Tb_br_TB, TC_Tb_bi_TB,
+                TC_Tv_bv_TB, TC_Tv_vr_TB, TC_Tr_vr_TB, TC_Tr_ri_TB, TC_Ti_ri_TB, TC_Tv_vi_TB, TC_Ti_vi_TB, TC_Tr_vi_TB}
+    End Function
+
+    ''' <summary>
+    ''' The box name without its "TC_" prefix and "_TB" suffix is the coefficient's field in
+    ''' CorrectionCoef, e.g. TC_Tb_bv_TB holds Tb_bv and EC_SO_U_TB holds EC_SO_U.
+    ''' </summary>
+    Private Function CorrectionCoefField(Box As Control) As Reflection.FieldInfo
+        Return GetType(PersistentMemory.cCorrectionCoef).GetField(Box.Name.Replace("TC_", "").Replace("_TB", ""))
+    End Function
+
+    ''' <summary>
+    ''' Like the first order boxes: unparsable text resets to 0.0 without storing, valid text is
+    ''' rewritten in normalised form, stored and saved.
+    ''' </summary>
+    Private Sub CorrectionCoef_TB_Leave(sender As Object, e As EventArgs) Handles EC_SO_U_TB.Leave, EC_SO_B_TB.Leave, EC_SO_V_TB.Leave, EC_SO_R_TB.Leave, EC_SO_I_TB.Leave,
+            TC_Tub_TB.Leave, TC_Tuv_TB.Leave, TC_Tur_TB.Leave, TC_Tui_TB.Leave, TC_Tbv_TB.Leave, TC_Tbr_TB.Leave, TC_Tbi_TB.Leave, TC_Tvr_TB.Leave, TC_Tri_TB.Leave, TC_Tvi_TB.Leave,
+            TC_Tu_ub_TB.Leave, TC_Tu_uv_TB.Leave, TC_Tu_ur_TB.Leave, TC_Tu_ui_TB.Leave, TC_Tb_ub_TB.Leave, TC_Tb_bv_TB.Leave, TC_Tb_br_TB.Leave, TC_Tb_bi_TB.Leave,
+            TC_Tv_bv_TB.Leave, TC_Tv_vr_TB.Leave, TC_Tr_vr_TB.Leave, TC_Tr_ri_TB.Leave, TC_Ti_ri_TB.Leave, TC_Tv_vi_TB.Leave, TC_Ti_vi_TB.Leave, TC_Tr_vi_TB.Leave
+        Dim Val As Double
+        If Double.TryParse(sender.Text, Val) Then
+            sender.Text = Val.ToString
+            CorrectionCoefField(sender).SetValue(My.Forms.PhotoRT.PM.CorrectionCoef, Val)
+            My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+        Else
+            sender.Text = "0.0"
+        End If
+    End Sub
+
+    Private Sub Settings_TC_Clear_Btn_Click(sender As Object, e As EventArgs) Handles Settings_TC_Clear_Btn.Click
+        For Each Box As TextBox In TransformationCoefficientBoxes()
+            Box.Text = "0.0"
+            CorrectionCoefField(Box).SetValue(My.Forms.PhotoRT.PM.CorrectionCoef, 0.0)
+        Next
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    ''' <summary>
+    ''' Names with "_" are magnitude coefficients in the export file, the others colour-index
+    ''' coefficients. A coefficient the file lacks becomes 0.0.
+    ''' </summary>
+    Private Sub Settings_TC_ImportTG_Btn_Click(sender As Object, e As EventArgs) Handles Settings_TC_ImportTG_Btn.Click
+        Dim dialog As New OpenFileDialog()
+        dialog.Filter = "Text files (*.txt)|*.txt|All files (*.*)|*.*"
+        dialog.RestoreDirectory = True
+        If dialog.ShowDialog() <> DialogResult.OK Then Exit Sub
+        Dim TG As New TransformationCoefficients
+        If Not TG.ReadCoefficientsFromAAVSOTransformExportFile(dialog.FileName) Then
+            MsgBox("No transformation coefficients found in " & dialog.FileName, MsgBoxStyle.Critical, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
+            Exit Sub
+        End If
+        For Each Box As TextBox In TransformationCoefficientBoxes()
+            Dim Field As Reflection.FieldInfo = CorrectionCoefField(Box)
+            Dim Val As Double = If(Field.Name.Contains("_"), TG.MagnitudeCoeff_Get(Field.Name), TG.ColorIndexCoeff_Get(Field.Name))
+            Box.Text = Val.ToString
+            Field.SetValue(My.Forms.PhotoRT.PM.CorrectionCoef, Val)
+        Next
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+        MsgBox("Transformation coefficients imported: " & TG.Description, MsgBoxStyle.Information, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
+    End Sub
+
+#End Region
+
+#Region "Miscellaneous, settings files and window width"
+
+    Private Sub Settings_FlipLongitudeSign_CheckedChanged(sender As Object, e As EventArgs) Handles Settings_FlipLongitudeSign.CheckedChanged
+        If Not FormLoaded Then Exit Sub
+        My.Forms.PhotoRT.PM.MainLevel.FlipLongitudeSign = Settings_FlipLongitudeSign.Checked
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    Private Sub Settings_Misc_CursorSize_CB_SelectedIndexChanged(sender As Object, e As EventArgs) Handles Settings_Misc_CursorSize_CB.SelectedIndexChanged
+        If Not FormLoaded Then Exit Sub
+        My.Forms.PhotoRT.PM.MainLevel.MouseCursorSize = Settings_Misc_CursorSize_CB.SelectedIndex
+        My.Forms.PhotoRT.ChangeCursorSize()
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    Private Sub Settings_SyncFolder_CB_CheckedChanged(sender As Object, e As EventArgs) Handles Settings_SyncFolder_CB.CheckedChanged
+        If Not FormLoaded Then Exit Sub
+        My.Forms.PhotoRT.PM.MainLevel.SyncFolderOption = Settings_SyncFolder_CB.Checked
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+        ' The Synchronize menu item follows this option.
+        My.Forms.PhotoRT.UpdateMainMenuItemsVisibility()
+    End Sub
+
+    Private Sub Settings_SyncFolder_Btn_Click(sender As Object, e As EventArgs) Handles Settings_SyncFolder_Btn.Click
+        Dim cfd As New CommonOpenFileDialog
+        cfd.InitialDirectory = Base.GetExistingParentFolder(My.Forms.PhotoRT.PM.MainLevel.SyncFolderPath)
+        cfd.IsFolderPicker = True
+        cfd.Title = "Select the ID Cards synchronization folder"
+        cfd.Multiselect = False
+        If cfd.ShowDialog = CommonFileDialogResult.Ok Then
+            Settings_SyncFolder_TB.Text = cfd.FileNames(0)
+            My.Forms.PhotoRT.PM.MainLevel.SyncFolderPath = Settings_SyncFolder_TB.Text
+            My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+        End If
+    End Sub
+
+    Private Sub Settings_PreserveFitsFileSize_CB_CheckedChanged(sender As Object, e As EventArgs) Handles Settings_PreserveFitsFileSize_CB.CheckedChanged
+        If Not FormLoaded Then Exit Sub
+        My.Forms.PhotoRT.PM.MainLevel.PreserveFitsFileSize = Settings_PreserveFitsFileSize_CB.Checked
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    Private Sub Settings_OptimizeFWHM_CB_CheckedChanged(sender As Object, e As EventArgs) Handles Settings_OptimizeFWHM_CB.CheckedChanged
+        If Not FormLoaded Then Exit Sub
+        My.Forms.PhotoRT.PM.MainLevel.OptimizeFWHM = Settings_OptimizeFWHM_CB.Checked
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    Private Sub Settings_OptimizeFWHM_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_OptimizeFWHM_TB.Leave
+        If Not FormLoaded Then Exit Sub
+        ' Non-numeric text is shown as the 100-star default but not saved.
+        If Not IsNumeric(Settings_OptimizeFWHM_TB.Text) Then
+            Settings_OptimizeFWHM_TB.Text = "100"
+            Exit Sub
+        End If
+        My.Forms.PhotoRT.PM.MainLevel.OptimizeFWHMmaxStars = CInt(Settings_OptimizeFWHM_TB.Text)
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    Private Sub Settings_StarLimitSuggestion_Btn_Click(sender As Object, e As EventArgs) Handles Settings_StarLimitSuggestion_Btn.Click
+        If StarLimitSuggestionVisible Then
+            SLSuggestionForm.BringToFront()
+        Else
+            SLSuggestionForm = New StarLimitSuggestionForm(Me)
+            SLSuggestionForm.Initialize()
+        End If
+    End Sub
+
+    Private Sub SaveSettings_Btn_Click(sender As Object, e As EventArgs) Handles SaveSettings_Btn.Click
+        My.Forms.PhotoRT.SaveSettings()
+    End Sub
+
+    ''' <summary>
+    ''' LoadSettings reinitialises this form while it is open, so the loaded values show here.
+    ''' </summary>
+    Private Sub LoadSettings_Btn_Click(sender As Object, e As EventArgs) Handles LoadSettings_Btn.Click
+        My.Forms.PhotoRT.LoadSettings()
+    End Sub
+
+    Private Sub TabControl1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles TabControl1.SelectedIndexChanged, TabControl1.Click
+        TabControl_SetExpandedWidth()
+        If Not FormLoaded Then Exit Sub
+        ' Initialize selects the page again by this name.
+        My.Forms.PhotoRT.PM.MainLevel.LastSelectedTabPage = TabControl1.SelectedTab.Name
+        My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+    End Sub
+
+    ''' <summary>
+    ''' The correction coefficients and default values pages need a wider window than the others.
+    ''' </summary>
+    Private Sub TabControl_SetExpandedWidth()
+        If TabControl1.SelectedTab Is Transformation_TP Then
+            Me.Width = expandedWidthCorrectionCoefficients
+        ElseIf TabControl1.SelectedTab Is DefaultValues_TP Then
+            Me.Width = expandedWidthDefaultValues
+        Else
+            Me.Width = standardWidth
+        End If
+        TabControl1.Width = Me.Width - Base.SX(20)
+    End Sub
 
 #End Region
 

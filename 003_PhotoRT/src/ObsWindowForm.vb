@@ -1345,14 +1345,14 @@ Public Class ObsWindowForm
         Try
             If IsProcessRunning("Peranso") Then
                 ' Write current settings so that Peranso can read the contents of the obs windows
-                SaveLayoutToFile(GetPathWithoutExtension(PhoransoLayoutFile) + GetUniqueString() + ".nper")
+                SaveLayoutToFile(RemoveFileExtension(PhoransoLayoutFile) + GetUniqueString() + ".nper")
                 Exit Sub
             End If
 
             ' Look if Peranso is installed
 
             If PhotoRT.mySiLP.IPI() Then
-                SaveLayoutToFile(GetPathWithoutExtension(PhoransoLayoutFile) + GetUniqueString() + ".nper")
+                SaveLayoutToFile(RemoveFileExtension(PhoransoLayoutFile) + GetUniqueString() + ".nper")
                 MsgBox("Launch Peranso to complete this operation", vbOKOnly, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
             Else
                 ' Peranso isn't installed

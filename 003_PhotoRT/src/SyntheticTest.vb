@@ -438,7 +438,7 @@ Public Class SyntheticTest
         If u1 < 0.000000000001 Then u1 = 0.000000000001
 
         ' Only the cosine output is used, so each draw consumes two uniforms.
-        Return Math.Sqrt(-2.0 * Math.Log(u1)) * Cos(2.0 * Math.PI * u2)
+        Return Math.Sqrt(-2.0 * Math.Log(u1)) * Math.Cos(2.0 * Math.PI * u2)
     End Function
     Private Shared Function Erf(ByVal x As Double) As Double
         ' Abramowitz & Stegun approximation, max error ~1.5e-7
