@@ -407,7 +407,7 @@ Partial Public Module Base
     ''' Uses the stored catalogue name instead of pattern tests; an unknown name leaves Catalog and
     ''' ID unchanged.
     ''' </summary>
-    Public Sub ExtractPhotometricCatalogAndID(mStar As cPhotometricStar, ByRef Catalog As String, ByRef ID As String)
+    Public Sub ExtractPhotometricCatalogAndID(mStar As ReportingEngine.cPhotometricStar, ByRef Catalog As String, ByRef ID As String)
         Try
             Dim IngestedID As String = mStar.PhotometricCatalogID
             If mStar.PhotometricCatalogName = "UCAC4" Then

@@ -724,8 +724,7 @@ Public Class PersistentMemory
         ' eCalibrationMethod. A fresh instance with the attribute missing keeps 0, which is not a
         ' member.
         Calibration.CalibrationMethod = CType(CInt(SettingsReader.LoadAttribute("CalibrationMethod")), eCalibrationMethod)
-        ' eCustomCalibrationMethod defines only 0, which is also what a fresh instance keeps when
-        ' the attribute is missing.
+        ' A fresh instance keeps 0 when the attribute is missing.
         Calibration.CustomCalibrationMethod = CType(CInt(SettingsReader.LoadAttribute("CustomCalibrationMethod")), eCustomCalibrationMethod)
         Calibration.SolveDuringCalibration = CBool(SettingsReader.LoadAttribute("SolveDuringCalibration"))
         Calibration.LogErrorsOnly = CBool(SettingsReader.LoadAttribute("LogErrorsOnly"))
@@ -1539,9 +1538,10 @@ Public Class PersistentMemory
         cCustom = 3
     End Enum
     ''' <summary>
-    ''' Only one member, 0.
+    ''' 0 and 1, the indexes of the custom calibration combo box.
     ''' </summary>
     Public Enum eCustomCalibrationMethod
         cFlatCorrectionOnly = 0
+        cDarkAndFlatCorrectionOnly = 1
     End Enum
 End Class
