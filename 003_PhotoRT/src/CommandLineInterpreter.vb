@@ -737,6 +737,8 @@ Public Class CommandLineInterpreter
             ' Pass necessary parameters from the active Phoranso session to the command line instance of Phoranso
             PhotometryVariables.PM = My.Forms.PhotoRT.PM
             PhotometryVariables.IDCardsMemory = My.Forms.PhotoRT.mIDCardsMemory
+            ' The photometry reads -SS from the settings, as the window's run does.
+            PhotometryVariables.PM.MainLevel.SkipSolving = SkipSolving
             ' "-1" is the declared default and means no stop time. Any other value goes through
             ' CDate with the current culture, and text that is not a date throws and ends the
             ' command with an ERROR line. Exactly one of the two stop criteria is set True.

@@ -1,0 +1,201 @@
+Imports Xunit
+Imports System.IO
+Imports System.Text
+
+''' <summary>
+''' One synthetic star field: a 16-bit FITS image a frame, WCS in the header, a variable whose V
+''' magnitude is set frame by frame, comparison and check stars, the UCAC4 zone records of the
+''' field and the variable's ID card.
+''' </summary>
+Public Module SyntheticField
+    Public Const Width As Integer = 400, Height As Integer = 400
+    Public Const CRVAL1 As Double = 150.0, CRVAL2 As Double = 30.0
+    Public Const Scale As Double = 1.5 / 3600.0
+    Public Const ZeroPoint As Double = 24.0, Sigma As Double = 1.8, Sky As Double = 500.0
+    Public Const TargetName As String = "SYN VAR"
+    ' x, y (FITS pixels), V; the first star is the variable, then ref, comps, check, field stars.
+    Public ReadOnly Stars(,) As Double = {{200, 200, 12.0}, {120, 110, 11.5}, {300, 140, 12.2}, {90, 300, 12.8},
+                                          {310, 310, 12.5}, {60, 60, 13.0}, {340, 70, 13.3}, {250, 330, 13.6}}
+
+    Public Sub PixToSky(x As Double, y As Double, ByRef ra As Double, ByRef dec As Double)
+        Dim d = Math.PI / 180, xi = -Scale * (x - (Width / 2 + 0.5)) * d, eta = Scale * (y - (Height / 2 + 0.5)) * d
+        Dim d0 = CRVAL2 * d
+        ra = CRVAL1 + Math.Atan2(xi, Math.Cos(d0) - eta * Math.Sin(d0)) / d
+        dec = Math.Asin((Math.Sin(d0) + eta * Math.Cos(d0)) / Math.Sqrt(1 + xi * xi + eta * eta)) / d
+    End Sub
+
+    ''' <summary>Writes one frame: the variable at VarMag, observed at JD (start of a 60 s exposure).</summary>
+    Public Sub WriteFrame(FileName As String, VarMag As Double, JD As Double, Seed As Integer)
+        Dim Rnd As New Random(Seed)
+        Dim Img(Width * Height - 1) As Double
+        For n = 0 To Stars.GetLength(0) - 1
+            Dim Flux = 10 ^ (-0.4 * ((If(n = 0, VarMag, Stars(n, 2))) - ZeroPoint))
+            For y = CInt(Stars(n, 1)) - 12 To CInt(Stars(n, 1)) + 12
+                For x = CInt(Stars(n, 0)) - 12 To CInt(Stars(n, 0)) + 12
+                    Dim r2 = (x - Stars(n, 0)) ^ 2 + (y - Stars(n, 1)) ^ 2
+                    Img((y - 1) * Width + x - 1) += Flux / (2 * Math.PI * Sigma ^ 2) * Math.Exp(-r2 / (2 * Sigma ^ 2))
+                Next
+            Next
+        Next
+        Dim DateObs = DateTime.FromOADate(JD - 2415018.5)
+        Dim Cards As New List(Of String) From {
+            Card("SIMPLE", "T"), Card("BITPIX", "16"), Card("NAXIS", "2"), Card("NAXIS1", Width.ToString), Card("NAXIS2", Height.ToString),
+            Card("BZERO", "32768"), Card("BSCALE", "1"), Card("OBJECT", "'" & TargetName & "'"),
+            Card("DATE-OBS", "'" & DateObs.ToString("yyyy-MM-ddTHH:mm:ss") & "'"), Card("EXPTIME", "60."), Card("FILTER", "'V'"),
+            Card("OBSERVER", "'TEST'"), Card("SITELAT", "45.0"), Card("SITELONG", "5.0"), Card("AIRMASS", "1.2"),
+            Card("CTYPE1", "'RA---TAN'"), Card("CTYPE2", "'DEC--TAN'"), Card("CRVAL1", F(CRVAL1)), Card("CRVAL2", F(CRVAL2)),
+            Card("CRPIX1", F(Width / 2 + 0.5)), Card("CRPIX2", F(Height / 2 + 0.5)),
+            Card("CD1_1", F(-Scale)), Card("CD1_2", "0."), Card("CD2_1", "0."), Card("CD2_2", F(Scale)), "END"}
+        Using fs As New FileStream(FileName, FileMode.Create)
+            Dim Header As New StringBuilder
+            For Each c In Cards : Header.Append(c.PadRight(80)) : Next
+            While Header.Length Mod 2880 <> 0 : Header.Append(" "c) : End While
+            Dim hb = Encoding.ASCII.GetBytes(Header.ToString)
+            fs.Write(hb, 0, hb.Length)
+            Dim Data(((Img.Length * 2 + 2879) \ 2880) * 2880 - 1) As Byte
+            For i = 0 To Img.Length - 1
+                ' Gaussian noise of the sky and of the star light (gain 1).
+                Dim v = Sky + Img(i) + Math.Sqrt(Sky + Img(i)) * Math.Sqrt(-2 * Math.Log(1 - Rnd.NextDouble)) * Math.Cos(2 * Math.PI * Rnd.NextDouble)
+                Dim s = CShort(Math.Max(0, Math.Min(65535, Math.Round(v))) - 32768)
+                Data(2 * i) = CByte((s >> 8) And &HFF) : Data(2 * i + 1) = CByte(s And &HFF)
+            Next
+            fs.Write(Data, 0, Data.Length)
+        End Using
+    End Sub
+
+    ''' <summary>Writes the UCAC4 zone files u4b\zNNN around the field, holding the field's stars.</summary>
+    Public Sub WriteUCAC4Zones(CatalogFolder As String)
+        Dim Folder = Path.Combine(CatalogFolder, "u4b")
+        Directory.CreateDirectory(Folder)
+        Dim Records As New SortedDictionary(Of Integer, List(Of Byte()))
+        For n = 0 To Stars.GetLength(0) - 1
+            Dim ra, dec As Double
+            PixToSky(Stars(n, 0), Stars(n, 1), ra, dec)
+            Dim r(77) As Byte
+            BitConverter.GetBytes(CInt(ra * 3600000.0)).CopyTo(r, 0)
+            BitConverter.GetBytes(CInt((dec + 90) * 3600000.0)).CopyTo(r, 4)
+            Dim mm = CShort(Stars(n, 2) * 1000)
+            BitConverter.GetBytes(mm).CopyTo(r, 8) : BitConverter.GetBytes(mm).CopyTo(r, 10)
+            BitConverter.GetBytes(CShort((Stars(n, 2) + 0.6) * 1000)).CopyTo(r, 46) ' B (B-V 0.6)
+            BitConverter.GetBytes(mm).CopyTo(r, 48) ' V
+            r(56) = 3 : r(57) = 3
+            Dim Zone = CInt(Math.Floor((dec + 90) / 0.2)) + 1
+            If Not Records.ContainsKey(Zone) Then Records(Zone) = New List(Of Byte())
+            Records(Zone).Add(r)
+        Next
+        For Zone = 590 To 612
+            Dim L = If(Records.ContainsKey(Zone), Records(Zone).OrderBy(Function(b) BitConverter.ToInt32(b, 0)).ToList, New List(Of Byte()))
+            Using fs As New FileStream(Path.Combine(Folder, "z" & Zone.ToString("000")), FileMode.Create)
+                For Each b In L : fs.Write(b, 0, b.Length) : Next
+            End Using
+        Next
+    End Sub
+
+    ''' <summary>The variable's ID card (ref star 1, comps 2 and 3, check star 4), written by the program's IDCardWriter.</summary>
+    Public Sub WriteIDCard(FileName As String)
+        Dim Card As New Global.PhotoRT.IDCard With {.TargetName = TargetName, .Designation = TargetName, .VariabilityType = "EA", .MinMag = "13.0", .MaxMag = "12.0", .Period = "1.0", .Comment = "", .ChartID = "X0000"}
+        Card.TargetStar = MakeStar(0, "") : Card.TargetStar.Label = TargetName
+        Card.ListOfRefStars.Add(MakeStar(1, "115"))
+        Card.ListOfCompStars.Add(MakeStar(2, "122"))
+        Card.ListOfCompStars.Add(MakeStar(3, "128"))
+        Card.CheckStar = MakeStar(4, "125")
+        Call New Global.PhotoRT.IDCardWriter().SaveIDCardWithPhotometricStars(Card, FileName)
+    End Sub
+
+    Private Function MakeStar(n As Integer, Label As String) As Global.PhotoRT.APR.PhotometricStar
+        Dim s As New Global.PhotoRT.APR.PhotometricStar
+        PixToSky(Stars(n, 0), Stars(n, 1), s.RAd, s.DEd)
+        s.ID = "000-" & (100000 + n).ToString : s.Label = Label
+        s.Origin = Global.PhotoRT.PhotometricCatalogBase.CatalogSource.AUID
+        If n > 0 Then s.V = Stars(n, 2) : s.Verr = 0.01 : s.B = Stars(n, 2) + 0.6 : s.Berr = 0.01
+        Return s
+    End Function
+
+    Private Function Card(Key As String, Value As String) As String
+        Return Key.PadRight(8) & "= " & Value.PadLeft(20)
+    End Function
+
+    Private Function F(v As Double) As String
+        Return v.ToString("0.0##########E+00", Globalization.CultureInfo.InvariantCulture)
+    End Function
+End Module
+
+''' <summary>
+''' Photometry jobs on the synthetic field, through the program's own classes as its menu items
+''' and command line join them.
+''' </summary>
+Public Class PhotometryTests
+    Implements IDisposable
+
+    Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "PhotometryTests_" & Guid.NewGuid.ToString("N"))
+    Private ReadOnly VarMags() As Double = {12.0, 12.3, 12.6, 12.9, 12.45}
+
+    ''' <summary>The main window's default instance (My.Forms.PhotoRT), which the command line reads its settings from.</summary>
+    Private Shared Function MainForm() As Global.PhotoRT.PhotoRT
+        Dim MyProject = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
+        Dim Forms = MyProject.GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(Nothing)
+        Return CType(Forms.GetType.GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
+    End Function
+
+    ''' <summary>Frames, catalogue and ID card of the field; the settings the photometry reads.</summary>
+    Private Function PrepareField() As String
+        Dim Night = Path.Combine(Root, "night1")
+        Directory.CreateDirectory(Night)
+        For i = 0 To VarMags.Length - 1
+            WriteFrame(Path.Combine(Night, "frame" & (i + 1).ToString("00") & ".fits"), VarMags(i), 2460371.4 + i * 0.01, i + 1)
+        Next
+        WriteUCAC4Zones(Path.Combine(Root, "ucac4"))
+        Dim Main = MainForm()
+        ' As CLI.Init sets it when the program is started with a command.
+        Main.BatchMode = True
+        Main.DocumentsFolder = Path.Combine(Root, "Documents")
+        Main.TempDocumentsFolder = Path.Combine(Main.DocumentsFolder, "Temp")
+        Directory.CreateDirectory(Main.TempDocumentsFolder)
+        ' The settings file is written and read back, so unset values take the program's defaults.
+        Main.PM.PhoransoSettingsFile = Path.Combine(Main.DocumentsFolder, "PhoransoSettings.xml")
+        Main.PM.WriteMemoryToFile(True)
+        Main.PM.ReadMemoryFromFile()
+        With Main.PM.MainLevel
+            .SelectedPhotometricCatalogIndex = 1
+            .UCAC4ReferencePath = Path.Combine(Root, "ucac4")
+            .AAVSOReport = True : .CSVReport = True : .ExcelReport = False : .ZALVONORReport = False
+            .AAVSOReportsMerge = False : .TimeBJD = False : .MultipleRingsetsEnabled = False
+        End With
+        Dim CardsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards")
+        ' The folders the program's start creates.
+        Directory.CreateDirectory(Path.Combine(CardsFolder, "Inactives"))
+        WriteIDCard(Path.Combine(CardsFolder, "SYN_VAR.xml"))
+        Main.mIDCardsMemory = New Global.PhotoRT.IDCardsMemory(CardsFolder, New Global.PhotoRT.Logger)
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+        Return Night
+    End Function
+
+    <Fact>
+    Public Sub CommandLinePhotometryWritesReportsThatFollowTheVariable()
+        Dim Night = PrepareField()
+        Dim Params As New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}
+        Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
+
+        Dim Reports = Directory.GetFiles(Night, "*", SearchOption.AllDirectories).Where(Function(f) f.Contains("Reports")).ToList
+        Assert.Contains(Reports, Function(f) f.EndsWith(".csv"))
+        Dim Aavso = Reports.Where(Function(f) File.ReadAllText(f).StartsWith("#TYPE=EXTENDED")).ToList
+        Assert.NotEmpty(Aavso)
+        ' AAVSO extended lines: NAME,DATE,MAG,MERR,FILT,...
+        Dim Lines = File.ReadAllLines(Aavso(0)).Where(Function(l) l.StartsWith(TargetName & ",")).ToList
+        Assert.NotEmpty(Lines)
+        For Each l In Lines
+            Dim f = l.Split(","c)
+            Dim JD = Double.Parse(f(1), Globalization.CultureInfo.InvariantCulture)
+            Dim Frame = CInt(Math.Round((JD - 2460371.4) / 0.01))
+            Assert.InRange(Double.Parse(f(2), Globalization.CultureInfo.InvariantCulture), VarMags(Frame) - 0.05, VarMags(Frame) + 0.05)
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards", "SYN_VAR.xml"))
+            Directory.Delete(Root, True)
+        Catch
+        End Try
+    End Sub
+End Class
