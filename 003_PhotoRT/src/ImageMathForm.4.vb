@@ -318,10 +318,10 @@ Partial Public Class ImageMathForm
 
             Dim Extensions As String() = {".fts", ".fit", ".fits"}
             ' Only the top level of Source is searched, and extensions are matched without regard
-            ' to case.
+            ' to case. Groups are taken in file name order, as Windows lists them.
             Dim files As String() = Directory.GetFiles(Source) _
     .Where(Function(file As String) Extensions.Contains(Path.GetExtension(file), StringComparer.OrdinalIgnoreCase)) _
-    .ToArray()
+    .OrderBy(Function(file As String) file, StringComparer.OrdinalIgnoreCase).ToArray()
             ' The counter restarts at 1 on every run and goes up by one per finished group.
             AdvancedFolder_FileCounter = 1
             AdvancedFolder_Aborted = False
