@@ -182,7 +182,7 @@ Partial Public Module Base
             VSXstr = ReplaceInStr(VSXstr, "+", "%2B")
             VSXstr = ReplaceInStr(VSXstr, " ", "%20")
 
-            Dim Source As Uri = New Uri(AAVSOvsxVotableURL & VSXstr)
+            Dim Source As Uri = New Uri(AAVSOaddress(AAVSOvsxVotableURL) & VSXstr)
             Dim client As New WebClient()
             ' This sets the protocol for every later connection in the process.
             System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
@@ -267,7 +267,7 @@ Partial Public Module Base
     Public Function AAVSO_DownloadChartAsPng(ChartId As String) As Boolean
         Try
             WaitCursor(True)
-            Dim address As String = AAVSOchartURL & ChartId & ".png"
+            Dim address As String = AAVSOaddress(AAVSOchartURL) & ChartId & ".png"
             Dim url As New Uri(address)
             Using client As New WebClient()
                 AddHandler client.DownloadFileCompleted, New System.ComponentModel.AsyncCompletedEventHandler(AddressOf DownloadFileCallback)
@@ -324,7 +324,7 @@ Partial Public Module Base
                 Else
                     FovString = FovString & "20.0"
                 End If
-                Dim Source As Uri = New Uri(AAVSOvspURL & FovString & "&star=" & starStr & AAVSOvsp2URL)
+                Dim Source As Uri = New Uri(AAVSOaddress(AAVSOvspURL) & FovString & "&star=" & starStr & AAVSOvsp2URL)
 
                 Dim client As New WebClient()
                 System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12
@@ -395,7 +395,7 @@ Partial Public Module Base
                 ChartId = local_ChartId
             End If
 
-            Dim url As New Uri(AAVSOvspBaseURL & ChartId & "/?format=xml")
+            Dim url As New Uri(AAVSOaddress(AAVSOvspBaseURL) & ChartId & "/?format=xml")
 
             Dim xdoc As XDocument = DownloadAAVSOCompStarsXmlFileSync(url, ChartId, 15)
             Dim photometryEntries = xdoc.Descendants("photometry").Elements("list-item")

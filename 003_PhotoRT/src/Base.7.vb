@@ -42,7 +42,8 @@ Partial Module Base
             ' Task.WhenAny(...).Result blocks the calling thread for at most totalMs. On timeout
             ' the download is not cancelled and goes on running in the background, but its result
             ' is ignored.
-            Dim theTask = Task.Run(Function() myWebClient.DownloadStringTaskAsync("https://vsx.aavso.org/index.php?view=results.get&coords=Recenter&format=t1&ident=" & InformalNameURL))
+            Dim VSXaddress As String = AAVSOaddress("https://vsx.aavso.org/index.php?view=results.get&coords=Recenter&format=t1&ident=") & InformalNameURL
+            Dim theTask = Task.Run(Function() myWebClient.DownloadStringTaskAsync(VSXaddress))
             Dim timeoutTask = Task.Delay(totalMs)
 
             Dim firstCompleted As Task = Task.WhenAny(theTask, timeoutTask).Result
@@ -144,7 +145,7 @@ Partial Module Base
 
 
             ' aavsoURL must be correct or else vizier data query will fail
-            Dim aavsoURL As String = AAVSOapassDR10url
+            Dim aavsoURL As String = AAVSOaddress(AAVSOapassDR10url)
 
             ' Drop coords precision
             Dim raHigh As Double = RAdegMax
@@ -316,7 +317,7 @@ Partial Module Base
 
             ' Encode URL manually (optional if AAVSO does not require encoding)
             formalName = formalName.Replace("+", "%2B").Replace(" ", "%20")
-            Dim aavsoUrl As String = "https://vsx.aavso.org/index.php?view=api.object&ident=" & formalName
+            Dim aavsoUrl As String = AAVSOaddress(AAVSOvsxObjectURL) & formalName
 
             ' Blocking (needed only if you call this from UI thread for a reason)
             Dim response As HttpResponseMessage = http.GetAsync(aavsoUrl).Result
@@ -442,7 +443,7 @@ Partial Module Base
             formalName = Base.ReplaceInStr(formalName, "+", "%2B")       ' URL have the + sign replaced with %2B
             formalName = Base.ReplaceInStr(formalName, " ", "%20")       ' URL have spaces replaced with %20
 
-            Dim url As New Uri("https://vsx.aavso.org/index.php?view=api.object&ident=" & formalName)
+            Dim url As New Uri(AAVSOaddress(AAVSOvsxObjectURL) & formalName)
 
             Dim timeoutSec As Integer = 10  ' 10 seconds max
             Dim resultString As String
@@ -502,6 +503,14 @@ Partial Module Base
             PhoransothrowError(ex, False)
             Return False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Points an AAVSO address at the VSX and VSP servers of the settings, which are AAVSO's own
+    ''' unless changed.
+    ''' </summary>
+    Public Function AAVSOaddress(URL As String) As String
+        Return URL.Replace("https://vsx.aavso.org", PhotoRT.PM.MainLevel.AAVSOvsxServer).Replace("https://app.aavso.org", PhotoRT.PM.MainLevel.AAVSOvspServer)
     End Function
 
     Private Function GetFieldValue(xmlString As String, fieldName As String) As String

@@ -3245,7 +3245,7 @@ Validate3naxes:
         AAVSOquery = "&fromra=" + RAdMin.ToString + "&tora=" + RAdMax.ToString + "&fromdec=" + DEdMin.ToString + "&todec=" + DEdMax.ToString
       End If
 
-      Dim uriVSX As New Uri("https://vsx.aavso.org/index.php?view=api.list" + AAVSOquery)
+      Dim uriVSX As New Uri(AAVSOaddress(AAVSOvsxListURL) + AAVSOquery)
 
       Dim WC1 As New WebClient
       ' This setting is process-wide and affects every later connection made through

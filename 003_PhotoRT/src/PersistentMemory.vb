@@ -260,6 +260,18 @@ Public Class PersistentMemory
         MainLevel.SelectedPhotometricCatalogIndex = Base.SetDefaultValueInt(MainLevel.SelectedPhotometricCatalogIndex, 1)
         MainLevel.UCAC4ReferencePath = SettingsReader.LoadAttribute("UCAC4ReferencePath")
         MainLevel.ATLASReferencePath = SettingsReader.LoadAttribute("ATLASReferencePath")
+        MainLevel.AAVSOvsxServer = SettingsReader.LoadAttribute("AAVSOvsxServer")
+        If MainLevel.AAVSOvsxServer = "" Then MainLevel.AAVSOvsxServer = "https://vsx.aavso.org"
+        MainLevel.AAVSOvspServer = SettingsReader.LoadAttribute("AAVSOvspServer")
+        If MainLevel.AAVSOvspServer = "" Then MainLevel.AAVSOvspServer = "https://app.aavso.org"
+        MainLevel.AutoUpdateXML = SettingsReader.LoadAttribute("AutoUpdateXML")
+        If MainLevel.AutoUpdateXML = "" Then MainLevel.AutoUpdateXML = Phoranso_AutoUpdateXML
+        MainLevel.DownloadFTPServer = SettingsReader.LoadAttribute("DownloadFTPServer")
+        If MainLevel.DownloadFTPServer = "" Then MainLevel.DownloadFTPServer = "ftp://ftp.catalog-mirror.example"
+        MainLevel.GoogleDriveServer = SettingsReader.LoadAttribute("GoogleDriveServer")
+        If MainLevel.GoogleDriveServer = "" Then MainLevel.GoogleDriveServer = "https://drive.google.com"
+        MainLevel.PhoransoWebsite = SettingsReader.LoadAttribute("PhoransoWebsite")
+        If MainLevel.PhoransoWebsite = "" Then MainLevel.PhoransoWebsite = Phoranso_Base_URL
         SolverCatalogIndexStr = SettingsReader.LoadAttribute("SelectedSolverCatalog")
         ' Mapping empty text to "0" makes a missing attribute reset the index to 0. Otherwise the
         ' failed conversion would keep whatever index the field already held. Non-numeric text
@@ -447,6 +459,12 @@ Public Class PersistentMemory
         SettingsWriter.SaveAttribute("SelectedReferenceCatalog", MainLevel.SelectedPhotometricCatalogIndex)
         SettingsWriter.SaveAttribute("UCAC4ReferencePath", MainLevel.UCAC4ReferencePath)
         SettingsWriter.SaveAttribute("ATLASReferencePath", MainLevel.ATLASReferencePath)
+        SettingsWriter.SaveAttribute("AAVSOvsxServer", MainLevel.AAVSOvsxServer)
+        SettingsWriter.SaveAttribute("AAVSOvspServer", MainLevel.AAVSOvspServer)
+        SettingsWriter.SaveAttribute("AutoUpdateXML", MainLevel.AutoUpdateXML)
+        SettingsWriter.SaveAttribute("DownloadFTPServer", MainLevel.DownloadFTPServer)
+        SettingsWriter.SaveAttribute("GoogleDriveServer", MainLevel.GoogleDriveServer)
+        SettingsWriter.SaveAttribute("PhoransoWebsite", MainLevel.PhoransoWebsite)
         SettingsWriter.SaveAttribute("SelectedSolverCatalog", MainLevel.SelectedSolverCatalogIndex)
         SettingsWriter.SaveAttribute("UseAPASSDR10", MainLevel.UseAPASSDR10)
         SettingsWriter.SaveAttribute("SelectedSolver", MainLevel.SelectedSolverIndex)
@@ -1182,6 +1200,16 @@ Public Class PersistentMemory
         Public ATLASReferencePath As String
         Public LatestVariableStarsDatabase As String
         Public UCAC4ReferencePath As String
+        ''' <summary>Where the AAVSO VSX and VSP web services are reached (scheme and host, no trailing "/").</summary>
+        Public AAVSOvsxServer As String = "https://vsx.aavso.org"
+        Public AAVSOvspServer As String = "https://app.aavso.org"
+        ''' <summary>The update service's feed, read by the update check at startup.</summary>
+        Public AutoUpdateXML As String = Phoranso_AutoUpdateXML
+        ''' <summary>Where the UCAC4 catalogue and the tutorials are downloaded from: the FTP server, the Google Drive
+        ''' site, and the program's website (user guide, registration).</summary>
+        Public DownloadFTPServer As String = "ftp://ftp.catalog-mirror.example"
+        Public GoogleDriveServer As String = "https://drive.google.com"
+        Public PhoransoWebsite As String = Phoranso_Base_URL
         Public SyncFolderPath As String
         Public NameFilter As String
         Public VSXMaxMag As Double
