@@ -36,15 +36,13 @@ Public Class AstrometryNetSolver_ansvr
     Public Overrides Function Connect(Optional foo As Boolean = True) As Boolean
         Try
             ' Paths are resolved only on the first call, from the per-user local application data
-            ' folder; later calls return True at once.
+            ' folder; every call checks that the server's bash is there.
             If Me.BashPath = "" Then
                 Dim UserProfile As String = System.Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
                 BashPath = UserProfile & "\cygwin_ansvr\bin\bash.exe"
                 AnsvrIndexPath = Path.Combine(UserProfile, "cygwin_ansvr", "usr", "share", "astrometry", "data")
-                Return File.Exists(BashPath)
-            Else
-                Return True
             End If
+            Return File.Exists(BashPath)
         Catch ex As Exception
             Return False
         End Try
@@ -171,10 +169,11 @@ Public Class AstrometryNetSolver_ansvr
                     Me.MaxSolveTime = 30
                 End If
 
-                ' Each path is wrapped by BashQuote so spaces survive as one bash word. -D, -k,
-                ' -W, -B and -N name the output folder, .axy, .awcs, .corr and solved FITS; -M
+                ' Each path is wrapped by BashQuote so spaces survive as one bash word. -D names the
+                ' output folder, where solve-field writes the .axy itself (a -k path of the same
+                ' name makes it fail); -W, -B and -N name the .awcs, .corr and solved FITS; -M
                 ' none and -R none suppress the match and rdls outputs.
-                batchScriptContent = String.Format("/usr/bin/solve-field -p --uniformize 0 --overwrite --no-remove-lines -q -O -D {0} -k {1} -W {2} -B {3} -N {4} -M none -R none -L {5} -H {6} -u arcminwidth --crpix-center {7}",
+                batchScriptContent = String.Format("/usr/bin/solve-field -p --uniformize 0 --overwrite --no-remove-lines -q -O -D {0} -W {2} -B {3} -N {4} -M none -R none -L {5} -H {6} -u arcminwidth --crpix-center {7}",
                            BashQuote(CygwinFolderPath),
                            BashQuote(CygwinAXYFilePath.Replace("\", "/").Replace("C:", "/cygdrive/c")),
                            BashQuote(CygwinNewWcsFilePathWindows.Replace("\", "/").Replace("C:", "/cygdrive/c")),
@@ -185,7 +184,7 @@ Public Class AstrometryNetSolver_ansvr
                            BashQuote(CygwinFitsFilePath))
 
             Else
-                batchScriptContent = String.Format("/usr/bin/solve-field -p --uniformize 0 --overwrite --no-remove-lines -q -O -D {0} -k {1} -W {2} -B {3} -N {4} -M none -R none -L {5} -H {6} -u arcminwidth --crpix-center {7} --ra {8} --dec {9} --radius {10}",
+                batchScriptContent = String.Format("/usr/bin/solve-field -p --uniformize 0 --overwrite --no-remove-lines -q -O -D {0} -W {2} -B {3} -N {4} -M none -R none -L {5} -H {6} -u arcminwidth --crpix-center {7} --ra {8} --dec {9} --radius {10}",
                                 BashQuote(CygwinFolderPath),
                                 BashQuote(CygwinAXYFilePath.Replace("\", "/").Replace("C:", "/cygdrive/c")),
                                 BashQuote(CygwinNewWcsFilePathWindows.Replace("\", "/").Replace("C:", "/cygdrive/c")),

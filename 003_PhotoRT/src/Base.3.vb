@@ -262,9 +262,9 @@ Partial Public Module Base
                 Dim mScaleArcSecPerPixel As Double
                 ' CD elements are in degrees per pixel; the scale is the square root of the CD
                 ' determinant times 3600. Example: CD1_1 = CD2_2 = 0.0004 with zero cross terms
-                ' gives sqrt(1.6e-7) = 0.0004 degrees = 1.44 arcsec. A negative determinant makes
-                ' Sqrt return NaN, which is reported as -1.
-                mScaleArcSecPerPixel = Math.Sqrt(WCSHeader.CD1_1 * WCSHeader.CD2_2 - WCSHeader.CD1_2 * WCSHeader.CD2_1) * 3600
+                ' gives sqrt(1.6e-7) = 0.0004 degrees = 1.44 arcsec. The determinant is negative for
+                ' the usual orientation (east left), so its size is taken.
+                mScaleArcSecPerPixel = Math.Sqrt(Math.Abs(WCSHeader.CD1_1 * WCSHeader.CD2_2 - WCSHeader.CD1_2 * WCSHeader.CD2_1)) * 3600
                 If Double.IsNaN(mScaleArcSecPerPixel) Then Return -1
                 Return mScaleArcSecPerPixel
             Else
