@@ -234,8 +234,7 @@ Partial Public Module Base
     ''' Converts Phoranso product version to Autoupdater version
     ''' </summary>
     Public Function ConvertPhoransoProductVersionToAutoUpdaterVersion() As String
-        Dim CurrentVersionPhoranso As String = PhotoRT.ProductVersion
-        CurrentVersionPhoranso = AddTrailingZeroesFrac(CurrentVersionPhoranso, 3)
+        Dim CurrentVersionPhoranso As String = AddTrailingZeroesFrac(PhotoRT.PhoransoProductVersion, 3)
         ConvertPhoransoProductVersionToAutoUpdaterVersion = CStr(Left(CurrentVersionPhoranso, 1)) + "." + CStr(Mid(CurrentVersionPhoranso, 3, 1)) + "." + CStr(Mid(CurrentVersionPhoranso, 4, 1)) + "." + CStr(Mid(CurrentVersionPhoranso, 5, 1))
     End Function
 #End Region

@@ -4,6 +4,8 @@ Public Class CatchUnhandledExceptions
     Dim Logger As New Logger
 
     Public Sub Init()
+        ' Errors go to the main window's log, the PhoransoGlobalLog file that the message names.
+        Logger = PhotoRT.Logger
         AddHandlersToCatchAllUnhandledExceptions()
     End Sub
 

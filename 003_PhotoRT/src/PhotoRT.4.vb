@@ -150,6 +150,8 @@ Partial Public Class PhotoRT
     End Sub
 
     Private Sub Control_Click(sender As Object, e As EventArgs)
+        ' Not for the menu bar: under Mono, raising the window covers the menu that the click opened.
+        If TypeOf sender Is MenuStrip Then Exit Sub
         BringToFront()
     End Sub
 
@@ -366,6 +368,8 @@ Partial Public Class PhotoRT
                 mPoint = New Point(CType(Me.Width / 2 - mSplashScreen.Width / 2, Integer), CType(Me.Top + Me.Height / 2 - mSplashScreen.Height / 1.2, Integer))
                 mSplashScreen.Location = mPoint
                 mSplashScreen.AboutMode = False
+                ' Set before Show as well: a parent set only in the splash's Load leaves Mono a second, top-level window.
+                mSplashScreen.MdiParent = Me
                 mSplashScreen.Show()
             End If
         Catch ex As Exception
@@ -408,7 +412,7 @@ Partial Public Class PhotoRT
                 ' Version needs a "major.minor[.build[.revision]]" string; a malformed value
                 ' throws and the update check is skipped without a message.
                 AutoUpdater.InstalledVersion = New Version(ConvertPhoransoProductVersionToAutoUpdaterVersion)
-                AutoUpdater.Start("https://www.astrosoftware.example/Phoranso/PhoransoAutoUpdater.XML")
+                AutoUpdater.Start(PM.MainLevel.AutoUpdateXML)
             Catch
             End Try
 

@@ -463,7 +463,7 @@ Partial Public Class PhotoRT
 #End Region
 #Region "Light Curve generator"
 #Region "Variable or New object detection"
-    Private Sub DiscoverVariablesToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub DiscoverVariablesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DetectVariablesToolStripMenuItem.Click
         Me.DiscoverVariablesForm = New DiscoverVariablesForm
         Me.DiscoverVariablesForm.Initialize()
 
@@ -776,6 +776,8 @@ Partial Public Class PhotoRT
             Dim t As New Point(CInt(Me.Width / 2 - mSplashScreen.Width / 2), CInt(Me.Top + Me.Height / 2 - mSplashScreen.Height / 1.2))
             mSplashScreen.Location = t
             mSplashScreen.AboutMode = True
+            ' Set before Show as well, as in ShowSplashScreen.
+            mSplashScreen.MdiParent = Me
             mSplashScreen.Show()
 
         Catch ex As Exception
@@ -843,7 +845,7 @@ Partial Public Class PhotoRT
         Try
             ' On .NET Framework, Process.Start on a URL opens it in the default browser through
             ' the shell.
-            System.Diagnostics.Process.Start("http://www.stargazers-group.example/Phoranso/UserGuideHTML/html/Phoranso User Guide.html")
+            System.Diagnostics.Process.Start(PM.MainLevel.PhoransoWebsite & "/UserGuideHTML/html/Phoranso User Guide.html")
 
         Catch ex As Exception
 
@@ -853,7 +855,7 @@ Partial Public Class PhotoRT
 
     Private Sub PhoransoWebsiteToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles PhotoRTWebsiteToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start("https://www.stargazers-group.example/Phoranso/#intro")
+            System.Diagnostics.Process.Start(PM.MainLevel.PhoransoWebsite & "/#intro")
 
         Catch ex As Exception
 
@@ -862,7 +864,7 @@ Partial Public Class PhotoRT
 
     Private Sub RegisterOnlineToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RegisterOnlineToolStripMenuItem.Click
         Try
-            System.Diagnostics.Process.Start("https://www.stargazers-group.example/Phoranso/#purchase")
+            System.Diagnostics.Process.Start(PM.MainLevel.PhoransoWebsite & "/#purchase")
 
         Catch ex As Exception
 
