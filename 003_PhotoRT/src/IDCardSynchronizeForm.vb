@@ -77,7 +77,7 @@ Public Class IDCardSynchronizeForm
             Dim SyncDirInfo As DirectoryInfo = New DirectoryInfo(SyncFolderPath)
             For Each SyncFile As FileInfo In SyncDirInfo.GetFiles("*.xml")
                 mIDCardReader = New IDCardReader
-                mIDCardReader.ReadIDCard(RemoveFileExtension(SyncFile.Name))
+                mIDCardReader.ReadIDCardFromFolder(SyncFile.FullName)
                 Dim newIDCardFileName = ConvertToValidFileName(SyncFile.Name, False)
                 ' Keys are the sanitised file names and must be unique across both folders. A
                 ' duplicate makes Add throw, which skips the save.
@@ -96,9 +96,7 @@ Public Class IDCardSynchronizeForm
             SyncDirInfo = New DirectoryInfo(SyncFolderPath & "\Inactives")
             For Each SyncFile As FileInfo In SyncDirInfo.GetFiles("*.xml")
                 mIDCardReader = New IDCardReader
-                ' The reader takes a path relative to the sync folder without extension, so
-                ' inactive cards need the subfolder prefix.
-                mIDCardReader.ReadIDCard("Inactives\" + RemoveFileExtension(SyncFile.Name))
+                mIDCardReader.ReadIDCardFromFolder(SyncFile.FullName)
                 ' This is set after reading, so the flag is False whatever the card file says.
                 mIDCardReader.IDCardInfo.Active = False
                 Dim newIDCardFileName = ConvertToValidFileName(SyncFile.Name, False)
