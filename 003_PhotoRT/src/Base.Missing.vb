@@ -316,14 +316,18 @@ Partial Public Module Base
     End Function
 
     ''' <summary>
-    ''' Full name of a report file in the reports subfolder of the photometry folder, e.g.
-    ''' "C:\Obs\Reports\RR Lyr_AAVSO TransCorr.txt"; with multiple ring sets the aperture is added
-    ''' ("..._Ap4.5.txt"). The reports subfolder is created when missing.
+    ''' Full name of a report file in the reports subfolder of the photometry folder, named as the
+    ''' AAVSO reports concatenator finds them: "C:\Obs\Reports\RR Lyr AAVSO report.txt" and
+    ''' "RR Lyr AAVSO TransCorr.txt", or "RR Lyr AAVSO rpt.txt" and "RR Lyr AAVSO TrCorr.txt" with
+    ''' short file names; with multiple ring sets the aperture is added ("... report_Ap4.5.txt").
+    ''' The reports subfolder is created when missing.
     ''' </summary>
     Public Function BuildReportFileName(ReportKind As String, ReportType As String, mStarReport As ReportingEngine.TargetStarReport,
                                         mGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW) As String
         Dim Folder As String = CreateSubfolderWithPermissionsOfParentFolder(mGlobalVars.FoldersTB, mGlobalVars.ReportsSubfolderTB)
-        Dim Name As String = ConvertToValidFileName(mStarReport.TargetName) & "_" & ReportType
+        Dim Short As Boolean = mGlobalVars.PM.MainLevel.ShortFileNames
+        Dim Kind As String = If(ReportType.EndsWith(" TransCorr"), ReportType.Replace(" TransCorr", If(Short, " TrCorr", " TransCorr")), ReportType & If(Short, " rpt", " report"))
+        Dim Name As String = ConvertToValidFileName(mStarReport.TargetName) & " " & Kind
         If mGlobalVars.PM.MainLevel.MultipleRingsetsEnabled Then Name &= "_Ap" & mStarReport.mGlobalReportInfo.Aperture.Pixels.ToString()
         Dim Extension As String = If(ReportKind = "CSV", ".csv", If(ReportKind = "Excel" OrElse ReportKind = "Aperture Radius", ".xlsx", ".txt"))
         Return Folder & "\" & Name & Extension

@@ -104,7 +104,7 @@ Public Class CleanPhotometryMemoryForm
                         ' The match is on any path holding "\Memory", so folders below a Memory
                         ' folder are listed too; a failed delete, such as one already removed with
                         ' its parent, is skipped and not counted.
-                        If subD.Contains("\Memory") Then
+                        If subD.Contains(Path.DirectorySeparatorChar & "Memory") Then
                             Directory.Delete(subD, True)
                             NumErased += 1
                         End If

@@ -523,6 +523,7 @@ Partial Public Class PhotometryForm
                 If mGlobalVars.BatchMode Then
                     mReportsVars.TrialMode = PhotoRT.TM
                     mCreateReportsBGW = New BackgroundWorker
+                    mCreateReportsBGW.WorkerReportsProgress = True
                     CreateReports(mCreateReportsBGW, New DoWorkEventArgs(mReportsVars))
                 Else
                     PhotometryBgwReportProgress(PhotometryRecipient.GenerateReports, mReportsVars)

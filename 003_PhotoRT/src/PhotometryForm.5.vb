@@ -463,8 +463,6 @@ Partial Public Class PhotometryForm
                 End With
                 If ApertureRingset.FWHMEnabled = True Then pTarget_star.StarAperture = -1
 
-                ' mSelectedTargetStars must already exist here; only CreateLightCurveWindows
-                ' checks it for Nothing.
                 mSelectedTargetStars.Add(pTarget_star)
                 CreateLightCurveWindows()
             End If

@@ -95,7 +95,7 @@ Partial Public Class PhotometryForm
 
     'CreateReportsWorker
     Private WithEvents mCreateReportsBGW As ComponentModel.BackgroundWorker
-    Public mSelectedTargetStars As List(Of TargetStarDescriptor)
+    Public mSelectedTargetStars As New List(Of TargetStarDescriptor)
 
     'Calibration group selector form is used to select the calibration group and the from where the light curves will be re-created
     Public CalibrationGroupSelector As CalibrationGroupSelectorForm

@@ -21,7 +21,7 @@ Public Class UCAC4PhotometricCatalog : Inherits PhotometricCatalogBase
         Return "UCAC4"
     End Function
 
-    Public Function GetListOfCatalogStarsForImage_old(PM As PersistentMemory, CenterRAd As Double, CenterDECd As Double, Radiusd As Double) As Boolean
+    Public Overrides Function GetListOfCatalogStarsForImage(ByRef ParentFitsFile As FitsFile, PM As PersistentMemory, ByVal CenterRAd As Double, ByVal CenterDECd As Double, ByVal Radiusd As Double) As Boolean
         Try
             ' CatalogStarsCollected is set only on the successful path below, so a failed run
             ' reads everything again next time.
@@ -97,6 +97,9 @@ Public Class UCAC4PhotometricCatalog : Inherits PhotometricCatalogBase
 
                 Dim TolerancePlusOrMinusTenArcSeconds As Double = 1 / 3600
                 Dim RADArray = (From d In ListOfDR10StarsTemp Select New Double() {d.RA_J2000, d.DEC_J2000}).ToArray
+                ListOfCatalogStars.Clear()
+                ' The 5 is in arcseconds; CorrelateStarLists divides it by 3600.
+                ListOfCatalogStars = CorrelateStarLists(RawListOfUCAC4Stars, ListOfDR10StarsTemp, 5)
 
             Else
 ' Reached directly when DR10 is not wanted, or by the GoTo fallbacks when DR10 data cannot be had.
@@ -116,9 +119,6 @@ UseUCAC4Stars:
                     ListOfCatalogStars.Add(NewStarToAdd)
                 Next
             End If
-            ListOfCatalogStars.Clear()
-            ' The 5 is in arcseconds; CorrelateStarLists divides it by 3600.
-            ListOfCatalogStars = CorrelateStarLists(RawListOfUCAC4Stars, ListOfDR10StarsTemp, 5)
             If PM.MainLevel.UseAPASSDR10 = True AndAlso ListOfCatalogStars.Count = 0 Then
                 Select Case MsgBox("APASS DR10 catalog data not available for your image field of view. Select Yes use APASS DR6 (UCAC4) instead, or No to cancel?",
                                    MsgBoxStyle.YesNo Or MsgBoxStyle.Critical Or MsgBoxStyle.Question,
