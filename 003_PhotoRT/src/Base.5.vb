@@ -47,7 +47,7 @@ Partial Public Module Base
     ''' </summary>
     ''' <returns>Returns flag status of https://gaia.aip.de/tap/availability (http=200 (ok) and message&available = true). Any other URL issue returns false</returns>
     Public Function GaiaDR3WebSiteIsUp() As Boolean
-        Dim TestURL As String = Base.GaiaDR3germanMirrorURL
+        Dim TestURL As String = PhotoRT.PM.MainLevel.GaiaDR3Server & "/availability"
         Try
             Dim request As Net.HttpWebRequest = Net.WebRequest.Create(TestURL)
             request.Method = "GET"

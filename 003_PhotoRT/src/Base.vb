@@ -66,7 +66,7 @@ Partial Public Module Base
 
     Public Const NasaJPLhorizonsURL As String = "https://ssd.jpl.nasa.gov/api/horizons.api?format=text"
     Public Const GaiaDR3URL As String = "https://gea.esac.esa.int"
-    Public Const GaiaDR3germanMirrorURL As String = "https://gaia.aip.de/tap/availability"
+    Public Const GaiaDR3germanMirrorURL As String = "https://gaia.aip.de/tap"
 
     Public Const PinPoint_Object As String = "PinPoint.Plate"
     Public Const ASTAP_StarCatalog As String = "D50 (Gaia)"

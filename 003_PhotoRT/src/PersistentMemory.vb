@@ -270,6 +270,8 @@ Public Class PersistentMemory
         If MainLevel.DownloadFTPServer = "" Then MainLevel.DownloadFTPServer = "ftp://ftp.catalog-mirror.example"
         MainLevel.GoogleDriveServer = SettingsReader.LoadAttribute("GoogleDriveServer")
         If MainLevel.GoogleDriveServer = "" Then MainLevel.GoogleDriveServer = "https://drive.google.com"
+        MainLevel.GaiaDR3Server = SettingsReader.LoadAttribute("GaiaDR3Server")
+        If MainLevel.GaiaDR3Server = "" Then MainLevel.GaiaDR3Server = Base.GaiaDR3germanMirrorURL
         MainLevel.PhoransoWebsite = SettingsReader.LoadAttribute("PhoransoWebsite")
         If MainLevel.PhoransoWebsite = "" Then MainLevel.PhoransoWebsite = Phoranso_Base_URL
         SolverCatalogIndexStr = SettingsReader.LoadAttribute("SelectedSolverCatalog")
@@ -464,6 +466,7 @@ Public Class PersistentMemory
         SettingsWriter.SaveAttribute("AutoUpdateXML", MainLevel.AutoUpdateXML)
         SettingsWriter.SaveAttribute("DownloadFTPServer", MainLevel.DownloadFTPServer)
         SettingsWriter.SaveAttribute("GoogleDriveServer", MainLevel.GoogleDriveServer)
+        SettingsWriter.SaveAttribute("GaiaDR3Server", MainLevel.GaiaDR3Server)
         SettingsWriter.SaveAttribute("PhoransoWebsite", MainLevel.PhoransoWebsite)
         SettingsWriter.SaveAttribute("SelectedSolverCatalog", MainLevel.SelectedSolverCatalogIndex)
         SettingsWriter.SaveAttribute("UseAPASSDR10", MainLevel.UseAPASSDR10)
@@ -1209,6 +1212,8 @@ Public Class PersistentMemory
         ''' site, and the program's website (user guide, registration).</summary>
         Public DownloadFTPServer As String = "ftp://ftp.catalog-mirror.example"
         Public GoogleDriveServer As String = "https://drive.google.com"
+        ''' <summary>The Gaia DR3 TAP service (its root) that the Gaia check and WCSAutoSolver's catalogue query reach.</summary>
+        Public GaiaDR3Server As String = Base.GaiaDR3germanMirrorURL
         Public PhoransoWebsite As String = Phoranso_Base_URL
         Public SyncFolderPath As String
         Public NameFilter As String

@@ -444,6 +444,7 @@ Public Class WCSAutoSolver
             sArgs.Add("-nquery")
             sArgs.Add(2500)
             Try
+                AstraCarta.Server = PM.MainLevel.GaiaDR3Server
                 query = AstraCarta.Query(RAdeg,
                                          DECdegrees,
                                          scale,

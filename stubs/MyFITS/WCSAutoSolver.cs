@@ -55,8 +55,15 @@ namespace MyFITS
                 var a = stars.Select(p => new[] { parity * p[0], p[1] }).ToList();
                 var pairs = PointMatcher.Match(a, sky, scaleLow, scaleHigh, 2 * scaleHigh, Math.Max(3, nMatchesStop));
                 if (pairs == null) continue;
-                var t = PointMatcher.Affine(pairs.Select(p => new[] { stars[p[0]][0] + 1, stars[p[0]][1] + 1 }).ToList(),
-                                            pairs.Select(p => new[] { sky[p[1]][0] / 3600, sky[p[1]][1] / 3600 }).ToList());
+                var pix = pairs.Select(p => new[] { stars[p[0]][0] + 1, stars[p[0]][1] + 1 }).ToList();
+                var t = PointMatcher.Affine(pix, pairs.Select(p => new[] { sky[p[1]][0] / 3600, sky[p[1]][1] / 3600 }).ToList());
+                // Fitted again about the sky point at the image centre, which becomes the reference point.
+                double xc = (image.Image.GetLength(0) + 1) / 2.0, yc = (image.Image.GetLength(1) + 1) / 2.0;
+                Deproject(t[0] * xc + t[1] * yc + t[2], t[3] * xc + t[4] * yc + t[5], ra0, dec0, out ra0, out dec0);
+                t = PointMatcher.Affine(pix, pairs.Select(p =>
+                {
+                    double xi, eta; WorldCoordinateSolution.Project(cat[p[1]][0], cat[p[1]][1], ra0, dec0, out xi, out eta); return new[] { xi, eta };
+                }).ToList());
                 double det = t[0] * t[4] - t[1] * t[3];
                 WCS_Solution = new WorldCoordinateSolution
                 {
@@ -68,6 +75,14 @@ namespace MyFITS
                 return;
             }
             log.AppendLine("No solution found.");
+        }
+
+        /// <summary>Sky position (deg) of the gnomonic standard coordinates xi, eta (deg) about ra0, dec0.</summary>
+        static void Deproject(double xi, double eta, double ra0, double dec0, out double ra, out double dec)
+        {
+            double r = Math.PI / 180, x = xi * r, y = eta * r, d0 = dec0 * r, den = Math.Cos(d0) - y * Math.Sin(d0);
+            ra = (ra0 + Math.Atan2(x, den) / r + 360) % 360;
+            dec = Math.Atan2(Math.Sin(d0) + y * Math.Cos(d0), Math.Sqrt(x * x + den * den)) / r;
         }
 
         /// <summary>(ra, dec, mag) of the VOTable rows, brightest first, at most maxCatalogue.</summary>

@@ -49,7 +49,7 @@ namespace MyFITS
 
         public void SetCRPIXn(int n, double value) { if (n == 1) CRPIX1 = value; else CRPIX2 = value; }
 
-        /// <summary>Writes CTYPE, CRVAL, CRPIX, CD, CROTA2 and CDELT (arcsec/pixel, or degrees when cdeltInDegrees) to the header.</summary>
+        /// <summary>Writes CTYPE, CRVAL, CRPIX, CD, CROTA2, CDELT (arcsec/pixel, or degrees when cdeltInDegrees) and CCVALS1/2 (CRVAL as sexagesimal text) to the header.</summary>
         public void CopyTo(FITSHeader h, bool cdeltInDegrees)
         {
             if (CD_Matrix == null) return;
@@ -62,6 +62,17 @@ namespace MyFITS
             h.SetKey("CD2_1", CD_Matrix[1, 0], "", true); h.SetKey("CD2_2", CD_Matrix[1, 1], "", true);
             h.SetKey("CDELT1", s1 * f, "", true); h.SetKey("CDELT2", s2 * f, "", true);
             h.SetKey("CROTA2", Math.Atan2(CD_Matrix[1, 0], CD_Matrix[1, 1]) / D2R, "", true);
+            // The reference point also as sexagesimal text, "HH:MM:SS.sss" and "+DD:MM:SS.ss".
+            h.SetKey("CCVALS1", Sexagesimal(((CRVAL1 % 360) + 360) % 360 / 15, 3, false), "", true);
+            h.SetKey("CCVALS2", Sexagesimal(CRVAL2, 2, true), "", true);
+        }
+
+        static string Sexagesimal(double v, int decimals, bool signed)
+        {
+            double a = Math.Round(Math.Abs(v) * 3600, decimals);
+            string s = string.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:00}:{1:00}:{2:00." + new string('0', decimals) + "}",
+                Math.Floor(a / 3600), Math.Floor(a % 3600 / 60), a % 60);
+            return (v < 0 ? "-" : signed ? "+" : "") + s;
         }
 
         static double Sq(double v) { return v * v; }

@@ -126,4 +126,38 @@ Public Class SolvingTests
         Assert.Equal("Could not establish connection with Astrometry.net solver", ff.SolveError)
     End Sub
 
+    <Fact>
+    Public Sub WCSAutoSolverSolvesStarFieldFromTheGaiaService()
+        Dim folder = NewFolder()
+        ' The Gaia DR3 TAP service's local stand-in, answering from the same Tycho-2 index.
+        Dim free As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        free.Start()
+        Dim port = CType(free.LocalEndpoint, Net.IPEndPoint).Port
+        free.Stop()
+        Dim server = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "..", "stubs", "GaiaDR3", "serve.py")
+        Using gaia = Process.Start(New ProcessStartInfo("python3", """" & server & """ " & port) With {.UseShellExecute = False})
+            Try
+                Threading.Thread.Sleep(1000)
+                Dim stars As List(Of Double()) = Nothing
+                Dim ff = NewFitsFile(folder, stars)
+                ff.PM.MainLevel.SelectedSolverIndex = 3     'WCSAutoSolver
+                ff.PM.MainLevel.GaiaDR3Server = "http://localhost:" & port & "/tap"
+
+                Assert.True(ff.Solve(Nothing), ff.SolveError)
+
+                ' The centre the results window shows is the field's centre.
+                Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
+                Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
+                For Each st In stars.Take(20)
+                    Dim ra, dec As Double
+                    ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
+                    Assert.InRange(Math.Abs(ra - st(0)) * Math.Cos(dec * Math.PI / 180) * 3600, 0, 5)
+                    Assert.InRange(Math.Abs(dec - st(1)) * 3600, 0, 5)
+                Next
+            Finally
+                gaia.Kill()
+            End Try
+        End Using
+    End Sub
+
 End Class
