@@ -325,8 +325,8 @@ Partial Public Module Base
     Public Function BuildReportFileName(ReportKind As String, ReportType As String, mStarReport As ReportingEngine.TargetStarReport,
                                         mGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW) As String
         Dim Folder As String = CreateSubfolderWithPermissionsOfParentFolder(mGlobalVars.FoldersTB, mGlobalVars.ReportsSubfolderTB)
-        Dim Short As Boolean = mGlobalVars.PM.MainLevel.ShortFileNames
-        Dim Kind As String = If(ReportType.EndsWith(" TransCorr"), ReportType.Replace(" TransCorr", If(Short, " TrCorr", " TransCorr")), ReportType & If(Short, " rpt", " report"))
+        Dim ShortNames As Boolean = mGlobalVars.PM.MainLevel.ShortFileNames
+        Dim Kind As String = If(ReportType.EndsWith(" TransCorr"), ReportType.Replace(" TransCorr", If(ShortNames, " TrCorr", " TransCorr")), ReportType & If(ShortNames, " rpt", " report"))
         Dim Name As String = ConvertToValidFileName(mStarReport.TargetName) & " " & Kind
         If mGlobalVars.PM.MainLevel.MultipleRingsetsEnabled Then Name &= "_Ap" & mStarReport.mGlobalReportInfo.Aperture.Pixels.ToString()
         Dim Extension As String = If(ReportKind = "CSV", ".csv", If(ReportKind = "Excel" OrElse ReportKind = "Aperture Radius", ".xlsx", ".txt"))
