@@ -126,7 +126,15 @@ Public Class DetectTransientsForm_Claude
         Return True
     End Function
 
+    ''' <summary>
+    ''' Opens the checked outputs, which the pipeline writes beside the science image, in image
+    ''' windows.
+    ''' </summary>
     Private Sub OpenRequestedOutputs()
+        Dim Folder As String = IO.Path.GetDirectoryName(txtScience.Text.Trim())
+        For Each Output In {(chkOpenDiff, "Sci_resamp_diff.fit"), (chkOpenSignificance, "diff_significance.fit"), (chkOpenResampRef, "Ref_resamp.fit"), (chkOpenResampSci, "Sci_resamp.fit")}
+            If Output.Item1.Checked Then PhotoRT.OpenFITSimage(IO.Path.Combine(Folder, Output.Item2))
+        Next
     End Sub
 
 
@@ -370,6 +378,8 @@ Public Class DetectTransientsForm_Claude
         ' Cancellation is checked only between stages, so a stage that has started always
         ' finishes. If the token is already cancelled before the task starts, Task.Run ends it as
         ' cancelled and the await throws OperationCanceledException.
+        Dim Gain As Double = numGain.Value, ReadNoise As Double = numReadNoise.Value, Saturation As Double = numSaturation.Value
+        Dim DetectThresh As Double = numDetectThresh.Value, StarMask As Double = numStarMask.Value
         Await Task.Run(Sub()
                            ct.ThrowIfCancellationRequested()
                            ' SetStage and AppendLog go through RunOnUi, so from this worker thread
@@ -378,24 +388,12 @@ Public Class DetectTransientsForm_Claude
                            AppendLog("Solve: assuming Astrometry.net WCS+SIP already present.")
                            SetStage("Solve", StageState.Done)
 
-                           ct.ThrowIfCancellationRequested()
-                           SetStage("Resample", StageState.Running)
-                           AppendLog("Resample: SIP->PV, build .head, SWarp ref & sci onto reference grid.")
-                           SetStage("Resample", StageState.Done)
-
-                           ct.ThrowIfCancellationRequested()
-                           SetStage("Align", StageState.Running)
-                           AppendLog("Align: extract catalogs, CheckAlignment, refine science if needed.")
-                           SetStage("Align", StageState.Done)
-
-                           ct.ThrowIfCancellationRequested()
-                           SetStage("Subtract", StageState.Running)
-                           AppendLog("Subtract: HOTPANTS difference + noise image, build significance map.")
-                           SetStage("Subtract", StageState.Done)
-
-                           ct.ThrowIfCancellationRequested()
-                           SetStage("Detect", StageState.Running)
-                           AppendLog("Detect: extract on significance map, mask stars, reject dipoles.")
+                           ' The pipeline runs the Resample, Align, Subtract and Detect stages and
+                           ' shows them and its results here.
+                           If Not ImageSubtractionTest_Swarp_Hotpants.RunTest(refPath, sciPath, Gain, ReadNoise, Saturation, DetectThresh, StarMask, Me, ct) Then
+                               ct.ThrowIfCancellationRequested()
+                               Throw New Exception("Image subtraction failed; see the progress log.")
+                           End If
                            SetStage("Detect", StageState.Done)
 
                            RunOnUi(Sub() OpenRequestedOutputs())

@@ -37,6 +37,23 @@ Public Class DetectVariables
 
         End Try
     End Sub
+    ''' <summary>
+    ''' Sets each candidate's error-weighted mean magnitude and Stetson's variability index
+    ''' L = J K / 0.798 (Stetson 1996, one measurement at a time). Measurements without a magnitude
+    ''' error are left out; a candidate with fewer than two keeps L = 0.
+    ''' </summary>
+    Public Sub ComputeStatistics()
+        For Each C As Candidate In CandidatesList
+            Dim M = C.AllMeasurements.Where(Function(x) x.MagError > 0).ToList()
+            If M.Count = 0 Then Continue For
+            C.MeanMag = M.Sum(Function(x) x.Mag / x.MagError ^ 2) / M.Sum(Function(x) 1 / x.MagError ^ 2)
+            If M.Count < 2 Then Continue For
+            Dim Delta = M.Select(Function(x) Math.Sqrt(M.Count / (M.Count - 1)) * (x.Mag - C.MeanMag) / x.MagError).ToList()
+            Dim J = Delta.Average(Function(d) Math.Sign(d * d - 1) * Math.Sqrt(Math.Abs(d * d - 1)))
+            Dim K = Delta.Average(Function(d) Math.Abs(d)) / Math.Sqrt(Delta.Average(Function(d) d * d))
+            C.StetsonL = J * K / 0.798
+        Next
+    End Sub
     Class Candidate
         Public Property ID As String
         Public Property RA As Double

@@ -245,4 +245,55 @@ Public Class DiscoverVariablesForm
         mVarsToBePassedToBGW.PM.MainLevel.WcslibSupported = PhotoRT.PM.MainLevel.WcslibSupported
     End Sub
 
+    Private mDiscoverVariables As DetectVariables
+
+    ''' <summary>
+    ''' Runs the photometry in DiscoverVariables mode on every FITS image of the folder. Each image
+    ''' gets its own reducer, which sends that image's measurements back with progress code 9.
+    ''' </summary>
+    Private Sub DiscoverBGW_DoWork(sender As Object, e As DoWorkEventArgs) Handles mDiscoverBGW.DoWork
+        Dim mVars As PhotometryForm.VariablesToBePassedToPhotometryBGW = e.Argument
+        mDiscoverVariables = New DetectVariables
+        For Each FileName As String In CalibrationBase.GetFitsFilesInFolder(mVars.ScienceFoldersTB)
+            If Aborted OrElse mDiscoverBGW.CancellationPending Then e.Cancel = True : Exit For
+            PhotometricReducer = New PhotometricReduction(Logger) With {.PhotometryBGW = mDiscoverBGW, .BatchMode = mVars.BatchMode}
+            PhotometricReducer.FindTargetStarsAndPerformPhotometry(FileName, mVars, mVars.BatchMode)
+        Next
+    End Sub
+
+    Private Sub DiscoverBGW_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles mDiscoverBGW.ProgressChanged
+        Select Case e.ProgressPercentage
+            Case 1 : PhotoRT.WriteStatus(Me, e.UserState, False, 1)
+            Case 2 : PhotoRT.WriteStatusAppend(Me, e.UserState, False, 1)
+            Case 9 : mDiscoverVariables.AddMeasurement(e.UserState)
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Lists the measured stars in the log, most variable (highest Stetson L) first.
+    ''' </summary>
+    Private Sub DiscoverBGW_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles mDiscoverBGW.RunWorkerCompleted
+        mDiscoverVariables.ComputeStatistics()
+        For Each C In mDiscoverVariables.CandidatesList.OrderByDescending(Function(x) x.StetsonL)
+            Logger.Log(Logger.LogType.ProgressM, String.Format(Globalization.CultureInfo.InvariantCulture, "{0}  RA {1:0.00000}  Dec {2:+0.00000;-0.00000}  mean mag {3:0.000}  Stetson L {4:0.00}  ({5} images)",
+                                                                C.ID, C.RA, C.Dec, C.MeanMag, C.StetsonL, C.AllMeasurements.Count), Nothing)
+        Next
+        Logger.Log(Logger.LogType.WriteToFile, "", Nothing)
+        PhotoRT.WriteStatus(Me, "Discover variables finished: " & mDiscoverVariables.CandidatesList.Count & " stars measured", False, 1)
+        Abort_Btn.Enabled = False
+        Discover_Btn.Enabled = True
+        PhotoRT.PhotometryMode = FitsFile.ePhotometryMode.SingleFile
+    End Sub
+
+    Private Sub Abort_Btn_Click(sender As Object, e As EventArgs) Handles Abort_Btn.Click
+        Aborted = True
+        If IsSomething(PhotometricReducer) Then PhotometricReducer.UserAborted = True
+        mDiscoverBGW.CancelAsync()
+    End Sub
+
+    Private Sub LogFile_Btn_Click(sender As Object, e As EventArgs) Handles LogFile_Btn.Click
+        Logger.Log(Logger.LogType.WriteToFile, "", Nothing)
+        Logger.Log(Logger.LogType.ShowForm, "False", Nothing)
+    End Sub
+
 End Class

@@ -6,31 +6,44 @@ Imports System.Text
 Imports MyFITS
 
 ''' <summary>
-''' Runs the whole nova-search pipeline once on a fixed reference/science pair. Each stage reads
+''' Runs the whole nova-search pipeline once on a reference/science pair. Each stage reads
 ''' files the previous stage wrote, so the steps must keep this order.
 ''' </summary>
 Public Class ImageSubtractionTest_Swarp_Hotpants
 
     ''' <summary>
     ''' Returns True only if every step completes without throwing. Any exception, including a
-    ''' nonzero SWarp or HOTPANTS exit, gives False, and the exception detail is not kept.
+    ''' nonzero SWarp or HOTPANTS exit, gives False; with a Form, the stage that failed and the
+    ''' exception text are shown there, and the form also gets the stages and the results.
     ''' </summary>
-    Public Shared Function RunTest() As Boolean
-
+    Public Shared Function RunTest(Optional Ref1_A0 As String = "C:\Users\synetro\My Drive\Synetro\Astro\Nova Search\Workflow using Astroalign and Zogy\Raw files\Calibrated\Reference1_M31_A0_hotpixels_removed.fit",
+                                   Optional Sci1_A0 As String = "C:\Users\synetro\My Drive\Synetro\Astro\Nova Search\Workflow using Astroalign and Zogy\Raw files\Calibrated\Science1_M31_A0_hotpixels_removed.fit",
+                                   Optional Gain As Double = 0, Optional HOTPANTS_Rn As Double = 10, Optional HOTPANTS_SAT As Double = 55000,
+                                   Optional DetectThresh As Double = 5, Optional StarMaskRadius As Double = 5.0,
+                                   Optional Form As DetectTransientsForm_Claude = Nothing, Optional ct As Threading.CancellationToken = Nothing) As Boolean
+        Dim Current As String = ""
+        ' Each stage ends the one before it on the form; a cancel stops the run between stages.
+        Dim Stage As Action(Of String, String) = Sub(Name, Log)
+                                                     If Form Is Nothing Then Return
+                                                     If Current <> "" Then Form.SetStage(Current, DetectTransientsForm_Claude.StageState.Done)
+                                                     ct.ThrowIfCancellationRequested()
+                                                     Current = Name
+                                                     Form.SetStage(Name, DetectTransientsForm_Claude.StageState.Running)
+                                                     Form.AppendLog(Log)
+                                                 End Sub
         Try
 
             Dim ErrStr As String = ""
-            ' All inputs, intermediates and outputs sit in this one folder. Both tool wrappers
+            ' All intermediates and outputs sit in the science image's folder. Both tool wrappers
             ' require that, because they pass bare filenames.
-            Dim INPUT_FOLDER As String = "C:\Users\synetro\My Drive\Synetro\Astro\Nova Search\Workflow using Astroalign and Zogy\Raw files\Calibrated"
-            Dim Ref1_A0 As String = System.IO.Path.Combine(INPUT_FOLDER, "Reference1_M31_A0_hotpixels_removed.fit")
+            Dim INPUT_FOLDER As String = System.IO.Path.GetDirectoryName(Sci1_A0)
             Dim Ref1_pv As String = System.IO.Path.Combine(INPUT_FOLDER, "ref_pv.fit")
             Dim Ref_resamp As String = System.IO.Path.Combine(INPUT_FOLDER, "Ref_resamp.fit")
 
-            Dim Sci1_A0 As String = System.IO.Path.Combine(INPUT_FOLDER, "Science1_M31_A0_hotpixels_removed.fit")
             Dim Sci_pv As String = System.IO.Path.Combine(INPUT_FOLDER, "sci_pv.fit")
             Dim Sci_resamp As String = System.IO.Path.Combine(INPUT_FOLDER, "Sci_resamp.fit")
             Dim Sci_resamp_diff As String = System.IO.Path.Combine(INPUT_FOLDER, "Sci_resamp_diff.fit")
+            Stage("Resample", "Resample: SIP->PV, build .head, SWarp ref & sci onto reference grid.")
             Dim fits As New FitsFile(False)
             fits.LoadFile(Ref1_A0, False, ErrStr, True, False)
             Dim bitpix As Integer = CInt(fits.MyFitsImage.Header.GetKeyValue("BITPIX"))
@@ -68,6 +81,7 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
             RunSwarp(swarpExe, Sci_pv, Sci_resamp, inHeadRef)
 
             ' ---- PExtractor on both resampled frames ------------------------
+            Stage("Align", "Align: extract catalogs, CheckAlignment, refine science if needed.")
             ' The .exs catalog is placed in the same folder as the resampled
             ' FITS input.
             Dim exsRef As String = System.IO.Path.Combine(
@@ -111,18 +125,22 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
             End If
 
 
+            If Form IsNot Nothing Then
+                Form.AppendLogBlock(Result1.Report)
+                Form.SetStat("Registration", If(Result1.RegistrationReady, "OK", "Offset") & String.Format(CultureInfo.InvariantCulture, " ({0:0.00} px)", Math.Sqrt(Result1.MedianDx ^ 2 + Result1.MedianDy ^ 2)), If(Result1.RegistrationReady, Color.Green, Color.Red))
+                Form.SetStat("Frames", If(Result1.OverallReady, "Ready", "Not ready"), If(Result1.OverallReady, Color.Green, Color.Red))
+            End If
+
             ' ---- HOTPANTS difference ----------------------------------------
-            Dim HOTPANTS_SAT As Integer = 55000
+            Stage("Subtract", "Subtract: HOTPANTS difference + noise image, build significance map.")
             Dim HOTPANTS_rx As Integer = 1
             ' The same gain and read noise are passed for both the science image and the
             ' template.
-            Dim HOTPANTS_Rn As Double = 10
             Dim hotpantsExe As String = System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "hotpants.exe")
 
-            ' Gain from the reference frame
+            ' Gain from the reference frame, where none is given
             fits.PM = PhotoRT.PM
-            Dim Gain As Double
-            fits.EgainD(Gain)
+            If Gain = 0 Then fits.EgainD(Gain)
 
             Dim Sci_resamp_noise As String = System.IO.Path.Combine(INPUT_FOLDER, "diff_noise.fit")
             ' The science frame is the -inim image and the reference frame is the template.
@@ -138,7 +156,8 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
 
 
             ' ---- PExtractor on the significance map -------------------------
-            Dim okDiff As Boolean = Base.RunPExtractorProcess(Sci_resamp_significance, 5, 5, True)
+            Stage("Detect", "Detect: extract on significance map, mask stars, reject dipoles.")
+            Dim okDiff As Boolean = Base.RunPExtractorProcess(Sci_resamp_significance, DetectThresh, DetectThresh, True)
 
             Dim exsDiff As String = System.IO.Path.Combine(
                 System.IO.Path.GetDirectoryName(Sci_resamp_significance),
@@ -148,7 +167,7 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
             Dim candidates As System.Collections.Generic.List(Of DiffCheck.Candidate) =
                 DiffCheck.FindTransientCandidates(
                     exsDiff, exsRef,
-                    5.0, 0.0,
+                    StarMaskRadius, 0.0,
                     1.8, 1.5,
                     12.0, True,
                     15.0,
@@ -157,9 +176,34 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
 
 
             Dim ReportOutput As String = DiffCheck.TransientReport(candidates)
+            If Form IsNot Nothing Then
+                ' Candidates are listed brightest first, as in the report, with the map's significance at each.
+                Dim Kept = candidates.Where(Function(c) c.Kept).OrderByDescending(Function(c) c.Flux).ToList()
+                Dim Sig As New FitsFile(False)
+                Sig.LoadFile(Sci_resamp_significance, False, ErrStr, True, False)
+                ' The output grid is the reference's linear TAN one (PV terms dropped), which the
+                ' transform's own TAN formulas cover.
+                Dim H As FITSHeader = fits.MyFitsImage.Header
+                Dim Wcs As New WCStransform(New WCStransform.iWCSheader With {.CRPIX1 = CDbl(H.GetKeyValue("CRPIX1")), .CRPIX2 = CDbl(H.GetKeyValue("CRPIX2")),
+                    .CRVAL1 = CDbl(H.GetKeyValue("CRVAL1")), .CRVAL2 = CDbl(H.GetKeyValue("CRVAL2")), .CD1_1 = CDbl(H.GetKeyValue("CD1_1")),
+                    .CD1_2 = CDbl(H.GetKeyValue("CD1_2")), .CD2_1 = CDbl(H.GetKeyValue("CD2_1")), .CD2_2 = CDbl(H.GetKeyValue("CD2_2"))}, False)
+                Form.AppendLogBlock(ReportOutput)
+                Form.SetStat("Candidates", Kept.Count.ToString)
+                Form.SetRejectionSummary(String.Join(", ", candidates.Where(Function(c) Not c.Kept).GroupBy(Function(c) c.Reason).Select(Function(g) g.Count() & " " & g.Key)))
+                For i As Integer = 0 To Kept.Count - 1
+                    Dim RA, Dec As Double
+                    Wcs.PixelXYtoRADecDegrees(Kept(i).X, Kept(i).Y, RA, Dec)
+                    Form.AddCandidateRow(i + 1, String.Format(CultureInfo.InvariantCulture, "{0:0.00000} {1:+0.00000;-0.00000}", RA, Dec), Kept(i).X, Kept(i).Y,
+                                         Sig.MyFitsImage.Image(CInt(Kept(i).X) - 1, CInt(Kept(i).Y) - 1), Kept(i).Fwhm, Kept(i).Elong)
+                Next
+            End If
 
             RunTest = True
         Catch ex As Exception
+            If Form IsNot Nothing AndAlso Current <> "" Then
+                Form.SetStage(Current, DetectTransientsForm_Claude.StageState.Failed)
+                Form.AppendLog("ERROR: " & ex.Message)
+            End If
             RunTest = False
         End Try
 

@@ -56,6 +56,7 @@ Partial Public Class PhotoRT
             AssignCleanPhotometryMemoryForm(mForm, CleanPhotometryMemoryForm)
         ElseIf TypeOf mForm Is AAVSOReportsConcatenatorForm Then
             AssignAAVSOReportsConcatenatorForm(mForm, mAAVSOReportsConcatenator)
+        ElseIf TypeOf mForm Is DiscoverVariablesForm Then
         ElseIf TypeOf mForm Is DetectTransientsForm_old Then
             AssignDetectTransientsForm(mForm, My.Forms.DetectTransientsForm)
         Else
