@@ -4,7 +4,7 @@
 ''' <summary>The charts of a sheet.</summary>
 Public Class ChartObjects
     Implements IEnumerable
-    Private ReadOnly Items As New List(Of ChartObject)
+    Friend ReadOnly Items As New List(Of ChartObject)
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
         Return Items.GetEnumerator()
     End Function

@@ -1,7 +1,7 @@
 ' Stands in for Microsoft Excel's automation interface (Microsoft.Office.Interop.Excel), a host program that is not
 ' to be had here. Plain stand-in: it keeps the cell values written to it; Save writes those values as a CSV file
 ' beside the workbook's file (<name>.values.csv), since no .xlsx can be written. A workbook opened from a file
-' starts empty: the file's contents (and its charts) cannot be read.
+' cannot be read: it starts as the report template, an empty sheet holding one XY chart with a "magnitude" series.
 Imports System.Globalization
 Imports System.IO
 Imports System.Runtime.InteropServices
@@ -34,6 +34,9 @@ Public Class Workbooks
     Public Function Open(Filename As String) As Workbook
         If Not File.Exists(Filename) Then Throw New FileNotFoundException("Workbook not found", Filename)
         Dim WB As New Workbook(Me, Path.GetFullPath(Filename))
+        Dim Template As New ChartObject
+        CType(Template.Chart.SeriesCollection(), SeriesCollection).NewSeries().Name = "magnitude"
+        WB.Sheets(1).Charts.Items.Add(Template)
         Books.Add(WB)
         Return WB
     End Function
@@ -125,9 +128,11 @@ Public Class Worksheet
         End Get
     End Property
 
-    ''' <summary>The chart objects on the sheet: none, as the stand-in reads no charts from files.</summary>
+    Friend ReadOnly Charts As New ChartObjects
+
+    ''' <summary>The chart objects on the sheet.</summary>
     Public Function ChartObjects() As ChartObjects
-        Return New ChartObjects
+        Return Charts
     End Function
 
     Friend Shared Function Key(Row As Integer, Col As Integer) As Long
