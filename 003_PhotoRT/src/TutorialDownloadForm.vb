@@ -11,7 +11,7 @@ Public Class TutorialDownloadForm
     Inherits Form
 
     Private cts As CancellationTokenSource
-    Private ftpServer As String = "ftp.catalog-mirror.example"
+    Private ftpServer As New Uri(PhotoRT.PM.MainLevel.DownloadFTPServer)
     Private username As String = "mirroruser@mirroruser"
     Private password As String = "YOUR_FTP_PASSWORD"
     Private localBase As String = PhotoRT.DocumentsFolder + "\Tutorials"
@@ -37,7 +37,7 @@ Public Class TutorialDownloadForm
                                                          pbOverallProgress.Value = Math.Min(100, CInt(100 * (p.FileIndex + 1) / Math.Max(1, p.FileCount)))
                                                      End Sub)
         Try
-            Using client As New AsyncFtpClient(ftpServer, username, password)
+            Using client As New AsyncFtpClient(ftpServer.Host, username, password, ftpServer.Port)
                 Await client.Connect(cts.Token)
                 Await client.DownloadDirectory(localBase, "/Tutorials", FtpFolderSyncMode.Update, FtpLocalExists.Overwrite, FtpVerify.None, Nothing, Progress, cts.Token)
             End Using

@@ -4,7 +4,7 @@
 Public Class TutorialDownloadFromGoogleDriveForm
     Inherits UCAC4DownloadFromGoogleDriveForm
 
-    Private Const LinkLabel_URL As String = "https://drive.google.com/drive/folders/EXAMPLE_TUTORIAL_FOLDER_ID?usp=sharing"
+    Private ReadOnly LinkLabel_URL As String = PhotoRT.PM.MainLevel.GoogleDriveServer & "/drive/folders/EXAMPLE_TUTORIAL_FOLDER_ID?usp=sharing"
 
     Public Shadows Sub Initialize()
         MyBase.Initialize()

@@ -6,7 +6,7 @@ Imports System.Threading
 
 Public Class UCAC4DownloadFormNew
     Private cts As CancellationTokenSource
-    Private ftpServer As String = "ftp://ftp.catalog-mirror.example"
+    Private ftpServer As String = PhotoRT.PM.MainLevel.DownloadFTPServer
     Private username As String = "mirroruser@mirroruser"
     Private password As String = "YOUR_FTP_PASSWORD"
     Private localBase As String = PhotoRT.DocumentsFolder + "\UCAC4"

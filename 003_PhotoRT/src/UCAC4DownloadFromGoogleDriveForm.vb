@@ -1,9 +1,8 @@
 Public Class UCAC4DownloadFromGoogleDriveForm
     ''' <summary>
-    ''' This constant is both the link target and the clipboard fallback, so changing it here
-    ''' updates both.
+    ''' This is both the link target and the clipboard fallback, so changing it here updates both.
     ''' </summary>
-    Private Const LinkLabel_URL As String = "https://drive.google.com/drive/folders/EXAMPLE_FOLDER_ID?usp=sharing"
+    Private ReadOnly LinkLabel_URL As String = PhotoRT.PM.MainLevel.GoogleDriveServer & "/drive/folders/EXAMPLE_FOLDER_ID?usp=sharing"
 
     Private Sub Form_Loading(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Set the parent of this form to the main form
