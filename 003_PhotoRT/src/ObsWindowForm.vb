@@ -1274,7 +1274,11 @@ Public Class ObsWindowForm
                 PhotoRT.RightClick_SetVisibilityAll(True)
             End If
             If ParentObsWin.NbrObsSets = 0 Then Exit Sub
-            PhotoRT.RightMouseClickPopUp_CMS.Show(Me, position)
+            ' Shown as this window's own context menu (WM_CONTEXTMENU), the way Mono too sets the
+            ' SourceControl that the items' handlers read; Show(Me, position) leaves it empty there.
+            ContextMenuStrip = PhotoRT.RightMouseClickPopUp_CMS
+            WndProc(Message.Create(Handle, &H7B, Handle, New IntPtr((PointToScreen(position).Y << 16) Or (PointToScreen(position).X And &HFFFF))))
+            ContextMenuStrip = Nothing
         Catch
             Exit Sub
         End Try
