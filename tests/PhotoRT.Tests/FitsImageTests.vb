@@ -129,7 +129,7 @@ Public Class FitsImageTests
     End Sub
 
     <Fact>
-    Public Sub LightCurveWindow_FullViewAndProperties_AndItsImageSavesAsPng()
+    Public Sub LightCurveWindow_RightClickMenu_FullViewPropertiesAndSaveImageToPng()
         ' The window as the photometry window makes it: the form and its ObsWindow joined both ways.
         Dim Form As New ObsWindowForm With {.Text = "Light curve of TEST", .MdiParent = Main}
         Dim Win As New ObsWindow
@@ -148,22 +148,31 @@ Public Class FitsImageTests
         Assert.True(Win.DrawLightCurve(Obs))
         Assert.Equal(10, Win.NbrObs)
 
-        ' Right-click menu items, as their handlers call the window (Full view, Properties).
+        ' The main window's right-click menu, opened by a right click on the chart away from the points.
+        Dim Menu As ContextMenuStrip = CType(GetType(Global.PhotoRT.PhotoRT).GetProperty("RightMouseClickPopUp_CMS", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), ContextMenuStrip)
+        Dim Choose = Sub(ItemName As String)
+                         GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(GetType(ObsWindowForm).GetProperty("Chart1").GetValue(Form), {New MouseEventArgs(MouseButtons.Right, 1, 3, 3, 0)})
+                         Assert.Same(Form, Menu.SourceControl)
+                         Menu.Items(ItemName).PerformClick()
+                         Menu.Close()
+                     End Sub
+
+        ' Full view.
         Win.ZoomArea(2460371.42, 2460371.45, 13, 11)
         Win.ZoomMode = True
-        Form.Form_FullView()
+        Choose("RightClick_FullView")
         Assert.False(Win.ZoomMode)
         Assert.Equal(Win.XAxisMinOvershootValue, Win.XAxisMinZoomValue)
         Assert.True(Win.XAxisMinZoomValue < 2460371.4 AndAlso Win.XAxisMaxZoomValue > 2460371.49)
 
-        Form.ObsWinPropertiesForm = New ObsWinPropertiesForm()
-        Form.ObsWinPropertiesForm.Initialize(Form)
-        Form.ObsWinPropertiesForm.Show()
+        ' Properties.
+        Choose("RightClick_Properties")
         Assert.True(Form.ObsWinPropertiesFormVisible)
         Assert.Contains(AllControls(Form.ObsWinPropertiesForm), Function(c) TypeOf c Is LSComboBoxCSharp.LineStyleComboBox AndAlso CType(c, ComboBox).Items.Count = 5)
         Form.ObsWinPropertiesForm.Close()
 
-        ' Save image to png file: the image the window shows, as a PNG.
+        ' Save image to png file: the picture its handler writes. (Under Mono it is the window's
+        ' background only: DrawToBitmap there paints no child controls.)
         Directory.CreateDirectory(Folder)
         Dim Png As String = Path.Combine(Folder, "lightcurve.png")
         Using Bmp As Bitmap = Form.CopyChartAndLabelsToBmp()

@@ -8,6 +8,7 @@ Imports Xunit
 ''' Variable ID card jobs through the program's own classes, against the VSX and VSP stand-ins of
 ''' stubs/ started here on free local ports and reached through the program's AAVSO server settings.
 ''' </summary>
+<Collection("Program windows")>
 Public Class IDCardTests
     Implements IDisposable
 
@@ -45,6 +46,8 @@ Public Class IDCardTests
     Public Sub New()
         Assert.True(Services)
         OpenWindow.Show()
+        ' The scale of the windows, as the main window's Load sets it at 96 dpi.
+        Main.ScaleX = 1 : Main.ScaleY = 1
         Main.PM.MainLevel.AAVSOvsxServer = VsxServer
         Main.PM.MainLevel.AAVSOvspServer = VspServer
         ' The APASS cache goes to a folder of its own; ID cards load from the user's Documents as at start.
@@ -57,6 +60,74 @@ Public Class IDCardTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         OpenWindow.Close()
+    End Sub
+
+    ''' <summary>A card of one ref, one check and one comp star, written as the program writes a card it holds.</summary>
+    Private Shared Function WriteCard(Name As String, RAd As Double, DEd As Double, CardFolder As String) As IDCard
+        Dim Card As New IDCard With {.TargetName = Name, .Comment = "made", .ChartID = "X1", .VariabilityType = "EA", .MaxMag = "10.1 V", .MinMag = "11.3 V", .Period = "1.25"}
+        Card.TargetStar.RAd = RAd : Card.TargetStar.DEd = DEd
+        Card.ListOfRefStars.Add(New APR.PhotometricStar With {.ID = Name & " R", .RAd = RAd + 0.01, .DEd = DEd, .V = 10.5})
+        Card.CheckStar = New APR.PhotometricStar With {.ID = Name & " K", .RAd = RAd, .DEd = DEd + 0.01, .V = 11.5}
+        Card.ListOfCompStars.Add(New APR.PhotometricStar With {.ID = Name & " C", .RAd = RAd - 0.01, .DEd = DEd, .V = 12.5})
+        Directory.CreateDirectory(CardFolder)
+        Assert.True(New IDCardWriter().SaveIDCardWithPhotometricStars(Card, Path.Combine(CardFolder, Name & ".xml")))
+        Return Card
+    End Function
+
+    Private Shared Function Member(Target As Object, Name As String) As Object
+        Return Target.GetType().GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.IgnoreCase).GetValue(Target)
+    End Function
+
+    Private Shared Function MenuItem(Items As ToolStripItemCollection, ParamArray Texts As String()) As ToolStripMenuItem
+        Dim Item As ToolStripMenuItem = Items.OfType(Of ToolStripMenuItem).Single(Function(i) i.Text = Texts(0))
+        Return If(Texts.Length = 1, Item, MenuItem(Item.DropDownItems, Texts.Skip(1).ToArray))
+    End Function
+
+    <Fact>
+    Public Sub Manager_ListsSortsDeactivatesFiltersAndDeletesCards()
+        For Each Name As String In {"MGR Alpha", "MGR Beta", "MGR Gamma"}
+            File.Delete(Path.Combine(Main.IDCardsFolder, "Inactives", Name & ".xml"))
+        Next
+        WriteCard("MGR Beta", 30, 10, Main.IDCardsFolder)
+        WriteCard("MGR Alpha", 20, 10, Main.IDCardsFolder)
+        WriteCard("MGR Gamma", 10, 10, Main.IDCardsFolder)
+        Main.CurrentDataBaseName = "Master"
+        Dim Manager As New NewIDCardManagerForm
+        Try
+            Manager.Initialize()
+            Dim Grid As DataGridView = CType(Member(Manager, "_DGV2"), DataGridView)
+            Dim Menus As MenuStrip = CType(Member(Manager, "MenuStrip1"), MenuStrip)
+            Dim Shown As Func(Of String()) = Function() CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Select(Function(c) c.TargetName).Where(Function(n) n.StartsWith("MGR")).ToArray
+            Dim SelectRow As Action(Of String) = Sub(Name) Grid.CurrentCell = Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CType(r.DataBoundItem, IDCard).TargetName = Name).Cells(0)
+            Assert.Equal({"MGR Alpha", "MGR Beta", "MGR Gamma"}, Shown())
+
+            ' A click on the RA header sorts by RA.
+            Dim HeaderClick As MethodInfo = GetType(NewIDCardManagerForm).GetMethod("DGV2_ColumnHeaderMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+            HeaderClick.Invoke(Manager, {Grid, New DataGridViewCellMouseEventArgs(Grid.Columns("RA").Index, -1, 0, 0, New MouseEventArgs(MouseButtons.Left, 1, 0, 0, 0))})
+            Assert.Equal({"MGR Gamma", "MGR Alpha", "MGR Beta"}, Shown())
+
+            ' Edit > Deactivate ID Cards on the selected row moves its file to Inactives.
+            SelectRow("MGR Alpha")
+            MenuItem(Menus.Items, "Edit ID Cards", "Deactivate ID Cards").PerformClick()
+            Assert.True(File.Exists(Path.Combine(Main.IDCardsFolder, "Inactives", "MGR Alpha.xml")))
+            Assert.False(File.Exists(Path.Combine(Main.IDCardsFolder, "MGR Alpha.xml")))
+            MenuItem(Menus.Items, "Filter ID Cards", "Active only").PerformClick()
+            Assert.Equal({"MGR Gamma", "MGR Beta"}, Shown())
+
+            ' Edit > Delete > Complete ID Card, confirmed, takes the card off the list and off the disk.
+            SelectRow("MGR Beta")
+            Using Answer As New ModalAnswerer
+                MenuItem(Menus.Items, "Edit ID Cards", "Delete", "Complete ID Card").PerformClick()
+                Assert.Contains("Do you want to continue?", Answer.Said.Single)
+            End Using
+            Assert.False(File.Exists(Path.Combine(Main.IDCardsFolder, "MGR Beta.xml")))
+            Assert.Equal({"MGR Gamma"}, Shown())
+            MenuItem(Menus.Items, "Filter ID Cards", "Clear all filters").PerformClick()
+            Assert.Equal({"MGR Alpha", "MGR Gamma"}, Shown())
+            Assert.False(CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Single(Function(c) c.TargetName = "MGR Alpha").Active)
+        Finally
+            Manager.Close()
+        End Try
     End Sub
 
     <Fact>
@@ -100,6 +171,149 @@ Public Class IDCardTests
         Assert.Equal("edited", Edited.Comment)
         Assert.Equal({"000-BCP-303", "000-BCP-304"}, Edited.ListOfCompStars.Select(Function(s) s.ID).ToArray)
         Assert.Equal("000-BCP-302", Edited.CheckStar.ID)
+    End Sub
+
+    ''' <summary>Answers the folder windows the program opens with Folder, from a timer ticking in their message loop.</summary>
+    Private NotInheritable Class FolderAnswerer
+        Implements IDisposable
+        Private WithEvents Ticker As New Timer With {.Interval = 100}
+        Private ReadOnly Folder As String
+        Public Sub New(Folder As String)
+            Me.Folder = Folder
+            Ticker.Start()
+        End Sub
+        Private Sub Ticker_Tick(sender As Object, e As EventArgs) Handles Ticker.Tick
+            For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+                Dim Owner As FieldInfo = F.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance)
+                Dim Dialog As FolderBrowserDialog = If(Owner Is Nothing, Nothing, TryCast(Owner.GetValue(F), FolderBrowserDialog))
+                If F.Visible AndAlso Dialog IsNot Nothing Then
+                    Dialog.SelectedPath = Folder
+                    F.DialogResult = DialogResult.OK
+                End If
+            Next
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Ticker.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>What a card holds, as one line to compare.</summary>
+    Private Shared Function Summary(Card As IDCard) As String
+        Dim Star As Func(Of APR.PhotometricStar, String) = Function(s) $"{s.ID}@{s.RAd:F5},{s.DEd:F5}:{s.V:F3}"
+        Return $"{Card.TargetName}|{Card.Active}|{Card.TargetStar.RAd:F5},{Card.TargetStar.DEd:F5}|{Card.Comment}|{Card.VariabilityType}|{Card.MaxMag}|{Card.MinMag}|{Card.Period}|" &
+            String.Join(";", Card.ListOfRefStars.Select(Star)) & "|" & Star(Card.CheckStar) & "|" & String.Join(";", Card.ListOfCompStars.Select(Star))
+    End Function
+
+    Private Shared Function ForgetCards(ParamArray Names As String()) As String()
+        For Each Name As String In Names
+            File.Delete(Path.Combine(Main.IDCardsFolder, Name & ".xml"))
+            File.Delete(Path.Combine(Main.IDCardsFolder, "Inactives", Name & ".xml"))
+        Next
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+        Return Names
+    End Function
+
+    Private Shared Sub Click(Button As Button)
+        GetType(Button).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Button, {EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Variable ID Card > Export ID Cards to folder / to zip file, with Names selected; returns what the program said.</summary>
+    Private Shared Function ExportThrough(ToZip As Boolean, Folder As String, Names As String()) As String
+        ClickMenu(Main, If(ToZip, "ExportToZipFile_Click", "ExportToFolder_Click"))
+        Dim Form As IDCardExportForm = Main.IDCardExportForm
+        For Each Name As String In Names
+            Form.ListBox1.SetSelected(Form.ListBox1.Items.IndexOf(Name), True)
+        Next
+        Using Answer As New ModalAnswerer, Choose As New FolderAnswerer(Folder)
+            Click(Form.Export_Btn)
+            Return Answer.Said.Single
+        End Using
+    End Function
+
+    ''' <summary>Variable ID Card > Import ID Cards from folder / from zip file, on the source last chosen there.</summary>
+    Private Shared Function ImportThrough(FromZip As Boolean, Source As String) As String
+        If FromZip Then Main.PM.IDCardsImportForm.IDCardsZipFilePath = Source Else Main.PM.IDCardsImportForm.IDCardsImportFolder = Source
+        Main.PM.WriteMemoryToFile(False)
+        ClickMenu(Main, If(FromZip, "ImportFromZipFile_Click", "ImportFromFolder_Click"))
+        Using Answer As New ModalAnswerer
+            Click(Main.mIDCardsImportForm.Import_Btn)
+            Return Answer.Said.Single
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub ExportToFolderAndZip_ThenImport_GivesTheSameCards()
+        Dim Names As String() = ForgetCards("EXP One", "EXP Two")
+        WriteCard("EXP One", 100, -20, Main.IDCardsFolder)
+        WriteCard("EXP Two", 101, -21, Path.Combine(Main.IDCardsFolder, "Inactives"))
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+        Dim Before As String() = Names.Select(Function(n) Summary(Main.mIDCardsMemory.IDCardDict(n))).ToArray
+        Assert.EndsWith("|False|", Before(1).Substring(0, Before(1).IndexOf("|", 8) + 1))
+
+        Dim ToFolder As String = Path.Combine(Folder, "Exported")
+        Dim ToZip As String = Path.Combine(Folder, "Zipped")
+        Directory.CreateDirectory(ToFolder) : Directory.CreateDirectory(ToZip)
+        Assert.Equal("2 ID Cards successfully exported", ExportThrough(False, ToFolder, Names))
+        Assert.True(File.Exists(Path.Combine(ToFolder, "Inactives", "EXP Two.xml")))
+        Assert.Equal("2 ID Cards successfully exported to zip file PhoransoIDCards.zip", ExportThrough(True, ToZip, Names))
+
+        ForgetCards(Names)
+        Assert.Equal("Successfully created 2 new ID Cards", ImportThrough(False, ToFolder))
+        Assert.Equal(Before, Names.Select(Function(n) Summary(Main.mIDCardsMemory.IDCardDict(n))).ToArray)
+        Assert.True(File.Exists(Path.Combine(Main.IDCardsFolder, "Inactives", "EXP Two.xml")))
+
+        ForgetCards(Names)
+        Assert.Equal("Successfully created 2 new ID Cards", ImportThrough(True, Path.Combine(ToZip, "PhoransoIDCards.zip")))
+        Assert.Equal(Before, Names.Select(Function(n) Summary(Main.mIDCardsMemory.IDCardDict(n))).ToArray)
+        ' A second import of the same cards, with Skip chosen, adds none.
+        Main.PM.IDCardsImportForm.IDCskipCard = True
+        Assert.Equal("No new ID Cards added", ImportThrough(False, ToFolder))
+        Main.PM.IDCardsImportForm.IDCskipCard = False
+        Main.PM.WriteMemoryToFile(False)
+    End Sub
+
+    <Fact>
+    Public Sub Synchronize_LoadsTheCardsOfTheSyncFolderIntoTheDatabase()
+        Dim SyncFolder As String = Path.Combine(Folder, "Sync")
+        Dim Cards As IDCard() = {WriteCard("SYN One", 50, 5, SyncFolder), WriteCard("SYN Two", 51, 6, Path.Combine(SyncFolder, "Inactives"))}
+        Cards(1).Active = False
+        Main.PM.MainLevel.SyncFolderPath = SyncFolder
+        ClickMenu(Main, "SynchronizeIDCardToolStripMenuItem_Click")
+        Using Answer As New ModalAnswerer
+            Click(Main.mSynchronizeIDCardsForm.Start_Btn)
+            Assert.Equal("Variable Star Database has been synchronized with " & SyncFolder, Answer.Said.Single)
+        End Using
+        Assert.Equal({"SYN One", "SYN Two"}, Main.mIDCardsMemory.IDCardDict.Keys.OrderBy(Function(k) k).ToArray)
+        Assert.Equal(Cards.Select(AddressOf Summary), Main.mIDCardsMemory.IDCardDict.Values.OrderBy(Function(c) c.TargetName).Select(AddressOf Summary))
+    End Sub
+
+    <Fact>
+    Public Sub CardsMatchingFOV_OfAnImageWithWCS_ListTheCardsWhoseStarsAreInIt()
+        ' A 10' field at RA 150, Dec 30 with its WCS in the header; two cards inside it (one inactive), one beside it.
+        Dim Image As String = Path.Combine(Folder, "fov.fits")
+        Directory.CreateDirectory(Folder)
+        SyntheticField.WriteFrame(Image, 12.0, 2460000.5, 1)
+        ForgetCards("FOV In", "FOV Asleep", "FOV Beside")
+        WriteCard("FOV In", 150.0, 30.0, Main.IDCardsFolder)
+        WriteCard("FOV Asleep", 150.02, 30.02, Path.Combine(Main.IDCardsFolder, "Inactives"))
+        WriteCard("FOV Beside", 150.2, 30.0, Main.IDCardsFolder)
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+
+        Dim Card As New IDCardForm
+        Try
+            Card.Initialize(False, False)
+            Assert.True(Card.LoadFitsImage(Image, Main.PM))
+            ' Solve, with solving skipped where the header holds a WCS.
+            Main.PM.MainLevel.SkipSolving = True
+            Card.SolveClickInternal()
+            Assert.True(Card.FitsFile.AstrometricallySolved)
+            Card.ShowFOVform()
+            Dim Rows = Card.FOVForm.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) $"{r.Cells(0).Value} {r.Cells(1).Value}").Where(Function(r) r.StartsWith("FOV"))
+            Assert.Equal({"FOV In Active", "FOV Asleep Inactive"}, Rows.ToArray)
+        Finally
+            Card.FOVForm?.Close()
+            Card.Close()
+        End Try
     End Sub
 
     <Fact>

@@ -41,7 +41,7 @@ Public Module SyntheticField
         Dim Cards As New List(Of String) From {
             Card("SIMPLE", "T"), Card("BITPIX", "16"), Card("NAXIS", "2"), Card("NAXIS1", Width.ToString), Card("NAXIS2", Height.ToString),
             Card("BZERO", "32768"), Card("BSCALE", "1"), Card("OBJECT", "'" & TargetName & "'"),
-            Card("DATE-OBS", "'" & DateObs.ToString("yyyy-MM-ddTHH:mm:ss") & "'"), Card("EXPTIME", "60."), Card("FILTER", "'V'"),
+            Card("DATE-OBS", "'" & DateObs.ToString("yyyy-MM-ddTHH:mm:ss") & "'"), Card("EXPTIME", "60."), Card("EGAIN", "1."), Card("FILTER", "'V'"),
             Card("OBSERVER", "'TEST'"), Card("SITELAT", "45.0"), Card("SITELONG", "5.0"), Card("AIRMASS", "1.2"),
             Card("CTYPE1", "'RA---TAN'"), Card("CTYPE2", "'DEC--TAN'"), Card("CRVAL1", F(CRVAL1)), Card("CRVAL2", F(CRVAL2)),
             Card("CRPIX1", F(Width / 2 + 0.5)), Card("CRPIX2", F(Height / 2 + 0.5)),
@@ -124,28 +124,21 @@ End Module
 ''' Photometry jobs on the synthetic field, through the program's own classes as its menu items
 ''' and command line join them.
 ''' </summary>
+<Collection("Program windows")>
 Public Class PhotometryTests
     Implements IDisposable
 
     Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "PhotometryTests_" & Guid.NewGuid.ToString("N"))
-    Private ReadOnly VarMags() As Double = {12.0, 12.3, 12.6, 12.9, 12.45}
-
-    ''' <summary>The main window's default instance (My.Forms.PhotoRT), which the command line reads its settings from.</summary>
-    Private Shared Function MainForm() As Global.PhotoRT.PhotoRT
-        Dim MyProject = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
-        Dim Forms = MyProject.GetProperty("Forms", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public).GetValue(Nothing)
-        Return CType(Forms.GetType.GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
-    End Function
+    Friend Shared ReadOnly VarMags() As Double = {12.0, 12.3, 12.6, 12.9, 12.45}
 
     ''' <summary>Frames, catalogue and ID card of the field; the settings the photometry reads.</summary>
-    Private Function PrepareField() As String
+    Friend Shared Function PrepareField(Root As String) As String
         Dim Night = Path.Combine(Root, "night1")
         Directory.CreateDirectory(Night)
         For i = 0 To VarMags.Length - 1
             WriteFrame(Path.Combine(Night, "frame" & (i + 1).ToString("00") & ".fits"), VarMags(i), 2460371.4 + i * 0.01, i + 1)
         Next
         WriteUCAC4Zones(Path.Combine(Root, "ucac4"))
-        Dim Main = MainForm()
         ' As CLI.Init sets it when the program is started with a command.
         Main.BatchMode = True
         Main.DocumentsFolder = Path.Combine(Root, "Documents")
@@ -172,7 +165,7 @@ Public Class PhotometryTests
 
     <Fact>
     Public Sub CommandLinePhotometryWritesReportsThatFollowTheVariable()
-        Dim Night = PrepareField()
+        Dim Night = PrepareField(Root)
         Dim Params As New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}
         Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
 
@@ -181,14 +174,118 @@ Public Class PhotometryTests
         Dim Aavso = Reports.Where(Function(f) File.ReadAllText(f).StartsWith("#TYPE=EXTENDED")).ToList
         Assert.NotEmpty(Aavso)
         ' AAVSO extended lines: NAME,DATE,MAG,MERR,FILT,...
-        Dim Lines = File.ReadAllLines(Aavso(0)).Where(Function(l) l.StartsWith(TargetName & ",")).ToList
-        Assert.NotEmpty(Lines)
-        For Each l In Lines
-            Dim f = l.Split(","c)
-            Dim JD = Double.Parse(f(1), Globalization.CultureInfo.InvariantCulture)
-            Dim Frame = CInt(Math.Round((JD - 2460371.4) / 0.01))
-            Assert.InRange(Double.Parse(f(2), Globalization.CultureInfo.InvariantCulture), VarMags(Frame) - 0.05, VarMags(Frame) + 0.05)
+        AssertFollowsSetMagnitudes(File.ReadAllLines(Aavso(0)).Where(Function(l) l.StartsWith(TargetName & ",")).Select(Function(l) l.Split(","c).Skip(1).ToArray))
+    End Sub
+
+    <Fact>
+    Public Sub PhotometryWindowRunWritesTheReportsChosenInReportSettings()
+        Dim Night = PrepareField(Root)
+        Main.BatchMode = False
+        ' File > Settings: astrometry.net is the solver here, and the frames' WCS header stands.
+        Main.PM.MainLevel.SelectedSolverIndex = 5
+        Main.PM.MainLevel.SkipSolving = True
+        Using Answerer As New ModalAnswerer
+            ' Photometry > Report Settings...: AAVSO and CSV off, ZALVONOR on; kept in the settings file.
+            ClickMenu(Main, "ReportSettingsToolStripMenuItem_Click")
+            Dim Settings = Main.mReportsSettingsForm
+            Settings.Settings_AAVSOReport_CB.Checked = False
+            Settings.Settings_CSVLC_CB.Checked = False
+            Settings.Settings_ZALVONORReport_CB.Checked = True
+            Dim Kept As New Global.PhotoRT.PersistentMemory With {.PhoransoSettingsFile = Main.PM.PhoransoSettingsFile}
+            Kept.ReadMemoryFromFile()
+            Assert.False(Kept.MainLevel.AAVSOReport)
+            Assert.True(Kept.MainLevel.ZALVONORReport)
+
+            ' Photometry > Photometry...: the folder, the Photometry button, then Create Reports.
+            ClickMenu(Main, "WatchFolderToolStripMenuItem_Click")
+            Dim Form = Main.PhotometryForm
+            Form.ScienceImagesFolder_TB.Text = Night
+            Form.ReportsFolder_TB.Text = "Reports"
+            Form.CalibrateImages_CB.Checked = False
+            Form.CleanMemory_CB.Checked = False
+            Form.Photometry_Btn.PerformClick()
+            Assert.True(WaitFor(Function() Form.Photometry_Btn.Enabled, 120))
+            Form.CreateReports_Btn.PerformClick()
+            Assert.True(WaitFor(Function() Form.CreateReports_Btn.Enabled, 120))
+            Assert.Empty(Answerer.Said)
+        End Using
+
+        Dim Reports = Directory.GetFiles(Path.Combine(Night, "Reports"))
+        Assert.DoesNotContain(Reports, Function(f) f.EndsWith("AAVSO report.txt") OrElse f.EndsWith("CSV report.csv"))
+        ' ZALVONOR observation lines: JD, the variable's magnitude, its error, ...
+        Dim Zalvonor = Reports.Single(Function(f) f.EndsWith("ZALVONOR report.txt"))
+        AssertFollowsSetMagnitudes(File.ReadAllLines(Zalvonor).Where(Function(l) l.StartsWith("24603")).Select(Function(l) l.Split(" "c)))
+    End Sub
+
+    <Fact>
+    Public Sub PlotLightCurvesFromMemoryShowsTheVariable()
+        Dim Night = PrepareField(Root)
+        Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}))
+        Main.BatchMode = False
+        Using Answerer As New ModalAnswerer
+            ' Tools > Plot Light curves from Memory...: the run's memory file, then the selector's OK.
+            Answerer.FileName = Directory.GetFiles(Path.Combine(Night, "Memory"), "*.prt").Single
+            ClickMenu(Main, "PlotStoredLightCurvesToolStripMenuItem_Click")
+            Dim Selector = Application.OpenForms.OfType(Of Global.PhotoRT.PhotometryFormSelectorForm).Single
+            Selector.SelectAll_Btn.PerformClick()
+            Selector.OK_Btn.PerformClick()
+            Dim Curve = Application.OpenForms.OfType(Of Global.PhotoRT.ObsWindowForm).Single(Function(f) f.Text.StartsWith("Light curve of " & TargetName))
+            Dim VSet = CType(GetType(Global.PhotoRT.ObsWindow).GetField("TargetStarObsSetV", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Curve.ParentObsWin), Global.PhotoRT.ObsSet)
+            AssertFollowsSetMagnitudes(VSet.obs.Select(Function(o) {o.jd.ToString(Globalization.CultureInfo.InvariantCulture), o.mag.ToString(Globalization.CultureInfo.InvariantCulture)}))
+            Curve.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CleanPhotometricMemoryErasesOnlyTheMemoryFolders()
+        For Each Night In {"n1", "n2"}
+            Directory.CreateDirectory(Path.Combine(Root, Night, "Memory"))
+            File.WriteAllText(Path.Combine(Root, Night, "Memory", "frame01.wcs"), "")
+            File.WriteAllText(Path.Combine(Root, Night, "frame01.fits"), "")
         Next
+        Using Answerer As New ModalAnswerer
+            ' Photometry > Clean Photometric memory...: the folder, then OK.
+            ClickMenu(Main, "CleanPhotometryMemoryToolStripMenuItem_Click")
+            Main.CleanPhotometryMemoryForm.ScienceImagesFolder_TB.Text = Root
+            Main.CleanPhotometryMemoryForm.OK_Btn.PerformClick()
+            Assert.Equal({"2 Memory folders erased"}, Answerer.Said)
+        End Using
+        Assert.False(Directory.Exists(Path.Combine(Root, "n1", "Memory")) OrElse Directory.Exists(Path.Combine(Root, "n2", "Memory")))
+        Assert.True(File.Exists(Path.Combine(Root, "n1", "frame01.fits")))
+    End Sub
+
+    <Fact>
+    Public Sub AAVSOReportsConcatenatorJoinsTwoReportsIntoOne()
+        Dim Header = "#TYPE=EXTENDED" & vbLf & "#OBSCODE=TST" & vbLf & "#SOFTWARE=PhotoRT" & vbLf & "#DELIM=," & vbLf & "#DATE=JD" & vbLf & "#OBSTYPE=CCD" & vbLf &
+                     "#NAME,DATE,MAG,MERR,FILT,TRANS,MTYPE,CNAME,CMAG,KNAME,KMAG,AIRMASS,GROUP,CHART,NOTES" & vbLf
+        Directory.CreateDirectory(Path.Combine(Root, "n1"))
+        Directory.CreateDirectory(Path.Combine(Root, "n2"))
+        File.WriteAllText(Path.Combine(Root, "n1", "SYN VAR AAVSO report.txt"), Header & "SYN VAR,2460371.40035,12.006,0.007,V,NO,STD,ENSEMBLE,na,000-100004,12.510,1.200,na,X0000,na" & vbLf)
+        File.WriteAllText(Path.Combine(Root, "n2", "SYN VAR AAVSO report.txt"), Header & "SYN VAR,2460372.40035,12.302,0.008,V,NO,STD,ENSEMBLE,na,000-100004,12.497,1.200,na,X0000,na" & vbLf)
+        Using Answerer As New ModalAnswerer
+            ' Tools > AAVSO Reports concatenator...: the root folder, then OK.
+            ClickMenu(Main, "AAVSOReportsConcatenatorToolStripMenuItem_Click")
+            Main.mAAVSOReportsConcatenator.ScienceImagesFolder_TB.Text = Root
+            Main.mAAVSOReportsConcatenator.OK_Btn.PerformClick()
+            Assert.Single(Answerer.Said, Function(m) m.StartsWith("2 AAVSO reports concatenated"))
+        End Using
+        Dim Joined = File.ReadAllLines(Path.Combine(Root, "AavsoConcatenatedReport.txt"))
+        ' One header (one #NAME line), then both observations.
+        Assert.True(Global.PhotoRT.Base.IsAAVSOReportFile(Path.Combine(Root, "AavsoConcatenatedReport.txt")))
+        Assert.Single(Joined, Function(l) l.StartsWith("#NAME"))
+        Assert.Equal({"2460371.40035", "2460372.40035"}, Joined.Where(Function(l) l.StartsWith(TargetName)).Select(Function(l) l.Split(","c)(1)).OrderBy(Function(d) d))
+    End Sub
+
+    ''' <summary>Each report line (JD, magnitude, ...) gives the magnitude set for its frame, one line a frame.</summary>
+    Private Sub AssertFollowsSetMagnitudes(Lines As IEnumerable(Of String()))
+        Dim Frames As New List(Of Integer)
+        For Each l In Lines
+            Dim JD = Double.Parse(l(0), Globalization.CultureInfo.InvariantCulture)
+            Dim Frame = CInt(Math.Round((JD - 2460371.4) / 0.01))
+            Assert.InRange(Double.Parse(l(1), Globalization.CultureInfo.InvariantCulture), VarMags(Frame) - 0.05, VarMags(Frame) + 0.05)
+            Frames.Add(Frame)
+        Next
+        Assert.Equal({0, 1, 2, 3, 4}, Frames.OrderBy(Function(f) f))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -50,6 +50,9 @@ Public Class StartTests
                     Main.PM.MainLevel.HideScreenResolutionWarning = True
                     Main.PM.MainLevel.HideExcelWarning = True
                     Main.PM.WriteMemoryToFile(False)
+                    ' The first start's exit names its settings file for the next start, which
+                    ' otherwise reads the file another session named last (the LS command does).
+                    Base.SetEnvVarStr("Phoranso_Latest_SettingsFilePath", Main.PhoransoSettingsFile)
 
                     Dim Clicker As New System.Windows.Forms.Timer With {.Interval = 250}
                     AddHandler Clicker.Tick, Sub() AnswerStartupMessages(Main, Answered)
@@ -67,11 +70,13 @@ Public Class StartTests
             End Sub)
         ' With parameters the start is a command line session (CLI.Init), which ends the process.
         Dim TestHostArgs As String() = Environment.GetCommandLineArgs()
+        Dim LatestSettingsFile As String = Base.GetEnvVarStr("Phoranso_Latest_SettingsFilePath")
         mono_runtime_set_main_args(1, {GetType(Global.PhotoRT.PhotoRT).Assembly.Location})
         UI.SetApartmentState(ApartmentState.STA)
         UI.Start()
         Dim Finished As Boolean = UI.Join(TimeSpan.FromMinutes(3))
         mono_runtime_set_main_args(TestHostArgs.Length, TestHostArgs)
+        Base.SetEnvVarStr("Phoranso_Latest_SettingsFilePath", If(LatestSettingsFile, ""))
         Assert.True(Finished, "the start did not finish; answered: " & String.Join(" | ", Answered))
         Assert.Null(Failure)
 

@@ -1,0 +1,273 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports StarCatalogues
+Imports StarCatalogues.UCAC4
+Imports Xunit
+
+''' <summary>The program's windows share the main window's state, so these classes run one test at a time.</summary>
+<CollectionDefinition("Program windows", DisableParallelization:=True)>
+Public Class ProgramWindowsCollection
+End Class
+
+''' <summary>The program's main window and its menu handlers, as the menu items reach them.</summary>
+Friend Module ProgramWindows
+
+    ''' <summary>
+    ''' The program's main window, the one its own code reaches as PhotoRT, shown so that the windows it
+    ''' opens inside it show too. Its start (Load) is StartTests' job and is not run here.
+    ''' </summary>
+    Public ReadOnly Property Main As Global.PhotoRT.PhotoRT
+        Get
+            Dim MyProject As Type = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
+            Dim Forms As Object = MyProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+            Dim Window As Global.PhotoRT.PhotoRT = CType(Forms.GetType().GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
+            If Not Window.Visible Then
+                Dim Start As MethodInfo = GetType(Global.PhotoRT.PhotoRT).GetMethod("MainForm_Load", BindingFlags.NonPublic Or BindingFlags.Instance)
+                GetType(Form).GetEvent("Load").RemoveEventHandler(Window, [Delegate].CreateDelegate(GetType(EventHandler), Window, Start))
+                ' As the program's own start does (CatchUnhandledExceptions), errors of the window system
+                ' are caught rather than ending the windows: Mono paints a closed MDI child once more.
+                AddHandler Application.ThreadException, Sub(s, e) WindowErrors.Add(e.Exception)
+                Window.Show()
+            End If
+            Return Window
+        End Get
+    End Property
+
+    Public ReadOnly WindowErrors As New List(Of Exception)
+
+    ''' <summary>Runs the handler that a menu item of Window's menus is joined to.</summary>
+    Public Sub ClickMenu(Window As Form, Handler As String)
+        Window.GetType().GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Window, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>Lets the windows work until Done holds (or Seconds pass).</summary>
+    Public Function WaitFor(Done As Func(Of Boolean), Seconds As Integer) As Boolean
+        Dim Until As Date = Now.AddSeconds(Seconds)
+        While Not Done() AndAlso Now < Until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Return Done()
+    End Function
+
+    Public Function FreePort() As Integer
+        Dim L As New TcpListener(IPAddress.Loopback, 0)
+        L.Start()
+        FreePort = CType(L.LocalEndpoint, IPEndPoint).Port
+        L.Stop()
+    End Function
+
+    ''' <summary>Starts stubs/Name/serve.sh on Port with Root and waits until it answers.</summary>
+    Public Function StartStandIn(Name As String, Port As Integer, Root As String) As Process
+        Dim Dir As String = AppContext.BaseDirectory
+        While Not Directory.Exists(Path.Combine(Dir, "stubs", Name))
+            Dir = Path.GetDirectoryName(Dir)
+        End While
+        Dim P As Process = Process.Start(New ProcessStartInfo("/bin/sh", $"""{Path.Combine(Dir, "stubs", Name, "serve.sh")}"" {Port} ""{Root}""") With {.UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        P.BeginErrorReadLine() : P.BeginOutputReadLine()
+        WaitFor(Function()
+                    Try
+                        Using C As New TcpClient("127.0.0.1", Port)
+                            Return True
+                        End Using
+                    Catch
+                        Return False
+                    End Try
+                End Function, 20)
+        Return P
+    End Function
+
+End Module
+
+''' <summary>
+''' Answers the modal windows the program opens (message boxes, file dialogs, its own dialog boxes)
+''' from a timer that ticks inside their message loop, and keeps what they said.
+''' </summary>
+Friend NotInheritable Class ModalAnswerer
+    Implements IDisposable
+
+    Private WithEvents Ticker As New Timer With {.Interval = 100}
+    Public ReadOnly Said As New List(Of String)
+    Public FileName As String
+
+    Public Sub New()
+        Ticker.Start()
+    End Sub
+
+    Private Shared Function Field(Target As Object, Name As String) As Object
+        Dim T As Type = Target.GetType()
+        While T IsNot Nothing
+            Dim F As FieldInfo = T.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Instance)
+            If F IsNot Nothing Then Return F.GetValue(Target)
+            T = T.BaseType
+        End While
+        Return Nothing
+    End Function
+
+    Private Sub Ticker_Tick(sender As Object, e As EventArgs) Handles Ticker.Tick
+        For Each F As Form In Application.OpenForms.Cast(Of Form).ToList
+            If Not F.Visible Then Continue For
+            If F.GetType().Name = "MessageBoxForm" Then
+                Said.Add(CStr(Field(F, "msgbox_text")))
+                F.DialogResult = DialogResult.OK
+            ElseIf TypeOf Field(F, "owner") Is FileDialog Then
+                Dim D As Object = Field(F, "owner")
+                CType(Field(D, "fileNameComboBox"), ComboBox).Text = FileName
+                CType(Field(D, "openSaveButton"), Button).PerformClick()
+            ElseIf F.GetType() Is GetType(Form) AndAlso F.Modal Then
+                Said.Add(String.Join(vbLf, F.Controls.OfType(Of Label).Select(Function(l) l.Text)))
+                F.Close()
+            End If
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Ticker.Dispose()
+    End Sub
+End Class
+
+''' <summary>
+''' Tools, Window and Help menus and the command line: each job from the main window's own menu
+''' handler, on values worked out by hand.
+''' </summary>
+<Collection("Program windows")>
+Public Class ToolsTests
+
+    Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "PhotoRT.ToolsTests." & Guid.NewGuid().ToString("N"))
+
+    <Fact>
+    Public Sub JulianDayCalculator_DateToJD_AndBack()
+        ClickMenu(Main, "JulianDayCalculator_TSMI_Click")
+        Dim Calc As JDcalculatorForm = Main.JDcalculatorForm
+        Try
+            Calc.UseDayFraction_CB.Checked = False
+            ' 2024 March 1, 22:00:00 UT: JD 2460370.5 at 0h, plus 22/24 of a day.
+            Calc.Year_TB.Text = "2024" : Calc.Month_TB.Text = "3" : Calc.Day_TB.Text = "1"
+            Calc.Hour_TB.Text = "22" : Calc.Min_TB.Text = "0" : Calc.Sec_TB.Text = "0"
+            Calc.ToJD_Btn.PerformClick()
+            Assert.Equal(2460371.416667, CDbl(Calc.JD_TB.Text), 6)
+
+            ' J2000.0 (JD 2451545.0) is 2000 January 1, 12:00 UT; in day fractions the 1st and a half.
+            Calc.JD_TB.Text = "2451545.0"
+            GetType(Control).GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Calc.JD_TB, {EventArgs.Empty})
+            Calc.FromJD_Btn.PerformClick()
+            Assert.Equal({"2000", "1", "1", "12", "0", "0"}, {Calc.Year_TB.Text, Calc.Month_TB.Text, Calc.Day_TB.Text, Calc.Hour_TB.Text, Calc.Min_TB.Text, Calc.Sec_TB.Text})
+            Calc.UseDayFraction_CB.Checked = True
+            Assert.Equal(1.5, CDbl(Calc.Day_TB.Text))
+        Finally
+            Calc.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EphemerisCalculator_ListsTheMinimaInTheRange_AndExportsThem()
+        ClickMenu(Main, "EphemerisCalculatorTSMI_Click")
+        Dim Ephem As EphemerisCalculatorForm = Main.EphemerisForm
+        Try
+            ' Epoch 2460000.5, period 0.75 d; 2024-03-01 0h (JD 2460370.5) to 03-04 0h (2460373.5):
+            ' cycles 494..497, at 2460371.0, 2460371.75, 2460372.5 and 2460373.25.
+            Ephem.StarName_TB.Text = "TEST EA" : Ephem.Epoch_TB.Text = "2460000.5" : Ephem.E_TB.Text = "0.75" : Ephem.E2_TB.Text = "0"
+            Ephem.StartDate_DTP.Value = New Date(2024, 3, 1) : Ephem.StartTime_DTP.Value = New Date(2024, 3, 1, 0, 0, 0)
+            Ephem.EndDate_DTP.Value = New Date(2024, 3, 4) : Ephem.EndTime_DTP.Value = New Date(2024, 3, 4, 0, 0, 0)
+            Ephem.Calc_Btn.PerformClick()
+            Dim Listed As String() = Enumerable.Range(0, Ephem.DGV.RowCount).Select(Function(r) CStr(Ephem.DGV.Rows(r).Cells(2).Value)).ToArray
+            Assert.Equal({"2460371.000000", "2460371.750000", "2460372.500000", "2460373.250000"}, Listed)
+
+            Dim ExportFile As String = Path.Combine(Folder, "ephemeris.txt")
+            Directory.CreateDirectory(Folder)
+            Main.PM.ExportForm.ExportFilePath = ExportFile
+            Main.PM.ExportForm.ExportSeparator = "Semicolon"
+            Ephem.Export_Btn.PerformClick()
+            Using Answer As New ModalAnswerer
+                Ephem.ExportForm.Export_Btn.PerformClick()
+                Assert.Contains("Export to file completed", Answer.Said)
+            End Using
+            Dim Lines As String() = File.ReadAllLines(ExportFile)
+            Assert.Equal(Listed, Lines.Select(Function(l) l.Split(";"c)(2)).ToArray)
+            Assert.Equal("12:00:00", Lines(0).Split(";"c)(1))
+        Finally
+            Ephem.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DownloadUCAC4FromGoogleDrive_LinksToTheFolderOfTheSetting()
+        Dim Port As Integer = FreePort()
+        Dim Server As Process = StartStandIn("GoogleDrive", Port, Nothing)
+        Try
+            Main.PM.MainLevel.GoogleDriveServer = "http://127.0.0.1:" & Port
+            ClickMenu(Main, "DownloadUCAC4Catalog_FromGoogleDriveToolStripMenuItem_Click")
+            Dim Link As String = CStr(Main.UCAC4installationGoogleDriveForm.LinkLabel1.Links(0).LinkData)
+            Assert.Equal("http://127.0.0.1:" & Port & "/drive/folders/EXAMPLE_FOLDER_ID?usp=sharing", Link)
+            ' The folder the link opens lists the catalogue's zone folder.
+            Using Web As New WebClient
+                Assert.Contains("u4b/", Web.DownloadString(Link.Replace("?", "/?")))
+            End Using
+        Finally
+            Server.Kill()
+            Main.UCAC4installationGoogleDriveForm.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub WindowMenu_ClosesLightCurvesFirst_ThenAll()
+        Dim LightCurve As New Form With {.Tag = "Lightcurve"}
+        Dim Other As New Form
+        LightCurve.Show() : Other.Show()
+        ClickMenu(Main, "CloseAlllightCurvesToolStripMenuItem_Click")
+        Assert.True(LightCurve.IsDisposed)
+        Assert.False(Other.IsDisposed)
+        ClickMenu(Main, "CloseAllToolStripMenuItem_Click")
+        Assert.True(Other.IsDisposed)
+    End Sub
+
+    <Fact>
+    Public Sub HelpMenu_AboutShowsTheVersion_AndKeyInformationTheTrialState()
+        ClickMenu(Main, "AboutToolStripMenuItem_Click")
+        Assert.Equal("1.1.3.7", Main.mSplashScreen.Version_Lbl.Text)
+        Assert.Equal("Registration Key Validity: unregistered copy", Main.mSplashScreen.Registration_Lbl.Text)
+        Main.mSplashScreen.Close_Btn.PerformClick()
+
+        Using Answer As New ModalAnswerer
+            ClickMenu(Main, "ShowLicenseInformationMenuItem_Click")
+            ' No key: no version or fingerprint of a key, and the trial's days.
+            Assert.Contains("Version                  : invalid", Answer.Said(0))
+            Assert.Contains("Registration information : trial will expire in", Answer.Said(0))
+        End Using
+    End Sub
+
+    Private Shared Function RunCommandLine(ParamArray Args As String()) As String
+        Dim CLI As New CommandLineInterpreter
+        CLI.Init()
+        Dim Output As New StringWriter
+        Dim StdOut As TextWriter = Console.Out
+        Console.SetOut(Output)
+        Try
+            CLI.ParseAndExecute({"PhotoRT.exe"}.Concat(Args).ToArray, True)
+        Finally
+            Console.SetOut(StdOut)
+        End Try
+        Return Output.ToString
+    End Function
+
+    <Fact>
+    Public Sub CommandLine_HelpVersionAndLoadSettings()
+        Dim Help As String = RunCommandLine("h")
+        Assert.Contains("LoadSettings (LS) : Loads Phoranso settings from a Settings file", Help)
+        Assert.Contains("-SettingsFile (-SF) : Settings file to be loaded", Help)
+        Assert.Equal("1.1.3.7", RunCommandLine("v").Trim)
+
+        Dim SettingsFile As String = Path.Combine(Folder, "Observatory.xml")
+        Directory.CreateDirectory(Folder)
+        Main.PM.MainLevel.ObserverName = "Night observer"
+        Main.PM.WriteMemoryToTempFile(SettingsFile)
+        Main.PM.MainLevel.ObserverName = "Someone else"
+        Assert.Contains("Loaded Settingsfile: " & SettingsFile, RunCommandLine("LS", "-SF", SettingsFile))
+        Assert.Equal("Night observer", Main.PM.MainLevel.ObserverName)
+
+        Assert.Contains("Invalid parameter: -XX for command: LS", RunCommandLine("LS", "-XX", SettingsFile))
+    End Sub
+
+End Class
