@@ -14,9 +14,7 @@ Public Class FitsImageTests
     ''' <summary>The program's main window, the one its own code reaches as PhotoRT.</summary>
     Private Shared ReadOnly Property Main As Global.PhotoRT.PhotoRT
         Get
-            Dim MyProject As Type = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
-            Dim Forms As Object = MyProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-            Return CType(Forms.GetType().GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
+            Return DefaultInstance
         End Get
     End Property
 

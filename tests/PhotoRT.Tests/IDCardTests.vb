@@ -22,18 +22,9 @@ Public Class IDCardTests
     ''' <summary>The program's main window as its own code reaches it (PhotoRT) on this thread.</summary>
     Private Shared ReadOnly Property Main As Global.PhotoRT.PhotoRT
         Get
-            Dim MyProject As Type = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
-            Dim Forms As Object = MyProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-            Return CType(Forms.GetType().GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
+            Return DefaultInstance
         End Get
     End Property
-
-    Private Shared Function FreePort() As Integer
-        Dim L As New TcpListener(IPAddress.Loopback, 0)
-        L.Start()
-        FreePort = CType(L.LocalEndpoint, IPEndPoint).Port
-        L.Stop()
-    End Function
 
     Private Shared Function StartServices() As Boolean
         Dim StubFolder As String = Path.GetDirectoryName(GetType(VSX.VsxService).Assembly.Location)

@@ -30,7 +30,7 @@ Public Class ImageProcessingTests
         F.WriteImage(FileName, TypeCode.Single, True)
     End Sub
 
-    Private Shared Function RunCommandLine(ParamArray Args As String()) As String
+    Friend Shared Function RunCommandLine(ParamArray Args As String()) As String
         Dim CLI As New CommandLineInterpreter
         CLI.Init()
         Dim Output As New StringWriter

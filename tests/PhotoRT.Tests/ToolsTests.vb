@@ -20,9 +20,7 @@ Friend Module ProgramWindows
     ''' </summary>
     Public ReadOnly Property Main As Global.PhotoRT.PhotoRT
         Get
-            Dim MyProject As Type = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
-            Dim Forms As Object = MyProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-            Dim Window As Global.PhotoRT.PhotoRT = CType(Forms.GetType().GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
+            Dim Window As Global.PhotoRT.PhotoRT = DefaultInstance
             If Not Window.Visible Then
                 Dim Start As MethodInfo = GetType(Global.PhotoRT.PhotoRT).GetMethod("MainForm_Load", BindingFlags.NonPublic Or BindingFlags.Instance)
                 GetType(Form).GetEvent("Load").RemoveEventHandler(Window, [Delegate].CreateDelegate(GetType(EventHandler), Window, Start))
@@ -36,6 +34,15 @@ Friend Module ProgramWindows
     End Property
 
     Public ReadOnly WindowErrors As New List(Of Exception)
+
+    ''' <summary>The program's main window as its own code reaches it (PhotoRT) on this thread, not started.</summary>
+    Public ReadOnly Property DefaultInstance As Global.PhotoRT.PhotoRT
+        Get
+            Dim MyProject As Type = GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.My.MyProject")
+            Dim Forms As Object = MyProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+            Return CType(Forms.GetType().GetProperty("PhotoRT").GetValue(Forms), Global.PhotoRT.PhotoRT)
+        End Get
+    End Property
 
     ''' <summary>Runs the handler that a menu item of Window's menus is joined to.</summary>
     Public Sub ClickMenu(Window As Form, Handler As String)
@@ -238,36 +245,22 @@ Public Class ToolsTests
         End Using
     End Sub
 
-    Private Shared Function RunCommandLine(ParamArray Args As String()) As String
-        Dim CLI As New CommandLineInterpreter
-        CLI.Init()
-        Dim Output As New StringWriter
-        Dim StdOut As TextWriter = Console.Out
-        Console.SetOut(Output)
-        Try
-            CLI.ParseAndExecute({"PhotoRT.exe"}.Concat(Args).ToArray, True)
-        Finally
-            Console.SetOut(StdOut)
-        End Try
-        Return Output.ToString
-    End Function
-
     <Fact>
     Public Sub CommandLine_HelpVersionAndLoadSettings()
-        Dim Help As String = RunCommandLine("h")
+        Dim Help As String = ImageProcessingTests.RunCommandLine("h")
         Assert.Contains("LoadSettings (LS) : Loads Phoranso settings from a Settings file", Help)
         Assert.Contains("-SettingsFile (-SF) : Settings file to be loaded", Help)
-        Assert.Equal("1.1.3.7", RunCommandLine("v").Trim)
+        Assert.Equal("1.1.3.7", ImageProcessingTests.RunCommandLine("v").Trim)
 
         Dim SettingsFile As String = Path.Combine(Folder, "Observatory.xml")
         Directory.CreateDirectory(Folder)
         Main.PM.MainLevel.ObserverName = "Night observer"
         Main.PM.WriteMemoryToTempFile(SettingsFile)
         Main.PM.MainLevel.ObserverName = "Someone else"
-        Assert.Contains("Loaded Settingsfile: " & SettingsFile, RunCommandLine("LS", "-SF", SettingsFile))
+        Assert.Contains("Loaded Settingsfile: " & SettingsFile, ImageProcessingTests.RunCommandLine("LS", "-SF", SettingsFile))
         Assert.Equal("Night observer", Main.PM.MainLevel.ObserverName)
 
-        Assert.Contains("Invalid parameter: -XX for command: LS", RunCommandLine("LS", "-XX", SettingsFile))
+        Assert.Contains("Invalid parameter: -XX for command: LS", ImageProcessingTests.RunCommandLine("LS", "-XX", SettingsFile))
     End Sub
 
 End Class
