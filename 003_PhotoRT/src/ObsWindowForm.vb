@@ -419,6 +419,11 @@ Public Class ObsWindowForm
 
             Dim bm As Bitmap = New Bitmap(Width, Height)
             DrawToBitmap(bm, New Rectangle(0, 0, Width, Height))
+            ' Mono's DrawToBitmap paints the form alone, without its controls: they are drawn over
+            ' it at their place inside the window frame, the bottom one first.
+            For Each c As Control In Controls.Cast(Of Control).Reverse
+                If c.Visible Then c.DrawToBitmap(bm, New Rectangle(SystemInformation.FrameBorderSize.Width + SystemInformation.BorderSize.Width + c.Left, SystemInformation.BorderSize.Height + SystemInformation.FrameBorderSize.Height + SystemInformation.CaptionHeight + c.Top, c.Width, c.Height))
+            Next
 
             ' Restore mouselabel visibility
             MouseLabel.Visible = MouseLabelVisibility

@@ -11,18 +11,11 @@ Public Class FitsImageTests
 
     Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "PhotoRT.FitsImageTests." & Guid.NewGuid().ToString("N"))
 
-    ''' <summary>The program's main window, the one its own code reaches as PhotoRT.</summary>
-    Private Shared ReadOnly Property Main As Global.PhotoRT.PhotoRT
-        Get
-            Return DefaultInstance
-        End Get
-    End Property
-
     ''' <summary>
     ''' Writes a 40 x 30 16-bit image (BZERO 32768) of background 1000 with a star at (10, 12), or
     ''' with NAXIS3 = 3 planes scaled 1, 0.5 and 0.25.
     ''' </summary>
-    Private Shared Function WriteStarField(Name As String, Optional Planes As Integer = 1, Optional Extra As String() = Nothing) As String
+    Private Shared Function WriteStarField(Name As String, Optional Planes As Integer = 1, Optional Extra As String() = Nothing, Optional Mosaic As Func(Of Integer, Integer, Double) = Nothing) As String
         Directory.CreateDirectory(Folder)
         Dim FileName As String = Path.Combine(Folder, Name)
         Dim Cards As New List(Of String) From {"SIMPLE  =                    T", "BITPIX  =                   16",
@@ -41,6 +34,7 @@ Public Class FitsImageTests
                 For y As Integer = 0 To 29
                     For x As Integer = 0 To 39
                         Dim v As Double = (1000 + 5000 * Math.Exp(-((x - 10) ^ 2 + (y - 12) ^ 2) / 4.5)) / (2 ^ p)
+                        If Mosaic IsNot Nothing Then v = Mosaic(x, y)
                         Dim Raw As Short = CShort(Math.Round(v) - 32768)
                         W.Write(CByte((Raw >> 8) And &HFF))
                         W.Write(CByte(Raw And &HFF))
@@ -50,6 +44,12 @@ Public Class FitsImageTests
             W.Write(New Byte((2880 - (W.BaseStream.Length Mod 2880)) Mod 2880 - 1) {})
         End Using
         Return FileName
+    End Function
+
+    ''' <summary>The recent files list as the main window's start makes it, under File > Recent files.</summary>
+    Private Shared Function StartRecentFiles() As ToolStripMenuItem
+        GetType(Global.PhotoRT.PhotoRT).GetMethod("InitMRUManager", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Main, Nothing)
+        Return CType(GetType(Global.PhotoRT.PhotoRT).GetProperty("MRUFileList_TSMI", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Main), ToolStripMenuItem)
     End Function
 
     Private Shared Function Load(FileName As String) As FitsFile
@@ -64,23 +64,54 @@ Public Class FitsImageTests
         Dim Source As String = WriteStarField("open16.fits")
         ' File > Open FITS file: the image comes up in a new image window of the main window.
         Main.OpenFITSimage(Source)
-        Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Last
-        Assert.Equal(Source, Viewer.FitsFile.FileName)
+        Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Single(Function(f) f.FitsFile.FileName = Source)
         Dim Image As MyFITS.FITSImage = Viewer.FitsFile.MyFitsImage
         Assert.Equal(40, Image.Width)
         Assert.Equal(30, Image.Height)
         Assert.Equal(6000, Image.Image(10, 12), 0)
         Assert.Equal(1000, Image.Median(), 0)
 
-        ' File > Save FITS file as: the image window's image is written where the dialog points.
+        ' File > Save FITS file as: the active image window's image is written where the dialog points.
         Dim Saved As String = Path.Combine(Folder, "saved16.fits")
-        Base.FitsImage_WriteImage(Main.PM, Image, 0, Saved)
+        Viewer.Activate()
+        StartRecentFiles()
+        Using Answer As New ModalAnswerer With {.FileName = Saved}
+            ClickMenu(Main, "SaveFITSFileAsToolStripMenuItem_Click")
+        End Using
+        Assert.Equal(Saved, Viewer.Text)
         Dim Again As FitsFile = Load(Saved)
         Assert.Equal(Image.Image, Again.MyFitsImage.Image)
         Assert.Equal("16", Again.GetKeyValue("BITPIX"))
         Assert.Equal("TEST FIELD", Again.GetKeyValue("OBJECT"))
         Assert.Equal(60, CDbl(Again.GetKeyValue("EXPTIME")))
         Assert.Equal("2024-03-01T22:10:00", Again.GetKeyValue("DATE-OBS"))
+    End Sub
+
+    <Fact>
+    Public Sub RecentFiles_ListsTheFilesOpened_AndReopensOne()
+        Dim First As String = WriteStarField("first.fits"), Second As String = WriteStarField("second.fits")
+        Dim Recent As ToolStripMenuItem = StartRecentFiles()
+        For Each Name As String In {First, Second}
+            Using Answer As New ModalAnswerer With {.FileName = Name}
+                ClickMenu(Main, "OpenFileToolStripMenuItem_Click")
+            End Using
+        Next
+        Assert.Equal({"&1 " & Second, "&2 " & First}, Recent.DropDownItems.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray)
+        Assert.Equal(2, Main.ListOfIDCardForms.Count)
+
+        Recent.DropDownItems(1).PerformClick()
+        Assert.Equal(3, Main.ListOfIDCardForms.Count)
+        Assert.Equal(First, Main.ListOfIDCardForms.Last.FitsFile.FileName)
+        Assert.Equal("&1 " & First, Recent.DropDownItems(0).Text)
+    End Sub
+
+    <Fact>
+    Public Sub OpenFitsFile_WithABrokenHeaderValue_OpensTheImageWithTheValueAsWritten()
+        Dim Source As String = WriteStarField("broken.fits", Extra:={"GAIN    =                 1.O5 / e-/ADU"})
+        Main.OpenFITSimage(Source)
+        Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Single(Function(f) f.FitsFile.FileName = Source)
+        Assert.Equal(6000, Viewer.FitsFile.MyFitsImage.Image(10, 12), 0)
+        Assert.Equal("1.O5", Viewer.FitsFile.GetKeyValue("GAIN"))
     End Sub
 
     <Fact>
@@ -128,12 +159,11 @@ Public Class FitsImageTests
 
     <Fact>
     Public Sub LightCurveWindow_RightClickMenu_FullViewPropertiesAndSaveImageToPng()
-        ' The window as the photometry window makes it: the form and its ObsWindow joined both ways.
-        Dim Form As New ObsWindowForm With {.Text = "Light curve of TEST", .MdiParent = Main}
-        Dim Win As New ObsWindow
-        Form.ParentObsWin = Win
-        Form.Show()
-        Win.RegisterObsWindowForm(Form)
+        ' The window as the photometry window makes it, at the screen scale the main window sets at start.
+        Main.ScaleX = 1 : Main.ScaleY = 1
+        Dim Win As ObsWindow = CType(GetType(PhotometryForm).GetMethod("CreateNewObsWindowAndForm", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New PhotometryForm,
+            {"Photometry", New PhotometryForm.TargetStarDescriptor With {.TargetName = "TEST", .StarAperture = 5, .Gap = 3, .Annulus = 5}, True, False}), ObsWindow)
+        Dim Form As ObsWindowForm = Win.ObsWinForm
         Dim Obs As New List(Of LightCurveBroker.BrokerItem)
         For i As Integer = 0 To 9
             Dim Item As New LightCurveBroker.BrokerItem With {.TargetStarName = "TEST", .Filter = "V", .JDMidExp = 2460371.4 + i * 0.01,
@@ -169,18 +199,24 @@ Public Class FitsImageTests
         Assert.Contains(AllControls(Form.ObsWinPropertiesForm), Function(c) TypeOf c Is LSComboBoxCSharp.LineStyleComboBox AndAlso CType(c, ComboBox).Items.Count = 5)
         Form.ObsWinPropertiesForm.Close()
 
-        ' Save image to png file: the picture its handler writes. (Under Mono it is the window's
-        ' background only: DrawToBitmap there paints no child controls.)
+        ' Save image to png file: the window as shown, its labels and title included. (Under Mono the
+        ' chart itself stays empty: Mono's Chart cannot take a ChartArea.)
         Directory.CreateDirectory(Folder)
         Dim Png As String = Path.Combine(Folder, "lightcurve.png")
-        Using Bmp As Bitmap = Form.CopyChartAndLabelsToBmp()
-            Bmp.Save(Png, Imaging.ImageFormat.Png)
-            Using Back As New Bitmap(Png)
-                Assert.Equal(Bmp.Size, Back.Size)
-                Assert.True(Back.Width > 100 AndAlso Back.Height > 100)
-            End Using
+        Using Answer As New ModalAnswerer With {.FileName = Png}
+            Choose("RightClick_CopyImageToPngFile")
+            Assert.Contains("Image saved to png file", Answer.Said)
         End Using
-        Assert.Equal({&H89, &H50, &H4E, &H47}, File.ReadAllBytes(Png).Take(4).Select(Function(b) CInt(b)).ToArray)
+        Using Saved As New Bitmap(Png)
+            Assert.True(Saved.Width > 100 AndAlso Saved.Height > 100)
+            Dim Colours As New HashSet(Of Integer)
+            For y As Integer = 1 To Saved.Height - 2
+                For x As Integer = 1 To Saved.Width - 2
+                    Colours.Add(Saved.GetPixel(x, y).ToArgb)
+                Next
+            Next
+            Assert.True(Colours.Count > 2)
+        End Using
         Form.Close()
     End Sub
 
@@ -205,6 +241,29 @@ Public Class FitsImageTests
             Peaks.Add(Channel.MyFitsImage.Image(10, 12))
         Next
         Assert.Equal({6000.0, 3000.0, 1500.0}, Peaks.ToArray)
+    End Sub
+
+    <Fact>
+    Public Sub SplitColorFitsFile_BayerMosaic_BinsEachColourSiteOfTheSetPattern()
+        ' An RGGB mosaic without BAYERPAT: red sites 4000, green 2000 and 2200, blue 1000; the red of the cell (4, 5) is 9000.
+        Dim Source As String = WriteStarField("bayer.fits",
+            Mosaic:=Function(x, y) If(x Mod 2 = 0 AndAlso y Mod 2 = 0, If(x = 8 AndAlso y = 10, 9000, 4000), If(x Mod 2 = 1 AndAlso y Mod 2 = 1, 1000, If(y Mod 2 = 0, 2000, 2200))))
+        Dim R As String = Path.Combine(Folder, "BR"), G As String = Path.Combine(Folder, "BG"), B As String = Path.Combine(Folder, "BB")
+        For Each d In {R, G, B}
+            Directory.CreateDirectory(d)
+        Next
+        Dim Log As String = Path.Combine(Folder, "SplitLogFile.txt")
+        ' Without a pattern in the header or in the settings, the file is not taken for a colour one.
+        Main.PM.MainLevel.BayerPat = ""
+        Assert.False(New FitsColorConverter(Source, New ProgressBar).SplitColorFitsFile(R, G, B, "Bayer Binning", Log))
+        Assert.Contains("Not a color FITS file: " & Source, File.ReadAllText(Log))
+
+        Main.PM.MainLevel.BayerPat = "RGGB"
+        Assert.True(New FitsColorConverter(Source, New ProgressBar).SplitColorFitsFile(R, G, B, "Bayer Binning", Log))
+        Dim Channels As MyFITS.FITSImage() = {R, G, B}.Select(Function(d) Load(Directory.GetFiles(d).Single).MyFitsImage).ToArray
+        Assert.All(Channels, Sub(c) Assert.Equal({20, 15}, {c.Width, c.Height}))
+        Assert.Equal({9000.0, 2100.0, 1000.0}, Channels.Select(Function(c) c.Image(4, 5)).ToArray)
+        Assert.Equal({4000.0, 2100.0, 1000.0}, Channels.Select(Function(c) c.Image(0, 0)).ToArray)
     End Sub
 
 End Class
