@@ -31,7 +31,7 @@ namespace MyFITS
     {
         /// <summary>
         /// A 24-bit grey bitmap of the image (from pixel x0, y0 to the end), values mapped linearly from limits(0)..limits(1)
-        /// to black..white (white..black when not positive), bitmap pixel (x, y) = Image(x0 + x, y0 + y). Values outside the
+        /// to black..white (white..black when not positive), bitmap pixel (x, y) = Image(x0 + w - 1 - x, y0 + h - 1 - y) (turned half round; the program's views turn it back). Values outside the
         /// limits are clipped to black or white, or shown black when clip is False.
         /// </summary>
         public static Bitmap FITSImageToBmp(FITSImage img, int x0, int y0, bool positive, double[] limits, bool clip)
@@ -45,10 +45,10 @@ namespace MyFITS
             var row = new byte[bd.Stride];
             for (int r = 0; r < h; r++)
             {
-                int y = y0 + r;
+                int y = y0 + h - 1 - r;
                 for (int x = 0; x < w; x++)
                 {
-                    double v = (d[x0 + x, y] - lo) * k;
+                    double v = (d[x0 + w - 1 - x, y] - lo) * k;
                     byte g = (byte)(double.IsNaN(v) || !clip && (v < 0 || v > 255) ? 0 : Math.Max(0, Math.Min(255, v)));
                     if (!positive) g = (byte)(255 - g);
                     row[3 * x] = row[3 * x + 1] = row[3 * x + 2] = g;

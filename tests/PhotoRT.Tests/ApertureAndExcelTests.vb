@@ -3,7 +3,8 @@ Imports Microsoft.Win32
 Imports Xunit
 
 ''' <summary>
-''' Excel report of the synthetic field through the Excel stand-in, as Photometry > Report Settings... selects it.
+''' Excel report of the synthetic field through the Excel stand-in, as Photometry > Report Settings... selects it;
+''' the aperture tools on one frame of the field; the star-limit suggestion of the settings window.
 ''' </summary>
 <Collection("Program windows")>
 Public Class ApertureAndExcelTests
@@ -44,6 +45,10 @@ Public Class ApertureAndExcelTests
     ''' <summary>An ID card window on one frame of the field, solved from its header's WCS, as the active window.</summary>
     Private Function OpenCardOnFrame() As Global.PhotoRT.IDCardForm
         Directory.CreateDirectory(Root)
+        ' The settings as the program's start reads them: unset values take the program's defaults.
+        Main.PM.PhoransoSettingsFile = Path.Combine(Root, "PhoransoSettings.xml")
+        Main.PM.WriteMemoryToTempFile(Main.PM.PhoransoSettingsFile)
+        Main.PM.ReadMemoryFromFile()
         Dim Image = Path.Combine(Root, "frame.fits")
         WriteFrame(Image, 12.0, 2460371.4, 1)
         Dim Card As New Global.PhotoRT.IDCardForm
@@ -71,6 +76,78 @@ Public Class ApertureAndExcelTests
             Finder.Close()
         Finally
             Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AIAssistedApertureFinderShowsABrightFieldStarWithItsOptimalRadius()
+        Dim Card = OpenCardOnFrame()
+        Try
+            ClickMenu(Main, "AIAssistedToolStripMenuItem_Click")
+            Dim Finder = Card.mAIassistedStarApertureSelectorForm
+            Assert.Equal(" AI computations complete", Finder.Status_TB.Text)
+            ' Each bin's panel: optimal radius, sample star, X, Y, max SNR.
+            Dim Shown = Function(P As Panel) P.Controls.OfType(Of Label).ToDictionary(Function(l) l.Text.Split(":"c)(0), Function(l) If(l.Text.Contains(":"), Double.Parse(l.Text.Split(":"c)(1)), 0))
+            Dim Bright = Shown(Finder.Bright_Pnl), Faint = Shown(Finder.Faint_Pnl)
+            Assert.Contains(Enumerable.Range(0, Stars.GetLength(0)), Function(n) Math.Abs(Stars(n, 0) - Bright("X")) <= 1 AndAlso Math.Abs(Stars(n, 1) - Bright("Y")) <= 1)
+            Assert.True(Bright("Max SNR") > Faint("Max SNR"))
+            Assert.InRange(Bright("Optimal radius"), 1.0, 15.0)
+            ' The sample picture is centred on the star (seen in green: the optimal radius is drawn in red).
+            Dim Picture = CType(Finder.BrightImage_PB.Image, Bitmap)
+            Assert.True((From dx In Enumerable.Range(-5, 11) From dy In Enumerable.Range(-5, 11) Select Picture.GetPixel(Picture.Width \ 2 + dx, Picture.Height \ 2 + dy).G).Max() > 200)
+            Finder.Close()
+        Finally
+            Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub RingsetViewerMeasuresTheStarUnderThePointer()
+        Dim Card = OpenCardOnFrame()
+        Try
+            ClickMenu(Main, "ApertureViewer_TSMI_Click")
+            Dim Viewer = Card.ApertureToolForm
+            Assert.True(Card.ApertureToolFormVisible)
+            ' The window made large enough to show the image.
+            Card.Size = New Size(800, 700)
+            ' The pointer 2 pixels off the variable (FITS 200,200): the rings snap to the star.
+            Dim At = CInt(198 * Card.FitsFile.ScaleFactor)
+            GetType(Control).GetMethod("OnMouseMove", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.Image_PB, {New MouseEventArgs(MouseButtons.None, 0, At, At, 0)})
+            ' The next paint of the image draws the rings and measures inside them.
+            Assert.True(WaitFor(Function() Viewer.OtherCenter_Lbl.Text = "Aperture center: (200, 200)", 10))
+            Assert.InRange(Double.Parse(Viewer.BGMedian_Lbl.Text.Split(":"c)(1)), Sky - 5, Sky + 5)
+            Assert.True(Double.Parse(Viewer.OtherSNR_Lbl.Text.Split(":"c)(1)) > 50)
+            Viewer.Close()
+        Finally
+            Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub StarLimitSuggestionIsKeptInTheSettings()
+        Directory.CreateDirectory(Root)
+        Main.PM.PhoransoSettingsFile = Path.Combine(Root, "PhoransoSettings.xml")
+        Main.PM.WriteMemoryToTempFile(Main.PM.PhoransoSettingsFile)
+        Dim Settings As Global.PhotoRT.GlobalSettingsForm
+        ' With no ASTAP installed the settings window asks for its path: answered.
+        Using Answer As New ModalAnswerer
+            ClickMenu(Main, "SettingsToolStripMenuItem_Click")
+            Settings = Main.mGlobalSettingsForm
+        End Using
+        Try
+            Settings.TabControl1.SelectedTab = Settings.Miscellaneous_TP
+            Settings.Settings_StarLimitSuggestion_Btn.PerformClick()
+            Dim Suggestion = Application.OpenForms.OfType(Of Global.PhotoRT.StarLimitSuggestionForm).Single
+            ' "... suggests to use N stars based on your PC configuration", N from the timed fits, in tens.
+            Dim N = CInt(Suggestion.Suggestion_Lbl.Text.Split(" "c)(4))
+            Assert.True(N > 0 AndAlso N Mod 10 = 0)
+            Suggestion.UseSuggestion_Btn.PerformClick()
+            Assert.Equal(N.ToString, Settings.Settings_OptimizeFWHM_TB.Text)
+            Dim Kept As New Global.PhotoRT.PersistentMemory With {.PhoransoSettingsFile = Main.PM.PhoransoSettingsFile}
+            Kept.ReadMemoryFromFile()
+            Assert.Equal(N, Kept.MainLevel.OptimizeFWHMmaxStars)
+        Finally
+            Settings.Close()
         End Try
     End Sub
 

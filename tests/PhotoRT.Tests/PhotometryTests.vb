@@ -276,6 +276,35 @@ Public Class PhotometryTests
         Assert.Equal({"2460371.40035", "2460372.40035"}, Joined.Where(Function(l) l.StartsWith(TargetName)).Select(Function(l) l.Split(","c)(1)).OrderBy(Function(d) d))
     End Sub
 
+    <Fact>
+    Public Sub PhotometrySettingsAreKeptAndTheRingsetRangeStaysOrdered()
+        Directory.CreateDirectory(Root)
+        Main.PM.PhoransoSettingsFile = Path.Combine(Root, "PhoransoSettings.xml")
+        Main.PM.WriteMemoryToTempFile(Main.PM.PhoransoSettingsFile)
+        Main.PM.ReadMemoryFromFile()
+        Main.PM.MainLevel.StarAperturePix_RBChecked = True
+        ' Photometry > Photometry Settings...: from a pixel aperture to multiple ringsets from 8 to 8 pixels; a gap of 9.
+        ClickMenu(Main, "SettingsToolStripMenuItem1_Click")
+        Dim Settings = Main.mPhotometrySettingsForm
+        Settings.Settings_Gap_UD.Value = 9
+        Settings.Settings_MultipleRingsets_CB.Checked = True
+        Settings.Settings_MultipleRingsets_ToPixels_UD.Value = 8
+        Settings.Settings_MultipleRingsets_FromPixels_UD.Value = 8
+        ' Multiple ringsets replace the single aperture; "from" stays below "to".
+        Assert.False(Settings.Settings_StarAperturePix_RB.Checked OrElse Settings.Settings_StarApertureFWHM_RB.Checked)
+        Assert.Equal(7D, Settings.Settings_MultipleRingsets_FromPixels_UD.Value)
+        Settings.Close()
+
+        Dim Kept As New Global.PhotoRT.PersistentMemory With {.PhoransoSettingsFile = Main.PM.PhoransoSettingsFile}
+        Kept.ReadMemoryFromFile()
+        Assert.Equal({9.0, 7.0, 8.0}, {Kept.MainLevel.ApertureRings_Gap, Kept.MainLevel.MultipleRingsetsFromPixels, Kept.MainLevel.MultipleRingsetsToPixels})
+        Assert.True(Kept.MainLevel.MultipleRingsetsEnabled)
+        ClickMenu(Main, "SettingsToolStripMenuItem1_Click")
+        Assert.Equal(9D, Main.mPhotometrySettingsForm.Settings_Gap_UD.Value)
+        Assert.True(Main.mPhotometrySettingsForm.Settings_MultipleRingsets_CB.Checked)
+        Main.mPhotometrySettingsForm.Close()
+    End Sub
+
     ''' <summary>Each report line (JD, magnitude, ...) gives the magnitude set for its frame, one line a frame.</summary>
     Private Sub AssertFollowsSetMagnitudes(Lines As IEnumerable(Of String()))
         Dim Frames As New List(Of Integer)
