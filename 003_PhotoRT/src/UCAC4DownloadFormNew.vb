@@ -98,6 +98,9 @@ Public Class UCAC4DownloadFormNew
     ' ------------------------------------------------------------------------------------------
     Public Sub Initialize()
 
+        ' The window opens as a child of the main window (as Load sets it again): under Mono a window
+        ' made a child only in its Load keeps a paint pending that reaches it once it is closed.
+        Me.MdiParent = PhotoRT
         Me.Show()
 
         pbFileProgress.Minimum = 0

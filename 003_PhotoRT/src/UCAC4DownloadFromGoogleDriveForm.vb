@@ -59,6 +59,9 @@ Public Class UCAC4DownloadFromGoogleDriveForm
 
         ' Show raises Load, which assigns MdiParent. Placement relative to the main form therefore
         ' happens only after the parent is set.
+        ' The parent is set before Show as well: under Mono a window made a child only in its Load
+        ' keeps a paint pending that reaches it once it is closed.
+        Me.MdiParent = PhotoRT
         MyBase.Show()
         Call LoadRichTextBoxContents()
 

@@ -219,6 +219,47 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub DownloadUCAC4FromFTPServer_InstallsTheCatalogueTheProgramReads()
+        Dim Port As Integer = FreePort()
+        Dim Server As Process = StartStandIn("FTPServer", Port, Nothing)
+        Try
+            Main.PM.MainLevel.DownloadFTPServer = "ftp://127.0.0.1:" & Port
+            ClickMenu(Main, "DownloadedUCAC4Catalog_FromFTPServerToolStripMenuItem_Click")
+            Dim Download As UCAC4DownloadFormNew = Main.UCAC4installationForm
+            Using Answer As New ModalAnswerer
+                Download.OK_Btn.PerformClick()
+                Assert.True(WaitFor(Function() Download.IsDisposed, 60))
+                Assert.Contains("UCAC4 installation completed on " & Main.DocumentsFolder & "\UCAC4", Answer.Said)
+            End Using
+            ' The sample zone z451 holds three stars at RA 10.00, 10.01, 10.02 deg just north of the equator.
+            Assert.Equal(Main.DocumentsFolder & "\UCAC4", Main.PM.MainLevel.UCAC4ReferencePath)
+            Dim Catalogue As New UCAC4Catalogue(Main.PM.MainLevel.UCAC4ReferencePath & "\u4b", Main.DocumentsFolder)
+            Assert.Equal(3, Catalogue.GetStarsInRegion(10.01, 0.1, 0.09, 17, 2000).Count)
+        Finally
+            Server.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DownloadTutorialFromFTPServer_CopiesTheTutorialsFolder()
+        Dim Port As Integer = FreePort()
+        Dim Server As Process = StartStandIn("FTPServer", Port, Nothing)
+        Try
+            Main.PM.MainLevel.DownloadFTPServer = "ftp://127.0.0.1:" & Port
+            ClickMenu(Main, "TutorialDownloadFromFTPServerTSMU_Click")
+            Using Answer As New ModalAnswerer
+                ClickMenu(Main.mTutorialDownloadForm, "OK_Btn_Click")
+                Assert.True(WaitFor(Function() Answer.Said.Count > 0, 60))
+                Assert.Equal("Tutorial installation completed on " & Main.DocumentsFolder & "\Tutorials", Answer.Said(0))
+            End Using
+            Assert.StartsWith("Sample tutorial", File.ReadAllText(Main.DocumentsFolder & "\Tutorials\README.txt"))
+        Finally
+            Server.Kill()
+            Main.mTutorialDownloadForm.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub WindowMenu_ClosesLightCurvesFirst_ThenAll()
         Dim LightCurve As New Form With {.Tag = "Lightcurve"}
         Dim Other As New Form
