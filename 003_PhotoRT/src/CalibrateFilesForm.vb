@@ -589,9 +589,10 @@ Public Class CalibrateFilesForm
                         ' flat give 30, and the dark is divided by 30 before subtraction.
                         mratio = MasterDarkFrameExposure / FlatFrameImageExposure
                         PhotoRT.WriteStatus(Me, "Scaling master dark image...", False, CalibrateFilesForm.Recipient.ProgressBar_PB)
-                        ScaledMasterDarkFrame.SetImage(ScaledMasterDarkFrame / mratio, False, True)
+                        Dim FlatDarkFrame As New FITSImage(MasterFileName, True)
+                        FlatDarkFrame.SetImage(ScaledMasterDarkFrame / mratio, False, True)
                         PhotoRT.WriteStatus(Me, "Subtracting scaled master dark from flat image...", False, CalibrateFilesForm.Recipient.ProgressBar_PB)
-                        FlatFrame.SetImage(FlatFrame - ScaledMasterDarkFrame, True, True)
+                        FlatFrame.SetImage(FlatFrame - FlatDarkFrame, True, True)
                     End If
                     PhotoRT.WriteStatus(Me, "Normalizing flat image " & mFileName & "...", False, CalibrateFilesForm.Recipient.ProgressBar_PB)
                     ' The combination method also picks the normalizing statistic, so a flat with

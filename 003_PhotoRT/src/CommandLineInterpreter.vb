@@ -631,17 +631,17 @@ Public Class CommandLineInterpreter
             ImageMathForm_AdvancedProcessing.AdvancedFolder_SourceFolder_TB.Text = SourceFolder_TB
             ImageMathForm_AdvancedProcessing.AdvancedFolder_DestinationFolder_TB.Text = DestinationFolder_TB
             ImageMathForm_AdvancedProcessing.AdvancedFolder_CombinedFileName_TB.Text = CombinedFilename_TB
-            ' Only "Sum", "Mean", "Median" and "Sigma Mean" (any case) change the selection, and
-            ' the item is always set in that exact spelling. Other text leaves the form's own
-            ' selection.
+            ' Only "Sum", "Mean" or "Average", "Median" and "Sigma Mean" or "SigmaClipping" (any
+            ' case) change the selection, and the item is always set in the form's spelling.
+            ' Other text leaves the form's own selection.
             Select Case MathOperator
                 Case "Sum"
                     ImageMathForm_AdvancedProcessing.AdvancedFolder_MathOperator_CB.SelectedItem = "Sum"
-                Case "Mean"
+                Case "Mean", "Average"
                     ImageMathForm_AdvancedProcessing.AdvancedFolder_MathOperator_CB.SelectedItem = "Mean"
                 Case "Median"
                     ImageMathForm_AdvancedProcessing.AdvancedFolder_MathOperator_CB.SelectedItem = "Median"
-                Case "Sigma Mean"
+                Case "Sigma Mean", "SigmaClipping"
                     ImageMathForm_AdvancedProcessing.AdvancedFolder_MathOperator_CB.SelectedItem = "Sigma Mean"
             End Select
             ImageMathForm_AdvancedProcessing.AdvancedFolder_SigmaValue_TB.Text = SigmaValue

@@ -97,9 +97,11 @@ Partial Public Class ImageMathForm
             SigmaValue_TB.Text = PhotoRT.PM.Calibration.AdvancedSigmaValue
             Derotate_CB.Checked = PhotoRT.PM.Calibration.AdvancedDerotate
             AdvancedFolder_SigmaValue_TB.Text = PhotoRT.PM.Calibration.AdvancedFolderSigmaValue
-            ' Saved groupings below 2 are raised to 2, e.g. 0 or 1 becomes 2. A value outside the
-            ' control's Minimum and Maximum throws and ends Initialize.
+            ' Saved groupings below 2 are raised to 2, e.g. 0 or 1 becomes 2, and stored as shown,
+            ' since the folder calculation reads the stored value. A value above the control's
+            ' Maximum throws and ends Initialize.
             AdvancedFolder_Grouping_UD.Value = Max(PhotoRT.PM.Calibration.AdvancedFolderGrouping, 2)
+            PhotoRT.PM.Calibration.AdvancedFolderGrouping = AdvancedFolder_Grouping_UD.Value
             Normalize_CB.Checked = PhotoRT.PM.Calibration.AdvancedNormalize
             Stack_CB.Checked = PhotoRT.PM.Calibration.AdvancedStack
             RemoveHotPixels_CB.Checked = PhotoRT.PM.Calibration.AdvancedRemoveHotPixels

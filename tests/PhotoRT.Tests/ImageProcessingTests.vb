@@ -9,12 +9,12 @@ Public Class ImageProcessingTests
 
     Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "PhotoRT.ImageProcessingTests." & Guid.NewGuid().ToString("N"))
 
-    ''' <summary>Writes a 16 x 12 frame whose pixel (x, y) is Pixel(x, y).</summary>
-    Friend Shared Sub WriteFrame(FileName As String, Pixel As Func(Of Integer, Integer, Double), Optional ImageType As String = "Light Frame", Optional Exposure As Double = 60)
+    ''' <summary>Writes a Width x Height frame (16 x 12 unless told) whose pixel (x, y) is Pixel(x, y).</summary>
+    Friend Shared Sub WriteFrame(FileName As String, Pixel As Func(Of Integer, Integer, Double), Optional ImageType As String = "Light Frame", Optional Exposure As Double = 60, Optional Width As Integer = 16, Optional Height As Integer = 12)
         Directory.CreateDirectory(Path.GetDirectoryName(FileName))
-        Dim Data(15, 11) As Double
-        For x As Integer = 0 To 15
-            For y As Integer = 0 To 11
+        Dim Data(Width - 1, Height - 1) As Double
+        For x As Integer = 0 To Width - 1
+            For y As Integer = 0 To Height - 1
                 Data(x, y) = Pixel(x, y)
             Next
         Next
@@ -66,6 +66,24 @@ Public Class ImageProcessingTests
     End Sub
 
     <Fact>
+    Public Sub CombineImages_SigmaClipping_AsTheHelpNamesIt_LeavesOutTheOutlyingFrame()
+        ' Four frames near 100 and one of 1000: at 1.5 sigma the 1000 is clipped (the mean would be 280).
+        Dim Source As String = Path.Combine(Folder, "sigma")
+        Dim Destination As String = Path.Combine(Folder, "sigma_out")
+        Dim Levels As Integer() = {100, 101, 1000, 99, 100}
+        For i As Integer = 0 To 4
+            Dim Level As Integer = Levels(i)
+            WriteFrame(Path.Combine(Source, "img" & i & ".fit"), Function(x, y) Level + x + 20 * y)
+        Next
+
+        Dim Output As String = RunCommandLine("CI", "-SF", Source, "-DF", Destination, "-MO", "SigmaClipping", "-SV", "1.5", "-IG", "5")
+
+        Assert.Contains("Combine images command completed", Output)
+        Dim Combined As New FITSImage(Directory.GetFiles(Destination, "*SigmaMean*.fit").Single)
+        Assert.Equal(100 + 5 + 20 * 7, Combined.Image(5, 7), 3)
+    End Sub
+
+    <Fact>
     Public Sub CombineImages_WithoutGroupSize_IsRefused()
         Dim Output As String = RunCommandLine("CI", "-SF", Folder, "-DF", Folder, "-MO", "Mean")
         Assert.Contains("Mandatory parameter: -NbrImagesToGroup not found for command: CI", Output)
@@ -105,5 +123,282 @@ Public Class ImageProcessingTests
         Dim Calibrated As New FITSImage(Path.Combine(Raw, "Calibrated", "light1.fit"))
         Assert.Equal(400, Calibrated.Image(2, 3), 2)
         Assert.Equal(400, Calibrated.Image(12, 3), 2)
+    End Sub
+End Class
+
+''' <summary>
+''' Image processing > Image math... and Calibrate files...: the windows the main menu's own handlers open,
+''' worked through their buttons' handlers on frames whose right result is worked out by hand.
+''' </summary>
+<Collection("Program windows")>
+Public Class ImageProcessingWindowTests
+
+    Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "PhotoRT.ImageProcessingWindowTests." & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        ' The screen scale as the program's start sets it: the windows size their grid columns by it.
+        Main.ScaleX = 1 : Main.ScaleY = 1
+        ' The recent files list, as the program's start makes it: the file dialogs add to it.
+        If Main.MRUFileList Is Nothing Then Main.GetType().GetMethod("InitMRUManager", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Main, Nothing)
+        ' The folders as the program's start sets them; single results are written to the Temp one.
+        Main.DocumentsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso")
+        Main.TempDocumentsFolder = Path.Combine(Main.DocumentsFolder, "Temp")
+        Directory.CreateDirectory(Main.TempDocumentsFolder)
+    End Sub
+
+    ''' <summary>Runs the handler Name of Window as its control's event does.</summary>
+    Private Shared Sub Handler(Window As Object, Name As String)
+        Window.GetType().GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Window, {Nothing, EventArgs.Empty})
+    End Sub
+
+    Private Shared Function OpenImageMath() As ImageMathForm
+        ClickMenu(Main, "ImageMath_TSMI_Click")
+        Return Main.ImageMathForm
+    End Function
+
+    <Fact>
+    Public Sub ImageMath_MedianOfTheAddedFiles()
+        ' Frames of 100, 400 and 110 plus a gradient: the median keeps the 110 one (the mean would give 203.3).
+        Dim Levels As Integer() = {100, 400, 110}
+        Dim Files As New List(Of String)
+        For i As Integer = 0 To 2
+            Dim Level As Integer = Levels(i)
+            Files.Add(Path.Combine(Folder, "median", "img" & i & ".fit"))
+            ImageProcessingTests.WriteFrame(Files(i), Function(x, y) Level + x + 20 * y)
+        Next
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Using Answer As New ModalAnswerer
+                For Each FileName As String In Files
+                    Answer.FileName = FileName
+                    Handler(Window, "AddFiles_Btn_Click")
+                Next
+            End Using
+            Assert.Equal(Files, Window.SelectedFiles_LB.Items.Cast(Of String))
+            Window.MathMethod_CB.SelectedItem = "Median"
+            Window.Normalize_CB.Checked = False
+            Window.Stack_CB.Checked = False
+            Handler(Window, "Calculate_Btn_Click")
+
+            Dim ResultFile As String = Path.Combine(Folder, "median", "MathImage_Median.fit")
+            Dim Result As New FITSImage(ResultFile)
+            Assert.Equal(110 + 5 + 20 * 7, Result.Image(5, 7), 3)
+            Assert.Equal(110 + 15 + 20 * 11, Result.Image(15, 11), 3)
+            Assert.Contains("Median of 3 images", File.ReadAllText(ResultFile))
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImageMath_EmptyOrMismatchedSelection_IsRefused()
+        Dim Small As String = Path.Combine(Folder, "mismatch", "small.fit")
+        Dim Large As String = Path.Combine(Folder, "mismatch", "large.fit")
+        ImageProcessingTests.WriteFrame(Small, Function(x, y) 100)
+        ImageProcessingTests.WriteFrame(Large, Function(x, y) 100, Width:=20)
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Using Answer As New ModalAnswerer
+                Handler(Window, "Calculate_Btn_Click")
+                Window.SelectedFiles_LB.Items.Add(Small)
+                Handler(Window, "Calculate_Btn_Click")
+                Window.SelectedFiles_LB.Items.Add(Large)
+                Handler(Window, "Calculate_Btn_Click")
+                Assert.Equal("You first have to Add files or Add open images, before you can start a calculation", Answer.Said(0))
+                Assert.Equal("You have to add at least 2 files or images before you can start a calculation", Answer.Said(1))
+                Assert.StartsWith("Image sizes are not identical", Answer.Said(2))
+                Assert.Equal(3, Answer.Said.Count)
+            End Using
+            Assert.Empty(Directory.GetFiles(Path.Combine(Folder, "mismatch"), "MathImage*"))
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImageMath_NormalizedMean_ScalesEachFileToItsOwnMean()
+        ' Two flats of the same response (0.8 left, 1.2 right; mean 1) at levels 1000 and 2000: normalised,
+        ' both are the response itself, so their mean is too (unnormalised it would be 1500 times it).
+        Dim Files As String() = {Path.Combine(Folder, "normalize", "flat1.fit"), Path.Combine(Folder, "normalize", "flat2.fit")}
+        ImageProcessingTests.WriteFrame(Files(0), Function(x, y) 1000 * If(x < 8, 0.8, 1.2))
+        ImageProcessingTests.WriteFrame(Files(1), Function(x, y) 2000 * If(x < 8, 0.8, 1.2))
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Window.SelectedFiles_LB.Items.AddRange(Files)
+            Window.MathMethod_CB.SelectedItem = "Mean"
+            Window.Normalize_CB.Checked = True
+            Window.Stack_CB.Checked = False
+            Handler(Window, "Calculate_Btn_Click")
+
+            Dim Result As New FITSImage(Path.Combine(Folder, "normalize", "MathImage_Mean_Normalized.fit"))
+            Assert.Equal(0.8, Result.Image(3, 4), 5)
+            Assert.Equal(1.2, Result.Image(12, 4), 5)
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImageMath_SubtractingABrighterImage_ShiftsTheResultUpToZero()
+        ' 100 + 10 x minus 150 is -50 at x = 0: the whole difference is raised by 50, to 10 x.
+        Dim Image1 As String = Path.Combine(Folder, "subtract", "a.fit")
+        Dim Image2 As String = Path.Combine(Folder, "subtract", "b.fit")
+        ImageProcessingTests.WriteFrame(Image1, Function(x, y) 100 + 10 * x)
+        ImageProcessingTests.WriteFrame(Image2, Function(x, y) 150)
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Window.Image1_TB.Text = Image1
+            Window.Image2_TB.Text = Image2
+            Window.Images_MathOperator_CB.SelectedItem = "-"
+            Handler(Window, "Images_Calculate_Btn_Click")
+
+            Dim Result As New FITSImage(Path.Combine(Main.TempDocumentsFolder, "Math_Subtract.fit"))
+            Assert.Equal(0, Result.Image(0, 3), 5)
+            Assert.Equal(50, Result.Image(5, 3), 5)
+            Assert.Equal(150, Result.Image(15, 3), 5)
+            Assert.Equal(60, CDbl(Result.Header.GetKeyValue("EXPTIME")))
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImageMath_FolderInGroupsOfTwo_SumsEachGroup_AndTheRest()
+        ' Five frames of 10, 20, .. 50 plus a gradient, 60 s each: groups 1+2, 3+4 and 5 alone.
+        Dim Source As String = Path.Combine(Folder, "groups")
+        Dim Destination As String = Path.Combine(Folder, "groups_out")
+        For i As Integer = 0 To 4
+            Dim Level As Integer = 10 * (i + 1)
+            ImageProcessingTests.WriteFrame(Path.Combine(Source, "img" & i & ".fit"), Function(x, y) Level + x + 20 * y)
+        Next
+        Main.PM.Calibration.AdvancedFolderSource = Source
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Window.AdvancedFolder_DestinationFolder_TB.Text = Destination
+            Window.AdvancedFolder_CombinedFileName_TB.Text = "night"
+            Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Sum"
+            Window.AdvancedFolder_Stack_CB.Checked = False
+            Window.AdvancedFolder_RemoveHotPixels_CB.Checked = False
+            Window.AdvancedFolder_Grouping_UD.Value = 2
+            Handler(Window, "AdvancedFolder_Calculate_Btn_Click")
+
+            Assert.Equal({"night_Image_Sum_0001.fit", "night_Image_Sum_0002.fit", "night_Image_Sum_0003.fit"}, Directory.GetFiles(Destination).Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f))
+            Dim Pixel As Integer = 5 + 20 * 7
+            Dim Expected As Double()() = {New Double() {10 + 20 + 2 * Pixel, 120}, New Double() {30 + 40 + 2 * Pixel, 120}, New Double() {50 + Pixel, 60}}
+            For g As Integer = 0 To 2
+                Dim Result As New FITSImage(Path.Combine(Destination, "night_Image_Sum_000" & (g + 1) & ".fit"))
+                Assert.Equal(Expected(g)(0), Result.Image(5, 7), 3)
+                Assert.Equal(Expected(g)(1), CDbl(Result.Header.GetKeyValue("EXPOSURE")))
+            Next
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrateFiles_MasterFlat_FromFlatsLessBiasAndScaledDark()
+        ' Bias 100; 60 s dark 700 (10 a second); 2 s flats of 1000 and 2000 times the response (0.8 left,
+        ' 1.2 right) plus bias and 20 of dark. Less bias and the dark scaled to 2 s, each flat divided by its
+        ' mean is the response, for the second flat as for the first.
+        Dim Masters As String = Path.Combine(Folder, "masters")
+        Dim Bias As String = Path.Combine(Masters, "MasterBias.fit")
+        Dim Dark As String = Path.Combine(Masters, "MasterDark.fit")
+        ImageProcessingTests.WriteFrame(Bias, Function(x, y) 100, "Bias Frame", 0)
+        ImageProcessingTests.WriteFrame(Dark, Function(x, y) 700, "Dark Frame", 60)
+        Dim Flats As String() = {Path.Combine(Folder, "flats", "flat1.fit"), Path.Combine(Folder, "flats", "flat2.fit")}
+        ImageProcessingTests.WriteFrame(Flats(0), Function(x, y) 120 + 1000 * If(x < 8, 0.8, 1.2), "Flat Field", 2)
+        ImageProcessingTests.WriteFrame(Flats(1), Function(x, y) 120 + 2000 * If(x < 8, 0.8, 1.2), "Flat Field", 2)
+
+        ClickMenu(Main, "CalibrateFiles_TSMI_Click")
+        Dim Window As CalibrateFilesForm = Main.CalibrateFilesForm
+        Try
+            Window.MasterFlat_RB.Checked = True
+            Window.MasterBiasFrameForFlat_CB.Checked = True
+            Window.MasterDarkFrameForFlat_CB.Checked = True
+            Window.MasterBiasFrame_TB.Text = Bias
+            Window.MasterDarkFrame_TB.Text = Dark
+            Window.SelectedFiles_LB.Items.AddRange(Flats)
+            Window.MathMethod_CB.SelectedItem = "Mean"
+            Using Answer As New ModalAnswerer
+                Handler(Window, "CreateMasterImage_Btn_Click")
+                Assert.Empty(Answer.Said)
+            End Using
+
+            Dim Master As New FITSImage(Directory.GetFiles(Path.Combine(Folder, "flats"), "MasterFlat_Normalized_Mean*.fit").Single)
+            Assert.Equal(0.8, Master.Image(3, 4), 4)
+            Assert.Equal(1.2, Master.Image(12, 4), 4)
+            Assert.Equal("V", Master.Header.GetKeyValue("FILTER"))
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrateFiles_AdvancedMethod_ScalesTheDarkToTheLightsExposure()
+        ' Bias 100, 60 s dark 700 (10 a second), flat 2000 left and 3000 right (0.8 and 1.2 once normalised);
+        ' a 120 s light of bias + 1200 of dark + 400 times the flat response: less bias and twice
+        ' (dark - bias), over the flat, 400 everywhere.
+        Dim Masters As String = Path.Combine(Folder, "adv_masters")
+        ImageProcessingTests.WriteFrame(Path.Combine(Masters, "MasterBias.fit"), Function(x, y) 100, "Bias Frame", 0)
+        ImageProcessingTests.WriteFrame(Path.Combine(Masters, "MasterDark.fit"), Function(x, y) 700, "Dark Frame", 60)
+        ImageProcessingTests.WriteFrame(Path.Combine(Masters, "MasterFlat.fit"), Function(x, y) If(x < 8, 2000, 3000), "Flat Field", 2)
+        Dim Raw As String = Path.Combine(Folder, "adv_raw")
+        ImageProcessingTests.WriteFrame(Path.Combine(Raw, "light1.fit"), Function(x, y) 1300 + 400 * If(x < 8, 0.8, 1.2), Exposure:=120)
+
+        ClickMenu(Main, "CalibrateFiles_TSMI_Click")
+        Dim Window As CalibrateFilesForm = Main.CalibrateFilesForm
+        Try
+            ' The group: its masters added, named and saved, then loaded through the group selector.
+            Using Answer As New ModalAnswerer
+                For Each Master As String In Directory.GetFiles(Masters).OrderBy(Function(f) f)
+                    Answer.FileName = Master
+                    Handler(Window, "AddMasterImages_Btn_Click")
+                Next
+                Window.CalibrationGroupName_TB.Text = "AdvancedGroup"
+                Handler(Window, "SaveCalibrationGroup_Btn_Click")
+                Assert.Equal("Calibration group contents saved to AdvancedGroup", Answer.Said.Single)
+            End Using
+            Handler(Window, "CF_LoadCalibrationGroup_Btn_Click")
+            Dim Selector As CalibrationGroupSelectorForm = Window.CalibrationGroupSelector
+            Selector.CalibrationGroups_LB.SelectedItem = "AdvancedGroup"
+            Handler(Selector, "Open_Btn_Click")
+            Assert.Equal("AdvancedGroup", Window.CalibrateImages_CalibrationGroupName_TB.Text)
+
+            Window.RawImagesFolder_TB.Text = Raw
+            Window.CalibratedFilesFolder_TB.Text = "Calibrated"
+            Window.MasterFilesFolder_TB.Text = "Masterfiles"
+            Window.AdvancedCalibration_RB.Checked = True
+            Handler(Window, "Calibrate_Btn_Click")
+            Assert.True(WaitFor(Function() Window.Calibrate_Btn.Enabled, 60))
+
+            Dim Calibrated As New FITSImage(Path.Combine(Raw, "Calibrated", "light1.fit"))
+            Assert.Equal(400, Calibrated.Image(2, 3), 2)
+            Assert.Equal(400, Calibrated.Image(12, 3), 2)
+            Assert.Equal("BDF", Calibrated.Header.GetKeyValue("CALSTAT"))
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrationSettings_KeepANumber_AndRefuseText()
+        Dim Leave As Action(Of TextBox, String) = Sub(Box, Text)
+                                                      Box.Text = Text
+                                                      GetType(Control).GetMethod("OnLeave", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Box, {EventArgs.Empty})
+                                                  End Sub
+        Main.PM.Calibration.ExposureDifference = 3
+        ClickMenu(Main, "SettingsToolStripMenuItem2_Click")
+        Dim Window As ImageCalibrationSettingsForm = Main.mImageCalibrationSettingsForm
+        Try
+            Assert.Equal("3", Window.Settings_ExposureTolerance_TB.Text)
+            Leave(Window.Settings_TemperatureTolerance_TB, "4")
+            Leave(Window.Settings_ExposureTolerance_TB, "abc")
+            Assert.Equal(4, Main.PM.Calibration.TemperatureDifference)
+            ' The text is put back to the window's default; the setting keeps what it held.
+            Assert.Equal("2", Window.Settings_ExposureTolerance_TB.Text)
+            Assert.Equal(3, Main.PM.Calibration.ExposureDifference)
+        Finally
+            Window.Close()
+        End Try
     End Sub
 End Class
