@@ -659,7 +659,7 @@ Partial Module Base
         Try
             WaitCursor(True)
 
-            Dim myurlPlus As String = SkyView1URL & RAd.ToString & "," & DECd.ToString &
+            Dim myurlPlus As String = SkyView1URL.Replace("https://skyview.gsfc.nasa.gov", PhotoRT.PM.MainLevel.SkyViewServer) & RAd.ToString & "," & DECd.ToString &
                 "&Return=FITS&Projection=Tan&Rotation=180&Size=" & SizeDegrees.ToString &
                 "&Pixels=" & SizePixels.ToString & "&Catalog=" & Catalog
             Dim myUrl = New Uri(myurlPlus)

@@ -272,6 +272,8 @@ Public Class PersistentMemory
         If MainLevel.GoogleDriveServer = "" Then MainLevel.GoogleDriveServer = "https://drive.google.com"
         MainLevel.GaiaDR3Server = SettingsReader.LoadAttribute("GaiaDR3Server")
         If MainLevel.GaiaDR3Server = "" Then MainLevel.GaiaDR3Server = Base.GaiaDR3germanMirrorURL
+        MainLevel.SkyViewServer = SettingsReader.LoadAttribute("SkyViewServer")
+        If MainLevel.SkyViewServer = "" Then MainLevel.SkyViewServer = "https://skyview.gsfc.nasa.gov"
         MainLevel.PhoransoWebsite = SettingsReader.LoadAttribute("PhoransoWebsite")
         If MainLevel.PhoransoWebsite = "" Then MainLevel.PhoransoWebsite = Phoranso_Base_URL
         SolverCatalogIndexStr = SettingsReader.LoadAttribute("SelectedSolverCatalog")
@@ -467,6 +469,7 @@ Public Class PersistentMemory
         SettingsWriter.SaveAttribute("DownloadFTPServer", MainLevel.DownloadFTPServer)
         SettingsWriter.SaveAttribute("GoogleDriveServer", MainLevel.GoogleDriveServer)
         SettingsWriter.SaveAttribute("GaiaDR3Server", MainLevel.GaiaDR3Server)
+        SettingsWriter.SaveAttribute("SkyViewServer", MainLevel.SkyViewServer)
         SettingsWriter.SaveAttribute("PhoransoWebsite", MainLevel.PhoransoWebsite)
         SettingsWriter.SaveAttribute("SelectedSolverCatalog", MainLevel.SelectedSolverCatalogIndex)
         SettingsWriter.SaveAttribute("UseAPASSDR10", MainLevel.UseAPASSDR10)
@@ -1214,6 +1217,8 @@ Public Class PersistentMemory
         Public GoogleDriveServer As String = "https://drive.google.com"
         ''' <summary>The Gaia DR3 TAP service (its root) that the Gaia check and WCSAutoSolver's catalogue query reach.</summary>
         Public GaiaDR3Server As String = Base.GaiaDR3germanMirrorURL
+        ''' <summary>The SkyView image service (scheme and host) that DSS images are downloaded from.</summary>
+        Public SkyViewServer As String = "https://skyview.gsfc.nasa.gov"
         Public PhoransoWebsite As String = Phoranso_Base_URL
         Public SyncFolderPath As String
         Public NameFilter As String

@@ -18,7 +18,8 @@ namespace MyFITS
         /// <summary>
         /// Sources are 8-connected groups of at least two pixels more than pixMin above the median background;
         /// a group whose peak exceeds pixMax (saturation) is left out, as is one touching the image edge within
-        /// kernelRadius pixels. Results are sorted by volume, brightest first. The other arguments are accepted
+        /// kernelRadius pixels. Centroids are FITS pixel coordinates (the first pixel's centre is 1, 1), as the
+        /// program's WCS transforms take them. Results are sorted by volume, brightest first. The other arguments are accepted
         /// for the callers' form; saveFile, when not empty, gets one "x y volume snr" line per source.
         /// </summary>
         public void Extract_Sources(double[,] img, double saturation, double pixMin, double pixMax, double hfdMin, double hfdMax,
@@ -53,7 +54,7 @@ namespace MyFITS
                             }
                     }
                     if (n < 2 || atEdge || peak > pixMax || allowed != null && !allowed[sx, sy]) continue;
-                    found.Add(new[] { sxw / sum, syw / sum, sum, sum / (noise * Math.Sqrt(n)) });
+                    found.Add(new[] { sxw / sum + 1, syw / sum + 1, sum, sum / (noise * Math.Sqrt(n)) });
                 }
             found = found.OrderByDescending(f => f[2]).ToList();
             N_Sources = found.Count;
@@ -78,14 +79,14 @@ namespace MyFITS
             noise = Math.Max(1e-9, 1.4826 * ArrayStatistics.MedianInplace(arr));
         }
 
-        /// <summary>Sources more than nSigma noise above the background, brightest first, as (x, y).</summary>
+        /// <summary>Sources more than nSigma noise above the background, brightest first, as (x, y) array indices.</summary>
         internal static List<double[]> Stars(double[,] img, double nSigma)
         {
             double bg, noise;
             Background(img, out bg, out noise);
             var p = new PointSourceExtractor();
             p.Extract_Sources(img, double.MaxValue, nSigma * noise, double.MaxValue, 0, double.MaxValue, false, 2, 2, false, "", null, false, 0, false, false);
-            return Enumerable.Range(0, p.N_Sources).Select(i => new[] { p.Centroids_X[i], p.Centroids_Y[i] }).ToList();
+            return Enumerable.Range(0, p.N_Sources).Select(i => new[] { p.Centroids_X[i] - 1, p.Centroids_Y[i] - 1 }).ToList();
         }
     }
 

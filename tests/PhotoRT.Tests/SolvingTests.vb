@@ -16,21 +16,13 @@ Public Class SolvingTests
     ''' <summary>Writes the star field (16-bit FITS, TAN projection) and returns each star's RA, Dec, X, Y.</summary>
     Private Shared Function WriteStarField(path As String) As List(Of Double())
         Dim inv = CultureInfo.InvariantCulture
-        Dim psi As New ProcessStartInfo("query-starkd", String.Format(inv, "-T -r {0} -d {1} -R 2.2 {2}", CenterRA, CenterDec, IndexFile)) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
-        Dim lines() As String
-        Using p = Process.Start(psi)
-            lines = p.StandardOutput.ReadToEnd().Split(ChrW(10))
-            p.WaitForExit()
-        End Using
         Dim s As Double = ScaleArcSec / 3600, c As Double = Math.Cos(RotationDeg * Math.PI / 180), n As Double = Math.Sin(RotationDeg * Math.PI / 180)
         ' CD = s * [[-c, n], [n, c]], inverted by hand.
         Dim a0 = CenterRA * Math.PI / 180, d0 = CenterDec * Math.PI / 180
         Dim img(Height - 1, Width - 1) As Double
         Dim stars As New List(Of Double())
-        For Each ln In lines
-            Dim f = ln.Split(","c)
-            If f.Length <> 3 OrElse ln.StartsWith("#") Then Continue For
-            Dim ra = Double.Parse(f(0), inv), dec = Double.Parse(f(1), inv), mag = Double.Parse(f(2), inv)
+        For Each st In CatalogStars(2.2)
+            Dim ra = st(0), dec = st(1), mag = st(2)
             Dim a = ra * Math.PI / 180, d = dec * Math.PI / 180
             Dim den = Math.Sin(d) * Math.Sin(d0) + Math.Cos(d) * Math.Cos(d0) * Math.Cos(a - a0)
             Dim xi = Math.Cos(d) * Math.Sin(a - a0) / den * 180 / Math.PI
@@ -63,6 +55,17 @@ Public Class SolvingTests
             w.Write(New Byte((2880 - (Width * Height * 2) Mod 2880) Mod 2880 - 1) {})
         End Using
         Return stars
+    End Function
+
+    ''' <summary>RA, Dec and VT magnitude of the index's stars within Radius degrees of the field's centre.</summary>
+    Private Shared Function CatalogStars(Radius As Double) As List(Of Double())
+        Dim inv = CultureInfo.InvariantCulture
+        Dim psi As New ProcessStartInfo("query-starkd", String.Format(inv, "-T -r {0} -d {1} -R {2} {3}", CenterRA, CenterDec, Radius, IndexFile)) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Using p = Process.Start(psi)
+            Dim lines = p.StandardOutput.ReadToEnd().Split(ChrW(10))
+            p.WaitForExit()
+            Return lines.Where(Function(l) Not l.StartsWith("#") AndAlso l.Split(","c).Length = 3).Select(Function(l) l.Split(","c).Select(Function(v) Double.Parse(v, inv)).ToArray).ToList
+        End Using
     End Function
 
     Private Shared Function NewFitsFile(folder As String, ByRef stars As List(Of Double())) As FitsFile
@@ -115,6 +118,21 @@ Public Class SolvingTests
             Assert.InRange(Math.Abs(x - st(2)) + Math.Abs(y - st(3)), 0, 0.5)
         Next
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
+
+        ' The results window of the solved image shows that centre (in degrees under the mouse), scale and size.
+        Dim Results As New SolverResultsForm
+        Results.Initialize(New IDCardForm With {.FitsFile = ff})
+        Handler(Results, "CenterRA_TB_MouseEnter") : Handler(Results, "CenterDec_TB_MouseEnter")
+        Assert.Equal(CenterRA, CDbl(Results.CenterRA_TB.Text), 2)
+        Assert.Equal(CenterDec, CDbl(Results.CenterDec_TB.Text), 2)
+        Assert.Equal("10""x10""", Results.PixelScale_TB.Text)
+        Assert.Equal("200.0'x150.0'", Results.Size_TB.Text)
+        Assert.Equal("Astrometry.net", Results.AstrometricSolver_TB.Text)
+    End Sub
+
+    ''' <summary>Runs the handler Name of Window as its control's event does.</summary>
+    Private Shared Sub Handler(Window As Object, Name As String)
+        Window.GetType().GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Window, {Nothing, EventArgs.Empty})
     End Sub
 
     <Fact>
@@ -124,6 +142,94 @@ Public Class SolvingTests
 
         Assert.False(ff.Solve(Nothing))
         Assert.Equal("Could not establish connection with Astrometry.net solver", ff.SolveError)
+    End Sub
+
+    <Fact>
+    Public Sub IDCardLoadsTheDSSImageOfItsPositionFromSkyView()
+        Dim folder = NewFolder()
+        ' The program's own feature file: with no network here, its internet test is skipped.
+        File.WriteAllText(Path.Combine(folder, "PhoransoFeatures.json"), "{""SkipInternetTests"": true}")
+        Main.FeatureToggleManager = New FeatureToggleManager(Path.Combine(folder, "PhoransoFeatures.json"))
+        Main.ScaleX = 1 : Main.ScaleY = 1
+        ' SkyView's local stand-in, drawing the Tycho-2 stars of the asked field.
+        Dim port = FreePort()
+        Dim server = Path.Combine(AppContext.BaseDirectory, "..", "..", "..", "..", "..", "stubs", "DSS", "serve.py")
+        Using dss = Process.Start(New ProcessStartInfo("python3", """" & server & """ " & port) With {.UseShellExecute = False})
+            Dim Card As New IDCardForm
+            Try
+                Threading.Thread.Sleep(1000)
+                Main.PM.MainLevel.SkyViewServer = "http://127.0.0.1:" & port
+                Main.PM.MainLevel.DSSsizeArcmin = 30 : Main.PM.MainLevel.DSSsizePixels = 600
+                ' Named as the program's start names it: DSS610530 and 32 random characters.
+                Main.DSSdownloadFile = Path.Combine(folder, "DSS610530" & Guid.NewGuid().ToString("N") & ".fit")
+                Card.Initialize(False, False)
+                Card.RA_TB.Text = "03 47 00.00" : Card.DEC_TB.Text = "+24 07 12.0"
+                Using Answer As New ModalAnswerer
+                    Handler(Card, "LoadDSSimage_Btn_Click")
+                End Using
+
+                ' The window holds the downloaded image, whose header WCS centres it on the card's position,
+                ' and the stars found in it sit at their catalogue positions.
+                Assert.Equal(Main.DSSdownloadFile, Card.FitsFile.FileName)
+                Assert.Equal(CenterRA, Card.FitsFile.Solver.CenterRAd() * 15, 6)
+                Assert.Equal(CenterDec, Card.FitsFile.Solver.CenterDEd(), 6)
+                Dim catalog = CatalogStars(0.5)
+                Assert.InRange(Card.FitsFile.ListOfExtractedStars.Count, 5, 100)
+                For Each st In Card.FitsFile.ListOfExtractedStars
+                    Assert.InRange(catalog.Min(Function(c) Base.AngularSeparation(c(0), c(1), st.RAd, st.DEd)) * 3600, 0, 1)
+                Next
+            Finally
+                Card.Close()
+                dss.Kill()
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub IDCardManagerSortsByDistanceFromTheTypedPositionOfTheField()
+        ' The program's main window as its code reaches it, not shown (closing a shown one's children hangs under Mono).
+        Dim Program = DefaultInstance
+        Program.ScaleX = 1 : Program.ScaleY = 1
+        ' The folders as the program's start sets them; the cards memory always reads these.
+        Program.DocumentsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso")
+        Program.IDCardsFolder = Path.Combine(Program.DocumentsFolder, "IDCards")
+        Directory.CreateDirectory(Path.Combine(Program.IDCardsFolder, "Inactives"))
+        For Each c In {("RDF Far", 58.0, 25.0), ("RDF Near", 56.8, 24.1), ("RDF Mid", 57.2, 24.3)}
+            Dim Card As New IDCard With {.TargetName = c.Item1, .CheckStar = New APR.PhotometricStar With {.ID = c.Item1 & " K"}}
+            Card.TargetStar.RAd = c.Item2 : Card.TargetStar.DEd = c.Item3
+            Assert.True(New IDCardWriter().SaveIDCardWithPhotometricStars(Card, Path.Combine(Program.IDCardsFolder, c.Item1 & ".xml")))
+        Next
+        Program.mIDCardsMemory = New IDCardsMemory(Program.IDCardsFolder, New Logger)
+        Program.mIDCardsMemory.InitializeIDCardsMemory()
+        Program.CurrentDataBaseName = "Master"
+        Dim Manager As New NewIDCardManagerForm
+        Try
+            Manager.Initialize()
+            Dim Shown = Function() CType(Manager.GetType().GetField("bs", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Manager), BindingSource).Cast(Of IDCard).Select(Function(c) c.TargetName).Where(Function(n) n.StartsWith("RDF")).ToArray
+            ' Sort ID Cards > By distance from..., with a position typed in the form's window and OK clicked.
+            Dim SortFrom = Sub(Typed As String)
+                               Handler(Manager, "sortDistanceFromItem_Click")
+                               Dim Location = CType(Manager.GetType().GetField("mLocationForm", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Manager), RaDeForm)
+                               Location.StarName_TB.Text = Typed
+                               Handler(Location, "StarName_TB_TextChanged")     'its Leave, as the click on OK takes the focus
+                               Using Answer As New ModalAnswerer
+                                   Handler(Location, "OK_Btn_Click")
+                                   Assert.Empty(Answer.Said)
+                               End Using
+                           End Sub
+
+            ' The field's centre as the image window shows RA and Dec: kept in degrees, the cards nearest it first.
+            SortFrom("03 47 00.00; +24 07 12.0")
+            Dim Position = Program.PM.IDCard.RaDePosition_StarName.Split(" "c).Select(Function(v) CDbl(v)).ToArray
+            Assert.Equal(CenterRA, Position(0), 6)
+            Assert.Equal(CenterDec, Position(1), 6)
+            Assert.Equal({"RDF Near", "RDF Mid", "RDF Far"}, Shown())
+            ' A position in decimal degrees.
+            SortFrom("58.0; 25.0")
+            Assert.Equal({"RDF Far", "RDF Mid", "RDF Near"}, Shown())
+        Finally
+            Manager.Close()
+        End Try
     End Sub
 
     <Fact>
