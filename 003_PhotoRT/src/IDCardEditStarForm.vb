@@ -64,6 +64,9 @@ Public Class IDCardEditStarForm
         ParentIDCardForm = mParentIDCardForm
         ' Places the window relative to the parent ID card before it is shown.
         ParentChildWindowPlacementWithMemory(ParentIDCardForm, Me, eWindowPlacementMethod.cTopRightPlacement)
+        ' The window opens as a child of the main window (as Load sets it again): under Mono a window
+        ' made a child only in its Load keeps a paint pending that reaches it once it is closed.
+        Me.MdiParent = PhotoRT
         Show()
     End Sub
     ''' <summary>

@@ -85,6 +85,9 @@ Public Class IDCardSettingsForm
         ' While this is False, every change handler exits. Filling the controls below therefore
         ' neither writes back to MainLevel nor saves the file.
         FormLoaded = False
+        ' The window opens as a child of the main window (as Load sets it again): under Mono a window
+        ' made a child only in its Load keeps a paint pending that reaches it once it is closed.
+        Me.MdiParent = PhotoRT
 
         IDCardSettingsSave_Lbl.Text = "Settings file (" & RemoveFileExtension(PhotoRT.PhoransoSettingsFile) & ")"
         IDCardSettingsSave2_Lbl.Text = IDCardSettingsSave_Lbl.Text

@@ -56,6 +56,9 @@ Public Class IDCardStatsForm
             Me.Text = "Image statistics"
             ParentIDCardForm = mParentIDCardForm
             ' Show runs the Load handler, which sets MdiParent, before the fields are filled.
+            ' The window opens as a child of the main window (as Load sets it again): under Mono a
+            ' window made a child only in its Load keeps a paint pending that reaches it once closed.
+            Me.MdiParent = My.Forms.PhotoRT
             Me.Show()
             mParentIDCardForm.IDCardStatsFormVisible = True
             StatisticsParams = Params

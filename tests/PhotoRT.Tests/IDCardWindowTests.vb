@@ -3,7 +3,8 @@ Imports System.Reflection
 Imports Xunit
 
 ''' <summary>
-''' Tools > Import Torviren star sequences, through the window's own handlers.
+''' The ID card window (new and edit, AAVSO comparison-star selector) and Tools > Import Torviren star
+''' sequences, through the windows' own handlers.
 ''' </summary>
 <Collection("Program windows")>
 Public Class IDCardWindowTests
@@ -60,5 +61,170 @@ Public Class IDCardWindowTests
         Assert.Equal(12.401, Card.CheckStar.V, 3)
         Assert.Equal("000-BCP-303", Card.ListOfCompStars.Single.ID)
         Assert.Equal(325.67833, Card.TargetStar.RAd, 3)
+    End Sub
+
+    Private Shared ReadOnly VspServer As String = "http://localhost:" & FreePort()
+    Private Shared ReadOnly VsxServer As String = "http://localhost:" & FreePort()
+
+    ''' <summary>
+    ''' The VSX and VSP stand-ins of stubs/ on free local ports, reached through the program's AAVSO
+    ''' server settings; the chart picture goes where the program's start puts it.
+    ''' </summary>
+    Private Shared Sub UseAAVSOStandIns()
+        Static Started As Boolean
+        If Not Started Then
+            Dim StubFolder As String = Path.GetDirectoryName(GetType(VSX.VsxService).Assembly.Location)
+            Call New VSX.VsxService(StubFolder).Start(VsxServer)
+            Call New VSP.VspService(StubFolder).Start(VspServer)
+            Started = True
+        End If
+        Main.PM.MainLevel.AAVSOvsxServer = VsxServer
+        Main.PM.MainLevel.AAVSOvspServer = VspServer
+        Main.AAVSOChartDownloadFile = Path.Combine(Folder, "AAVSOchart.png")
+    End Sub
+
+    <Fact>
+    Public Sub NewCard_AAVSOLookupChartAndCompStarSelector_SavesTheChosenStars()
+        UseAAVSOStandIns()
+        File.Delete(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+        ClickMenu(Main, "NewToolStripMenuItem_Click")
+        Dim Card As IDCardForm = Main.mIDCardForm
+        Try
+            ' AAVSO Lookup resolves the typed name; Load AAVSO chart shows the chart and its sequence.
+            Card.StarName_TB.Text = "ss cyg"
+            Card.AAVSOChartFOV_TB.Text = "20"
+            Handler(Card, "AAVSOLookUp_Btn_Click")
+            Assert.Equal("SS Cyg", Card.StarName_TB.Text)
+            Assert.Equal("X001F20", Card.AAVSOChartId_TB.Text)
+            Handler(Card, "LoadAAVSOChart_Btn_Click")
+            Assert.True(Card.ShowingPngFile)
+            Assert.Equal(4, Card.ListOfAAVSOCompStars.Count)
+
+            ' The selector lists the chart's stars; a click on a row gives it the chosen role.
+            Handler(Card, "ShowAAVSOCompStarSelector_Btn_Click")
+            Dim Selector As AAVSOCompStarSelectorForm = Card.mAAVSOCompStarSelectorForm
+            Assert.Equal("000-BCP-301", Selector.DGV.Rows(0).Cells(7).Value)
+            Dim Pick As Action(Of RadioButton, Integer) = Sub(Role, Row)
+                                                              Role.Checked = True
+                                                              Handler(Selector, "DGV_RowClicked", New DataGridViewCellEventArgs(0, Row))
+                                                          End Sub
+            ' Apply without a check star is refused as the program says.
+            Pick(Selector.RefStars_RB, 0)
+            Using Answer As New ModalAnswerer
+                Handler(Selector, "Apply_Btn_Click")
+                Assert.Equal("You have to select one Check star", Answer.Said.Single)
+            End Using
+            Pick(Selector.CheckStar_RB, 1)
+            Pick(Selector.CompStars_RB, 2)
+            Pick(Selector.CompStars_RB, 3)
+            Handler(Selector, "Apply_Btn_Click")
+            Assert.Equal("000-BCP-302", Card.CheckStar_TB.Text)
+
+            Handler(Card, "Save_Btn_Click")
+            Dim Saved As IDCard = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
+            Assert.Equal("X001F20", Saved.ChartID)
+            Assert.Equal("UGSS+E", Saved.VariabilityType)
+            Assert.Equal("000-BCP-301", Saved.ListOfRefStars.Single.ID)
+            Assert.Equal("000-BCP-302", Saved.CheckStar.ID)
+            Assert.Equal({"000-BCP-303", "000-BCP-304"}, Saved.ListOfCompStars.Select(Function(s) s.ID).ToArray)
+            Assert.Equal(12.401, Saved.ListOfCompStars(1).V, 3)
+            Assert.True(Main.mIDCardsMemory.IDCardExists("SS Cyg"))
+        Finally
+            Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EditCard_OnItsAAVSOChart_RestoresItsStars_AndSavesADisabledCompStar()
+        UseAAVSOStandIns()
+        ' A card made on the AAVSO chart, as the program saves one: its stars carry their chart labels.
+        Dim Star As Func(Of String, String, Double, Double, Double, APR.PhotometricStar) =
+            Function(Id, Label, RAd, DEd, V) New APR.PhotometricStar With {.ID = Id, .Label = Label, .RAd = RAd, .DEd = DEd, .V = V}
+        Dim Made As New IDCard With {.TargetName = "SS Cyg", .ChartID = "X001F20", .Comment = "made"}
+        Made.TargetStar.RAd = 325.67834 : Made.TargetStar.DEd = 43.58608
+        Made.ListOfRefStars.Add(Star("000-BCP-301", "119", 325.69583, 43.575, 11.87))
+        Made.CheckStar = Star("000-BCP-302", "128", 325.6625, 43.6, 12.76)
+        Made.ListOfCompStars.Add(Star("000-BCP-303", "135", 325.71667, 43.60833, 13.513))
+        Made.ListOfCompStars.Add(Star("000-BCP-304", "124", 325.64167, 43.56667, 12.401))
+        Dim CardFile As String = Path.Combine(Main.IDCardsFolder, "SS Cyg.xml")
+        Assert.True(New IDCardWriter().SaveIDCardWithPhotometricStars(Made, CardFile))
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+
+        ClickMenu(Main, "EditToolStripMenuItem_Click")
+        Dim Card As IDCardForm = Main.ListOfIDCardForms.Last
+        Try
+            ' Edit finds the card; loading its chart puts its stars back in the window's lists.
+            Card.StarName_TB.Text = "SS Cyg"
+            Handler(Card, "AAVSOLookUp_Btn_Click")
+            Assert.Equal("X001F20", Card.AAVSOChartId_TB.Text)
+            Card.AAVSOChartFOV_TB.Text = "20"
+            Handler(Card, "LoadAAVSOChart_Btn_Click")
+            Assert.Equal({"AUID 000-BCP-301"}, Card.RefStars_CB.Items.Cast(Of String).ToArray)
+            Assert.Equal({"AUID 000-BCP-303", "AUID 000-BCP-304"}, Card.CompStars_CB.Items.Cast(Of String).ToArray)
+            Assert.Equal("AUID 000-BCP-302", Card.CheckStar_TB.Text)
+
+            ' The star editor of comp star 000-BCP-304 takes a new V magnitude (as its box is left) and
+            ' hands the star back on Apply; then the star is taken out of the photometry and saved.
+            Card.CompStars_CB.SelectedIndex = 1
+            Handler(Card, "CompStar_Edit_PB_Click")
+            Dim Editor As IDCardEditStarForm = Application.OpenForms.OfType(Of IDCardEditStarForm).Single
+            Editor.RefStarsV_TB.Text = "12.45 (0.02)"
+            Handler(Editor, "RefStarsV_TB_TextChanged")
+            Handler(Editor, "Apply_Btn_Click")
+            Assert.True(Editor.IsDisposed)
+            Application.DoEvents()
+            Card.CompStar_Enabled_CB.Checked = False
+            Using Answer As New ModalAnswerer
+                Handler(Card, "Save_Btn_Click")
+                Assert.Equal("ID Card of SS Cyg already exists. Do you want to overwrite it?", Answer.Said.Single)
+            End Using
+            Dim Edited As IDCard = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(CardFile)
+            Assert.Equal({"000-BCP-303", "000-BCP-304"}, Edited.ListOfCompStars.Select(Function(s) s.ID).ToArray)
+            Assert.Equal({False, True}, Edited.ListOfCompStars.Select(Function(s) s.Disabled).ToArray)
+            Assert.Equal(12.45, Edited.ListOfCompStars(1).V, 3)
+            Assert.Equal(0.02, Edited.ListOfCompStars(1).Verr, 3)
+            Assert.Equal("000-BCP-301", Edited.ListOfRefStars.Single.ID)
+            Assert.Equal("000-BCP-302", Edited.CheckStar.ID)
+        Finally
+            Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Settings_DSSSizeOutOfRange_IsSetBackAndKept()
+        ClickMenu(Main, "SettingsToolStripMenuItem3_Click")
+        Dim Settings As IDCardSettingsForm = Main.mIDCardSettingsForm
+        ' A DSS field above 30 arcmin falls back to 20 (as its box is left); one below 5 becomes 5.
+        Settings.Settings_DSSsizeArcmin_TB.Text = "45"
+        Handler(Settings, "Settings_DSSsizeArcmin_TB_TextChanged")
+        Assert.Equal("20", Settings.Settings_DSSsizeArcmin_TB.Text)
+        Assert.Equal(20, Main.PM.MainLevel.DSSsizeArcmin)
+        Settings.Settings_DSSsizeArcmin_TB.Text = "3"
+        Handler(Settings, "Settings_DSSsizeArcmin_TB_TextChanged")
+        Assert.Equal(5, Main.PM.MainLevel.DSSsizeArcmin)
+        Settings.Close()
+        Application.DoEvents()
+        Assert.False(Main.mIDCardSettingsFormVisible)
+    End Sub
+
+    <Fact>
+    Public Sub ImageStatistics_GiveThePixelScaleOfTheHeader_AndRecalculateATypedFocalLength()
+        ' A 20x10 8-bit image whose header holds its telescope and camera.
+        Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                   20", "NAXIS2  =                   10",
+                                 "FOCALLEN=                 1000", "XPIXSZ  =                  5.0", "YPIXSZ  =                  5.0", "XBINNING=                    1", "YBINNING=                    1", "END"}
+        Dim FileName As String = Path.Combine(Folder, "stats.fits")
+        File.WriteAllBytes(FileName, Text.Encoding.ASCII.GetBytes(String.Concat(Cards.Select(Function(c) c.PadRight(80))).PadRight(2880)).Concat(Enumerable.Range(0, 2880).Select(Function(i) CByte(i Mod 100))).ToArray)
+        Main.OpenFITSimage(FileName)
+        Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Last
+        Viewer.PopUpMenuItemHandler(New ToolStripMenuItem("Image statistics..."))
+        Dim Stats As IDCardStatsForm = Viewer.IDCardStatsForm
+        Assert.Equal("1.03x1.03", Stats.PixelScale_TB.Text)
+        Stats.TeleFocalLengthMm_TB.Text = "500"
+        Handler(Stats, "Recalculate_Btn_Click")
+        Assert.Equal("2.06x2.06", Stats.PixelScale_TB.Text)
+        Stats.Close()
+        Application.DoEvents()
+        Assert.False(Viewer.IDCardStatsFormVisible)
     End Sub
 End Class
