@@ -239,6 +239,48 @@ Public Class ImageProcessingWindowTests
     End Sub
 
     <Fact>
+    Public Sub ImageMath_StackedMean_PutsTheStarsOfShiftedFramesOnTheFirstFrames()
+        ' Six stars (x, y, flux) on a sky of 500, in three frames shifted by (0, 0), (5, -4) and (-4, 6) pixels.
+        ' Aligned on the first frame, each star's mean sits where the first frame has it, with its flux;
+        ' unaligned, only a third of it would be there.
+        Dim Stars As Double(,) = {{15, 12, 20000}, {45, 10, 15000}, {30, 25, 12000}, {10, 36, 9000}, {52, 38, 18000}, {38, 40, 7000}}
+        Dim Shifts As Integer(,) = {{0, 0}, {5, -4}, {-4, 6}}
+        Dim Files As New List(Of String)
+        For f As Integer = 0 To 2
+            Dim dx As Integer = Shifts(f, 0), dy As Integer = Shifts(f, 1), Seed As Integer = f
+            Files.Add(Path.Combine(Folder, "stack", "img" & f & ".fit"))
+            ImageProcessingTests.WriteFrame(Files(f), Function(x, y) 500 + ((x * 7919 + y * 104729 + Seed * 31) Mod 13) - 6 + Enumerable.Range(0, 6).Sum(Function(s) Stars(s, 2) / (2 * Math.PI * 2.25) * Math.Exp(-((x - Stars(s, 0) - dx) ^ 2 + (y - Stars(s, 1) - dy) ^ 2) / 4.5)), Width:=64, Height:=52)
+        Next
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Window.SelectedFiles_LB.Items.AddRange(Files.ToArray)
+            Window.MathMethod_CB.SelectedItem = "Mean"
+            Window.Normalize_CB.Checked = False
+            Window.RemoveHotPixels_CB.Checked = False
+            Window.Stack_CB.Checked = True
+            Window.Derotate_CB.Checked = False
+            Handler(Window, "Calculate_Btn_Click")
+
+            Dim Result As New FITSImage(Path.Combine(Folder, "stack", "StackImage_Mean.fit"))
+            For s As Integer = 0 To 5
+                Dim Flux As Double = 0, Fx As Double = 0, Fy As Double = 0
+                For x As Integer = CInt(Stars(s, 0)) - 3 To CInt(Stars(s, 0)) + 3
+                    For y As Integer = CInt(Stars(s, 1)) - 3 To CInt(Stars(s, 1)) + 3
+                        Dim Value As Double = Result.Image(x, y) - 500
+                        Flux += Value : Fx += Value * x : Fy += Value * y
+                    Next
+                Next
+                ' A 7 x 7 box holds 96.5 % of a star of sigma 1.5.
+                Assert.InRange(Flux / (0.965 * Stars(s, 2)), 0.98, 1.02)
+                Assert.InRange(Fx / Flux, Stars(s, 0) - 0.1, Stars(s, 0) + 0.1)
+                Assert.InRange(Fy / Flux, Stars(s, 1) - 0.1, Stars(s, 1) + 0.1)
+            Next
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ImageMath_SubtractingABrighterImage_ShiftsTheResultUpToZero()
         ' 100 + 10 x minus 150 is -50 at x = 0: the whole difference is raised by 50, to 10 x.
         Dim Image1 As String = Path.Combine(Folder, "subtract", "a.fit")
