@@ -79,7 +79,9 @@ Public Class AstapSolver
             Catch ex As Exception
             End Try
 
-            Dim Pathname_astap As String = """" + PM.MainLevel.ASTAPinstallPath + """"
+            ' The program's path unquoted: a file name is not split at spaces, and Mono's shell start
+            ' quotes it once more, finding no file.
+            Dim Pathname_astap As String = PM.MainLevel.ASTAPinstallPath
 
             Dim Arguments_astap3 As String
             Dim Arguments_astap2 As String

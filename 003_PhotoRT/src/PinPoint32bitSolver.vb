@@ -380,6 +380,7 @@ Public Class PinPoint32bitSolver
                 Dim NewFitsHeader As New MyFITS.FITSHeader(FitsFilePath)
                 NewFitsImage.Header = NewFitsHeader
                 ParentFitsFile.MyFitsImage = NewFitsImage
+                ParentFitsImage = NewFitsImage
 
                 ' This runs on the reloaded image before the WCS headers are filled.
                 ParentFitsFile.PerformSeestarCorrection()

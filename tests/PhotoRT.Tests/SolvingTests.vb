@@ -136,6 +136,75 @@ Public Class SolvingTests
     End Sub
 
     <Fact>
+    Public Sub PinPoint32SolvesStarFieldThroughItsHelper()
+        Dim stars As List(Of Double()) = Nothing
+        Dim ff = NewFitsFile(NewFolder(), stars)
+        ff.PM.MainLevel.SelectedSolverIndex = 1     'PinPoint 32-bit: its helper PhoransoPP32.exe (stubs/PinPoint) beside the program
+        ' The solver appends the helper's name to the program's folder, which ends in a separator; the test
+        ' host's folder does not, so the helper is also put at the path the solver builds here.
+        Dim Helper = AppDomain.CurrentDomain.BaseDirectory & "PhoransoPP32.exe"
+        If Not File.Exists(Helper) Then File.Copy(Path.Combine(AppContext.BaseDirectory, "PhoransoPP32.exe"), Helper)
+
+        Assert.True(ff.Solve(Nothing), ff.SolveError)
+
+        ' The helper wrote the solution into the file's header, and the solver's centre, scale and
+        ' every star's position (so its rotation too) are those of the field.
+        Dim solved As New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(solved.LoadFile(ff.FileName))
+        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
+        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+        Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
+        Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
+        Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
+        For Each st In stars
+            Dim ra, dec As Double
+            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
+            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub AstapSolvesStarFieldToItsCatalogPositions()
+        Dim stars As List(Of Double()) = Nothing
+        Dim ff = NewFitsFile(NewFolder(), stars)
+        ff.PM.MainLevel.SelectedSolverIndex = 0     'ASTAP (stubs/ASTAP), at the path set in the settings
+        ff.PM.MainLevel.ASTAPinstallPath = Path.Combine(AppContext.BaseDirectory, "astap.exe")
+        ff.PM.MainLevel.SNRforStarDetection = 10
+
+        Assert.True(ff.Solve(Nothing), ff.SolveError)
+
+        Dim solved As New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(solved.LoadFile(ff.FileName))
+        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
+        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+        For Each st In stars
+            Dim ra, dec As Double
+            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
+            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PlateSolve3SolvesStarFieldToItsCenter()
+        Dim stars As List(Of Double()) = Nothing
+        Dim ff = NewFitsFile(NewFolder(), stars)
+        ff.PM.MainLevel.SelectedSolverIndex = 4     'PlateSolve3 (stubs/PlateSolve3), at the path set in the settings
+        ff.PM.MainLevel.PlateSolve3installPath = Path.Combine(AppContext.BaseDirectory, "PlateSolve3.exe")
+
+        Assert.True(ff.Solve(Nothing), ff.SolveError)
+
+        ' PlateSolve3 gives the centre, scale and rotation; the centre is written into the file's header.
+        Assert.True(ff.PS3result.Success)
+        Assert.Equal(CenterRA, ff.PS3result.RaSolved_deg, 2)
+        Assert.Equal(CenterDec, ff.PS3result.DecSolved_deg, 2)
+        Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
+        Dim solved As New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(solved.LoadFile(ff.FileName))
+        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
+        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+    End Sub
+
+    <Fact>
     Public Sub AstrometryNetWithoutItsServerReportsNoConnection()
         Dim stars As List(Of Double()) = Nothing
         Dim ff = NewFitsFile(NewFolder(), stars)
