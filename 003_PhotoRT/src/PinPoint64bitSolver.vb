@@ -49,6 +49,16 @@ Public Class PinPoint64bitSolver
         Return True   ' PinPoint supports Blind Solving
     End Function
 
+    Public Overrides Function Solve(ParentFitsFile As FitsFile, mFitsImage As MyFITS.FITSImage, RAhours As Double, DECdegrees As Double) As Boolean
+        If Not MyBase.Solve(ParentFitsFile, mFitsImage, RAhours, DECdegrees) Then Return False
+        ' A blind solve runs in the helper beside the program; a regular one in the engine, on a copy with
+        ' hot pixels removed, whose solved header the file then takes its WCS from.
+        If UseBlindSolving(RAhours, DECdegrees) Then Return SolveAllSky(ParentFitsFile.FileName, RAhours, DECdegrees)
+        If Not TryWithHotPixelsRemoved(RAhours, DECdegrees) OrElse Not ParentFitsFile.RetrieveWCSInfo() Then Return False
+        PopulateWCSHeader()
+        Return WriteWCSHeaderToFile(ParentFitsFile.FileName)
+    End Function
+
     Private Function TryWithHotPixelsRemoved(RAhours As Double, DECdegrees As Double) As Boolean
         ' A GUID folder gives each attempt its own temp file, and the folder is deleted on every
         ' exit path.

@@ -78,11 +78,11 @@ Module SolveField
             If Card.Substring(0, 8).Trim() = "END" Then Exit Do
             If Not Cards.ContainsKey(Card.Substring(0, 8).Trim()) Then Header.Add(Card)
         Loop
-        DataStart = (DataStart + 2879) \ 2880 * 2880
+        DataStart = ((DataStart + 2879) \ 2880) * 2880
         Header.AddRange(Cards.Select(Function(c) (c.Key.PadRight(8) & "= " & c.Value.PadLeft(20)).PadRight(80)))
         Header.Add("END".PadRight(80))
         Dim Text = String.Concat(Header)
-        Text = Text.PadRight((Text.Length + 2879) \ 2880 * 2880)
+        Text = Text.PadRight(((Text.Length + 2879) \ 2880) * 2880)
         Using f = File.Create(FitsPath)
             f.Write(Encoding.ASCII.GetBytes(Text), 0, Text.Length)
             f.Write(Bytes, DataStart, Bytes.Length - DataStart)

@@ -164,6 +164,25 @@ Public Class SolvingTests
     End Sub
 
     <Fact>
+    Public Sub PinPoint64SolvesStarFieldThroughItsEngine()
+        Dim stars As List(Of Double()) = Nothing
+        Dim ff = NewFitsFile(NewFolder(), stars)
+        ff.PM.MainLevel.SelectedSolverIndex = 2     'PinPoint 64-bit: its engine CreateObject("PinPoint.Plate") (stubs/PinPoint)
+
+        Assert.True(ff.Solve(Nothing), ff.SolveError)
+
+        ' The engine's solution is the solver's: centre, scale and every star's position (so its rotation too).
+        Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
+        Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
+        Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
+        For Each st In stars
+            Dim ra, dec As Double
+            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
+            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub AstapSolvesStarFieldToItsCatalogPositions()
         Dim stars As List(Of Double()) = Nothing
         Dim ff = NewFitsFile(NewFolder(), stars)
