@@ -103,10 +103,7 @@ Public Class SolvingTests
 
         ' The WCS is in the header of the file on disk, and the solver's centre and scale (as the
         ' results window shows them) are those the field was made with.
-        Dim solved As New FitsFile(False) With {.PM = ff.PM}
-        Assert.True(solved.LoadFile(ff.FileName))
-        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
-        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+        AssertHeaderCentre(ff)
         ' Every star's pixel maps to its catalogue position within 2", and back (so the rotation is right too).
         Dim wcs As New WCStransform(ff.Solver.WCS_header, True)
         For Each st In stars
@@ -130,6 +127,23 @@ Public Class SolvingTests
         Assert.Equal("Astrometry.net", Results.AstrometricSolver_TB.Text)
     End Sub
 
+    ''' <summary>The file on disk holds the field's centre in its WCS header.</summary>
+    Private Shared Sub AssertHeaderCentre(ff As FitsFile)
+        Dim solved As New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(solved.LoadFile(ff.FileName))
+        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
+        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+    End Sub
+
+    ''' <summary>Every star's pixel maps through the solver to its catalogue position within 2" (so the rotation is right too).</summary>
+    Private Shared Sub AssertStarsAtCatalogPositions(ff As FitsFile, stars As List(Of Double()))
+        For Each st In stars
+            Dim ra, dec As Double
+            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
+            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
+        Next
+    End Sub
+
     ''' <summary>Runs the handler Name of Window as its control's event does.</summary>
     Private Shared Sub Handler(Window As Object, Name As String)
         Window.GetType().GetMethod(Name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Window, {Nothing, EventArgs.Empty})
@@ -149,18 +163,11 @@ Public Class SolvingTests
 
         ' The helper wrote the solution into the file's header, and the solver's centre, scale and
         ' every star's position (so its rotation too) are those of the field.
-        Dim solved As New FitsFile(False) With {.PM = ff.PM}
-        Assert.True(solved.LoadFile(ff.FileName))
-        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
-        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+        AssertHeaderCentre(ff)
         Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
         Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
-        For Each st In stars
-            Dim ra, dec As Double
-            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
-            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
-        Next
+        AssertStarsAtCatalogPositions(ff, stars)
     End Sub
 
     <Fact>
@@ -175,11 +182,7 @@ Public Class SolvingTests
         Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
         Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
-        For Each st In stars
-            Dim ra, dec As Double
-            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
-            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
-        Next
+        AssertStarsAtCatalogPositions(ff, stars)
     End Sub
 
     <Fact>
@@ -192,15 +195,8 @@ Public Class SolvingTests
 
         Assert.True(ff.Solve(Nothing), ff.SolveError)
 
-        Dim solved As New FitsFile(False) With {.PM = ff.PM}
-        Assert.True(solved.LoadFile(ff.FileName))
-        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
-        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
-        For Each st In stars
-            Dim ra, dec As Double
-            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
-            Assert.InRange(Base.AngularSeparation(ra, dec, st(0), st(1)) * 3600, 0, 2)
-        Next
+        AssertHeaderCentre(ff)
+        AssertStarsAtCatalogPositions(ff, stars)
     End Sub
 
     <Fact>
@@ -217,10 +213,7 @@ Public Class SolvingTests
         Assert.Equal(CenterRA, ff.PS3result.RaSolved_deg, 2)
         Assert.Equal(CenterDec, ff.PS3result.DecSolved_deg, 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
-        Dim solved As New FitsFile(False) With {.PM = ff.PM}
-        Assert.True(solved.LoadFile(ff.FileName))
-        Assert.Equal(CenterRA, CDbl(solved.GetKeyValue("CRVAL1")), 2)
-        Assert.Equal(CenterDec, CDbl(solved.GetKeyValue("CRVAL2")), 2)
+        AssertHeaderCentre(ff)
     End Sub
 
     <Fact>
