@@ -511,6 +511,7 @@ Partial Public Class IDCardForm
             AAVSOdesignation_TB.Text = ExistingTargetStar.Designation
             AAVSOdesignation_TB.Enabled = True
             AAVSOChartFOV_TB.Enabled = True
+            Comment_TB.Text = ExistingTargetStar.Comment
 
             FormStatus = eFormStatus.StarIdentificationCompleted
             UpdateForm()

@@ -192,6 +192,67 @@ Public Class IDCardWindowTests
     End Sub
 
     <Fact>
+    Public Sub CloneCard_ForAVariableOfTheSolvedImage_SavesItWithTheCardsStars()
+        UseAAVSOStandIns()
+        Dim Star As Func(Of String, String, Double, Double, Double, APR.PhotometricStar) =
+            Function(Id, Label, RAd, DEd, V) New APR.PhotometricStar With {.ID = Id, .Label = Label, .RAd = RAd, .DEd = DEd, .V = V}
+        Dim Made As New IDCard With {.TargetName = "SS Cyg", .ChartID = "X001F20", .Comment = "made"}
+        Made.TargetStar.RAd = 325.67834 : Made.TargetStar.DEd = 43.58608
+        Made.ListOfRefStars.Add(Star("000-BCP-301", "119", 325.69583, 43.575, 11.87))
+        Made.CheckStar = Star("000-BCP-302", "128", 325.6625, 43.6, 12.76)
+        Made.ListOfCompStars.Add(Star("000-BCP-303", "135", 325.71667, 43.60833, 13.513))
+        Assert.True(New IDCardWriter().SaveIDCardWithPhotometricStars(Made, Path.Combine(Main.IDCardsFolder, "SS Cyg.xml")))
+        File.Delete(Path.Combine(Main.IDCardsFolder, "ZTF J214250.0+433530.xml"))
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+        ' A 400x400 image of SS Cyg's field, 1.5"/pixel, its WCS in the header.
+        Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                  400", "NAXIS2  =                  400",
+                                 "CTYPE1  = 'RA---TAN'", "CTYPE2  = 'DEC--TAN'", "CRVAL1  =            325.67834", "CRVAL2  =             43.58608", "CRPIX1  =                200.5", "CRPIX2  =                200.5",
+                                 "CD1_1   =     -0.0004166666667", "CD1_2   =                   0.", "CD2_1   =                   0.", "CD2_2   =      0.0004166666667", "END"}
+        Dim Image As String = Path.Combine(Folder, "sscyg.fits")
+        File.WriteAllBytes(Image, Text.Encoding.ASCII.GetBytes(String.Concat(Cards.Select(Function(c) c.PadRight(80))).PadRight(2880)).Concat(Enumerable.Range(0, 161280).Select(Function(i) CByte(i Mod 97))).ToArray)
+
+        ClickMenu(Main, "EditToolStripMenuItem_Click")
+        Dim Card As IDCardForm = Main.ListOfIDCardForms.Last
+        Try
+            ' The card with its chart stars, then the image, solved from its header, with the variables of VSX shown.
+            Card.StarName_TB.Text = "SS Cyg"
+            Handler(Card, "AAVSOLookUp_Btn_Click")
+            Card.AAVSOChartFOV_TB.Text = "20"
+            Handler(Card, "LoadAAVSOChart_Btn_Click")
+            Assert.True(Card.LoadFitsImage(Image, Main.PM))
+            Main.PM.MainLevel.SkipSolving = True
+            Card.SolveClickInternal()
+            Main.PM.MainLevel.VSXMaxMag = 17     'the limit the program's settings start with
+            Card.OverlayToolStrip_ShowVarStars_CB.Checked = False
+            Card.OverlayToolStrip_ShowVarStars_CB.Checked = True
+
+            ' Clone lists the image's other variables; the chosen one gets a card with SS Cyg's stars.
+            Handler(Card, "CloneIDCard_Btn_Click")
+            Dim Clone As IDCardCloneForm = Card.IDCardCloneForm
+            Assert.Equal({"ZTF J214250.0+433530", "ZTF J214236.5+433455"}, Clone.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)).ToArray)
+            Clone.DGV.ClearSelection()
+            Clone.DGV.Rows(0).Cells(0).Selected = True
+            Using Answer As New ModalAnswerer
+                Handler(Clone, "SaveClonedIDCards_Btn_Click")
+                Assert.Equal("ID Cards saved for selected stars", Answer.Said.Single)
+            End Using
+            Dim Saved As IDCard = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(Path.Combine(Main.IDCardsFolder, "ZTF J214250.0+433530.xml"))
+            Assert.Equal(325.70833, Saved.TargetStar.RAd, 3)
+            Assert.Equal(43.59167, Saved.TargetStar.DEd, 3)
+            Assert.Equal("EW", Saved.VariabilityType)
+            Assert.Equal("X001F20", Saved.ChartID)
+            Assert.Equal("made", Saved.Comment)
+            Assert.Equal("000-BCP-301", Saved.ListOfRefStars.Single.ID)
+            Assert.Equal("000-BCP-302", Saved.CheckStar.ID)
+            Assert.Equal("000-BCP-303", Saved.ListOfCompStars.Single.ID)
+            Assert.True(Main.mIDCardsMemory.IDCardExists("ZTF J214250.0+433530"))
+            Assert.True(Clone.IsDisposed)
+        Finally
+            Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Settings_DSSSizeOutOfRange_IsSetBackAndKept()
         ClickMenu(Main, "SettingsToolStripMenuItem3_Click")
         Dim Settings As IDCardSettingsForm = Main.mIDCardSettingsForm
