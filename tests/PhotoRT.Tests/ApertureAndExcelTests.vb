@@ -152,10 +152,6 @@ Public Class ApertureAndExcelTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards", "SYN_VAR.xml"))
-            Directory.Delete(Root, True)
-        Catch
-        End Try
+        PhotometryTests.RemoveField(Root)
     End Sub
 End Class

@@ -163,6 +163,15 @@ Public Class PhotometryTests
         Return Night
     End Function
 
+    ''' <summary>Removes what PrepareField wrote: the field's folder and its ID card.</summary>
+    Friend Shared Sub RemoveField(Root As String)
+        Try
+            File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards", "SYN_VAR.xml"))
+            Directory.Delete(Root, True)
+        Catch
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CommandLinePhotometryWritesReportsThatFollowTheVariable()
         Dim Night = PrepareField(Root)
@@ -318,10 +327,6 @@ Public Class PhotometryTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Try
-            File.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards", "SYN_VAR.xml"))
-            Directory.Delete(Root, True)
-        Catch
-        End Try
+        PhotometryTests.RemoveField(Root)
     End Sub
 End Class
