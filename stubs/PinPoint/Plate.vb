@@ -8,7 +8,6 @@
 ' solve-field does not give it.
 Imports System.IO
 Imports System.Runtime.InteropServices
-Imports System.Text
 
 <ComVisible(True), ProgId("PinPoint.Plate")>
 Public Class Plate
@@ -67,9 +66,15 @@ Public Class Plate
             XyToSky(Num(Solution, "CRPIX1"), Num(Solution, "CRPIX2"))
             RightAscension = ScratchX : Declination = ScratchY
             ImageStars = New List(Of PlateStar)
-            For Each Row In ReadTable(Path.Combine(Folder, "s.axy"))
-                XyToSky(Row("X"), Row("Y"))
-                ImageStars.Add(New PlateStar With {.X = Row("X"), .Y = Row("Y"), .RawFlux = Row("FLUX"), .RightAscension = ScratchX, .Declination = ScratchY})
+            ' The stars solve-field found: the binary table of s.axy, read by the CSharpFITS stand-in.
+            Dim Table As New nom.tam.fits.Fits(Path.Combine(Folder, "s.axy"))
+            Dim Stars = CType(Table.GetHDU(1), nom.tam.fits.BinaryTableHDU)
+            Dim Column = Function(Name As String) CType(Stars.GetColumn(Name), Array).Cast(Of Object).Select(Function(v) CDbl(v)).ToArray
+            Dim X = Column("X"), Y = Column("Y"), Flux = Column("FLUX")
+            Table.Close()
+            For i = 0 To X.Length - 1
+                XyToSky(X(i), Y(i))
+                ImageStars.Add(New PlateStar With {.X = X(i), .Y = Y(i), .RawFlux = Flux(i), .RightAscension = ScratchX, .Declination = ScratchY})
             Next
             Return True
         Finally
@@ -105,38 +110,6 @@ Public Class Plate
         ScratchX = Num(Solution, "CRPIX1") + (CD22 * Xi - CD12 * Eta) / Det
         ScratchY = Num(Solution, "CRPIX2") + (-CD21 * Xi + CD11 * Eta) / Det
     End Sub
-
-    ''' <summary>The rows of the first binary table of a FITS file, by column name (E and D columns).</summary>
-    Private Shared Function ReadTable(FitsPath As String) As List(Of Dictionary(Of String, Double))
-        Dim Bytes = File.ReadAllBytes(FitsPath)
-        Dim Pos = 0, Cards As New Dictionary(Of String, String)
-        For Hdu = 1 To 2
-            Cards.Clear()
-            Do
-                Dim Card = Encoding.ASCII.GetString(Bytes, Pos, 80)
-                Pos += 80
-                If Card.Substring(0, 8).Trim() = "END" Then Exit Do
-                If Card.Substring(8, 2) = "= " Then Cards(Card.Substring(0, 8).Trim()) = Card.Substring(10).Split("/"c)(0).Trim().Trim("'"c).Trim()
-            Loop
-            Pos = ((Pos + 2879) \ 2880) * 2880
-        Next
-        Dim Sizes As New Dictionary(Of Char, Integer) From {{"L"c, 1}, {"B"c, 1}, {"I"c, 2}, {"J"c, 4}, {"K"c, 8}, {"E"c, 4}, {"D"c, 8}}
-        Dim Rows As New List(Of Dictionary(Of String, Double))
-        For r = 0 To CInt(Cards("NAXIS2")) - 1
-            Dim Row As New Dictionary(Of String, Double), At = Pos + r * CInt(Cards("NAXIS1"))
-            For c = 1 To CInt(Cards("TFIELDS"))
-                Dim Form = Cards("TFORM" & c), Count = If(Form.Length > 1, CInt(Form.Substring(0, Form.Length - 1)), 1), Kind = Form.Last()
-                Dim Value(Sizes(Kind) - 1) As Byte
-                Array.Copy(Bytes, At, Value, 0, Value.Length)
-                Array.Reverse(Value)
-                If Kind = "E"c Then Row(Cards("TTYPE" & c)) = BitConverter.ToSingle(Value, 0)
-                If Kind = "D"c Then Row(Cards("TTYPE" & c)) = BitConverter.ToDouble(Value, 0)
-                At += Sizes(Kind) * Count
-            Next
-            Rows.Add(Row)
-        Next
-        Return Rows
-    End Function
 End Class
 
 ''' <summary>A star the engine found in the image: pixel (from 1), RA hours, Dec degrees, flux.</summary>
