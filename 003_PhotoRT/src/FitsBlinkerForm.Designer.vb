@@ -160,7 +160,6 @@ Partial Class FitsBlinkerForm
         Settings_GB.Controls.Add(RemoveHotpixels_CB)
         Settings_GB.Controls.Add(FineAlignment_CB)
         Settings_GB.Controls.Add(SaveAligned2_CB)
-        Settings_GB.Controls.Add(SaveAligned_CB)
         Settings_GB.Controls.Add(ImagesAligned_CB)
         Settings_GB.Location = New Point(6, 6)
         Settings_GB.Name = "Settings_GB"

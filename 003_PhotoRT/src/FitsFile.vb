@@ -2938,15 +2938,19 @@ Validate3naxes:
       Dim threadSafeDistance As Double = 99.9E+100
       Dim threadSafeExtractedStar As PhoransoStar = Nothing
 
+      ' The nearest so far is compared and set under a lock: the iterations run at once.
+      Dim Gate As New Object()
       'Parallel version did not improve the speed at all
       Parallel.For(0, ListOfExtractedStars.Count,
              Sub(index)
                Dim tDist As Double
                tDist = EuclideanDistance(X, Y, ListOfExtractedStars(index).X, ListOfExtractedStars(index).Y)
-               If tDist < threadSafeDistance Then
-                 threadSafeDistance = tDist
-                 threadSafeExtractedStar = ListOfExtractedStars(index)
-               End If
+               SyncLock Gate
+                 If tDist < threadSafeDistance Then
+                   threadSafeDistance = tDist
+                   threadSafeExtractedStar = ListOfExtractedStars(index)
+                 End If
+               End SyncLock
                If threadSafeDistance < 0.000001 Then
                  Return
                End If
@@ -2970,15 +2974,19 @@ Validate3naxes:
           ListOfOriginalExtractedStars = New List(Of PhoransoStar)(ListOfExtractedStars)
         End If
       End If
+      ' The nearest so far is compared and set under a lock: the iterations run at once.
+      Dim Gate As New Object()
       'Parallel version did not improve the speed at all
       Parallel.For(0, ListOfOriginalExtractedStars.Count,
              Sub(index)
                Dim tDist As Double
                tDist = EuclideanDistance(X, Y, ListOfOriginalExtractedStars(index).X, ListOfOriginalExtractedStars(index).Y)
-               If tDist < threadSafeDistance Then
-                 threadSafeDistance = tDist
-                 threadSafeExtractedStar = ListOfOriginalExtractedStars(index)
-               End If
+               SyncLock Gate
+                 If tDist < threadSafeDistance Then
+                   threadSafeDistance = tDist
+                   threadSafeExtractedStar = ListOfOriginalExtractedStars(index)
+                 End If
+               End SyncLock
                If threadSafeDistance < 0.000001 Then
                  Return
                End If

@@ -573,7 +573,7 @@ Public Class IDCardFOVForm
             Dim List_Of_DGV_Rows_To_Delete As List(Of Integer) = New List(Of Integer)
             ' With FullRowSelect every selected row contributes several selected cells, hence
             ' Distinct on the row indices.
-            For i As Integer = 0 To DGV.GetCellCount(DataGridViewElementStates.Selected) - 1
+            For i As Integer = 0 To DGV.SelectedCells.Count - 1
                 Dim RowIndex As Integer = DGV.SelectedCells(i).RowIndex       'select entire row - row index corresponds to ListOfXXXXXRefs index
                 List_Of_DGV_Rows_To_Delete.Add(RowIndex)
             Next
@@ -632,7 +632,7 @@ Public Class IDCardFOVForm
     Private Sub Activate_Btn_Click(sender As Object, e As EventArgs) Handles Activate_Btn.Click
         Try
             Dim List_Of_DGV_Rows_To_Switch As List(Of Integer) = New List(Of Integer)
-            For i As Integer = 0 To DGV.GetCellCount(DataGridViewElementStates.Selected) - 1
+            For i As Integer = 0 To DGV.SelectedCells.Count - 1
                 Dim RowIndex As Integer = DGV.SelectedCells(i).RowIndex       'select entire row - row index corresponds to ListOfXXXXXRefs index
                 List_Of_DGV_Rows_To_Switch.Add(RowIndex)
             Next
@@ -676,7 +676,7 @@ Public Class IDCardFOVForm
     Private Sub Deactivate_Btn_Click(sender As Object, e As EventArgs) Handles Deactivate_Btn.Click
         Try
             Dim List_Of_DGV_Rows_To_Switch As List(Of Integer) = New List(Of Integer)
-            For i As Integer = 0 To DGV.GetCellCount(DataGridViewElementStates.Selected) - 1
+            For i As Integer = 0 To DGV.SelectedCells.Count - 1
                 Dim RowIndex As Integer = DGV.SelectedCells(i).RowIndex       'select entire row - row index corresponds to ListOfXXXXXRefs index
                 List_Of_DGV_Rows_To_Switch.Add(RowIndex)
             Next
@@ -718,7 +718,7 @@ Public Class IDCardFOVForm
     Private Sub RequestAUID_Btn_Click(sender As Object, e As EventArgs) Handles RequestAUID_Btn.Click
         Try
             Dim List_Of_DGV_Rows_To_Request As List(Of Integer) = New List(Of Integer)
-            For i As Integer = 0 To DGV.GetCellCount(DataGridViewElementStates.Selected) - 1
+            For i As Integer = 0 To DGV.SelectedCells.Count - 1
                 Dim RowIndex As Integer = DGV.SelectedCells(i).RowIndex       'select entire row - row index corresponds to ListOfXXXXXRefs index
                 List_Of_DGV_Rows_To_Request.Add(RowIndex)
             Next

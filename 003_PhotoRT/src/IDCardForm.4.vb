@@ -278,31 +278,32 @@ Partial Public Class IDCardForm
 
 
     ''' <summary>
-    ''' Only 0, 90, 180 and -90 are handled. Any other angle leaves both ByRef outputs untouched. At
-    ''' 90, a displayed (x, y) becomes (y, HeaderHeight - x).
+    ''' Only 0, 90, 180 and -90 are handled. Any other angle leaves both ByRef outputs untouched. The
+    ''' displayed pixels count from 0, the result in FITS pixels from 1, as the extracted stars and the
+    ''' WCS count them. At 90, a displayed (x, y) becomes (y + 1, HeaderHeight - x).
     ''' </summary>
     Private Sub ConvertXYtoZeroRotationXY(ByVal ImageX As Double, ByVal ImageY As Double, ByRef XZeroRot As Double, ByRef YZeroRot As Double)
         Select Case FitsFile.RotationAngle
             Case 0
-                XZeroRot = ImageX
-                YZeroRot = ImageY
+                XZeroRot = ImageX + 1
+                YZeroRot = ImageY + 1
             Case 90
-                XZeroRot = ImageY
+                XZeroRot = ImageY + 1
                 YZeroRot = FitsFile.HeaderHeight - ImageX
             Case 180
                 XZeroRot = FitsFile.HeaderWidth - ImageX
                 YZeroRot = FitsFile.HeaderHeight - ImageY
             Case -90
                 XZeroRot = FitsFile.HeaderWidth - ImageY
-                YZeroRot = ImageX
+                YZeroRot = ImageX + 1
         End Select
     End Sub
 
 
     ''' <summary>
-    ''' This undoes ConvertXYtoZeroRotationXY for each handled angle. At 90, (a, b) becomes
-    ''' (HeaderHeight - b, a), which returns the original (x, y). Other angles leave the outputs
-    ''' untouched.
+    ''' This undoes ConvertXYtoZeroRotationXY for each handled angle but for the count from 1, which
+    ''' the drawings take off (their rings start one pixel up and left). At 90, (a, b) becomes
+    ''' (HeaderHeight - b, a). Other angles leave the outputs untouched.
     ''' </summary>
     Private Sub ConvertNonScaledXYtoZeroRotationXY(ByVal ImageX As Double, ByVal ImageY As Double, ByRef XZeroRot As Double, ByRef YZeroRot As Double)
         Select Case FitsFile.RotationAngle
@@ -322,16 +323,17 @@ Partial Public Class IDCardForm
     End Sub
 
     ''' <summary>
-    ''' Any failure, such as a position outside the image, returns -1. A rotation angle that is not
-    ''' handled reads pixel (0, 0), because the outputs stay at their initial zero.
+    ''' Any failure, such as a position outside the image, returns -1. So does a rotation angle that
+    ''' is not handled, because the outputs stay at their initial zero, before the first FITS pixel.
     ''' </summary>
     Public Function GetImageValue(ImageX As Double, ImageY As Double) As Double
         Dim XZeroRotation As Double
         Dim YZeroRotation As Double
         Try
             ConvertXYtoZeroRotationXY(ImageX, ImageY, XZeroRotation, YZeroRotation)
-            ' CInt rounds half to even, so 2.5 reads pixel 2 and 3.5 reads pixel 4.
-            Return FitsFile.GetImageValueDouble(CInt(XZeroRotation), CInt(YZeroRotation))
+            ' CInt rounds half to even, so 2.5 reads pixel 2 and 3.5 reads pixel 4. The image array
+            ' counts from 0, the FITS pixels from 1.
+            Return FitsFile.GetImageValueDouble(CInt(XZeroRotation) - 1, CInt(YZeroRotation) - 1)
         Catch ex As Exception
             Return -1
         End Try

@@ -884,7 +884,7 @@ Partial Public Class PhotoRT
         sa(1) = "Hardware fingerprint     : " & HWFPinString
         sa(2) = "Registration information : " & licenseString
         Dim sbuttons(0) As String
-        sbuttons(0) = " O k   "
+        sbuttons(0) = "OK"
         mySiLP.EraseForm()
         mySiLP.ShowMyDialogBox(s, sa, sbuttons, MessageBoxIcon.Information, "License information")
 

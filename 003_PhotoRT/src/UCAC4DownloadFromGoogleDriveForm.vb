@@ -1,6 +1,6 @@
 Public Class UCAC4DownloadFromGoogleDriveForm
     ''' <summary>
-    ''' This is both the link target and the clipboard fallback, so changing it here updates both.
+    ''' This is the link target; the clipboard fallback copies the link, so changing it here updates both.
     ''' </summary>
     Private ReadOnly LinkLabel_URL As String = PhotoRT.PM.MainLevel.GoogleDriveServer & "/drive/folders/EXAMPLE_FOLDER_ID?usp=sharing"
 
@@ -133,9 +133,8 @@ Public Class UCAC4DownloadFromGoogleDriveForm
             ' simple fallback: show the URL for manual copy
             MessageBox.Show("Could not open the browser. The link has been copied to the clipboard instead." & Environment.NewLine & ex.Message,
                             "Open link failed", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-            ' This copies the constant rather than the LinkData; both hold the same URL because
-            ' Initialize built the link from it.
-            Clipboard.SetText(LinkLabel_URL)
+            ' The link's own URL is copied: the tutorial's window points the link at its folder.
+            Clipboard.SetText(e.Link.LinkData.ToString())
         End Try
     End Sub
 

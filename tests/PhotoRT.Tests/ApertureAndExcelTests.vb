@@ -68,11 +68,13 @@ Public Class ApertureAndExcelTests
         Try
             ClickMenu(Main, "ManualToolStripMenuItem_Click")
             Dim Finder = Card.mStarApertureSelectorForm
-            ' A click on the image near the variable (FITS 200,200) hands the pixel to the finder.
-            Finder.ComputeOptimalAperture(198, 198)
-            ' The centroid (0- or 1-based pixel) is the star's, not the clicked pixel.
+            ' A click on the image 2 pixels left of and above the variable, which shows at (199, 199)
+            ' from the image's corner (FITS 200,200), hands the pixel to the finder.
+            Dim At = CInt(197 * Card.FitsFile.ScaleFactor)
+            GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.Image_PB, {New MouseEventArgs(MouseButtons.Left, 1, At, At, 0)})
+            ' The centroid (FITS pixels) is the star's, not the clicked pixel.
             Dim XY = Finder.StarCentroid_Lbl.Text.Split({"X:", "Y:"}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) Double.Parse(v)).ToArray
-            Assert.All(XY, Sub(v) Assert.InRange(v, 199.0, 200.0))
+            Assert.All(XY, Sub(v) Assert.InRange(v, 199.5, 200.5))
             Finder.Close()
         Finally
             Card.Close()

@@ -1,5 +1,6 @@
 Imports Xunit
 Imports System.IO
+Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' Discovery menu jobs (blink images, detect variables, detect transients) from the main window's
@@ -27,6 +28,36 @@ Public Class DiscoveryTests
         Next
         File.WriteAllBytes(FileName, Bytes)
     End Sub
+
+    <DllImport("libX11")>
+    Private Shared Function XOpenDisplay(Name As IntPtr) As IntPtr
+    End Function
+    <DllImport("libX11")>
+    Private Shared Function XDefaultRootWindow(Display As IntPtr) As IntPtr
+    End Function
+    <DllImport("libX11")>
+    Private Shared Function XTranslateCoordinates(Display As IntPtr, Source As IntPtr, Destination As IntPtr, X As Integer, Y As Integer, ByRef DestinationX As Integer, ByRef DestinationY As Integer, ByRef Child As IntPtr) As Boolean
+    End Function
+    <DllImport("libX11")>
+    Private Shared Function XCloseDisplay(Display As IntPtr) As Integer
+    End Function
+
+    ''' <summary>The control that a user's click on Target, 6 pixels in from its corner, reaches: the X server's window on top there.</summary>
+    Private Shared Function ControlOnTopOf(Target As Control) As Control
+        Application.DoEvents()
+        Dim Display = XOpenDisplay(IntPtr.Zero), Root = XDefaultRootWindow(Display), Window = Root, Child As IntPtr, X, Y As Integer
+        Try
+            XTranslateCoordinates(Display, Target.Handle, Root, 6, 6, X, Y, Child)
+            Child = Root
+            While Child <> IntPtr.Zero
+                Window = Child
+                XTranslateCoordinates(Display, Root, Window, X, Y, 0, 0, Child)
+            End While
+        Finally
+            XCloseDisplay(Display)
+        End Try
+        Return Control.FromChildHandle(Window)
+    End Function
 
     ''' <summary>Settings in a file of the test's own; astrometry.net is the solver here, and the frames' WCS header stands.</summary>
     Private Function PrepareSettings() As Global.PhotoRT.PhotoRT
@@ -67,6 +98,8 @@ Public Class DiscoveryTests
         Next
         File.WriteAllBytes(Sci, Shifted)
 
+        ' The main window as large as the screen, so that the blinker shows whole.
+        Main.Size = Screen.PrimaryScreen.WorkingArea.Size
         Using Answerer As New ModalAnswerer
             ClickMenu(Main, "BlinkImagesToolStripMenuItem_Click")
             Dim Blinker = Main.mFitsBlinkerForm
@@ -74,7 +107,9 @@ Public Class DiscoveryTests
                 Blinker.txtPath1.Text = Ref
                 Blinker.txtPath2.Text = Sci
                 Blinker.ImagesAligned_CB.Checked = False
-                Blinker.SaveAligned2_CB.Checked = True
+                ' "Save aligned image" clicked where the user sees it.
+                Dim Box = ControlOnTopOf(Blinker.SaveAligned2_CB)
+                GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Box, {EventArgs.Empty})
                 Blinker.btnLoad.PerformClick()
                 Blinker.btnStart.PerformClick()
                 ' The first tick aligns the frames; then the two are shown in turn.

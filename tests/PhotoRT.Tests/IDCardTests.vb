@@ -279,7 +279,7 @@ Public Class IDCardTests
     End Sub
 
     <Fact>
-    Public Sub CardsMatchingFOV_OfAnImageWithWCS_ListTheCardsWhoseStarsAreInIt()
+    Public Sub CardsMatchingFOV_OfAnImageWithWCS_ListTheCardsWhoseStarsAreInIt_AndSwitchThemOnAndOff()
         ' A 10' field at RA 150, Dec 30 with its WCS in the header; two cards inside it (one inactive), one beside it.
         Dim Image As String = Path.Combine(Folder, "fov.fits")
         Directory.CreateDirectory(Folder)
@@ -301,6 +301,20 @@ Public Class IDCardTests
             Card.ShowFOVform()
             Dim Rows = Card.FOVForm.DGV.Rows.Cast(Of DataGridViewRow).Select(Function(r) $"{r.Cells(0).Value} {r.Cells(1).Value}").Where(Function(r) r.StartsWith("FOV"))
             Assert.Equal({"FOV In Active", "FOV Asleep Inactive"}, Rows.ToArray)
+
+            ' A row selected as a click selects it (the whole row), then Activate / Deactivate: the
+            ' card's file moves between the folders and the row and the card memory follow.
+            Dim Switch = Sub(Name As String, Button As Button)
+                             Card.FOVForm.DGV.ClearSelection()
+                             Card.FOVForm.DGV.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = Name).Selected = True
+                             Click(Button)
+                         End Sub
+            Switch("FOV Asleep", Card.FOVForm.Activate_Btn)
+            Switch("FOV In", Card.FOVForm.Deactivate_Btn)
+            Assert.Equal({"FOV In Inactive", "FOV Asleep Active"}, Rows.ToArray)
+            Assert.True(File.Exists(Path.Combine(Main.IDCardsFolder, "FOV Asleep.xml")))
+            Assert.True(File.Exists(Path.Combine(Main.IDCardsFolder, "Inactives", "FOV In.xml")))
+            Assert.Equal({False, True}, {Main.mIDCardsMemory.IDCardDict("FOV In").Active, Main.mIDCardsMemory.IDCardDict("FOV Asleep").Active})
         Finally
             Card.FOVForm?.Close()
             Card.Close()

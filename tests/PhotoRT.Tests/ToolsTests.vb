@@ -98,6 +98,13 @@ Friend NotInheritable Class ModalAnswerer
     Private WithEvents Ticker As New Timer With {.Interval = 100}
     Public ReadOnly Said As New List(Of String)
     Public FileName As String
+    ''' <summary>
+    ''' When set, the program's own dialog boxes are answered with their button of this text, as a user
+    ''' reads it (spaces and case aside); a box that the button leaves open is closed on the next tick
+    ''' and said so. When not set, they are closed.
+    ''' </summary>
+    Public Answer As String
+    Private Answered As Form
 
     Public Sub New()
         Ticker.Start()
@@ -124,8 +131,19 @@ Friend NotInheritable Class ModalAnswerer
                 CType(Field(D, "fileNameComboBox"), ComboBox).Text = FileName
                 CType(Field(D, "openSaveButton"), Button).PerformClick()
             ElseIf F.GetType() Is GetType(Form) AndAlso F.Modal Then
+                If F Is Answered Then
+                    Said.Add("left open by " & Answer)
+                    F.Close()
+                    Continue For
+                End If
                 Said.Add(String.Join(vbLf, F.Controls.OfType(Of Label).Select(Function(l) l.Text)))
-                F.Close()
+                Dim Button As Button = F.Controls.OfType(Of Button).FirstOrDefault(Function(b) Answer IsNot Nothing AndAlso String.Equals(b.Text.Replace(" ", ""), Answer, StringComparison.OrdinalIgnoreCase))
+                If Button Is Nothing Then
+                    F.Close()
+                Else
+                    Answered = F
+                    Button.PerformClick()
+                End If
             End If
         Next
     End Sub
@@ -219,6 +237,23 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub DownloadTutorialFromGoogleDrive_PutsTheTutorialsLinkOnTheClipboardWhenNoBrowserOpensIt()
+        Main.PM.MainLevel.GoogleDriveServer = "http://127.0.0.1:" & FreePort()
+        ClickMenu(Main, "TutorialDownloadFromGoogleDriveTSMU_Click")
+        Dim Download As TutorialDownloadFromGoogleDriveForm = Main.mTutorialGoogleDriveDownloadForm
+        Try
+            ' No browser here (xdg-open): the program says so and copies the link instead.
+            Using Answer As New ModalAnswerer
+                GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Download.LinkLabel1, {New LinkLabelLinkClickedEventArgs(Download.LinkLabel1.Links(0))})
+                Assert.StartsWith("Could not open the browser.", Answer.Said.Single)
+            End Using
+            Assert.Equal(Main.PM.MainLevel.GoogleDriveServer & "/drive/folders/EXAMPLE_TUTORIAL_FOLDER_ID?usp=sharing", Clipboard.GetText())
+        Finally
+            Download.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DownloadUCAC4FromFTPServer_InstallsTheCatalogueTheProgramReads()
         Dim Port As Integer = FreePort()
         Dim Server As Process = StartStandIn("FTPServer", Port, Nothing)
@@ -278,9 +313,11 @@ Public Class ToolsTests
         Assert.Equal("Registration Key Validity: unregistered copy", Main.mSplashScreen.Registration_Lbl.Text)
         Main.mSplashScreen.Close_Btn.PerformClick()
 
-        Using Answer As New ModalAnswerer
+        ' Registration key information, closed by its Ok button.
+        Using Answer As New ModalAnswerer With {.Answer = "OK"}
             ClickMenu(Main, "ShowLicenseInformationMenuItem_Click")
             ' No key: no version or fingerprint of a key, and the trial's days.
+            Assert.DoesNotContain("left open by OK", Answer.Said)
             Assert.Contains("Version                  : invalid", Answer.Said(0))
             Assert.Contains("Registration information : trial will expire in", Answer.Said(0))
         End Using
