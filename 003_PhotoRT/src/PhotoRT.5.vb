@@ -577,6 +577,9 @@ Partial Public Class PhotoRT
             ' The End statement that follows stops the process at once. Anything that must reach
             ' disk, including the log written above, has to happen before it.
             CleanEmptyPhoransoGlobalLogFiles() 'clean any empty Phoranso Log files
+            ' Under Mono, End finalizes the windows still open, and an image window's tool strip then
+            ' lays itself out on fonts and a display already gone: the open windows are disposed first.
+            My.Application.OpenForms.Cast(Of Form)().Except(New Form() {Me}).ToList.ForEach(Sub(openForm) openForm.Dispose())
             End
         Catch ex As Exception
             ' On failure, the culture is still restored and the error is reported, but End is not

@@ -87,6 +87,67 @@ Public Class FitsImageTests
         Assert.Equal("2024-03-01T22:10:00", Again.GetKeyValue("DATE-OBS"))
     End Sub
 
+    ''' <summary>xdotool, a user's mouse and keys on the display the tests run on; returns what it prints.</summary>
+    Private Shared Function Xdo(Args As String) As String
+        Using P As Process = Process.Start(New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Xdo = P.StandardOutput.ReadToEnd()
+            P.WaitForExit()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub FileExit_WithImageWindowsOpen_EndsTheProgramAndNamesItsSettingsFile()
+        ' The program as the README starts it, in a process of its own (Exit ends its process), on
+        ' the settings a first start leaves, with the Gaia service pointed at this machine.
+        Dim Home As String = Path.Combine(Folder, "home"), Documents As String = Path.Combine(Home, "Phoranso")
+        Directory.CreateDirectory(Documents)
+        File.WriteAllText(Path.Combine(Documents, "PhoransoFeatures.json"), "{""SkipInternetTests"": true}")
+        Dim Settings As Global.PhotoRT.PhotoRT = DefaultInstance
+        Settings.DocumentsFolder = Documents
+        Settings.PM.PhoransoSettingsFile = ""
+        Settings.PM.MainLevel.HideScreenResolutionWarning = True
+        Settings.PM.MainLevel.HideExcelWarning = True
+        Settings.PM.MainLevel.GaiaDR3Server = "http://127.0.0.1:" & FreePort()
+        Settings.PM.WriteMemoryToFile(False)
+        Dim Image As String = WriteStarField("exit16.fits")
+
+        Dim Start As New ProcessStartInfo("mono", """" & GetType(Global.PhotoRT.PhotoRT).Assembly.Location & """") With {.UseShellExecute = False, .WorkingDirectory = Home, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        Start.EnvironmentVariables("HOME") = Home
+        Start.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using Program As Process = Process.Start(Start)
+            Program.BeginOutputReadLine() : Program.BeginErrorReadLine()
+            Try
+                Dim Shown = Function(Name As String) Xdo("search --onlyvisible --name """ & Name & """") <> ""
+                ' The start's questions answered as a user does (trial mode: Continue; OK; No).
+                Assert.True(WaitFor(Function()
+                                        Xdo("search --onlyvisible --name ""^(Continue|OK|No)$"" mousemove --window %1 4 4 click 1")
+                                        Return Shown("^MainMenu_MS$") AndAlso Not Shown("^(Continue|OK|No)$")
+                                    End Function, 120))
+                ' File (the menu strip's first item), then the item's key.
+                Dim FileMenu = Sub(Key As String)
+                                   Xdo("search --onlyvisible --name ""^MainMenu_MS$"" mousemove --window %1 20 10 click 1")
+                                   Threading.Thread.Sleep(1000)
+                                   Xdo("key " & Key)
+                               End Sub
+                For i As Integer = 1 To 5
+                    FileMenu("o")
+                    Assert.True(WaitFor(Function() Shown("^Open$"), 30))
+                    Xdo("type """ & Image & """")
+                    Xdo("key Return")
+                    Assert.True(WaitFor(Function() Not Shown("^Open$") AndAlso Xdo("search --onlyvisible --name ""^" & Image & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Length = i, 30))
+                Next
+                ' Exit ends the program with the windows open, as it does with none.
+                FileMenu("x")
+                Assert.True(Program.WaitForExit(20000), "File > Exit did not end the program")
+                Assert.Equal(0, Program.ExitCode)
+            Finally
+                If Not Program.HasExited Then Program.Kill()
+            End Try
+        End Using
+        ' The next start reads the settings file that the Mono registry names.
+        Assert.Contains(">" & Home & "\Phoranso\PhoransoSettings.xml<", File.ReadAllText(Path.Combine(Home, ".mono", "registry", "CurrentUser", "phoranso", "values.xml")))
+    End Sub
+
     <Fact>
     Public Sub RecentFiles_ListsTheFilesOpened_AndReopensOne()
         Dim First As String = WriteStarField("first.fits"), Second As String = WriteStarField("second.fits")
