@@ -95,6 +95,7 @@ Public Class AAVSOCompStarSelectorForm
     ''' </summary>
     Public Sub Initialize(mParentIDCardForm As IDCardForm, ByRef tAAVSOCompStarList As List(Of FitsFile.PhoransoStar))
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentIDCardForm = mParentIDCardForm
             ParentIDCardForm.mAAVSOCompStarSelectorFormVisible = True
 

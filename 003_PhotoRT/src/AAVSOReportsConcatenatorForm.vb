@@ -68,6 +68,7 @@ Public Class AAVSOReportsConcatenatorForm
         ' Initialise the dialog box.
         Try
             ' Set before Show, and not reset if a later step throws and Initialize returns False.
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             PhotoRT.mAAVSOReportsConcatenatorVisible = True
 
             Call PhotoRT.WriteStatus(Me, "Choose a folder for concatenating AAVSO Reports. All AAVSO report files within this", False, 1)

@@ -66,6 +66,7 @@ Public Class AAVSOvsxInfoForm
     Public Function Initialize() As Boolean
 
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
             PhotoRT.AAVSOvsxInfoFormVisible = True
             ParentChildWindowPlacement(PhotoRT, Me, eWindowPlacementMethod.cCenteredPlacement)

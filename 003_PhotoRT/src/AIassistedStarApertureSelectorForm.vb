@@ -77,6 +77,7 @@ Public Class AIassistedStarApertureSelectorForm
     Public Function Initialize() As Boolean
         Try
             Me.mParentIDCard.mAIassistedStarApertureSelectorFormVisible = True
+            Me.MdiParent = My.Forms.PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             Base.ParentChildWindowPlacement(Me.mParentIDCard, Me, Base.eWindowPlacementMethod.cTopRightPlacement)
 

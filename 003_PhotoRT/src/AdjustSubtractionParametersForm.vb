@@ -83,6 +83,7 @@ Public Class AdjustSubtractionParametersForm
     End Sub
 
     Public Sub Initialize()
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         Call ParentChildWindowPlacement(SubtractedFits, Me, eWindowPlacementMethod.cTopRightPlacement)
     End Sub
 

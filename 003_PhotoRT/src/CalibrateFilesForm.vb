@@ -125,6 +125,7 @@ Public Class CalibrateFilesForm
     Public Function Initialize() As Boolean
         Try
             FormIsLoading = True
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             PhotoRT.PM.ReadMemoryFromFile()
             TabControl1.SelectedIndex = PhotoRT.PM.Calibration.LastOpenTabIndex
             ' Show raises Load, which parks the form off screen; the two placement calls below

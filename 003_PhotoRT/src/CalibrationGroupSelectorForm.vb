@@ -63,6 +63,7 @@ Public Class CalibrationGroupSelectorForm
         Try
             ' Show raises Load before the parent is stored, so Form_Loading must not use either
             ' parent field.
+            MdiParent = My.Forms.PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
             ParentCalibrateFilesForm = mParentCFF
             ParentCalibrateFilesForm.CalibrationGroupSelectorVisible = True
@@ -76,6 +77,7 @@ Public Class CalibrationGroupSelectorForm
     End Function
     Public Function Initialize(mParentPF As PhotometryForm) As Boolean
         Try
+            MdiParent = My.Forms.PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
             ParentPhotometryForm = mParentPF
             ParentPhotometryForm.CalibrationGroupSelectorVisible = True

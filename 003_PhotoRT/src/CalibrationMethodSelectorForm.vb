@@ -61,6 +61,7 @@ Public Class CalibrationMethodSelectorForm
 
             PhotometrySettingsSave_Lbl.Text = "Your selection is automatically saved to the current Settings file (" & RemoveFileExtension(My.Forms.PhotoRT.PhoransoSettingsFile) & ")"
 
+            MdiParent = My.Forms.PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
             ParentChildWindowPlacement(ParentPhotometryForm, Me, eWindowPlacementMethod.cTopRightPlacement)
             UpdateCalibrationMethodFields()

@@ -55,6 +55,7 @@ Public Class CleanPhotometryMemoryForm
     Public Function Initialize() As Boolean
         Try
             ' Set before Show so the main window sees the dialog as open.
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             PhotoRT.CleanPhotometryMemoryFormVisible = True
 
             PhotoRT.WriteStatus(Me, "Phoranso stores its Photometric memory in subfolders with the name 'Memory'.", False, 1)

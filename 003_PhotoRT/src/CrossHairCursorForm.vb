@@ -66,6 +66,7 @@ Public Class CrossHairCursorForm
         Try
             ParentCrossHairCursor = mParentCrossHairCursor
             ParentIDCardForm = mParentIDCardForm
+            MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             Base.ParentChildWindowPlacement(ParentIDCardForm, Me, eWindowPlacementMethod.cTopRightPlacement)
 

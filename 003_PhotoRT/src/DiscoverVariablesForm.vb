@@ -129,6 +129,7 @@ Public Class DiscoverVariablesForm
     Public Function Initialize() As Boolean
         Try
             FormIsLoading = True
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
 
             PhotoRT.DiscoverVariablesFormVisible = True

@@ -49,6 +49,7 @@ Public Class EphemerisCalculatorForm
     Public Function Initialize() As Boolean
         On Error Resume Next
         ' While this is set, the Leave validators on the text boxes do nothing.
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         FormIsLoading = True
         With StartDate_DTP : .Format = DateTimePickerFormat.Custom : .CustomFormat = CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern : End With
         With StartTime_DTP : .Format = DateTimePickerFormat.Time : .ShowUpDown = True : End With

@@ -114,6 +114,7 @@ Public Class EphemerisExportForm
 
         Try
 
+            MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentEphemerisCalculatorForm = pTrCalcForm
             ' Export_Btn_Click clears this flag on both its success and failure paths.
             ParentEphemerisCalculatorForm.ExportFormVisible = True

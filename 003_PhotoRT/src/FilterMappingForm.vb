@@ -74,6 +74,7 @@ Public Class FilterMappingForm
 			FilterMapping_SZ_TB.Text = PhotoRT.PM.PhotometryForm.FilterMapping_SZ
 			' Show raises Load, which places this form relative to the parent. So the parent must
 			' be assigned before this call.
+			Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
 			Me.Show()
 			Initialize = True
 		Catch ex As Exception

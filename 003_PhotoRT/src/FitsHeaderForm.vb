@@ -92,6 +92,7 @@ Public Class FitsHeaderForm
     ''' </summary>
     Public Sub Initialize(mParentIDCardForm As IDCardForm)
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentIDCardForm = mParentIDCardForm
             ParentIDCardForm.FitsHeaderFormVisible = True
             Me.Text = TruncatedFormTitle("FITS Header of " & ParentIDCardForm.FitsFile.FileName, Me.Width + SX(60), "Start")

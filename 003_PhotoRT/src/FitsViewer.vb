@@ -169,6 +169,7 @@ Public Class FitsViewer
 
             MaximizeBox = False
 
+            Me.MdiParent = My.Forms.PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
 
             Solve_TSB.Visible = Not HideSolverAndCatalogButtons 'A lie in this case, needed to prevent problems

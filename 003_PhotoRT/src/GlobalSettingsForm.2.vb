@@ -82,6 +82,7 @@ Partial Public Class GlobalSettingsForm
         ' Any failing step is skipped so the rest of the fields still load. The handlers return
         ' early while FormLoaded is False, so filling the fields does not write the settings back.
         On Error Resume Next
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         SetSize()
         FormLoaded = False
 

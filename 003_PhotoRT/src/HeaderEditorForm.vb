@@ -64,6 +64,7 @@ Public Class HeaderEditorForm
   End Sub
   Public Function Initialize() As Boolean
     Try
+      MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
       Show()
       PhotoRT.HeaderEditorFormVisible = True
       ParentChildWindowPlacement(PhotoRT, Me, eWindowPlacementMethod.cCenteredPlacement)

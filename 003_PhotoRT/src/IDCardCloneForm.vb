@@ -149,6 +149,7 @@ Public Class IDCardCloneForm
 #Region "Misc Sub and functions"
     Public Sub Initialize(mParentIDCardForm As IDCardForm)
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentIDCardForm = mParentIDCardForm
             ParentIDCardForm.IDCardCloneFormVisible = mTrue
 

@@ -61,6 +61,7 @@ Public Class IDCardExportForm
     Public Sub Initialize(ToZipFile As Boolean)
         'fill the form with the contents of PhotoRT.mIDCardsMemory
 
+        MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         ExportModeIsZipFile = ToZipFile
         If ExportModeIsZipFile Then
             Me.Text = "Select ID Cards to export to a zip file"

@@ -468,6 +468,7 @@ Partial Public Class IDCardForm
             PhotoRT.ExtendedBringToFront(FOVForm)
         Else
             FOVForm = New IDCardFOVForm
+            FOVForm.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             FOVForm.Initialize(Me)
             FOVForm.Show()
         End If

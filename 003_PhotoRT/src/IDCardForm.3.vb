@@ -373,6 +373,7 @@ Partial Public Class IDCardForm
 
             ' Show raises Load, and Load moves the form to the primary screen's far corner. The
             ' placement calls must therefore come after Show, or Load would overwrite them.
+            MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
             ParentChildWindowPlacement(PhotoRT, Me, eWindowPlacementMethod.cTopLeftPlacement)
             PositionFormRelativeToPreviousForm()

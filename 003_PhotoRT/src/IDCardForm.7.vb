@@ -184,6 +184,7 @@ Partial Public Class IDCardForm
             ApertureToolForm = New ApertureToolForm
             ' If Initialize fails, the new form is left unshown.
             If ApertureToolForm.Initialize(Me, FitsFile) = False Then Exit Sub
+            ApertureToolForm.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ApertureToolForm.Show()
             ParentChildWindowPlacement(Me, ApertureToolForm, eWindowPlacementMethod.cTopRightPlacement)
 

@@ -145,6 +145,7 @@ Public Class IDCardImportForm
 
             ' Show raises Load the first time. Load places the form and wires the click handlers
             ' before the placement call.
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             Base.ParentChildWindowPlacement(PhotoRT, Me, Base.eWindowPlacementMethod.cCenteredPlacement)
             Application.DoEvents()

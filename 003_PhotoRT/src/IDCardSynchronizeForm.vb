@@ -49,6 +49,7 @@ Public Class IDCardSynchronizeForm
     End Sub
 
     Public Sub Initialize(IDcardsSyncFolderLocation As String)
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         SyncFolderPath = IDcardsSyncFolderLocation
         ' Counts XML files in every subfolder. This count sets the progress bar maximum, and zero
         ' leaves the bar unconfigured so that Start only reports an error.

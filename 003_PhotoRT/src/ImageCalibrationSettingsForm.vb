@@ -56,6 +56,7 @@ Public Class ImageCalibrationSettingsForm
 
     Public Sub Initialize()
         On Error Resume Next
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         FormLoaded = False
 
         ' Setting Text here does not save, because the save handlers run only on Leave.

@@ -67,6 +67,7 @@ Partial Public Class ImageMathForm
             ' Set while saved values are pushed into controls. It is cleared on both the success
             ' and failure paths.
             FormIsLoading = True
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             TabControl1.SelectedIndex = PhotoRT.PM.Calibration.ImageMathLastOpenTabIndex
             ' The first Show raises Load, so click handlers and the MDI parent are set before
             ' placement.

@@ -57,6 +57,7 @@ Public Class JDcalculatorForm
     Dim InternalJD As Double
     Sub Initialize()
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Dim UT As DateTime
             UT = DateTime.Now.ToUniversalTime
             InternalJD = JDNow() 'initial JD is right now

@@ -138,7 +138,7 @@ Partial Public Class NewIDCardManagerForm
                     If refStarCell.Items.Count > 0 Then
                         ' The first reference star becomes the shown value. A value missing from
                         ' Items raises DataError, which DGV2_DataError silences for combo columns.
-                        refStarCell.Value = refStarCell.Items(0)
+                        e.Value = refStarCell.Items(0)
                     End If
                 Case 12
                     Dim ckCatName As String = Nothing
@@ -162,7 +162,7 @@ Partial Public Class NewIDCardManagerForm
 
                     ' Set the default value for the cell if items were added.
                     If compsCell.Items.Count > 0 Then
-                        compsCell.Value = compsCell.Items(0)
+                        e.Value = compsCell.Items(0)
                     End If
                 Case 14
                     e.Value = card.CreationDate
@@ -438,6 +438,7 @@ Partial Public Class NewIDCardManagerForm
                     Dim IDCFrm As New IDCardPngForm
                     ' The form is shown and initialized before the name is set. The search button
                     ' click is what loads the card.
+                    IDCFrm.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
                     IDCFrm.Show()
                     IDCFrm.Initialize()
                     IDCFrm.VarStarName_TB.Text = newcard.TargetName

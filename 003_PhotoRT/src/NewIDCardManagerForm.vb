@@ -198,6 +198,7 @@ Partial Public Class NewIDCardManagerForm
     ''' is what builds and shows the form.
     ''' </summary>
     Public Sub Initialize()
+        MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         IDCardManagerFormMain()
     End Sub
 

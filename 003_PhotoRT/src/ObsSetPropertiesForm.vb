@@ -65,6 +65,7 @@ Public Class ObsSetPropertiesForm
     ''' </summary>
     Public Sub Initialize(mParentObsWinForm As ObsWindowForm, mObsSet As ObsSet)
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentObsWinForm = mParentObsWinForm
             ParentObsWin = ParentObsWinForm.ParentObsWin
             ActiveObsSet = mObsSet

@@ -47,6 +47,7 @@ Public Class ObsWinInfoForm
     ''' </summary>
     Public Sub Initialize(mParentObsWinForm As ObsWindowForm)
         Try
+            MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentObsWinForm = mParentObsWinForm
             Text = "Info on " & ParentObsWinForm.Text
 

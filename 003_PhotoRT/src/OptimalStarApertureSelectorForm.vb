@@ -119,6 +119,7 @@ Public Class OptimalStarApertureSelectorForm
         Try
             mParentIDCard.mStarApertureSelectorFormVisible = True
             mParentIDCard.mStarApertureSelectionOngoing = True
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             ParentChildWindowPlacement(mParentIDCard, Me, eWindowPlacementMethod.cTopRightPlacement)
 

@@ -109,6 +109,7 @@ Partial Public Class PhotoRT
         Dim e2 As Exception
         Try
             Dim IDcardForm1 As New IDCardPngForm
+            IDcardForm1.MdiParent = Me ' before Show: Mono rebuilds a window made a child in its Load
             IDcardForm1.Show()
             IDcardForm1.Initialize()
 
@@ -433,6 +434,7 @@ Partial Public Class PhotoRT
             ExtendedBringToFront(mFitsBlinkerForm)
         Else
             mFitsBlinkerForm = New FitsBlinkerForm
+            mFitsBlinkerForm.MdiParent = Me ' before Show: Mono rebuilds a window made a child in its Load
             mFitsBlinkerForm.Initialize()
             mFitsBlinkerForm.Show()
         End If
@@ -448,6 +450,7 @@ Partial Public Class PhotoRT
             ExtendedBringToFront(mDetectTransientsForm)
         Else
             mDetectTransientsForm = New DetectTransientsForm_Claude
+            mDetectTransientsForm.MdiParent = Me ' before Show: Mono rebuilds a window made a child in its Load
             mDetectTransientsForm.Show()
         End If
     End Sub

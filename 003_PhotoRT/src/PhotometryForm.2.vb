@@ -173,6 +173,7 @@ Partial Public Class PhotometryForm
     Function Initialize() As Boolean
         Try
             FormIsLoading = True
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             PhotoRT.PhotometryFormVisible = True
             '=================================================================================

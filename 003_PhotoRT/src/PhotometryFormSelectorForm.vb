@@ -60,6 +60,7 @@ Public Class PhotometryFormSelectorForm
         Try
             ParentPhotometryForm = mParentPhotometryForm
             ParentPhotometryForm.PhotometrySelectorFormVisible = True
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             ParentChildWindowPlacement(mParentPhotometryForm, Me, eWindowPlacementMethod.cTopRightPlacement)
 
@@ -146,6 +147,7 @@ Public Class PhotometryFormSelectorForm
 
             ListBox1.Sorted = True
 
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
 
             ParentChildWindowPlacement(mParentPhotometryForm, Me, eWindowPlacementMethod.cCenteredPlacement)

@@ -81,6 +81,7 @@ Public Class PhotometrySettingsForm
 
         ' While False, every change handler exits at once, so loading values into the controls
         ' neither writes back to the model nor saves the file.
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         FormLoaded = False
 
 

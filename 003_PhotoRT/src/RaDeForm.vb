@@ -71,6 +71,7 @@ Public Class RaDeForm
 
     Public Sub Initialize(ByVal mParentForm As NewIDCardManagerForm, Optional mIsFOVform As Boolean = False, Optional mIsDeepSkyObject As Boolean = False)
 
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         ParentForm = mParentForm
         IsFOVform = mIsFOVform
         IsDeepSkyObject = mIsDeepSkyObject

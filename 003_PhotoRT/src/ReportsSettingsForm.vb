@@ -61,6 +61,7 @@ Public Class ReportsSettingsForm
 
         ' While FormLoaded is False every change handler exits at once, so filling the controls
         ' below does not write each value back and save the file.
+        Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
         Me.FormLoaded = False
 
         ' Shows the current settings file name without its extension.

@@ -71,6 +71,7 @@ Public Class SolverResultsForm
 
     Public Sub Initialize(ByVal mParentIDCardForm As IDCardForm)
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentIDCardForm = mParentIDCardForm
             ParentIDCardForm.mSolverResultsFormVisible = True
 

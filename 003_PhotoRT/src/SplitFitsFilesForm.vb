@@ -91,6 +91,7 @@ Public Class SplitFitsFilesForm
         Try
             FormIsLoading = True
 
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             PhotoRT.mSplitFitsFilesFormVisible = True
 

@@ -60,6 +60,7 @@ Public Class StarLimitSuggestionForm
 
     Public Function Initialize() As Boolean
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Me.Show()
             ParentChildWindowPlacement(ParentSettingsForm, Me, eWindowPlacementMethod.cTopRightPlacement)
             Return True

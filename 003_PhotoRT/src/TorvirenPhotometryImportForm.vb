@@ -89,6 +89,7 @@ Public Class TorvirenPhotometryImportForm
                 Ask_RB.Checked = True
             End If
 
+            MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
 
             ' Centring happens after Show. FormLoading stays True until then.

@@ -68,6 +68,7 @@ Public Class ObsWinPropertiesForm
     ''' </summary>
     Public Sub Initialize(mParentObsWinForm As ObsWindowForm)
         Try
+            Me.MdiParent = PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             ParentObsWinForm = mParentObsWinForm
             Me.Text = "Window properties of " & ParentObsWinForm.Text
             ParentObsWinForm.ObsWinPropertiesFormVisible = True

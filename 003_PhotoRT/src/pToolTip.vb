@@ -26,6 +26,7 @@ Public Class pToolTip
         ' so the active window is raised again afterwards.
         If Not ShowedOnce Then
             Location = New Point(SX(-300), SY(-300))
+            MdiParent = My.Forms.PhotoRT ' before Show: Mono rebuilds a window made a child in its Load
             Show()
             ShowedOnce = True
             If IsSomething(pActiveControl) Then pActiveControl.BringToFront()

@@ -10,21 +10,11 @@ Imports Xunit
 ''' </summary>
 <Collection("Program windows")>
 Public Class IDCardTests
-    Implements IDisposable
 
     Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "PhotoRT.IDCardTests." & Guid.NewGuid().ToString("N"))
     Private Shared ReadOnly VsxServer As String = "http://localhost:" & FreePort()
     Private Shared ReadOnly VspServer As String = "http://localhost:" & FreePort()
     Private Shared ReadOnly Services As Boolean = StartServices()
-    ''' <summary>The program always has its main window open; its web calls ask that window for the UI thread.</summary>
-    Private ReadOnly OpenWindow As New Form With {.ShowInTaskbar = False}
-
-    ''' <summary>The program's main window as its own code reaches it (PhotoRT) on this thread.</summary>
-    Private Shared ReadOnly Property Main As Global.PhotoRT.PhotoRT
-        Get
-            Return DefaultInstance
-        End Get
-    End Property
 
     Private Shared Function StartServices() As Boolean
         Dim StubFolder As String = Path.GetDirectoryName(GetType(VSX.VsxService).Assembly.Location)
@@ -36,7 +26,6 @@ Public Class IDCardTests
 
     Public Sub New()
         Assert.True(Services)
-        OpenWindow.Show()
         ' The scale of the windows, as the main window's Load sets it at 96 dpi.
         Main.ScaleX = 1 : Main.ScaleY = 1
         Main.PM.MainLevel.AAVSOvsxServer = VsxServer
@@ -47,10 +36,6 @@ Public Class IDCardTests
         Directory.CreateDirectory(Path.Combine(Main.IDCardsFolder, "Inactives"))
         Main.mIDCardsMemory = New IDCardsMemory(Main.IDCardsFolder, New Logger)
         Main.mIDCardsMemory.InitializeIDCardsMemory()
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        OpenWindow.Close()
     End Sub
 
     ''' <summary>A card of one ref, one check and one comp star, written as the program writes a card it holds.</summary>
@@ -91,6 +76,16 @@ Public Class IDCardTests
             Dim Shown As Func(Of String()) = Function() CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Select(Function(c) c.TargetName).Where(Function(n) n.StartsWith("MGR")).ToArray
             Dim SelectRow As Action(Of String) = Sub(Name) Grid.CurrentCell = Grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CType(r.DataBoundItem, IDCard).TargetName = Name).Cells(0)
             Assert.Equal({"MGR Alpha", "MGR Beta", "MGR Gamma"}, Shown())
+            ' Edit ID Cards drops down over the grid while the window messages are processed: the grid
+            ' does not paint itself over and over (the menus never showed).
+            Dim Paints As Integer = 0
+            AddHandler Grid.Paint, Sub()
+                                       Paints += 1
+                                       If Paints > 100 Then Throw New InvalidOperationException("The grid paints itself without end")
+                                   End Sub
+            MenuItem(Menus.Items, "Edit ID Cards").ShowDropDown()
+            Application.DoEvents()
+            MenuItem(Menus.Items, "Edit ID Cards").HideDropDown()
 
             ' A click on the RA header sorts by RA.
             Dim HeaderClick As MethodInfo = GetType(NewIDCardManagerForm).GetMethod("DGV2_ColumnHeaderMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance)
@@ -113,6 +108,8 @@ Public Class IDCardTests
             End Using
             Assert.False(File.Exists(Path.Combine(Main.IDCardsFolder, "MGR Beta.xml")))
             Assert.Equal({"MGR Gamma"}, Shown())
+            Application.DoEvents()
+            Assert.Equal(CType(Member(Manager, "bs"), BindingSource).Count, Grid.Rows.Count)
             MenuItem(Menus.Items, "Filter ID Cards", "Clear all filters").PerformClick()
             Assert.Equal({"MGR Alpha", "MGR Gamma"}, Shown())
             Assert.False(CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Single(Function(c) c.TargetName = "MGR Alpha").Active)
@@ -217,8 +214,11 @@ Public Class IDCardTests
         Next
         Using Answer As New ModalAnswerer, Choose As New FolderAnswerer(Folder)
             Click(Form.Export_Btn)
-            Return Answer.Said.Single
+            ExportThrough = Answer.Said.Single
         End Using
+        ' The window closes after the export; its closing, with the messages that follow, leaves the program running.
+        Application.DoEvents()
+        Assert.True(Form.IsDisposed)
     End Function
 
     ''' <summary>Variable ID Card > Import ID Cards from folder / from zip file, on the source last chosen there.</summary>
@@ -274,6 +274,8 @@ Public Class IDCardTests
             Click(Main.mSynchronizeIDCardsForm.Start_Btn)
             Assert.Equal("Variable Star Database has been synchronized with " & SyncFolder, Answer.Said.Single)
         End Using
+        Application.DoEvents()
+        Assert.True(Main.mSynchronizeIDCardsForm.IsDisposed)
         Assert.Equal({"SYN One", "SYN Two"}, Main.mIDCardsMemory.IDCardDict.Keys.OrderBy(Function(k) k).ToArray)
         Assert.Equal(Cards.Select(AddressOf Summary), Main.mIDCardsMemory.IDCardDict.Values.OrderBy(Function(c) c.TargetName).Select(AddressOf Summary))
     End Sub

@@ -94,6 +94,7 @@ Public Class IDCardWindowTests
             ' AAVSO Lookup resolves the typed name; Load AAVSO chart shows the chart and its sequence.
             Card.StarName_TB.Text = "ss cyg"
             Card.AAVSOChartFOV_TB.Text = "20"
+            Card.ActiveControl = Card.AAVSOLookUp_Btn      'the click on it takes the focus (the name box's Leave)
             Handler(Card, "AAVSOLookUp_Btn_Click")
             Assert.Equal("SS Cyg", Card.StarName_TB.Text)
             Assert.Equal("X001F20", Card.AAVSOChartId_TB.Text)
@@ -121,7 +122,16 @@ Public Class IDCardWindowTests
             Handler(Selector, "Apply_Btn_Click")
             Assert.Equal("000-BCP-302", Card.CheckStar_TB.Text)
 
-            Handler(Card, "Save_Btn_Click")
+            ' Save ID Card lies in the card's window on the screen, and saves when clicked there as a user
+            ' does (the card, taller than the main window here, is first scrolled up to it).
+            Application.DoEvents()
+            Dim Save As Rectangle = Card.Save_Btn.RectangleToScreen(Card.Save_Btn.ClientRectangle)
+            Assert.True(Card.RectangleToScreen(Card.ClientRectangle).Contains(Save), $"Save ID Card at {Save}, outside its window")
+            Dim Inside As MdiClient = Main.Controls.OfType(Of MdiClient).Single
+            Card.Top -= Math.Max(0, Save.Bottom + 10 - Math.Min(Screen.PrimaryScreen.Bounds.Bottom, Inside.RectangleToScreen(Inside.ClientRectangle).Bottom))
+            Save = Card.Save_Btn.RectangleToScreen(Card.Save_Btn.ClientRectangle)
+            Process.Start("xdotool", $"mousemove {Save.X + Save.Width \ 2} {Save.Y + Save.Height \ 2} click 1").WaitForExit()
+            Assert.True(WaitFor(Function() File.Exists(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml")), 20))
             Dim Saved As IDCard = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
             Assert.Equal("X001F20", Saved.ChartID)
             Assert.Equal("UGSS+E", Saved.VariabilityType)

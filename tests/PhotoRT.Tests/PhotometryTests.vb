@@ -204,6 +204,9 @@ Public Class PhotometryTests
             Kept.ReadMemoryFromFile()
             Assert.False(Kept.MainLevel.AAVSOReport)
             Assert.True(Kept.MainLevel.ZALVONORReport)
+            ' Closed, with the window messages that follow, it leaves the program running.
+            Settings.Close()
+            Application.DoEvents()
 
             ' Photometry > Photometry...: the folder, the Photometry button, then Create Reports.
             ClickMenu(Main, "WatchFolderToolStripMenuItem_Click")
@@ -303,6 +306,7 @@ Public Class PhotometryTests
         Assert.False(Settings.Settings_StarAperturePix_RB.Checked OrElse Settings.Settings_StarApertureFWHM_RB.Checked)
         Assert.Equal(7D, Settings.Settings_MultipleRingsets_FromPixels_UD.Value)
         Settings.Close()
+        Application.DoEvents()
 
         Dim Kept As New Global.PhotoRT.PersistentMemory With {.PhoransoSettingsFile = Main.PM.PhoransoSettingsFile}
         Kept.ReadMemoryFromFile()

@@ -268,8 +268,7 @@ Public Class SolvingTests
 
     <Fact>
     Public Sub IDCardManagerSortsByDistanceFromTheTypedPositionOfTheField()
-        ' The program's main window as its code reaches it, not shown (closing a shown one's children hangs under Mono).
-        Dim Program = DefaultInstance
+        Dim Program = Main
         Program.ScaleX = 1 : Program.ScaleY = 1
         ' The folders as the program's start sets them; the cards memory always reads these.
         Program.DocumentsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso")

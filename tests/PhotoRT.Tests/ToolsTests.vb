@@ -24,16 +24,14 @@ Friend Module ProgramWindows
             If Not Window.Visible Then
                 Dim Start As MethodInfo = GetType(Global.PhotoRT.PhotoRT).GetMethod("MainForm_Load", BindingFlags.NonPublic Or BindingFlags.Instance)
                 GetType(Form).GetEvent("Load").RemoveEventHandler(Window, [Delegate].CreateDelegate(GetType(EventHandler), Window, Start))
-                ' As the program's own start does (CatchUnhandledExceptions), errors of the window system
-                ' are caught rather than ending the windows: Mono paints a closed MDI child once more.
-                AddHandler Application.ThreadException, Sub(s, e) WindowErrors.Add(e.Exception)
+                ' An error of the window system, which the program's own start reports as fatal
+                ' (CatchUnhandledExceptions), ends the test with it.
+                AddHandler Application.ThreadException, Sub(s, e) Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(e.Exception).Throw()
                 Window.Show()
             End If
             Return Window
         End Get
     End Property
-
-    Public ReadOnly WindowErrors As New List(Of Exception)
 
     ''' <summary>The program's main window as its own code reaches it (PhotoRT) on this thread, not started.</summary>
     Public ReadOnly Property DefaultInstance As Global.PhotoRT.PhotoRT
