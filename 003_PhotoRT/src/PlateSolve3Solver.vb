@@ -219,7 +219,7 @@ Public Class PlateSolve3Solver
                         'This particular waiting method allows the Abort Button to work
                         ' This test looks at the value of the "AbortButtonClicked" to know when to stop waiting for output results
                         HiddenDesktopRunner.RunExeHiddenWithAbortAndTimeout(inputPath, sArguments, filePath,
-                            PM.MainLevel.MaxSolveTime, MaxWaitTimeOrAbortCheck,
+                            timeout, MaxWaitTimeOrAbortCheck,
                             ParentFitsFile.ParentIDCardForm.AbortButtonClicked)
                     Else
                         'This waiting method does not check the Abort button status

@@ -7,7 +7,9 @@
 ' PinPoint32result.txt beside the image ("Connected <version>", "Solved", or the reason it failed), writes
 ' the TAN solution into the image's header and image.wcs into the memory folder: the solver's name, CRPIX1,
 ' CRPIX2, CD1_1, CD1_2, CD2_1, CD2_2, CRVAL1, CRVAL2, the catalogue and matched star counts and the mean
-' residual (NaN: solve-field does not give it).
+' residual (NaN: solve-field does not give it). Run as PhoransoPP64AllSky.exe (a copy beside the program),
+' it stands in for the helper of the 64-bit PinPoint solver's blind solve and writes PinPoint64result.txt
+' and "PinPoint 64-bit" instead.
 Imports System.Diagnostics
 Imports System.IO
 
@@ -18,7 +20,9 @@ Module Program
             Return 1
         End If
         Dim Image = ToLocalPath(args(1))
-        Dim Result = Path.Combine(Path.GetDirectoryName(Image), "PinPoint32result.txt")
+        ' The 64-bit helper is this program under the name PhoransoPP64AllSky.exe.
+        Dim Bits = If(Path.GetFileName(Environment.GetCommandLineArgs()(0)).Contains("PP64"), "64", "32")
+        Dim Result = Path.Combine(Path.GetDirectoryName(Image), "PinPoint" & Bits & "result.txt")
         If args(0) = "Connect" Then
             Using p = Process.Start(New ProcessStartInfo("solve-field", "--version") With {.UseShellExecute = False, .RedirectStandardOutput = True})
                 File.WriteAllText(Result, "Connected astrometry.net " & p.StandardOutput.ReadToEnd().Trim() & vbLf)
@@ -36,7 +40,7 @@ Module Program
         Dim Memory = ToLocalPath(args(2))
         Directory.CreateDirectory(Memory)
         File.WriteAllLines(Path.Combine(Memory, Path.GetFileNameWithoutExtension(Image) & ".wcs"),
-                           {"PinPoint 32-bit"}.Concat({"CRPIX1", "CRPIX2", "CD1_1", "CD1_2", "CD2_1", "CD2_2", "CRVAL1", "CRVAL2", "nindex", "nmatch"}.Select(Function(k) Solution(k))).Concat({"NaN"}))
+                           {"PinPoint " & Bits & "-bit"}.Concat({"CRPIX1", "CRPIX2", "CD1_1", "CD1_2", "CD2_1", "CD2_2", "CRVAL1", "CRVAL2", "nindex", "nmatch"}.Select(Function(k) Solution(k))).Concat({"NaN"}))
         File.WriteAllText(Result, "Solved" & vbLf)
         Return 0
     End Function

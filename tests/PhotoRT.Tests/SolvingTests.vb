@@ -154,10 +154,7 @@ Public Class SolvingTests
         Dim stars As List(Of Double()) = Nothing
         Dim ff = NewFitsFile(NewFolder(), stars)
         ff.PM.MainLevel.SelectedSolverIndex = 1     'PinPoint 32-bit: its helper PhoransoPP32.exe (stubs/PinPoint) beside the program
-        ' The solver appends the helper's name to the program's folder, which ends in a separator; the test
-        ' host's folder does not, so the helper is also put at the path the solver builds here.
-        Dim Helper = AppDomain.CurrentDomain.BaseDirectory & "PhoransoPP32.exe"
-        If Not File.Exists(Helper) Then File.Copy(Path.Combine(AppContext.BaseDirectory, "PhoransoPP32.exe"), Helper)
+        HelperBesideProgram("PhoransoPP32.exe")
 
         Assert.True(ff.Solve(Nothing), ff.SolveError)
 
@@ -168,6 +165,15 @@ Public Class SolvingTests
         Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
         AssertStarsAtCatalogPositions(ff, stars)
+    End Sub
+
+    ''' <summary>
+    ''' The PinPoint solvers append a helper's name to the program's folder, which ends in a separator; the test
+    ''' host's folder does not, so the helper is also put at the path the solver builds here.
+    ''' </summary>
+    Private Shared Sub HelperBesideProgram(Name As String)
+        Dim Helper = AppDomain.CurrentDomain.BaseDirectory & Name
+        If Not File.Exists(Helper) Then File.Copy(Path.Combine(AppContext.BaseDirectory, Name), Helper)
     End Sub
 
     <Fact>
@@ -186,6 +192,47 @@ Public Class SolvingTests
     End Sub
 
     <Fact>
+    Public Sub PinPoint64BlindSolvesStarFieldThroughItsAllSkyHelper()
+        Dim stars As List(Of Double()) = Nothing
+        Dim Image = NewFitsFile(NewFolder(), stars).FileName
+        ' PinPoint 64-bit chosen in Settings, Phoranso deciding its limits; a blind solve runs its helper
+        ' PhoransoPP64AllSky.exe (stubs/PinPoint) beside the program.
+        Dim PM = DefaultInstance.PM
+        PM.MainLevel.SelectedSolverIndex = 2 : PM.MainLevel.PhotoRTdecides = True
+        PM.MainLevel.WcslibSupported = Base.IsWcslibSupported()
+        HelperBesideProgram("PhoransoPP64AllSky.exe")
+
+        Dim ff = SolveInImageWindow(Image, "Blind Solve image")
+
+        ' Solved with no position: the helper's solution is the solver's, centre, scale and every star's position.
+        Assert.True(ff.IsBlindSolved)
+        Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
+        Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
+        Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
+        AssertStarsAtCatalogPositions(ff, stars)
+    End Sub
+
+    ''' <summary>
+    ''' Opens Image in an image window on the program's settings and clicks Item of its right-click menu, as a
+    ''' user does; no message box may show. Returns the window's file once the window is closed again.
+    ''' </summary>
+    Private Shared Function SolveInImageWindow(Image As String, Item As String) As FitsFile
+        Dim Card As New IDCardForm
+        Try
+            Card.Initialize(False, False)
+            Assert.True(Card.LoadFitsImage(Image, DefaultInstance.PM))
+            Using Answer As New ModalAnswerer
+                Card.PopUpMenuItemHandler(New ToolStripMenuItem(Item))
+                Assert.Empty(Answer.Said)
+            End Using
+            Return Card.FitsFile
+        Finally
+            For Each Results In Application.OpenForms.OfType(Of SolverResultsForm).ToList : Results.Close() : Next
+            Card.Close()
+        End Try
+    End Function
+
+    <Fact>
     Public Sub AstapSolvesStarFieldToItsCatalogPositions()
         Dim stars As List(Of Double()) = Nothing
         Dim ff = NewFitsFile(NewFolder(), stars)
@@ -202,11 +249,16 @@ Public Class SolvingTests
     <Fact>
     Public Sub PlateSolve3SolvesStarFieldToItsCenter()
         Dim stars As List(Of Double()) = Nothing
-        Dim ff = NewFitsFile(NewFolder(), stars)
-        ff.PM.MainLevel.SelectedSolverIndex = 4     'PlateSolve3 (stubs/PlateSolve3), at the path set in the settings
-        ff.PM.MainLevel.PlateSolve3installPath = Path.Combine(AppContext.BaseDirectory, "PlateSolve3.exe")
+        Dim Image = NewFitsFile(NewFolder(), stars).FileName
+        ' The program's settings as a new user's settings file holds them (no max solve time, Phoranso does not
+        ' decide), with PlateSolve3 (stubs/PlateSolve3) chosen in Settings at its path.
+        Dim PM = DefaultInstance.PM
+        PM.MainLevel.PhotoRTdecides = False : PM.MainLevel.MaxSolveTime = 0
+        PM.MainLevel.SelectedSolverIndex = 4
+        PM.MainLevel.PlateSolve3installPath = Path.Combine(AppContext.BaseDirectory, "PlateSolve3.exe")
+        PM.MainLevel.WcslibSupported = Base.IsWcslibSupported()
 
-        Assert.True(ff.Solve(Nothing), ff.SolveError)
+        Dim ff = SolveInImageWindow(Image, "Solve image")
 
         ' PlateSolve3 gives the centre, scale and rotation; the centre is written into the file's header.
         Assert.True(ff.PS3result.Success)
@@ -325,11 +377,29 @@ Public Class SolvingTests
             Try
                 Threading.Thread.Sleep(1000)
                 Dim stars As List(Of Double()) = Nothing
-                Dim ff = NewFitsFile(folder, stars)
-                ff.PM.MainLevel.SelectedSolverIndex = 3     'WCSAutoSolver
-                ff.PM.MainLevel.GaiaDR3Server = "http://localhost:" & port & "/tap"
+                Dim Image = NewFitsFile(folder, stars).FileName
+                Dim PM = DefaultInstance.PM
+                PM.MainLevel.SelectedSolverIndex = 3     'WCSAutoSolver
+                PM.MainLevel.GaiaDR3Server = "http://localhost:" & port & "/tap"
+                PM.MainLevel.WcslibSupported = Base.IsWcslibSupported()
+                ' The program's clock-change check ticks on a pool thread, where PhotoRT is a new window of that thread;
+                ' the thread keeps that window's synchronization context, which posts to the program's window thread.
+                ' Here each pool worker has run such a tick, as the program's timer leaves them over time.
+                Dim Workers, Io As Integer
+                Threading.ThreadPool.GetMinThreads(Workers, Io)
+                Dim Tick = GetType(Base).GetMethod("ClockChangeTimerTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+                Using Ticked As New Threading.CountdownEvent(Workers)
+                    For k = 1 To Workers
+                        Threading.ThreadPool.UnsafeQueueUserWorkItem(Sub(State)
+                                                                         Tick.Invoke(Nothing, Nothing)
+                                                                         Ticked.Signal()
+                                                                         Ticked.Wait()
+                                                                     End Sub, Nothing)
+                    Next
+                    Ticked.Wait()
+                End Using
 
-                Assert.True(ff.Solve(Nothing), ff.SolveError)
+                Dim ff = SolveInImageWindow(Image, "Solve image")
 
                 ' The centre the results window shows is the field's centre.
                 Assert.Equal(CenterRA, ff.Solver.CenterRAd() * 15, 2)
