@@ -130,12 +130,12 @@ Public Class PhotometrySettingsForm
         ' gives the picker a valid full DateTime. A stored 23:30:00 shows as 23:30:00.
         Settings_LiveMode_StopTime_DTP.Value = DateTime.UtcNow.Date.Add(reqTime)
  
-        ' This runs while FormLoaded is still False, so the checkbox follows the restored radio
-        ' state rather than the stored MultipleRingsetsEnabled, and nothing is saved yet. If
-        ' neither aperture flag was stored, multiple ringsets end up checked.
+        ' The checkbox follows the restored radio state: if neither aperture flag was stored,
+        ' multiple ringsets end up checked. FormLoaded is True by then, so a change of the
+        ' checkbox reaches the model (and its range) as a click on it does.
+        FormLoaded = True
         Call Set_MultipleRingsets_GB_Visibility()
 
-        FormLoaded = True
         PhotoRT.ExtendedBringToFront(Me)
 
     End Sub

@@ -64,7 +64,7 @@ Public Class Series
     Public Property MarkerBackgroundColor As Integer
     Public ReadOnly Property Border As New Border
 
-    ''' <summary>Set to a Range or an array; read back as a 1-based array of the values.</summary>
+    ''' <summary>Set to a Range or an array; read back as an array of the values.</summary>
     Public Property XValues As Object
         Get
             Return mXValues

@@ -77,7 +77,8 @@ Public Class Range
         End Set
     End Property
 
-    ''' <summary>The values of the range, row by row, as a 1-based 1-D array (what a chart series plots).</summary>
+    ''' <summary>The values of the range, row by row (what a chart series plots). Excel gives them 1-based; here they
+    ''' are 0-based, as Mono's LINQ takes a 1-based 1-D array for an IList(Of Object) and aborts the process.</summary>
     Friend Function ValuesList() As Array
         Dim L As New List(Of Object)
         For R As Integer = Row1 To Row2
@@ -85,11 +86,7 @@ Public Class Range
                 L.Add(CellValue(R, C))
             Next
         Next
-        Dim A As Array = Array.CreateInstance(GetType(Object), {L.Count}, {1})
-        For I As Integer = 0 To L.Count - 1
-            A.SetValue(L(I), I + 1)
-        Next
-        Return A
+        Return L.ToArray()
     End Function
 
     Public Sub ClearContents()

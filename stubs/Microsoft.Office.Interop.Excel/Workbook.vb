@@ -1,9 +1,10 @@
 ' Stands in for Microsoft Excel's automation interface (Microsoft.Office.Interop.Excel), a host program that is not
 ' to be had here. Plain stand-in: it keeps the cell values written to it; Save writes those values as a CSV file
 ' beside the workbook's file (<name>.values.csv), since no .xlsx can be written. A workbook opened from a file
-' cannot be read: it starts as the report template, an empty sheet holding one XY chart with a "magnitude" series.
+' (.xlsx) brings the charts the file holds, each with its series' names; its cell values are not read.
 Imports System.Globalization
 Imports System.IO
+Imports System.IO.Compression
 Imports System.Runtime.InteropServices
 Imports System.Text
 
@@ -34,9 +35,18 @@ Public Class Workbooks
     Public Function Open(Filename As String) As Workbook
         If Not File.Exists(Filename) Then Throw New FileNotFoundException("Workbook not found", Filename)
         Dim WB As New Workbook(Me, Path.GetFullPath(Filename))
-        Dim Template As New ChartObject
-        CType(Template.Chart.SeriesCollection(), SeriesCollection).NewSeries().Name = "magnitude"
-        WB.Sheets(1).Charts.Items.Add(Template)
+        Dim C As Xml.Linq.XNamespace = "http://schemas.openxmlformats.org/drawingml/2006/chart"
+        Using Zip As ZipArchive = ZipFile.OpenRead(Filename)
+            For Each Part As ZipArchiveEntry In Zip.Entries.Where(Function(E) E.FullName.StartsWith("xl/charts/chart"))
+                Dim Chart As New ChartObject
+                Using S As Stream = Part.Open()
+                    For Each Ser As Xml.Linq.XElement In Xml.Linq.XDocument.Load(S).Descendants(C + "ser")
+                        CType(Chart.Chart.SeriesCollection(), SeriesCollection).NewSeries().Name = Ser.Element(C + "tx")?.Descendants(C + "v").FirstOrDefault()?.Value
+                    Next
+                End Using
+                WB.Sheets(1).Charts.Items.Add(Chart)
+            Next
+        End Using
         Books.Add(WB)
         Return WB
     End Function

@@ -3,43 +3,76 @@ Imports Microsoft.Win32
 Imports Xunit
 
 ''' <summary>
-''' Excel report of the synthetic field through the Excel stand-in, as Photometry > Report Settings... selects it;
-''' the aperture tools on one frame of the field; the star-limit suggestion of the settings window.
+''' Excel and Aperture Radius reports of the synthetic field through the Excel stand-in, as Photometry > Report
+''' Settings... and Photometry Settings... select them; the aperture tools on one frame of the field; the star-limit
+''' suggestion of the settings window.
 ''' </summary>
 <Collection("Program windows")>
 Public Class ApertureAndExcelTests
     Implements IDisposable
 
     Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "ApertureAndExcelTests_" & Guid.NewGuid.ToString("N"))
-    Private Const ExcelKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\excel.exe"
+
+    ''' <summary>
+    ''' Excel as a user installs it for the stand-in: its App Paths key, which Mono keeps under MONO_REGISTRY_PATH,
+    ''' and the report templates built beside the program, copied to the main window's Documents\Phoranso folder:
+    ''' here the field's, and for a report made on a worker thread, that thread's own main window's, $HOME/Phoranso.
+    ''' </summary>
+    Private Sub InstallExcel()
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\excel.exe").Close()
+        Assert.True(Global.PhotoRT.Base.IsExcelInstalled())
+        For Each Folder In {Main.DocumentsFolder, Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso")}
+            For Each Template In Directory.GetFiles(Path.GetDirectoryName(GetType(Global.PhotoRT.PhotoRT).Assembly.Location), "* template.xlsx")
+                File.Copy(Template, Path.Combine(Folder, Path.GetFileName(Template)), True)
+            Next
+        Next
+    End Sub
 
     <Fact>
     Public Sub ExcelReportHoldsTheVariablesMagnitudes()
         Dim Night = PhotometryTests.PrepareField(Root)
-        ' Excel counts as installed when its App Paths key stands; Mono keeps that key under MONO_REGISTRY_PATH.
-        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Root, "registry"))
-        Registry.LocalMachine.CreateSubKey(ExcelKey).Close()
-        Try
-            Assert.True(Global.PhotoRT.Base.IsExcelInstalled())
-            File.WriteAllBytes(Path.Combine(Main.DocumentsFolder, "Excel report template.xlsx"), {})
-            Main.BatchMode = False
-            ClickMenu(Main, "ReportSettingsToolStripMenuItem_Click")
-            Main.mReportsSettingsForm.Settings_XLSReport_CB.Checked = True
-            Main.mReportsSettingsForm.Close()
-            Main.BatchMode = True
+        InstallExcel()
+        RunLicenceCheck()
+        Main.BatchMode = False
+        ClickMenu(Main, "ReportSettingsToolStripMenuItem_Click")
+        Main.mReportsSettingsForm.Settings_XLSReport_CB.Checked = True
+        Main.BatchMode = True
+        Using Answerer As New ModalAnswerer
             Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}))
-        Finally
-            Registry.LocalMachine.DeleteSubKey(ExcelKey, False)
-        End Try
+        End Using
 
         ' The stand-in saves the sheet's values beside the workbook; observation rows: file, target, JD, magnitude, ...
         Dim Saved = Directory.GetFiles(Night, "*.values.csv", SearchOption.AllDirectories).Single
-        Dim Rows = File.ReadAllLines(Saved).Where(Function(l) l.StartsWith("frame")).Select(Function(l) l.Split(","c)).ToList
-        Assert.Equal(PhotometryTests.VarMags.Length, Rows.Count)
-        For Each r In Rows
-            Dim Frame = CInt(Math.Round((Double.Parse(r(2), Globalization.CultureInfo.InvariantCulture) - 2460371.4) / 0.01))
-            Assert.InRange(Double.Parse(r(3), Globalization.CultureInfo.InvariantCulture), PhotometryTests.VarMags(Frame) - 0.05, PhotometryTests.VarMags(Frame) + 0.05)
-        Next
+        PhotometryTests.AssertFollowsSetMagnitudes(File.ReadAllLines(Saved).Where(Function(l) l.StartsWith("frame")).Select(Function(l) l.Split(","c).Skip(2).ToArray), True)
+    End Sub
+
+    <Fact>
+    Public Sub ApertureRadiusReportOfAPhotometryWindowRunOnFiveRingsets()
+        Dim Night = PhotometryTests.PrepareField(Root)
+        InstallExcel()
+        RunLicenceCheck()
+        Main.BatchMode = False
+        ' Photometry > Photometry Settings...: with no aperture mode stored, multiple ringsets show checked; 3 to 7
+        ' pixels, step 1: the five ringsets the report needs.
+        ClickMenu(Main, "SettingsToolStripMenuItem1_Click")
+        Dim Settings = Main.mPhotometrySettingsForm
+        Assert.True(Settings.Settings_MultipleRingsets_CB.Checked)
+        Settings.Settings_MultipleRingsets_ToPixels_UD.Value = 7
+        Settings.Settings_MultipleRingsets_FromPixels_UD.Value = 3
+        Settings.Settings_MultipleRingsets_StepSize_UD.Value = 1
+        Using Answerer As New ModalAnswerer
+            PhotometryTests.RunPhotometryWindow(Night)
+        End Using
+
+        ' The stand-in saves the sheet's values beside the workbook: the radii, the combined scatter, the optimal radius.
+        Dim Saved = File.ReadAllLines(Directory.GetFiles(Path.Combine(Night, "Reports"), "*Aperture Radius report*.values.csv").Single)
+        ' Trial mode: 5 to 7 of the 8 frames.
+        Assert.InRange(CInt(Saved.Single(Function(l) l.StartsWith("Aperture Radius results based on")).Split(" "c)(5)), 5, 7)
+        Dim Row = Function(Name As String) Saved.Last(Function(l) l.StartsWith(Name & ",")).Split(","c).Skip(1).Where(Function(v) v.Trim <> "").Select(Function(v) Double.Parse(v, Globalization.CultureInfo.InvariantCulture)).ToArray
+        Assert.Equal({3.0, 4.0, 5.0, 6.0, 7.0}, Row("Radius"))
+        Assert.All(Row("Phoranso Combined stddev"), Sub(v) Assert.InRange(v, 0.0001, 0.05))
+        Assert.Contains(Row("Optimal Radius").Single, Row("Radius"))
     End Sub
 
     ''' <summary>An ID card window on one frame of the field, solved from its header's WCS, as the active window.</summary>

@@ -129,7 +129,9 @@ Public Class PhotometryTests
     Implements IDisposable
 
     Private ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "PhotometryTests_" & Guid.NewGuid.ToString("N"))
-    Friend Shared ReadOnly VarMags() As Double = {12.0, 12.3, 12.6, 12.9, 12.45}
+    Friend Shared ReadOnly VarMags() As Double = {12.0, 12.3, 12.6, 12.9, 12.45, 12.15, 12.75, 12.3}
+    ''' <summary>What the reports' run says when the licence check left trial mode on.</summary>
+    Friend Const TrialNotice As String = "Trial mode restriction: photometric reports will contain a random selection of your observations"
 
     ''' <summary>Frames, catalogue and ID card of the field; the settings the photometry reads.</summary>
     Friend Shared Function PrepareField(Root As String) As String
@@ -175,24 +177,26 @@ Public Class PhotometryTests
     <Fact>
     Public Sub CommandLinePhotometryWritesReportsThatFollowTheVariable()
         Dim Night = PrepareField(Root)
+        RunLicenceCheck()
         Dim Params As New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}
-        Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
+        Using Answerer As New ModalAnswerer
+            Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
+            Assert.Equal({TrialNotice}, Answerer.Said)
+        End Using
 
         Dim Reports = Directory.GetFiles(Night, "*", SearchOption.AllDirectories).Where(Function(f) f.Contains("Reports")).ToList
         Assert.Contains(Reports, Function(f) f.EndsWith(".csv"))
         Dim Aavso = Reports.Where(Function(f) File.ReadAllText(f).StartsWith("#TYPE=EXTENDED")).ToList
         Assert.NotEmpty(Aavso)
         ' AAVSO extended lines: NAME,DATE,MAG,MERR,FILT,...
-        AssertFollowsSetMagnitudes(File.ReadAllLines(Aavso(0)).Where(Function(l) l.StartsWith(TargetName & ",")).Select(Function(l) l.Split(","c).Skip(1).ToArray))
+        AssertFollowsSetMagnitudes(File.ReadAllLines(Aavso(0)).Where(Function(l) l.StartsWith(TargetName & ",")).Select(Function(l) l.Split(","c).Skip(1).ToArray), True)
     End Sub
 
     <Fact>
     Public Sub PhotometryWindowRunWritesTheReportsChosenInReportSettings()
         Dim Night = PrepareField(Root)
+        RunLicenceCheck()
         Main.BatchMode = False
-        ' File > Settings: astrometry.net is the solver here, and the frames' WCS header stands.
-        Main.PM.MainLevel.SelectedSolverIndex = 5
-        Main.PM.MainLevel.SkipSolving = True
         Using Answerer As New ModalAnswerer
             ' Photometry > Report Settings...: AAVSO and CSV off, ZALVONOR on; kept in the settings file.
             ClickMenu(Main, "ReportSettingsToolStripMenuItem_Click")
@@ -208,25 +212,34 @@ Public Class PhotometryTests
             Settings.Close()
             Application.DoEvents()
 
-            ' Photometry > Photometry...: the folder, the Photometry button, then Create Reports.
-            ClickMenu(Main, "WatchFolderToolStripMenuItem_Click")
-            Dim Form = Main.PhotometryForm
-            Form.ScienceImagesFolder_TB.Text = Night
-            Form.ReportsFolder_TB.Text = "Reports"
-            Form.CalibrateImages_CB.Checked = False
-            Form.CleanMemory_CB.Checked = False
-            Form.Photometry_Btn.PerformClick()
-            Assert.True(WaitFor(Function() Form.Photometry_Btn.Enabled, 120))
-            Form.CreateReports_Btn.PerformClick()
-            Assert.True(WaitFor(Function() Form.CreateReports_Btn.Enabled, 120))
-            Assert.Empty(Answerer.Said)
+            RunPhotometryWindow(Night)
+            Assert.Equal({TrialNotice}, Answerer.Said)
         End Using
 
         Dim Reports = Directory.GetFiles(Path.Combine(Night, "Reports"))
         Assert.DoesNotContain(Reports, Function(f) f.EndsWith("AAVSO report.txt") OrElse f.EndsWith("CSV report.csv"))
         ' ZALVONOR observation lines: JD, the variable's magnitude, its error, ...
         Dim Zalvonor = Reports.Single(Function(f) f.EndsWith("ZALVONOR report.txt"))
-        AssertFollowsSetMagnitudes(File.ReadAllLines(Zalvonor).Where(Function(l) l.StartsWith("24603")).Select(Function(l) l.Split(" "c)))
+        AssertFollowsSetMagnitudes(File.ReadAllLines(Zalvonor).Where(Function(l) l.StartsWith("24603")).Select(Function(l) l.Split(" "c)), True)
+    End Sub
+
+    ''' <summary>
+    ''' File > Settings: astrometry.net is the solver here, and the frames' WCS header stands. Photometry >
+    ''' Photometry...: the folder, the Photometry button, then Create Reports.
+    ''' </summary>
+    Friend Shared Sub RunPhotometryWindow(Night As String)
+        Main.PM.MainLevel.SelectedSolverIndex = 5
+        Main.PM.MainLevel.SkipSolving = True
+        ClickMenu(Main, "WatchFolderToolStripMenuItem_Click")
+        Dim Form = Main.PhotometryForm
+        Form.ScienceImagesFolder_TB.Text = Night
+        Form.ReportsFolder_TB.Text = "Reports"
+        Form.CalibrateImages_CB.Checked = False
+        Form.CleanMemory_CB.Checked = False
+        Form.Photometry_Btn.PerformClick()
+        Assert.True(WaitFor(Function() Form.Photometry_Btn.Enabled, 120))
+        Form.CreateReports_Btn.PerformClick()
+        Assert.True(WaitFor(Function() Form.CreateReports_Btn.Enabled, 120))
     End Sub
 
     <Fact>
@@ -243,7 +256,7 @@ Public Class PhotometryTests
             Selector.OK_Btn.PerformClick()
             Dim Curve = Application.OpenForms.OfType(Of Global.PhotoRT.ObsWindowForm).Single(Function(f) f.Text.StartsWith("Light curve of " & TargetName))
             Dim VSet = CType(GetType(Global.PhotoRT.ObsWindow).GetField("TargetStarObsSetV", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Curve.ParentObsWin), Global.PhotoRT.ObsSet)
-            AssertFollowsSetMagnitudes(VSet.obs.Select(Function(o) {o.jd.ToString(Globalization.CultureInfo.InvariantCulture), o.mag.ToString(Globalization.CultureInfo.InvariantCulture)}))
+            AssertFollowsSetMagnitudes(VSet.obs.Select(Function(o) {o.jd.ToString(Globalization.CultureInfo.InvariantCulture), o.mag.ToString(Globalization.CultureInfo.InvariantCulture)}), False)
             Curve.Close()
         End Using
     End Sub
@@ -318,8 +331,11 @@ Public Class PhotometryTests
         Main.mPhotometrySettingsForm.Close()
     End Sub
 
-    ''' <summary>Each report line (JD, magnitude, ...) gives the magnitude set for its frame, one line a frame.</summary>
-    Private Sub AssertFollowsSetMagnitudes(Lines As IEnumerable(Of String()))
+    ''' <summary>
+    ''' Each line (JD, magnitude, ...) gives the magnitude set for its frame, one line a frame: every frame, or in
+    ''' trial mode the random 5 to 7 of the 8 frames that the program's trial rule keeps in its reports.
+    ''' </summary>
+    Friend Shared Sub AssertFollowsSetMagnitudes(Lines As IEnumerable(Of String()), TrialMode As Boolean)
         Dim Frames As New List(Of Integer)
         For Each l In Lines
             Dim JD = Double.Parse(l(0), Globalization.CultureInfo.InvariantCulture)
@@ -327,7 +343,8 @@ Public Class PhotometryTests
             Assert.InRange(Double.Parse(l(1), Globalization.CultureInfo.InvariantCulture), VarMags(Frame) - 0.05, VarMags(Frame) + 0.05)
             Frames.Add(Frame)
         Next
-        Assert.Equal({0, 1, 2, 3, 4}, Frames.OrderBy(Function(f) f))
+        Assert.Equal(Frames.Count, Frames.Distinct.Count)
+        If TrialMode Then Assert.InRange(Frames.Count, 5, 7) Else Assert.Equal(VarMags.Length, Frames.Count)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -42,6 +42,16 @@ Friend Module ProgramWindows
         End Get
     End Property
 
+    ''' <summary>
+    ''' The licence check that the program's start runs: with no key it takes its trial path, which turns trial mode
+    ''' on (PhotoRT.TM); its trial dialog is closed, as its Continue button does.
+    ''' </summary>
+    Public Sub RunLicenceCheck()
+        Using Answerer As New ModalAnswerer
+            Main.mySiLP.Graphics_Start()
+        End Using
+    End Sub
+
     ''' <summary>Runs the handler that a menu item of Window's menus is joined to.</summary>
     Public Sub ClickMenu(Window As Form, Handler As String)
         Window.GetType().GetMethod(Handler, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Window, {Nothing, EventArgs.Empty})
