@@ -87,14 +87,6 @@ Public Class FitsImageTests
         Assert.Equal("2024-03-01T22:10:00", Again.GetKeyValue("DATE-OBS"))
     End Sub
 
-    ''' <summary>xdotool, a user's mouse and keys on the display the tests run on; returns what it prints.</summary>
-    Private Shared Function Xdo(Args As String) As String
-        Using P As Process = Process.Start(New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-            Xdo = P.StandardOutput.ReadToEnd()
-            P.WaitForExit()
-        End Using
-    End Function
-
     <Fact>
     Public Sub FileExit_WithImageWindowsOpen_EndsTheProgramAndNamesItsSettingsFile()
         ' The program as the README starts it, in a process of its own (Exit ends its process), on

@@ -130,7 +130,7 @@ Public Class IDCardWindowTests
             Dim Inside As MdiClient = Main.Controls.OfType(Of MdiClient).Single
             Card.Top -= Math.Max(0, Save.Bottom + 10 - Math.Min(Screen.PrimaryScreen.Bounds.Bottom, Inside.RectangleToScreen(Inside.ClientRectangle).Bottom))
             Save = Card.Save_Btn.RectangleToScreen(Card.Save_Btn.ClientRectangle)
-            Process.Start("xdotool", $"mousemove {Save.X + Save.Width \ 2} {Save.Y + Save.Height \ 2} click 1").WaitForExit()
+            Xdo($"mousemove {Save.X + Save.Width \ 2} {Save.Y + Save.Height \ 2} click 1")
             Assert.True(WaitFor(Function() File.Exists(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml")), 20))
             Dim Saved As IDCard = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
             Assert.Equal("X001F20", Saved.ChartID)

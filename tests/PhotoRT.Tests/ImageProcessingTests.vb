@@ -155,8 +155,7 @@ Public Class ImageProcessingWindowTests
         ClickMenu(Main, "ImageMath_TSMI_Click")
         ' The window opens whole, in one window of its name on the screen.
         Application.DoEvents()
-        Dim Search As Process = Process.Start(New ProcessStartInfo("xdotool", "search --onlyvisible --name ""^Image math$""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        Assert.Single(Search.StandardOutput.ReadToEnd.Split(ChrW(10)).Where(Function(l) l <> ""))
+        Assert.Single(Xdo("search --onlyvisible --name ""^Image math$""").Split(ChrW(10)).Where(Function(l) l <> ""))
         Return Main.ImageMathForm
     End Function
 

@@ -67,6 +67,14 @@ Friend Module ProgramWindows
         Return Done()
     End Function
 
+    ''' <summary>xdotool, a user's mouse and keys on the display the tests run on; returns what it prints.</summary>
+    Public Function Xdo(Args As String) As String
+        Using P As Process = Process.Start(New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Xdo = P.StandardOutput.ReadToEnd()
+            P.WaitForExit()
+        End Using
+    End Function
+
     Public Function FreePort() As Integer
         Dim L As New TcpListener(IPAddress.Loopback, 0)
         L.Start()
