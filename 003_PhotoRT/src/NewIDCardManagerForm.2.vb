@@ -165,6 +165,7 @@ Partial Public Class NewIDCardManagerForm
             .Name = "SearchTextBox"
             .AutoSize = False
             .Width = Base.SX(180)
+            .Control.MinimumSize = New Size(.Width, 0) ' Mono lays the box out at its text box's preferred width (0), not at Width
             AddHandler .KeyDown, Sub(sender, e)
                                      If e.KeyCode = Keys.Enter Then
                                          ' The term is read before the deferred call so the search

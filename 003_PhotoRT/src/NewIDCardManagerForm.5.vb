@@ -539,6 +539,7 @@ Partial Public Class NewIDCardManagerForm
             e.Handled = True
             ' The Delete key always removes the .xml and the .png, never the image alone.
             DeleteIDCardsClick(False)
+            DGV2.Focus() ' under Mono the grid gets no keys after the confirmation box closes
         End If
         If e.Control AndAlso e.KeyCode = Keys.C Then
             e.Handled = True

@@ -267,6 +267,7 @@ Partial Public Class NewIDCardManagerForm
                 .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
                 .RowHeadersVisible = False
                 .AllowUserToAddRows = False
+                .AllowUserToDeleteRows = False ' the Delete key deletes through DGV2_KeyDown; Mono's grid would also remove rows itself
                 .AllowUserToResizeRows = False
                 .SelectionMode = DataGridViewSelectionMode.FullRowSelect
                 .EnableHeadersVisualStyles = False

@@ -118,6 +118,61 @@ Public Class IDCardTests
         End Try
     End Sub
 
+    ''' <summary>Variable ID Card > ID Cards manager, on the cards MGR Alpha, MGR Beta and MGR Gamma.</summary>
+    Private Shared Function OpenManager() As NewIDCardManagerForm
+        For Each Name As String In ForgetCards("MGR Alpha", "MGR Beta", "MGR Gamma")
+            WriteCard(Name, 10, 10, Main.IDCardsFolder)
+        Next
+        Main.CurrentDataBaseName = "Master"
+        ClickMenu(Main, "IDCardManager_TSMI_Click")
+        Application.DoEvents()
+        Return Main.NewIDCardManagerForm
+    End Function
+
+    <Fact>
+    Public Sub Manager_FindBox_TakesATypedName_AndEnterSelectsItsRow()
+        Dim Manager As NewIDCardManagerForm = OpenManager()
+        Try
+            ' Clicked in the middle of the field the menu bar shows for it (180 pixels from its left edge).
+            Dim Box As ToolStripTextBox = CType(Member(Manager, "searchTextBox"), ToolStripTextBox)
+            Dim Field As Rectangle = Box.Owner.RectangleToScreen(New Rectangle(Box.Bounds.X, Box.Bounds.Y, Base.SX(180), Box.Bounds.Height))
+            Xdo($"mousemove {Field.X + Field.Width \ 2} {Field.Y + Field.Height \ 2} click 1")
+            Xdo("type ""MGR Gamma""")
+            Xdo("key Return")
+            Dim Grid As DataGridView = CType(Member(Manager, "_DGV2"), DataGridView)
+            Assert.True(WaitFor(Function() CType(Grid.CurrentRow.DataBoundItem, IDCard).TargetName = "MGR Gamma", 10))
+        Finally
+            Manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Manager_DeleteKey_NoKeepsEveryCard_YesRemovesOnlyTheSelectedCard()
+        Dim Manager As NewIDCardManagerForm = OpenManager()
+        Try
+            Dim Grid As DataGridView = CType(Member(Manager, "_DGV2"), DataGridView)
+            Dim Rows As Func(Of String()) = Function() Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CType(r.DataBoundItem, IDCard).TargetName).Where(Function(n) n.StartsWith("MGR")).ToArray
+            Dim Files As Func(Of String()) = Function() {"MGR Alpha", "MGR Beta", "MGR Gamma"}.Where(Function(n) File.Exists(Path.Combine(Main.IDCardsFolder, n & ".xml"))).ToArray
+            ' MGR Gamma's row clicked and the Delete key pressed, twice: the box answered No, then Yes, by a
+            ' click on its button from outside (the box holds the window messages).
+            For Each Answer As String In {"No", "Yes"}
+                Dim Row As Rectangle = Grid.RectangleToScreen(Grid.GetRowDisplayRectangle(Array.IndexOf(Rows(), "MGR Gamma"), True))
+                Xdo($"mousemove {Row.X + 20} {Row.Y + Row.Height \ 2} click 1")
+                Using Answering As Process = Process.Start("timeout", $"20 xdotool search --sync --onlyvisible --name ^{Answer}$ mousemove --window %1 4 4 click 1")
+                    Xdo("key Delete")
+                    Assert.True(WaitFor(Function() Answering.HasExited, 30) AndAlso Answering.ExitCode = 0, $"No box to answer {Answer}")
+                End Using
+                Application.DoEvents()
+                Dim Kept As String() = If(Answer = "No", {"MGR Alpha", "MGR Beta", "MGR Gamma"}, {"MGR Alpha", "MGR Beta"})
+                Assert.Equal(Kept, Rows())
+                Assert.Equal(Kept, Files())
+            Next
+            Assert.EndsWith($"Showing {Grid.Rows.Count} ID Cards", Manager.Text)
+        Finally
+            Manager.Close()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub NewCard_FromAAVSOChart_IsSavedAndOpensWithTheSameStars()
         ' The look-up of the New ID card window: the typed name resolves to the chart of its formal name.
