@@ -199,7 +199,14 @@ Public Class ThreadSafeTimer
     Private Sub TimerCallback(ByVal state As Object)
         ' Raised on a thread-pool thread, not the UI thread. Handlers that touch controls must
         ' marshal. A tick can start before the previous one has finished.
-        RaiseEvent Tick(Me, EventArgs.Empty)
+        ' A window a handler makes here installs its synchronization context on the pool thread, which Mono's pool,
+        ' unlike .NET's, keeps after the callback: it is put back, or later work there posts to the UI thread.
+        Dim Context As Threading.SynchronizationContext = Threading.SynchronizationContext.Current
+        Try
+            RaiseEvent Tick(Me, EventArgs.Empty)
+        Finally
+            Threading.SynchronizationContext.SetSynchronizationContext(Context)
+        End Try
     End Sub
 End Class
 

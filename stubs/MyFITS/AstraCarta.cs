@@ -28,7 +28,7 @@ namespace MyFITS
                 "WHERE 1=CONTAINS(POINT('ICRS',ra,dec),CIRCLE('ICRS',{1},{2},{3})) ORDER BY phot_g_mean_mag", top, ra, dec, radius);
             string url = Server.TrimEnd('/') + "/sync?REQUEST=doQuery&LANG=ADQL&FORMAT=votable&QUERY=" + Uri.EscapeDataString(adql);
             // python3 fetches it, not Mono's WebClient: waited on here from the program's window thread, WebClient takes its
-            // answer in on a pool thread, and on one that made a window (the program's clock-change check does) posts it on
+            // answer in on a pool thread, and on one that made a window (as the clock-change check's did, until its timer put the context back) posts it on
             // to the window thread, which waits here: the query then failed after WebClient's 100 s time-out.
             try
             {

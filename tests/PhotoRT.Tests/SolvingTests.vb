@@ -384,7 +384,7 @@ Public Class SolvingTests
                 PM.MainLevel.WcslibSupported = Base.IsWcslibSupported()
                 ' The program's clock-change check ticks on a pool thread, where PhotoRT is a new window of that thread;
                 ' the thread keeps that window's synchronization context, which posts to the program's window thread.
-                ' Here each pool worker has run such a tick, as the program's timer leaves them over time.
+                ' Here each pool worker has run such a tick outside the timer (which puts the context back), as other pool work may.
                 Dim Workers, Io As Integer
                 Threading.ThreadPool.GetMinThreads(Workers, Io)
                 Dim Tick = GetType(Base).GetMethod("ClockChangeTimerTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)

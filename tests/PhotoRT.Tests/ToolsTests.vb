@@ -295,8 +295,45 @@ Public Class ToolsTests
     Public Sub DownloadTutorialFromFTPServer_CopiesTheTutorialsFolder()
         Dim Port As Integer = FreePort()
         Dim Server As Process = StartStandIn("FTPServer", Port, Nothing)
+        ' The windows run on a thread of their own, so that a freeze of that thread fails the test after a time limit.
+        Dim Failed As Runtime.ExceptionServices.ExceptionDispatchInfo = Nothing
+        Dim Window As New Threading.Thread(Sub()
+                                               Try
+                                                   DownloadTutorialFromFTPServer(Port)
+                                               Catch ex As Exception
+                                                   Failed = Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex)
+                                               End Try
+                                           End Sub) With {.IsBackground = True}
+        Try
+            Window.Start()
+            Assert.True(Window.Join(TimeSpan.FromSeconds(90)), "The program stopped responding")
+            Failed?.Throw()
+        Finally
+            Server.Kill()
+        End Try
+    End Sub
+
+    Private Sub DownloadTutorialFromFTPServer(Port As Integer)
         Try
             Main.PM.MainLevel.DownloadFTPServer = "ftp://127.0.0.1:" & Port
+            ' The clock-change check, started as the program's start does; its timer's tick (which makes PhotoRT, a
+            ' window, on its pool thread) has run on each pool worker, as the timer spreads its ticks over time (minutes
+            ' apart: two ticks on one thread within the clock's millisecond would be a clock change).
+            ClockChangeTimerStart(300)
+            Dim ClockTimer As Object = GetType(Base).GetField("_ClockChangeTimer", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+            Dim Workers, Io As Integer
+            Threading.ThreadPool.GetMinThreads(Workers, Io)
+            Using Ticked As New Threading.CountdownEvent(Workers)
+                For k = 1 To Workers
+                    Threading.ThreadPool.UnsafeQueueUserWorkItem(Sub(State)
+                                                                     Threading.Thread.Sleep(10)
+                                                                     ClockTimer.GetType().GetMethod("TimerCallback", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ClockTimer, {Nothing})
+                                                                     Ticked.Signal()
+                                                                     Ticked.Wait()
+                                                                 End Sub, Nothing)
+                Next
+                Ticked.Wait()
+            End Using
             ClickMenu(Main, "TutorialDownloadFromFTPServerTSMU_Click")
             Using Answer As New ModalAnswerer
                 ClickMenu(Main.mTutorialDownloadForm, "OK_Btn_Click")
@@ -305,7 +342,6 @@ Public Class ToolsTests
             End Using
             Assert.StartsWith("Sample tutorial", File.ReadAllText(Main.DocumentsFolder & "\Tutorials\README.txt"))
         Finally
-            Server.Kill()
             Main.mTutorialDownloadForm.Close()
         End Try
     End Sub
