@@ -385,19 +385,8 @@ Public Class SolvingTests
                 ' The program's clock-change check ticks on a pool thread, where PhotoRT is a new window of that thread;
                 ' the thread keeps that window's synchronization context, which posts to the program's window thread.
                 ' Here each pool worker has run such a tick outside the timer (which puts the context back), as other pool work may.
-                Dim Workers, Io As Integer
-                Threading.ThreadPool.GetMinThreads(Workers, Io)
                 Dim Tick = GetType(Base).GetMethod("ClockChangeTimerTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
-                Using Ticked As New Threading.CountdownEvent(Workers)
-                    For k = 1 To Workers
-                        Threading.ThreadPool.UnsafeQueueUserWorkItem(Sub(State)
-                                                                         Tick.Invoke(Nothing, Nothing)
-                                                                         Ticked.Signal()
-                                                                         Ticked.Wait()
-                                                                     End Sub, Nothing)
-                    Next
-                    Ticked.Wait()
-                End Using
+                OnEachPoolWorker(Sub() Tick.Invoke(Nothing, Nothing))
 
                 Dim ff = SolveInImageWindow(Image, "Solve image")
 

@@ -67,6 +67,22 @@ Friend Module ProgramWindows
         Return Done()
     End Function
 
+    ''' <summary>Runs Work once on each pool worker, all of them at once, as the program's pool work spreads over them in time.</summary>
+    Public Sub OnEachPoolWorker(Work As Action)
+        Dim Workers, Io As Integer
+        Threading.ThreadPool.GetMinThreads(Workers, Io)
+        Using Ticked As New Threading.CountdownEvent(Workers)
+            For k = 1 To Workers
+                Threading.ThreadPool.UnsafeQueueUserWorkItem(Sub(State)
+                                                                 Work()
+                                                                 Ticked.Signal()
+                                                                 Ticked.Wait()
+                                                             End Sub, Nothing)
+            Next
+            Ticked.Wait()
+        End Using
+    End Sub
+
     ''' <summary>xdotool, a user's mouse and keys on the display the tests run on; returns what it prints.</summary>
     Public Function Xdo(Args As String) As String
         Using P As Process = Process.Start(New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
@@ -321,19 +337,10 @@ Public Class ToolsTests
             ' apart: two ticks on one thread within the clock's millisecond would be a clock change).
             ClockChangeTimerStart(300)
             Dim ClockTimer As Object = GetType(Base).GetField("_ClockChangeTimer", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-            Dim Workers, Io As Integer
-            Threading.ThreadPool.GetMinThreads(Workers, Io)
-            Using Ticked As New Threading.CountdownEvent(Workers)
-                For k = 1 To Workers
-                    Threading.ThreadPool.UnsafeQueueUserWorkItem(Sub(State)
-                                                                     Threading.Thread.Sleep(10)
-                                                                     ClockTimer.GetType().GetMethod("TimerCallback", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ClockTimer, {Nothing})
-                                                                     Ticked.Signal()
-                                                                     Ticked.Wait()
-                                                                 End Sub, Nothing)
-                Next
-                Ticked.Wait()
-            End Using
+            OnEachPoolWorker(Sub()
+                                 Threading.Thread.Sleep(10)
+                                 ClockTimer.GetType().GetMethod("TimerCallback", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(ClockTimer, {Nothing})
+                             End Sub)
             ClickMenu(Main, "TutorialDownloadFromFTPServerTSMU_Click")
             Using Answer As New ModalAnswerer
                 ClickMenu(Main.mTutorialDownloadForm, "OK_Btn_Click")
