@@ -101,6 +101,7 @@ Public Module FitsImageDecomposition
 
             Dim globalMinFlux As New FluxPixel(0, 0, Double.MaxValue)
             Dim globalMaxFlux As New FluxPixel(0, 0, Double.MinValue)
+            Dim globalExtremesLock As New Object()
 
             Dim options = New ParallelOptions With {
                         .MaxDegreeOfParallelism = Environment.ProcessorCount
@@ -144,12 +145,14 @@ Public Module FitsImageDecomposition
                                                    _BgMetrics.FastLocalBgMapPerRegion(region.RegionSequenceNumber, 2) = region.LocalBackgroundThresold
 
                                                    Dim localpeaks As New List(Of FluxPixel)
+                                                   Dim regionMinFlux As New FluxPixel(0, 0, Double.MaxValue)
+                                                   Dim regionMaxFlux As New FluxPixel(0, 0, Double.MinValue)
                                                    For row As Integer = region.BoundingBox.Top To region.BoundingBox.Bottom
                                                        For col As Integer = region.BoundingBox.Left To region.BoundingBox.Right
                                                            Dim pixelValue = _fluxMatrix(row, col)
 
-                                                           If _fluxMatrix(row, col) >= globalMaxFlux.Value Then globalMaxFlux.Value = _fluxMatrix(row, col) : globalMaxFlux.Row = row : globalMaxFlux.Col = col
-                                                           If _fluxMatrix(row, col) <= globalMinFlux.Value Then globalMinFlux.Value = _fluxMatrix(row, col) : globalMinFlux.Row = row : globalMinFlux.Col = col
+                                                           If _fluxMatrix(row, col) >= regionMaxFlux.Value Then regionMaxFlux.Value = _fluxMatrix(row, col) : regionMaxFlux.Row = row : regionMaxFlux.Col = col
+                                                           If _fluxMatrix(row, col) <= regionMinFlux.Value Then regionMinFlux.Value = _fluxMatrix(row, col) : regionMinFlux.Row = row : regionMinFlux.Col = col
 
                                                            ' A pixel counts as a peak if it is at or above its
                                                            ' region threshold and no neighbour is strictly
@@ -185,6 +188,10 @@ Public Module FitsImageDecomposition
                                                    For Each fp In localpeaks
                                                        fluxPeaks.Add(fp)
                                                    Next
+                                                   SyncLock globalExtremesLock
+                                                       If regionMaxFlux.Value >= globalMaxFlux.Value Then globalMaxFlux.Value = regionMaxFlux.Value : globalMaxFlux.Row = regionMaxFlux.Row : globalMaxFlux.Col = regionMaxFlux.Col
+                                                       If regionMinFlux.Value <= globalMinFlux.Value Then globalMinFlux.Value = regionMinFlux.Value : globalMinFlux.Row = regionMinFlux.Row : globalMinFlux.Col = regionMinFlux.Col
+                                                   End SyncLock
                                                    regionMetrics.Add(region)
                                                End Sub)
 
@@ -501,9 +508,10 @@ Public Module FitsImageDecomposition
 
             ' The fill starts only if the peak pixel is strictly above element 2 of its own local
             ' background entry and no other fill has already claimed it. The visited array is
-            ' shared by every task in GetConnectedComponents, so a pixel joins at most one
+            ' shared by every task in GetConnectedComponents; the check, the claim and the fill
+            ' hold its lock, so one fill takes a whole component and a pixel joins at most one
             ' component.
-            If _fluxMatrix(row, col) > _BgMetrics.LocalBgMetrics(row, col)(2) AndAlso Not visited(row, col) Then
+            If _fluxMatrix(row, col) > _BgMetrics.LocalBgMetrics(row, col)(2) Then
                 ' From here on, minCol and maxCol hold row indices and minRow and maxRow hold
                 ' column indices. They feed the BoundingBox below in the same (top, left, bottom,
                 ' right) order used for the region boxes.
@@ -515,49 +523,52 @@ Public Module FitsImageDecomposition
 
                 Dim connectPixels As New List(Of FluxPixel)
                 Dim queue As New Queue(Of FluxPixel)
-                queue.Enqueue(fluxPeak)
-                visited(row, col) = True
+                SyncLock visited
+                    If visited(row, col) Then Return centroids
+                    queue.Enqueue(fluxPeak)
+                    visited(row, col) = True
 
-                Do While queue.Count > 0
-                    ' Pop front
-                    Dim current As FluxPixel = queue.Dequeue()
-                    connectPixels.Add(current)
+                    Do While queue.Count > 0
+                        ' Pop front
+                        Dim current As FluxPixel = queue.Dequeue()
+                        connectPixels.Add(current)
 
-                    ' Expand bounding box min and bounds if exceeded
-                    Dim currentRow As Integer = current.Row
-                    Dim currentCol As Integer = current.Col
+                        ' Expand bounding box min and bounds if exceeded
+                        Dim currentRow As Integer = current.Row
+                        Dim currentCol As Integer = current.Col
 
-                    If currentRow < minCol Then minCol = currentRow
-                    If currentRow > maxCol Then maxCol = currentRow
-                    If currentCol < minRow Then minRow = currentCol
-                    If currentCol > maxRow Then maxRow = currentCol
+                        If currentRow < minCol Then minCol = currentRow
+                        If currentRow > maxCol Then maxCol = currentRow
+                        If currentCol < minRow Then minRow = currentCol
+                        If currentCol > maxRow Then maxRow = currentCol
 
-                    ' Explore 8 neighbors
-                    For dr As Integer = -1 To 1
-                        For dc As Integer = -1 To 1
-                            ' Only offsets where dr or dc is zero pass this test. The fill
-                            ' therefore grows through the four edge-sharing neighbours, and
-                            ' diagonal-only contact does not join pixels.
-                            If dr * dc = 0 Then
-                                Dim nRow As Integer = currentRow + dr
-                                Dim nCol As Integer = currentCol + dc
-                                If nRow >= 0 AndAlso nRow < Me.RowsCount AndAlso
-                                    nCol >= 0 AndAlso nCol < Me.ColsCount AndAlso
-                                    Not visited(nRow, nCol) AndAlso
-                                        _fluxMatrix(nRow, nCol) > _BgMetrics.LocalBgMetrics(nRow, nCol)(2) Then
-                                    visited(nRow, nCol) = True
-                                    queue.Enqueue(New FluxPixel(nRow, nCol, _fluxMatrix(nRow, nCol)))
+                        ' Explore 8 neighbors
+                        For dr As Integer = -1 To 1
+                            For dc As Integer = -1 To 1
+                                ' Only offsets where dr or dc is zero pass this test. The fill
+                                ' therefore grows through the four edge-sharing neighbours, and
+                                ' diagonal-only contact does not join pixels.
+                                If dr * dc = 0 Then
+                                    Dim nRow As Integer = currentRow + dr
+                                    Dim nCol As Integer = currentCol + dc
+                                    If nRow >= 0 AndAlso nRow < Me.RowsCount AndAlso
+                                        nCol >= 0 AndAlso nCol < Me.ColsCount AndAlso
+                                        Not visited(nRow, nCol) AndAlso
+                                            _fluxMatrix(nRow, nCol) > _BgMetrics.LocalBgMetrics(nRow, nCol)(2) Then
+                                        visited(nRow, nCol) = True
+                                        queue.Enqueue(New FluxPixel(nRow, nCol, _fluxMatrix(nRow, nCol)))
 
-                                    ' Expand bounding box right away as well
-                                    If nRow < minCol Then minCol = nRow
-                                    If nRow > maxCol Then maxCol = nRow
-                                    If nCol < minRow Then minRow = nCol
-                                    If nCol > maxRow Then maxRow = nCol
+                                        ' Expand bounding box right away as well
+                                        If nRow < minCol Then minCol = nRow
+                                        If nRow > maxCol Then maxCol = nRow
+                                        If nCol < minRow Then minRow = nCol
+                                        If nCol > maxRow Then maxRow = nCol
+                                    End If
                                 End If
-                            End If
+                            Next
                         Next
-                    Next
-                Loop
+                    Loop
+                End SyncLock
 
                 ' A component spanning one step or less on either axis (at most 2 pixels wide or
                 ' tall) is dropped with no centroids. For example, a 2x10 streak is rejected.
@@ -614,10 +625,11 @@ Public Module FitsImageDecomposition
                 cm.CentroidRef = candidateCentroid
                 cm.FluxEsimator = Me
                 cm.FluxCutouts = GetObjectOriginalFluxCutout(candidateCentroid)
-                ' The shape uses every pixel of the connected component but this candidate's box
-                ' for sizing the aperture. Candidates from one split component therefore share the
-                ' same pixel set.
-                Dim shape = AnalyzePixelBlobShape(connectedPixels, candidateCentroid.DetectionBox)
+                ' When a component is split, the shape uses this candidate's assigned pixels;
+                ' otherwise every pixel of the connected component. This candidate's box sizes the
+                ' aperture.
+                Dim shapePixels As List(Of FluxPixel) = If(centroids.Count > 1, New List(Of FluxPixel)(candidateCentroid.DetectedBlob), connectedPixels)
+                Dim shape = AnalyzePixelBlobShape(shapePixels, candidateCentroid.DetectionBox)
                 If shape.LooksLikeRealObject(shapeCriteria) Then
                     cm.ShapeMetrics = shape
                     candidateCentroid.SetMetadata(cm)
