@@ -70,14 +70,14 @@ Friend Module PsfModelOptimizer
                     If VectorNorm(delta) / (VectorNorm(parameters) + 1.0E-12) < tolerance Then Exit While
 
                     ' Clamping happens after acceptance, so the residuals and cost stored below
-                    ' belong to the unclamped candidate.
+                    ' are recomputed for the clamped parameters.
                     If updatedParams(3) > maxSemiAxisFactor Then updatedParams(3) = maxSemiAxisFactor
                     If updatedParams(4) > maxSemiAxisFactor Then updatedParams(4) = maxSemiAxisFactor
 
 
                     parameters = updatedParams
-                    residuals = newResiduals
-                    cost = newCost
+                    residuals = ComputeResiduals(updatedParams)
+                    cost = ComputeCost(residuals)
 
                     ' With the default factor 10, λ = 0.001 becomes 0.0001 here on success, or
                     ' 0.01 on rejection.
