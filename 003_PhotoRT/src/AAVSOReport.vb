@@ -62,6 +62,8 @@ Public Class AAVSOReport
             ' with e.Cancel set.
             If mCreateReportsBGW.CancellationPending = True Then
                 e.Cancel = True
+                WaitCursor(False)
+                ReportWriter.Close()
                 Exit Function
             End If
 
