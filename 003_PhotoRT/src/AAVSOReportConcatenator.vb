@@ -171,10 +171,16 @@ Public Class AAVSOReportConcatenator
     Private Function GetAllFiles(ByVal folderPath As String) As List(Of String)
         Dim FulllistOfFiles As New List(Of String)
 
-        ' If GetFiles fails anywhere in the tree, the result is an empty list, not a partial one.
+        ' A folder that cannot be read is skipped; files from the other folders are still returned.
         Try
-            ' Get files in the folder and all its subfolders
-            FulllistOfFiles.AddRange(Directory.GetFiles(folderPath, "*.*", SearchOption.AllDirectories))
+            ' Get files in the folder, then in each of its subfolders
+            FulllistOfFiles.AddRange(Directory.GetFiles(folderPath, "*.*", SearchOption.TopDirectoryOnly))
+        Catch ex As Exception
+        End Try
+        Try
+            For Each SubFolder As String In Directory.GetDirectories(folderPath)
+                FulllistOfFiles.AddRange(GetAllFiles(SubFolder))
+            Next
         Catch ex As Exception
         End Try
 
@@ -192,7 +198,13 @@ Public Class AAVSOReportConcatenator
         Dim AAVSOStreamReader As StreamReader = My.Computer.FileSystem.OpenTextFileReader(AAVSOFile)
         ' True opens the combined file for append, so its content from an earlier run is kept and
         ' extended.
-        Dim ConcatStreamWriter As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(ConcatFile, True)
+        Dim ConcatStreamWriter As StreamWriter = Nothing
+        Try
+            ConcatStreamWriter = My.Computer.FileSystem.OpenTextFileWriter(ConcatFile, True)
+        Catch
+            AAVSOStreamReader.Close()
+            Throw
+        End Try
         Try
 
             ' Trim turns the Nothing from an empty file into "", so an empty file writes nothing.
@@ -229,7 +241,7 @@ Public Class AAVSOReportConcatenator
         Catch ex As Exception
             ConcatStreamWriter.Close()
             AAVSOStreamReader.Close()
-            Exit Sub
+            Throw
         End Try
 
 
