@@ -113,6 +113,7 @@ Public Class AAVSOReportsConcatenatorForm
                 Exit Sub
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, , "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
 
         End Try
     End Sub
