@@ -165,6 +165,8 @@ Public Class AAVSOvsxInfoForm
             End If
 
         Catch ex As Exception
+            Logger.Log(Logger.LogType.ErrorM, "AAVSOvsxInfoForm - FillAAVSOVSXInfo failed: " & ex.Message)
+            MsgBox("Could not read the catalogue values: " & ex.Message, MsgBoxStyle.Exclamation, "Cannot perform lookup")
         End Try
     End Function
 
@@ -188,6 +190,7 @@ Public Class AAVSOvsxInfoForm
         ' was never changed, so restoring it does no harm.
         If OriginalRAValue <> "" Then
             RA_TB.Text = OriginalRAValue
+            OriginalRAValue = ""
         End If
     End Sub
 
@@ -209,6 +212,7 @@ Public Class AAVSOvsxInfoForm
     Private Sub Dec_TB_MouseLeave(sender As Object, e As EventArgs) Handles Dec_TB.MouseLeave
         If OriginalDecValue <> "" Then
             Dec_TB.Text = OriginalDecValue
+            OriginalDecValue = ""
         End If
     End Sub
 End Class
