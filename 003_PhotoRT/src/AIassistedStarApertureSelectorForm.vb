@@ -316,24 +316,25 @@ Public Class AIassistedStarApertureSelectorForm
             ' Populate the labels with the values
             SampleStarNameLbl.Text = "Sample star"
             SampleStarNameLbl.Font = New Font("Microsoft Sans Serif", 8.25, FontStyle.Underline)
+            Dim sep As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
             XvalueLbl.Text = "X: " & Math.Round(mBin.PivotStar_CentroidX, 1).ToString
             ' Round(..., 1) drops a trailing zero, so whole numbers are padded: 4 becomes "4.0"
             ' where the decimal separator is a point.
-            If Not XvalueLbl.Text.Contains(".") Then
-                XvalueLbl.Text &= ".0"
+            If Not XvalueLbl.Text.Contains(sep) Then
+                XvalueLbl.Text &= sep & "0"
             End If
             YvalueLbl.Text = "Y: " & Math.Round(mBin.PivotStar_CentroidY, 1).ToString
-            If Not YvalueLbl.Text.Contains(".") Then
-                YvalueLbl.Text &= ".0"
+            If Not YvalueLbl.Text.Contains(sep) Then
+                YvalueLbl.Text &= sep & "0"
             End If
             MaxSNRLbl.Text = "Max SNR: " & Math.Round(mBin.PivotStar_MaxSNR, 1).ToString
-            If Not MaxSNRLbl.Text.Contains(".") Then
-                MaxSNRLbl.Text &= ".0"
+            If Not MaxSNRLbl.Text.Contains(sep) Then
+                MaxSNRLbl.Text &= sep & "0"
             End If
             ' The optimal radius shown is the bin mean of maxSNRradius.
             OptimalRadiusLbl.Text = "Optimal radius: " & Math.Round(mBin.medianMaxSNR_Radius, 1).ToString
-            If Not OptimalRadiusLbl.Text.Contains(".") Then
-                OptimalRadiusLbl.Text &= ".0"
+            If Not OptimalRadiusLbl.Text.Contains(sep) Then
+                OptimalRadiusLbl.Text &= sep & "0"
             End If
 
             ' Calculate the indents for the labels
@@ -381,10 +382,11 @@ Public Class AIassistedStarApertureSelectorForm
                 Dim headerWidth As Integer = ParentFitsFile.HeaderWidth
                 Dim headerHeight As Integer = ParentFitsFile.HeaderHeight
                 Dim limits = ParentFitsFile.GetPercentileContrastLimits(mFitsImage.Image, ParentFitsFile.Contrast, mFitsImage.Min, mFitsImage.Max)
-                mMasterBitmap = MyFITS.MyBitMap.FITSImageToBmp(mFitsImage, 0, 0, Not ParentFitsFile.NegativeImage, limits, True)
+                Dim fullBitmap As Bitmap = MyFITS.MyBitMap.FITSImageToBmp(mFitsImage, 0, 0, Not ParentFitsFile.NegativeImage, limits, True)
                 ' Built once and reused for all three bins; it is scaled by ScaleFactor, so
                 ' ScaleFactor must be nonzero before the first draw.
-                mMasterBitmap = New Bitmap(mMasterBitmap, New Size(headerWidth * ScaleFactor, headerHeight * ScaleFactor))
+                mMasterBitmap = New Bitmap(fullBitmap, New Size(headerWidth * ScaleFactor, headerHeight * ScaleFactor))
+                fullBitmap.Dispose()
             End If
             Dim centerX As Double = ParentFitsFile.HeaderWidth / 2 * ScaleFactor
             Dim centerY As Double = ParentFitsFile.HeaderHeight / 2 * ScaleFactor
@@ -416,10 +418,10 @@ Public Class AIassistedStarApertureSelectorForm
                     Dim centerY2 As Integer = mPB.Height / 2 - innerCircleDiameter / 2
                     Dim circleBounds2 As Rectangle = New Rectangle(centerX2, centerY2, innerCircleDiameter, innerCircleDiameter)
                     ' Draw the circle
+                    g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
                     Using pen
                         g.DrawEllipse(pen, circleBounds2)
                     End Using
-                    g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
                 End Using
             End If
 
@@ -470,12 +472,12 @@ Public Class AIassistedStarApertureSelectorForm
                 If actualCnt <= DownSampleCnt Then Exit Sub
 
                 ' Calculate the step to select N stars uniformly
-                Dim stepSize As Integer = Math.Floor(actualCnt / DownSampleCnt)
+                Dim stepSize As Double = actualCnt / DownSampleCnt
 
                 Dim count As Integer = 0
-                Dim index As Integer = 0
+                Dim index As Double = 0
                 While count < DownSampleCnt And index < actualCnt
-                    downSampledStars.Add(extractedStarsList(index))
+                    downSampledStars.Add(extractedStarsList(CInt(Math.Floor(index))))
                     count += 1
                     index += stepSize
                 End While
