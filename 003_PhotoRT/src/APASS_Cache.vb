@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.IO
 Imports System.Text
 Imports System.Xml.Linq
@@ -256,12 +257,12 @@ Public Class APASS_Cache
             Dim listOfStars As New List(Of APASS_DR10.DR10Star)
 
             For Each objectElement As XElement In xDoc.Descendants("Object")
-                ' Double.Parse uses the current culture, so the decimal separator of the server's
-                ' numbers is read according to the machine's settings.
+                ' Double.Parse uses the invariant culture, so the server's dot-decimal numbers are
+                ' read the same regardless of the machine's settings.
                 Dim newStar As New APASS_DR10.DR10Star With {
                     .Name = objectElement.Element("Name").Value,
-                    .RA_J2000 = Double.Parse(objectElement.Element("RA_J2000").Value),
-                    .DEC_J2000 = Double.Parse(objectElement.Element("DEC_J2000").Value),
+                    .RA_J2000 = Double.Parse(objectElement.Element("RA_J2000").Value, CultureInfo.InvariantCulture),
+                    .DEC_J2000 = Double.Parse(objectElement.Element("DEC_J2000").Value, CultureInfo.InvariantCulture),
                     .Filters = New List(Of APASS_DR10.DR10Filter)
                 }
                 ' Parse filters
@@ -271,8 +272,8 @@ Public Class APASS_Cache
                     If fa.Length = 4 Then
                         Dim newFilter As New APASS_DR10.DR10Filter() With {
                             .filterName = fa(0),        '//filter name
-                            .Mag = Double.Parse(fa(1)), '//mean apparent magnitude
-                            .MagErr = Double.Parse(fa(2))   '//standard deviation of the magnitude
+                            .Mag = Double.Parse(fa(1), CultureInfo.InvariantCulture), '//mean apparent magnitude
+                            .MagErr = Double.Parse(fa(2), CultureInfo.InvariantCulture)   '//standard deviation of the magnitude
                         }
                         newStar.Filters.Add(newFilter)
                     End If
