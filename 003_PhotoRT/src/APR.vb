@@ -24,6 +24,7 @@ Public Class APR
         X0 = mX0
         Y0 = mY0
         ARingSet = mRingSet
+        Me.BackgroundType = BackgroundType
         FitsFile = mFitsFile
         PM = mPM
     End Sub
@@ -454,6 +455,7 @@ Public Class APR
         Dim MaxPixelValue As Double
 
         Try
+            If InStringPartialCompare(mApertureResult.NOK, "star not detected", 14) Then mApertureResult.NOK = Nothing
             '--- determine which is the local background
             Select Case BackgroundType
                 Case eBackgroundType.Mean
@@ -734,9 +736,14 @@ Public Class APR
                             If STv.ApertureResults.Count = 0 Then Continue For
 
                             RefStarIntensityV = STv.ApertureResults.Item(0).Intensity
-                            ' Returns 0 when site coordinates are missing or on an exception, so
-                            ' such a star adds nothing to the summed intensity.
+                            ' Returns 0 when site coordinates are missing or on an exception, and
+                            ' the calculation then stops with an error.
                             Dim RefStarExoIntensityV As Double = ExtinctionIntensity(RefStarIntensityV, STv, mPhotometryGlobalResult)
+                            If RefStarExoIntensityV = 0 Then
+                                WaitCursor(False)
+                                ErrorMessage = mTargetStar.TargetName & ": extinction correction failed. Check site coordinates in the image header"
+                                Return False
+                            End If
                             NumeratorExoAvgIntens += RefStarExoIntensityV
 
                             '-------------------------------------------------------------------------------------------{VMAG
@@ -999,6 +1006,8 @@ Public Class APR
                 End If
                 Return True
             ElseIf Fltr = "U" Then
+                Mag = mStar.U
+                Return True
             ElseIf Fltr = "B" Then
                 Mag = mStar.B
                 Return True
@@ -1018,6 +1027,8 @@ Public Class APR
                 Mag = mStar.SI
                 Return True
             ElseIf Fltr = "SU" Then
+                Mag = mStar.SU
+                Return True
             ElseIf Fltr = "SR" Then
                 Mag = mStar.SR
                 Return True
