@@ -173,6 +173,7 @@ Public Class AdjustSubtractionParametersForm
             End If
         Catch ex As Exception
             WaitCursor(False)
+            MessageBox.Show($"Image subtraction failed.{vbCrLf}{ex.Message}", "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion(), MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
