@@ -120,7 +120,7 @@ Public Class Airmass
             End If
 
             ' tan(DE2) grows without bound near the poles, and so does this correction.
-            Dim deltaRA = ((Math.Cos(EpsilonRad) + Math.Sin(EpsilonRad) * Math.Sin(RA2 * Math.PI / 180.0) * Math.Tan(DE2 * Math.PI / 180.0)) * DeltaEpsiDeg) - (Math.Cos(RA2 * Math.PI / 180.0) * Math.Tan(DE2 * Math.PI / 180.0) * DeltaEpsiDeg)
+            Dim deltaRA = ((Math.Cos(EpsilonRad) + Math.Sin(EpsilonRad) * Math.Sin(RA2 * Math.PI / 180.0) * Math.Tan(DE2 * Math.PI / 180.0)) * DeltaPsiDeg) - (Math.Cos(RA2 * Math.PI / 180.0) * Math.Tan(DE2 * Math.PI / 180.0) * DeltaEpsiDeg)
             Dim DeltaDec = (Math.Sin(EpsilonRad) * Math.Cos(RA2 * Math.PI / 180.0) * DeltaPsiDeg) + (Math.Sin(RA2 * Math.PI / 180.0) * DeltaEpsiDeg)
 
             RA2 = RA2 + deltaRA + AberationDeltaRadeg
@@ -149,7 +149,7 @@ Public Class Airmass
 
             Dim T = (JD - JD2000) / 36525.0
             Dim SqT = T * T
-            Dim Temp = 102.93735 + 0.71953 * T + 0.00046 * SqT
+            Dim Temp = 102.93735 + 1.71946 * T + 0.00046 * SqT
             Temp = Temp * Math.PI / 180.0
             Dim TemRA As Double = RAdeg * Math.PI / 180.0
             Dim TemDE As Double = DEdeg * Math.PI / 180.0
@@ -228,15 +228,15 @@ Public Class Airmass
             Dim longmoon = (218.3165 + 481267.8813 * T) * Math.PI / 180.0
             '...Calculate DeltaPsi
             DeltaPsiDeg = (-171996.0 - 174.2 * T) * Math.Sin(Omega)
-            DeltaPsiDeg = DeltaPsiDeg + (-13187.0 - 1.6 * T) * (Math.Sin(-2 * M) + Math.Sin(2 * F) + Math.Sin(2 * Omega))
-            DeltaPsiDeg = DeltaPsiDeg + (-2274.0 - 0.2 * T) * (Math.Sin(2 * F) + Math.Sin(2 * Omega))
+            DeltaPsiDeg = DeltaPsiDeg + (-13187.0 - 1.6 * T) * Math.Sin(-2 * M + 2 * F + 2 * Omega)
+            DeltaPsiDeg = DeltaPsiDeg + (-2274.0 - 0.2 * T) * Math.Sin(2 * F + 2 * Omega)
             ' The coefficients are in units of 0.0001 arcsecond, and 36,000,000 = 3600 * 10000
             ' converts them to degrees. For example, -171996 becomes about -0.0047777 degrees.
             DeltaPsiDeg = DeltaPsiDeg / 36000000.0
             '...Calculate DeltaEpsilon
             DeltaEpsiDeg = (92025.0 + 8.9 * T) * Math.Cos(Omega)
-            DeltaEpsiDeg = DeltaEpsiDeg + (5736.0 - 3.1 * T) * (Math.Sin(-2 * M) + Math.Sin(2 * F) + Math.Sin(2 * Omega))
-            DeltaEpsiDeg = DeltaEpsiDeg + (977.0 - 0.5 * T) * (Math.Sin(2 * F) + Math.Sin(2 * Omega))
+            DeltaEpsiDeg = DeltaEpsiDeg + (5736.0 - 3.1 * T) * Math.Cos(-2 * M + 2 * F + 2 * Omega)
+            DeltaEpsiDeg = DeltaEpsiDeg + (977.0 - 0.5 * T) * Math.Cos(2 * F + 2 * Omega)
             DeltaEpsiDeg = DeltaEpsiDeg / 36000000.0
             ' Calculate current value of Obliquity of Ecliptic in radians
             EpsilonRad = 84381.448
