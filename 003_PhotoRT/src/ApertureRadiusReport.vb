@@ -78,8 +78,8 @@ Public Class ApertureRadiusReport
     Private CalcStdDevPairs As New System.Collections.Generic.List(Of CalculatedStdDevPair)
 
     ''' <summary>
-    ''' Returns True once the workbook is saved, and False on cancellation before writing, on any
-    ''' exception, or when saving fails.
+    ''' Returns True once the workbook is saved and every writing step succeeded, and False on
+    ''' cancellation, on any failed writing step or exception, or when saving fails.
     ''' </summary>
     Public Overrides Function GenerateReport(mStarReport As ReportingEngine.TargetStarReport, ReportType As String, Logger As Logger, pGlobalVars As PhotometryForm.VariablesToBePassedToCreateReportsBGW, mCreateReportsBGW As System.ComponentModel.BackgroundWorker, e As System.ComponentModel.DoWorkEventArgs, Optional NbrReports As Integer = 0) As Boolean
 
@@ -180,19 +180,19 @@ Public Class ApertureRadiusReport
             Catch ex2 As Exception
                 Logger.Log(Logger.LogType.ErrorM, $"Could not save contents to Excel file: {ex2.Message}")
                 Base.WaitCursor(False)
-                ReleaseAllComObjects()
+                CleanUp()
                 Return False
             End Try
 
             Base.WaitCursor(False)
             ReleaseAllComObjects()
-            Return True
+            Return allOK
 
         Catch ex As Exception
             Dim hexHResult As String = "0x" & ex.HResult.ToString("X8")
             Logger.Log(Logger.LogType.ErrorM, $"Unexpected error in ApertureRadius GenerateReport: {ex.Message} (HResult: {hexHResult})")
             Base.WaitCursor(False)
-            ReleaseAllComObjects()
+            CleanUp()
             Return False
         End Try
     End Function
@@ -758,7 +758,7 @@ Public Class ApertureRadiusReport
             CombinedStdDevSeries.MarkerStyle = Excel.XlMarkerStyle.xlMarkerStyleTriangle
             CombinedStdDevSeries.MarkerSize = 5
             CombinedStdDevSeries.MarkerForegroundColor = RGB(0, 255, 0)
-            CombinedStdDevSeries.MarkerBackgroundColor = CheckStarSeries.MarkerForegroundColor
+            CombinedStdDevSeries.MarkerBackgroundColor = CombinedStdDevSeries.MarkerForegroundColor
             CombinedStdDevSeries.Border.Color = Microsoft.VisualBasic.RGB(0, 255, 0)
             CombinedStdDevSeries.Border.Weight = 4
 
@@ -792,7 +792,7 @@ Public Class ApertureRadiusReport
 
             oChart.Chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary).MajorTickMark = Excel.XlTickMark.xlTickMarkCross
 
-            oChart.Chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).CrossesAt = oChart.Chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).MaximumScale
+            oChart.Chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).CrossesAt = YAxisMax
 
             ' Chart title
             oChart.Chart.HasTitle = True
@@ -816,8 +816,8 @@ Public Class ApertureRadiusReport
 
             ReleaseComObject(oChart)
             ReleaseComObject(oCharts)
-            CheckStarSeries = Nothing
             ReleaseComObject(CheckStarSeries)
+            CheckStarSeries = Nothing
             ReleaseComObject(CombinedStdDevSeries)
             ReleaseComObject(OptimalRadiusSeries)
             For Each curObj In addedCompRefSeries
@@ -1373,9 +1373,9 @@ Public Class ApertureRadiusReport
         b = Math.Max(0, Math.Min(255, b))
     End Sub
     ''' <summary>
-    ''' Runs only on the cancellation path. The order is: re-enable calculation, close without
-    ''' saving, quit, wait, release COM references, then kill any process started by this report
-    ''' that is still alive.
+    ''' Runs on cancellation, a failed save or an exception. The order is: re-enable calculation,
+    ''' close without saving, quit, wait, release COM references, then kill any process started by
+    ''' this report that is still alive.
     ''' </summary>
     Private Sub CleanUp()
         Base.WaitCursor(False)
