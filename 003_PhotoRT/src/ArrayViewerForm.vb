@@ -74,7 +74,7 @@ Public Class ArrayViewerForm
                 End If
             Next
         Next
-        If coreValues.Count = 0 Then Return New Bitmap(_nCols, _nRows)
+        If coreValues.Count = 0 Then coreValues.Add(0.0)
         coreValues.Sort()
         ' The 1st to 99th percentile stretch of finite values keeps outliers from flattening the
         ' image. With 1000 values, vMin = sorted(10) and vMax = sorted(990). Math.Min keeps the
