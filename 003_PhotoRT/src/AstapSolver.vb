@@ -24,6 +24,7 @@ Public Class AstapSolver
     Public Overrides Function VersionNbr() As String
         Dim VersionNbrStr As String
         Try
+            If Not File.Exists(PM.MainLevel.ASTAPinstallPath) Then Throw New FileNotFoundException(PM.MainLevel.ASTAPinstallPath)
             VersionNbrStr = File.GetLastWriteTime(PM.MainLevel.ASTAPinstallPath).ToString("yyyy.MM.dd")
         Catch ex As Exception
             VersionNbrStr = "Failed to connect"
@@ -42,6 +43,7 @@ Public Class AstapSolver
 
         Dim FitsFilePath As String = ParentFitsFile.FileName
         Dim TempFolder As String = Nothing
+        Dim BlindSolveStarted As Boolean = False
 
         Try
             If IsASTAPInstalled() = False Then
@@ -90,22 +92,24 @@ Public Class AstapSolver
                 ' if More then one Blind solve is running in parallel then ASTAP fails. So don't allow it....
                 If PhotoRT.BlindSolveIsRunning Then
                     MsgBox("ASTAP does not allow to run multiple Blind solves in parallel", MsgBoxStyle.Exclamation, "Phoranso " + Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
+                    Base.WaitCursor(False)
                     Return False
                 End If
 
                 If PM.MainLevel.PhotoRTdecides = True Then MaxSolveTime = 1200
                 ' RA degrees are divided by 15 to give hours, e.g. 180 degrees becomes 12 h. The
                 ' non-blind path passes RAhours as it is.
-                Arguments_astap3 = "-ra " + (PM.MainLevel.Blind_ASTAP_ApproxRADegrees / 15.0).ToString + " "
+                Arguments_astap3 = "-ra " + (PM.MainLevel.Blind_ASTAP_ApproxRADegrees / 15.0).ToString(System.Globalization.CultureInfo.InvariantCulture) + " "
                 ' -spd is south polar distance, which is Dec plus 90, e.g. Dec -30 becomes 60.
-                Arguments_astap3 += "-spd " + (PM.MainLevel.Blind_ASTAP_ApproxDecDegrees + 90.0).ToString + " "
-                Arguments_astap3 += "-r " + PM.MainLevel.Blind_ASTAP_MaxSearchRadiusDegrees.ToString + " "
-                Arguments_astap3 += "-update -fov " + FOV_height.ToString
+                Arguments_astap3 += "-spd " + (PM.MainLevel.Blind_ASTAP_ApproxDecDegrees + 90.0).ToString(System.Globalization.CultureInfo.InvariantCulture) + " "
+                Arguments_astap3 += "-r " + PM.MainLevel.Blind_ASTAP_MaxSearchRadiusDegrees.ToString(System.Globalization.CultureInfo.InvariantCulture) + " "
+                Arguments_astap3 += "-update -fov " + FOV_height.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 EnableAbortButton(True)
                 PhotoRT.BlindSolveIsRunning = True
+                BlindSolveStarted = True
             Else
-                Arguments_astap3 = " -ra " + RAhours.ToString + " -spd " + (DECdegrees + 90.0).ToString + " "
-                Arguments_astap3 += "-update -fov " + FOV_height.ToString
+                Arguments_astap3 = " -ra " + RAhours.ToString(System.Globalization.CultureInfo.InvariantCulture) + " -spd " + (DECdegrees + 90.0).ToString(System.Globalization.CultureInfo.InvariantCulture) + " "
+                Arguments_astap3 += "-update -fov " + FOV_height.ToString(System.Globalization.CultureInfo.InvariantCulture)
             End If
 
             ' Only one ASTAP solve can be done at a time - otherwise one will abort when the other one starts
@@ -113,7 +117,7 @@ Public Class AstapSolver
 
                 ' The solver works on the original path, not on the temp copy. -extract2 with the
                 ' SNR threshold makes it write a star .csv beside the image.
-                Arguments_astap2 = " -f " + """" + FitsFilePath + """" + " -extract2 " + PM.MainLevel.SNRforStarDetection.ToString + " "
+                Arguments_astap2 = " -f " + """" + FitsFilePath + """" + " -extract2 " + PM.MainLevel.SNRforStarDetection.ToString(System.Globalization.CultureInfo.InvariantCulture) + " "
                 Dim FolderKiller As New LowLevelProcessKiller
                 Dim TimeoutLoopTimer As New LoopTimer
 
@@ -125,6 +129,7 @@ Public Class AstapSolver
                 ' Reset before Start, so a flag left set by an earlier run cannot end the wait at
                 ' once.
                 SolvingCompleted = False
+                If SolvingProcess IsNot Nothing Then SolvingProcess.Dispose()
                 SolvingProcess = New System.Diagnostics.Process()
                 SolvingProcess.StartInfo = oProcessStartInfo
                 ' Without this, Exited never fires and the wait below ends only by timeout or
@@ -156,6 +161,7 @@ Public Class AstapSolver
                 If Base.IsSomething(ParentFitsFile.ParentIDCardForm) Then
                     If ParentFitsFile.ParentIDCardForm.AbortButtonClicked = True Then
                         FolderKiller.KillProcessById(SolvingProcess.Id)
+                        IO.File.Copy(TempFitsFilePath, FitsFilePath, True)
                         TimeoutLoopTimer.TimerStop()
                         EnableAbortButton(False)
                         PhotoRT.BlindSolveIsRunning = False
@@ -230,6 +236,7 @@ Public Class AstapSolver
             ' Runs on every return, the early ones included. The existence check also covers a
             ' TempFolder still Nothing when failing before it was set.
             If My.Computer.FileSystem.DirectoryExists(TempFolder) Then Directory.Delete(TempFolder, True)
+            If BlindSolveStarted Then PhotoRT.BlindSolveIsRunning = False
         End Try
     End Function
 
@@ -331,21 +338,22 @@ Public Class AstapSolver
     End Function
 
     ''' <summary>
-    ''' Deletes every .csv, .wcs and .ini file in the image's folder, not only those named after
-    ''' this image.
+    ''' Deletes the .csv, .wcs and .ini files in the image's folder that are named after this
+    ''' image.
     ''' </summary>
     Private Sub RemoveWcsAndIniFiles(FitsFilePath As String)
         Try
             Dim CurrentWorkingDirectory As String = IO.Path.GetDirectoryName(FitsFilePath)
-            Dim UserFiles As String() = Directory.GetFiles(CurrentWorkingDirectory, "*.csv")
+            Dim BaseName As String = IO.Path.GetFileNameWithoutExtension(FitsFilePath)
+            Dim UserFiles As String() = Directory.GetFiles(CurrentWorkingDirectory, BaseName + ".csv")
             For Each fileName As String In UserFiles
                 File.Delete(fileName)
             Next
-            UserFiles = Directory.GetFiles(CurrentWorkingDirectory, "*.wcs")
+            UserFiles = Directory.GetFiles(CurrentWorkingDirectory, BaseName + ".wcs")
             For Each fileName As String In UserFiles
                 File.Delete(fileName)
             Next
-            UserFiles = Directory.GetFiles(CurrentWorkingDirectory, "*.ini")
+            UserFiles = Directory.GetFiles(CurrentWorkingDirectory, BaseName + ".ini")
             For Each fileName As String In UserFiles
                 File.Delete(fileName)
             Next
@@ -445,7 +453,7 @@ Public Class AstapSolver
             Dim CsvFilename As String = Base.RemoveFileExtension(Base.ExtractFileNameFromPath(ParentFitsFile.FileName)) + ".csv"
             Dim CsvFilePath As String = Base.GetMemoryFolderFromFileName(ParentFitsFile.FileName) + "\" + CsvFilename
 
-            Dim MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(CsvFilePath)
+            Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(CsvFilePath)
             MyReader.Delimiters = New String() {","}
             MyReader.TextFieldType = FileIO.FieldType.Delimited
 
@@ -478,6 +486,7 @@ Public Class AstapSolver
             End While
 
             MyReader.Close()
+            End Using
 
             File.Delete(CsvFilePath)
 
