@@ -66,7 +66,7 @@ Public Class AstroAlign
         ' Rotation (rads) in rotating from srcPts to tgtPts.
         Public ReadOnly Property Rotation As Double
             Get
-                Return Base.Atan2(C - B, A + D) / 2
+                Return Base.Atan2(C - B, A + D)
             End Get
         End Property
 
@@ -134,7 +134,7 @@ Public Class AstroAlign
         ' Rotation in degrees from the linear coefficients
         Public ReadOnly Property RotationDeg As Double Implements IImageTransform.RotationDeg
             Get
-                Return Base.Atan2(CoeffY(1) - CoeffX(2), CoeffX(1) + CoeffY(2)) / 2 * 180 / Math.PI
+                Return Base.Atan2(CoeffY(1) - CoeffX(2), CoeffX(1) + CoeffY(2)) * 180 / Math.PI
             End Get
         End Property
 
@@ -250,11 +250,11 @@ Public Class AstroAlign
         ' not pixels.
         If matches.Count = 0 Then Throw New MaxIterException("No matching triangle invariants found.")
 
-        ' minMatches is 80% of the match count, rounded by CInt and kept within 1 to 10. For
-        ' example, 4 matches give 3, 2 give 2, and 30 give 24 capped to 10. It counts matches
-        ' other than the Ransac seed.
+        ' minMatches is 80% of the match count, rounded by CInt and kept within 1 to 10, but
+        ' never more than the other matches available. For example, 4 matches give 3, 2 give
+        ' 1, and 30 give 24 capped to 10. It counts matches other than the Ransac seed.
         Dim totalInvariants As Integer = matches.Count,
-            minMatches As Double = Base.Max(1, Base.Min(10, CInt(totalInvariants * MIN_MATCHES_FRACTION))),
+            minMatches As Double = Math.Min(totalInvariants - 1, CInt(Base.Max(1, Base.Min(10, CInt(totalInvariants * MIN_MATCHES_FRACTION))))),
             bestInlierIdxs As List(Of Integer) = Nothing,
             bestTrans As AffineTransform
 
@@ -581,9 +581,9 @@ Public Class AstroAlign
         Next
 
         ' --- Find the bin containing the middle pixel and return an approximation of the midpoint ---
-        Dim halfTotal As Long = totalPixels \ 2, cumulative As Long = 0
-        ' halfTotal is half of all pixels, invalid ones included, while only finite pixels
-        ' were binned. The value returned is the lower edge of the first bin where the running
+        Dim halfTotal As Long = merged.Sum() \ 2, cumulative As Long = 0
+        ' halfTotal is half of the finite pixels that were binned. The value returned is the
+        ' lower edge of the first bin where the running
         ' count reaches halfTotal; with invWidth 1, bin 500 gives globalMin + 500.
         For i As Integer = 0 To nBins - 1
             cumulative += merged(i)
@@ -592,7 +592,7 @@ Public Class AstroAlign
             End If
         Next
 
-        ' Reached only when fewer than halfTotal pixels were binned.
+        ' Not reached in practice, since the binned count always reaches halfTotal.
         Return globalMax
     End Function
 
@@ -665,13 +665,14 @@ Public Class AstroAlign
         invariants = New List(Of Double())
         triplets = New List(Of Integer())
         Dim numSources As Integer = sources.Length,
-            learningRate As Double = Base.Min(numSources - 1, NUM_NEAREST_NEIGHBORS)
+            learningRate As Double = Base.Min(If(numSources = 3, 3, numSources - 1), NUM_NEAREST_NEIGHBORS)
 
         ' Each star uses up to 5 nearest neighbours, fewer in a smaller catalogue. Every
         ' 3-combination of those neighbours forms a triangle, C(5,3) = 10 per star, and the
-        ' star itself is not a vertex. With 4 stars, each star yields one triangle.
+        ' star itself is not a vertex. With 4 stars, each star yields one triangle. With 3
+        ' stars, the one triangle of all three is used.
         For i As Integer = 0 To numSources - 1
-            Dim neighbours() As Integer = KNearestNeighbors(sources, i, CInt(learningRate))
+            Dim neighbours() As Integer = If(numSources = 3, New Integer() {0, 1, 2}, KNearestNeighbors(sources, i, CInt(learningRate)))
 
             For j1 As Double = 0 To learningRate - 3
                 For j2 As Double = j1 + 1 To learningRate - 2
