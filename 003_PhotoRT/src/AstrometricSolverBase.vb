@@ -283,6 +283,8 @@ Public MustInherit Class AstrometricSolverBase
                     ParentFitsFile.NAXIS1(NAXIS1)
                     ParentFitsFile.NAXIS2(NAXIS2)
                     WCS.PixelXYtoRADecDegrees(X_Pix, Y_Pix, RA_deg, Dec_deg, NAXIS1, NAXIS2, TR1, TR2)
+                Else
+                    WCS.PixelXYtoRADecDegrees(X_Pix, Y_Pix, RA_deg, Dec_deg, -1, -1, Nothing, Nothing)
                 End If
             Else
                 WCS.PixelXYtoRADecDegrees(X_Pix, Y_Pix, RA_deg, Dec_deg, -1, -1, Nothing, Nothing)
@@ -303,6 +305,8 @@ Public MustInherit Class AstrometricSolverBase
                     ParentFitsFile.NAXIS1(NAXIS1)
                     ParentFitsFile.NAXIS2(NAXIS2)
                     WCS.PixelXYtoRADecDegrees(X_Pix, Y_Pix, RA_deg, Dec_deg, NAXIS1, NAXIS2, TR1, TR2)
+                Else
+                    WCS.PixelXYtoRADecDegrees(X_Pix, Y_Pix, RA_deg, Dec_deg, -1, -1, Nothing, Nothing)
                 End If
             Else
                 WCS.PixelXYtoRADecDegrees(X_Pix, Y_Pix, RA_deg, Dec_deg, -1, -1, Nothing, Nothing)
@@ -336,6 +340,8 @@ Public MustInherit Class AstrometricSolverBase
                     ParentFitsFile.NAXIS1(NAXIS1)
                     ParentFitsFile.NAXIS2(NAXIS2)
                     WCS.RADecDegreesToPixelXY(RA_deg, Dec_deg, X_Pix, Y_Pix, NAXIS1, NAXIS2, TR1, TR2)
+                Else
+                    WCS.RADecDegreesToPixelXY(RA_deg, Dec_deg, X_Pix, Y_Pix, -1, -1, Nothing, Nothing)
                 End If
             Else
                 WCS.RADecDegreesToPixelXY(RA_deg, Dec_deg, X_Pix, Y_Pix, -1, -1, Nothing, Nothing)
