@@ -89,8 +89,8 @@ Public Class BJD
 
             ' Both corrections are in days. DeltaClocks is a projection in AU divided by c in AU
             ' per day, so a 1 AU projection gives 1 / 173.144633 ≈ 0.005775 days, about 499 s.
-            ' With 37 leap seconds the last term is (32.124 + 37) / 86400 ≈ 0.000800 days.
-            bjd(i) = jd(i) + DeltaClocks + (32.124 + deltaT_sec) / 86400.0
+            ' With 37 leap seconds the last term is (32.184 + 37) / 86400 ≈ 0.000801 days.
+            bjd(i) = jd(i) + DeltaClocks + (32.184 + deltaT_sec) / 86400.0
 
         Next i
 
@@ -222,16 +222,16 @@ Public Class BJD
 
             '' Query format as described on https://ssd.jpl.nasa.gov/horizons/manual.html.
             Dim JPL_API_QUERY As String = "https://ssd.jpl.nasa.gov/api/horizons.api?format=text&COMMAND=%270%27&MAKE_EPHEM=%27YES%27&EPHEM_TYPE=%27VECTORS%27&CENTER=%27coord%27&COORD_TYPE=%22GEODETIC%22"
-            JPL_API_QUERY += "&SITE_COORD=%27" + Elong.ToString + "," + Lat.ToString + "," + (Height_meter / 1000).ToString + "%27" '' need km
+            JPL_API_QUERY += "&SITE_COORD=%27" + Elong.ToString(CultureInfo.InvariantCulture) + "," + Lat.ToString(CultureInfo.InvariantCulture) + "," + (Height_meter / 1000).ToString(CultureInfo.InvariantCulture) + "%27" '' need km
             JPL_API_QUERY += "&REF_PLANE=%22E%22" '' E = ECLIPTIC
-            JPL_API_QUERY += "&START_TIME=%27JD" + jd1.ToString + "%27&STOP_TIME=%27JD" + jd2.ToString + "%27&STEP_SIZE=%271%20h%27&OUT_UNITS=%22AU-D%22"
+            JPL_API_QUERY += "&START_TIME=%27JD" + jd1.ToString(CultureInfo.InvariantCulture) + "%27&STOP_TIME=%27JD" + jd2.ToString(CultureInfo.InvariantCulture) + "%27&STEP_SIZE=%271%20h%27&OUT_UNITS=%22AU-D%22"
 
             ''  Adjust timeout value
             Dim TIMEOUT As Integer = 10000
 
             Dim _address As Uri = New Uri(JPL_API_QUERY)
             Using httpClient = New System.Net.Http.HttpClient()
-                httpClient.Timeout = TimeSpan.FromSeconds(TIMEOUT)
+                httpClient.Timeout = TimeSpan.FromMilliseconds(TIMEOUT)
 
                 Try
                     Dim response As Net.Http.HttpResponseMessage = httpClient.GetAsync(_address).Result
@@ -271,7 +271,7 @@ Public Class BJD
             Do Until ll.Contains("$$EOE") ''End Of Ephemeris
 
                 Dim jpl As New JPLHorizons
-                jpl.JD = result(i * 4).Split(CChar(" "))(0) '' first in the 4 strings of data. Others are the x-y-z positions and velocities
+                jpl.JD = Double.Parse(result(i * 4).Split(CChar(" "))(0), CultureInfo.InvariantCulture) '' first in the 4 strings of data. Others are the x-y-z positions and velocities
 
                 ' A record without parsable X, Y and Z fails the whole session instead of leaving
                 ' a gap in the table.
