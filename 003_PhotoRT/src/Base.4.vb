@@ -239,11 +239,11 @@ Partial Public Module Base
         End If
 
         ' Parse the parts as numbers and handle the plus or minus sign
-        Dim degrees As Double = Convert.ToDouble(parts(0))
-        Dim minutes As Double = Convert.ToDouble(parts(1))
+        Dim degrees As Double = Convert.ToDouble(parts(0), CultureInfo.InvariantCulture)
+        Dim minutes As Double = Convert.ToDouble(parts(1), CultureInfo.InvariantCulture)
         Dim seconds As Double = 0
         If parts.Length > 2 Then
-            seconds = Convert.ToDouble(parts(2))
+            seconds = Convert.ToDouble(parts(2).Replace(","c, "."c), CultureInfo.InvariantCulture)
         End If
 
         ' Convert to decimal format
@@ -602,12 +602,13 @@ Partial Public Module Base
                             IO.File.Move(tempExsFilePath, finalPath)
                         Catch ex As Exception
                             ' Handle any exception if necessary.
+                            Return False
                         End Try
                     End If
                 End If
 
-                ' This is True whenever the extractor exits with 0, even if no catalog was written
-                ' or the rename failed.
+                ' This is True whenever the extractor exits with 0 and no rename failed, even if no
+                ' catalog was written.
                 Return exitCode = 0
             End Using
         Catch ex As Exception
