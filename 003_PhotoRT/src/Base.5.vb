@@ -220,7 +220,9 @@ Partial Public Module Base
     Public Function IconFromResourceBmp(ByVal BmpName As Bitmap, _
     Optional ByVal Width As Integer = 20, _
     Optional ByVal Height As Integer = 20) As Icon
-        Dim resized_bm As New Bitmap(New Bitmap(BmpName), SX(Width), SY(Height))
+        Dim source_bm As New Bitmap(BmpName)
+        Dim resized_bm As New Bitmap(source_bm, SX(Width), SY(Height))
+        source_bm.Dispose()
         ' GetHicon creates a separate icon handle, so resized_bm can be disposed once the Icon
         ' exists.
         Dim result As Icon = Icon.FromHandle(resized_bm.GetHicon)
