@@ -42,13 +42,18 @@ Partial Public Module Base
 					gp.AddString(theString, fnt.FontFamily, CInt(FontStyle.Regular), theFont.Size, New Point(x1 + 2, y1), StringFormat.GenericTypographic)
 					If theShadow Then
 						.FillPath(Brushes.LightGray, gp)
-						' The offset stays on g after this sub returns, so later drawing on the
-						' same Graphics is also shifted 3 pixels up and left.
+						' The offset is undone after the outline is drawn, so later drawing on the
+						' same Graphics is not shifted.
 						.TranslateTransform(-3, -3)
 					End If
 					' The fill is always yellow. theFontcolor only sets the outline pen.
 					.FillPath(Brushes.Yellow, gp)
-					.DrawPath(New Pen(theFontcolor), gp)
+					Using outlinePen As New Pen(theFontcolor)
+						.DrawPath(outlinePen, gp)
+					End Using
+					If theShadow Then
+						.TranslateTransform(3, 3)
+					End If
 				End Using 'fnt
 			End Using 'gp
 		End With 'g
@@ -126,8 +131,7 @@ Partial Public Module Base
 
 	Public Function SerializeArrayToXMLString(ByVal TheArray As Object) As String
 
-		' Any failure, including a Nothing TheArray, is swallowed and the function returns
-		' Nothing.
+		' Any failure, including a Nothing TheArray, is passed on to the caller.
 		Try
 
 			Dim retData As String
@@ -143,6 +147,7 @@ Partial Public Module Base
 			Return retData
 
 		Catch ex As Exception
+			Throw
 		End Try
 
 	End Function
