@@ -112,7 +112,7 @@ Partial Public Module Base
         WaitCursor(True)
         ' The compaction request applies to one full blocking collection and then resets.
         Runtime.GCSettings.LargeObjectHeapCompactionMode = Runtime.GCLargeObjectHeapCompactionMode.CompactOnce
-        GC.Collect(1)
+        GC.Collect()
         WaitCursor(False)
     End Sub
 
@@ -322,8 +322,8 @@ Partial Public Module Base
                 If ExtendedSecs > 0 Then
                     ' In this branch, seconds that do not parse are silently left out. Example:
                     ' ExtendedSecs 3 formats 7.5 as "07.500".
-                    If Double.TryParse(TmpArray(2), 0.0#) Then
-                        Dim Secs As Double = Double.Parse(TmpArray(2))
+                    If Double.TryParse(TmpArray(2), NumberStyles.Float, CultureInfo.InvariantCulture, 0.0#) Then
+                        Dim Secs As Double = Double.Parse(TmpArray(2), NumberStyles.Float, CultureInfo.InvariantCulture)
                         Dim FormatStr As String = "00." & New String("0"c, ExtendedSecs)
                         Dim SecsStr As String = Secs.ToString(FormatStr)
                         ResultStr = ResultStr & SecsStr & "s"
@@ -355,8 +355,8 @@ Partial Public Module Base
             ' Unlike PrettyPrintRA, a missing seconds field throws here and the function returns
             ' "".
             If ExtendedSecs > 0 Then
-                If Double.TryParse(TmpArray(2), 0.0#) Then
-                    Dim Secs As Double = Double.Parse(TmpArray(2))
+                If Double.TryParse(TmpArray(2), NumberStyles.Float, CultureInfo.InvariantCulture, 0.0#) Then
+                    Dim Secs As Double = Double.Parse(TmpArray(2), NumberStyles.Float, CultureInfo.InvariantCulture)
                     Dim FormatStr As String = "00." & New String("0"c, ExtendedSecs)
                     Dim SecsStr As String = Secs.ToString(FormatStr)
                     ResultStr = ResultStr & SecsStr & "″"
