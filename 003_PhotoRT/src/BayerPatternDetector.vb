@@ -2,9 +2,9 @@ Public Module BayerPatternDetector
 
     Private ReadOnly BayerOffsets As (Integer, Integer)() = {
         (0, 0), ' RGGB
-        (0, 1), ' BGGR
+        (1, 1), ' BGGR
         (1, 0), ' GRBG
-        (1, 1)  ' GBRG
+        (0, 1)  ' GBRG
     }
 
     Private ReadOnly BayerPatterns As String() = {
