@@ -18,13 +18,13 @@ Public Class CArray
     End Sub 'New
 
     Public Function cGetUpperBound() As Integer
-        ' For Length 5 the stored bounds are 1 and 5; this returns 4, and cGetLowerBound returns
-        ' 2.
-        Return cArray.GetUpperBound(0) - 1
+        ' For Length 5 the stored bounds are 1 and 5; this returns 5, and cGetLowerBound returns
+        ' 1.
+        Return cArray.GetUpperBound(0)
     End Function
 
     Public Function cGetLowerBound() As Integer
-        Return cArray.GetLowerBound(0) + 1
+        Return cArray.GetLowerBound(0)
     End Function
 End Class
 
