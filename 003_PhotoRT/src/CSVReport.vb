@@ -1,6 +1,7 @@
 Option Compare Text
 
 Imports System.ComponentModel
+Imports System.Globalization
 Imports System.IO
 Imports System.Text
 Imports PhotoRT.ReportingEngine
@@ -208,6 +209,7 @@ Public Class CSVReport
                 Dim MultipleRefs As Boolean = False
                 Dim ErrMessage As String = ""
                 If ObsLine.RefsMag.Count > 1 Then MultipleRefs = True
+                XSLT_DataKeepOK = "OK"
                 If ErrorStatusInLine(ObsLine, ErrMessage) = True Then XSLT_DataKeepOK = "NOK"
 
                 l = Path.GetFileName(ObsLine.FitsFileName) + CSVDelimiter
@@ -481,20 +483,23 @@ Public Class CSVReport
                     l = l + ObsLine.Group.ToString + CSVDelimiter
                     l = l + FormatCell(ObsLine.TargetMag, MagFormatString, False) + CSVDelimiter
                     For RefIndex As Integer = 0 To mStarReport.mGlobalReportInfo.RefStars.Count - 1
-                        If InvalidDouble(ObsLine.RefsMag(RefIndex)) Then
+                        If RefIndex >= ObsLine.RefsMag.Count OrElse InvalidDouble(ObsLine.RefsMag(RefIndex)) Then
                             ErrMessage = "Invalid RefStar Mag"
+                            l = l + CSVDelimiter
                         Else
                             l = l + FormatCell(ObsLine.RefsMag(RefIndex), MagFormatString, False) + CSVDelimiter
                         End If
                     Next
                     If InvalidDouble(ObsLine.CheckMag) Then
                         ErrMessage = "Invalid CheckStar Mag"
+                        l = l + CSVDelimiter
                     Else
                         l = l + FormatCell(ObsLine.CheckMag, MagFormatString, False) + CSVDelimiter
                     End If
                     For CompIndex As Integer = 0 To mStarReport.mGlobalReportInfo.CompStars.Count - 1
-                        If InvalidDouble(ObsLine.CompsMag(CompIndex)) Then
+                        If CompIndex >= ObsLine.CompsMag.Count OrElse InvalidDouble(ObsLine.CompsMag(CompIndex)) Then
                             ErrMessage = "Invalid CompStar Mag"
+                            l = l + CSVDelimiter
                         Else
                             l = l + FormatCell(ObsLine.CompsMag(CompIndex), MagFormatString, False) + CSVDelimiter
                         End If
@@ -502,20 +507,23 @@ Public Class CSVReport
                 End If
 
                 For RefIndex As Integer = 0 To mStarReport.mGlobalReportInfo.RefStars.Count - 1
-                    If InvalidDouble(ObsLine.RefsMagError(RefIndex)) Then
+                    If RefIndex >= ObsLine.RefsMagError.Count OrElse InvalidDouble(ObsLine.RefsMagError(RefIndex)) Then
                         ErrMessage = "Invalid RefStar MagErr"
+                        l = l + CSVDelimiter
                     Else
                         l = l + FormatCell(ObsLine.RefsMagError(RefIndex), MagFormatString, False) + CSVDelimiter
                     End If
                 Next
                 If InvalidDouble(ObsLine.CheckMagError) Then
                     ErrMessage = "Invalid CheckStar MagErr"
+                    l = l + CSVDelimiter
                 Else
                     l = l + FormatCell(ObsLine.CheckMagError, MagFormatString, False) + CSVDelimiter
                 End If
                 For CompIndex As Integer = 0 To mStarReport.mGlobalReportInfo.CompStars.Count - 1
-                    If InvalidDouble(ObsLine.CompsMagError(CompIndex)) Then
+                    If CompIndex >= ObsLine.CompsMagError.Count OrElse InvalidDouble(ObsLine.CompsMagError(CompIndex)) Then
                         ErrMessage = "Invalid CompStar MagErr"
+                        l = l + CSVDelimiter
                     Else
                         l = l + FormatCell(ObsLine.CompsMagError(CompIndex), MagFormatString, False) + CSVDelimiter
                     End If
@@ -529,6 +537,7 @@ Public Class CSVReport
         Catch ex As Exception
             ' If an exception occurs partway through, the rows written before it stay in the file
             ' and the caller receives False.
+            Logger.Log(Logger.LogType.ErrorM, "Unexpected error in CSVReport WriteObsLines: " + ex.Message, Nothing)
             Return False
         End Try
 
@@ -536,13 +545,13 @@ Public Class CSVReport
 
     ''' <summary>
     ''' A value of exactly 0 becomes an empty cell when ZeroIsBlank is True. Other values are
-    ''' formatted with Double.ToString, which follows the current culture's number format.
+    ''' formatted with Double.ToString using the invariant culture's number format.
     ''' </summary>
     Private Function FormatCell(cVal As Double, FormatString As String, Optional ZeroIsBlank As Boolean = True) As String
         If cVal = 0 AndAlso ZeroIsBlank Then
             Return ""
         Else
-            Return cVal.ToString(FormatString)
+            Return cVal.ToString(FormatString, CultureInfo.InvariantCulture)
         End If
     End Function
 
