@@ -304,6 +304,10 @@ Module CalibrationBase
                                       CustomCalibrationMethod As PersistentMemory.eCustomCalibrationMethod,
                                       ByRef CalibratedImage As FITSImage, Optional SaveToTemp As Boolean = False, Optional ByRef CalStat As String = "",
                                       Optional mBGW As System.ComponentModel.BackgroundWorker = Nothing, Optional e As System.ComponentModel.DoWorkEventArgs = Nothing) As Boolean
+        Dim mRawFitsFile As FitsFile = Nothing
+        Dim mBiasCalFitsFile As FitsFile = Nothing
+        Dim mDarkCalFitsFile As FitsFile = Nothing
+        Dim mFlatCalFitsFile As FitsFile = Nothing
         Try
             Dim HaveBias As Boolean = IsSomething(MasterBiasImagePath) AndAlso MasterBiasImagePath <> ""
             Dim HaveDark As Boolean = IsSomething(MasterDarkImagePath) AndAlso MasterDarkImagePath <> ""
@@ -320,7 +324,7 @@ Module CalibrationBase
                 End If
             End If
 
-            Dim mRawFitsFile As New FitsFile(MyFitsRawImage, mGlobalVars.PM, mGlobalVars.PhotometryMode)
+            mRawFitsFile = New FitsFile(MyFitsRawImage, mGlobalVars.PM, mGlobalVars.PhotometryMode)
 
             '-----2. open master files
             If IsSomething(mBGW) AndAlso mBGW.CancellationPending Then
@@ -329,7 +333,6 @@ Module CalibrationBase
             End If
 
             Dim mBiasCalFitsImage As FITSImage             ' Nothing
-            Dim mBiasCalFitsFile As FitsFile = Nothing
             If HaveBias Then
                 mBiasCalFitsImage = New FITSImage(MasterBiasImagePath, Nothing, True, True, False, True)
                 mBiasCalFitsFile = New FitsFile(mBiasCalFitsImage, mGlobalVars.PM, mGlobalVars.PhotometryMode)
@@ -342,7 +345,6 @@ Module CalibrationBase
             End If
 
             Dim mDarkCalFitsImage As FITSImage             'Nothing
-            Dim mDarkCalFitsFile As FitsFile = Nothing
             If HaveDark Then
                 mDarkCalFitsImage = New FITSImage(MasterDarkImagePath, Nothing, True, True, False, True)
                 mDarkCalFitsFile = New FitsFile(mDarkCalFitsImage, mGlobalVars.PM, mGlobalVars.PhotometryMode)
@@ -355,7 +357,6 @@ Module CalibrationBase
             End If
 
             Dim mFlatCalFitsImage As FITSImage             'Nothing
-            Dim mFlatCalFitsFile As FitsFile = Nothing
             If HaveFlat Then
                 mFlatCalFitsImage = New FITSImage(MasterFlatImagePath, Nothing, True, True, True, True)
 
@@ -507,16 +508,19 @@ Module CalibrationBase
             If HaveBias Then
                 CalStat = "B"
                 mBiasCalFitsFile.Dispose()
+                mBiasCalFitsFile = Nothing
             End If
 
             If HaveDark Then
                 CalStat &= "D"
                 mDarkCalFitsFile.Dispose()
+                mDarkCalFitsFile = Nothing
             End If
 
             If HaveFlat Then
                 CalStat &= "F"
                 mFlatCalFitsFile.Dispose()
+                mFlatCalFitsFile = Nothing
             End If
 
             CalibratedImage.Header.SetKey("CALSTAT", CalStat, LongCalibStatus, True, -1)
@@ -542,6 +546,7 @@ Module CalibrationBase
             CreateSubfolderWithPermissionsOfParentFolder(ExtractPathFromFileName(mFullFileName))
             Base.FitsImage_WriteImage(mGlobalVars.PM, CalibratedImage, 0, mFullFileName)
             mRawFitsFile.Dispose()         'closes it
+            mRawFitsFile = Nothing
 
             '6. copy master files to the subfolder
             If HaveBias Then
@@ -562,6 +567,11 @@ Module CalibrationBase
         Catch ex As Exception
             ' Any failure returns False without a message, and nothing written so far is removed.
             Return False
+        Finally
+            If IsSomething(mRawFitsFile) Then mRawFitsFile.Dispose()
+            If IsSomething(mBiasCalFitsFile) Then mBiasCalFitsFile.Dispose()
+            If IsSomething(mDarkCalFitsFile) Then mDarkCalFitsFile.Dispose()
+            If IsSomething(mFlatCalFitsFile) Then mFlatCalFitsFile.Dispose()
         End Try
     End Function
 
