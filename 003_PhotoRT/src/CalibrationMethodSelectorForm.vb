@@ -39,12 +39,14 @@ Public Class CalibrationMethodSelectorForm
             WaitCursor(False)
             ParentPhotometryForm.mCalibrationMethodSelectorFormVisible = False
 
+            My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
+
             Dispose()
 
             Application.DoEvents()
-            My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
             CollectMemory()
         Catch ex As Exception
+            MessageBox.Show("The calibration selection could not be saved to the Settings file: " & ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
