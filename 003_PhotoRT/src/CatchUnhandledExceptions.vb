@@ -1,3 +1,4 @@
+Imports System.Linq
 Imports System.Threading
 
 Public Class CatchUnhandledExceptions
@@ -44,7 +45,10 @@ Public Class CatchUnhandledExceptions
         Logger.Log(Logger.LogType.ErrorM, "Fatal error: " + ex.Message, Nothing)
         Logger.Log(Logger.LogType.WriteToFile, "", Nothing)
 
-        '' Run the main form again
-        Application.Run(My.Forms.PhotoRT)
+        '' Show the main form again on the thread that owns it
+        Dim mainForm As PhotoRT = Application.OpenForms.OfType(Of PhotoRT)().FirstOrDefault()
+        If mainForm IsNot Nothing AndAlso mainForm.IsHandleCreated Then
+            mainForm.BeginInvoke(New MethodInvoker(AddressOf mainForm.Show))
+        End If
     End Sub
 End Class
