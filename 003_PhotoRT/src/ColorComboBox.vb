@@ -341,8 +341,10 @@ Public Class ColorComboBox : Inherits ComboBox
         If DesignMode Then Return
         With MyBase.Items
             .Clear()
-            For i As Integer = 0 To _ColorList.Count - 1
-                .Add(_ColorList.Item(i))
+            Dim TheColors As New List(Of Color)(_ColorList)
+            If _SortAlphabetical Then TheColors.Sort(AddressOf SortAlphabetical)
+            For i As Integer = 0 To TheColors.Count - 1
+                .Add(TheColors.Item(i))
             Next
         End With
     End Sub
@@ -391,6 +393,7 @@ Public Class ColorComboBox : Inherits ComboBox
             ' is in range, so nothing more happens.
             Case Me.Font.SizeInPoints > 12.0F : Me.Font = New Font(Me.Font.FontFamily, 12.0F, Me.Font.Style)
             Case Me.Font.SizeInPoints < 8.0F : Me.Font = New Font(Me.Font.FontFamily, 8.0F, Me.Font.Style)
+            Case Else : MyBase.OnFontChanged(e)
         End Select
     End Sub
 
@@ -412,8 +415,12 @@ Public Class ColorComboBox : Inherits ComboBox
                 ' For an item 16 px high, the swatch is 13 × 11 at x = 5. Inflating by 1 gives a
                 ' 15 × 13 black border at x = 4, and the text starts at x = 21.
                 Dim colorRect As New Rectangle(5, e.Bounds.Top + 2, e.Bounds.Height - 3, e.Bounds.Height - 5)
-                e.Graphics.DrawRectangle(New Pen(TheColor), colorRect)
-                e.Graphics.FillRectangle(New SolidBrush(TheColor), colorRect)
+                Using ThePen As New Pen(TheColor)
+                    e.Graphics.DrawRectangle(ThePen, colorRect)
+                End Using
+                Using TheBrush As New SolidBrush(TheColor)
+                    e.Graphics.FillRectangle(TheBrush, colorRect)
+                End Using
                 colorRect.Inflate(1, 1)
                 e.Graphics.DrawRectangle(Pens.Black, colorRect)
 
