@@ -127,7 +127,7 @@ Public Class ColorManager
     End Function
     Public Function MakeColorTransparent(bColor As Color, Transparency As Integer) As Color
         ' A higher Transparency gives a more opaque colour: 50 gives alpha 128.
-        Return Color.FromArgb(Transparency * 2.56, bColor.R, bColor.G, bColor.B)
+        Return Color.FromArgb(CInt(Math.Min(255.0, Transparency * 2.56)), bColor.R, bColor.G, bColor.B)
     End Function
 
     Public Sub SetNextColorIndex(IndexVal As Integer)
