@@ -163,7 +163,7 @@ Public Class ColumnFilterPopupForm
                              .Select(Function(cb) cb.Text) _
                              .ToList()
 
-        Dim isAllSelected As Boolean = (selected.Count = AvailableValues.Count)
+        Dim isAllSelected As Boolean = (selected.Count = checkBoxes.Count)
 
         ' The Apply button click handler is what generates the FilterAppliedEvent.
         RaiseEvent FilterApplied(Me, New FilterAppliedEventArgs With {
@@ -207,8 +207,8 @@ Public Class ColumnFilterPopupForm
     ' Property to check if all items are selected
     Public ReadOnly Property IsSelectAllChecked As Boolean
         Get
-            ' Checked is also True in the Indeterminate state, when only some boxes are ticked.
-            Return cbSelectAll.Checked
+            ' Checked is also True in the Indeterminate state, so only a full Checked state counts.
+            Return cbSelectAll.CheckState = CheckState.Checked
         End Get
     End Property
 
