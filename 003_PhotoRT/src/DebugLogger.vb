@@ -97,7 +97,7 @@ Module DebugLogger ' can be used to write debug messages to log file. just add D
             'Ensure no BOM codes are created when writing this text file
             Dim UTF8Encoding As System.Text.Encoding = New System.Text.UTF8Encoding(False)
             DebugLogWriter = My.Computer.FileSystem.OpenTextFileWriter(DebugLogFile, True, UTF8Encoding)
-            If My.Computer.Registry.LocalMachine.OpenSubKey("Hardware\Description\System\CentralProcessor\0").GetValue("Identifier").ToString.Contains("x86") Then
+            If My.Computer.Registry.LocalMachine.OpenSubKey("Hardware\Description\System\CentralProcessor\0")?.GetValue("Identifier")?.ToString.Contains("x86") Then
                 Bits = "32-bit"
             End If
 
@@ -137,16 +137,21 @@ Module DebugLogger ' can be used to write debug messages to log file. just add D
             DebugLogWriter.WriteLine(" ")
             DebugLogWriter.Close()
         Catch ex As Exception
+        Finally
+            If DebugLogWriter IsNot Nothing Then DebugLogWriter.Close()
         End Try
     End Sub
 
     Private Function DebugLog_NameAntiVirusSoftware() As String
         Try
-            Dim antiv = New System.Management.ManagementObjectSearcher("root\SecurityCenter2", "SELECT * FROM AntiVirusProduct")
-            For Each instance As System.Management.ManagementObject In antiv.Get()
-                Dim avstr As String = instance("displayname") + " " + instance("productState").ToString
-                Return avstr
-            Next
+            Using antiv = New System.Management.ManagementObjectSearcher("root\SecurityCenter2", "SELECT * FROM AntiVirusProduct")
+                Using results = antiv.Get()
+                    For Each instance As System.Management.ManagementObject In results
+                        Dim avstr As String = instance("displayname") + " " + instance("productState").ToString
+                        Return avstr
+                    Next
+                End Using
+            End Using
         Catch ex As Exception
             Return "not found"
         End Try
