@@ -314,6 +314,7 @@ Public Class DetectTransients
                     Return False
                 ElseIf proc.ExitCode <> 0 Then
                     ' Process exited, but with an error code → failure
+                    proc.WaitForExit()
                     ErrorMessage = "HOTPANTS failed: " & errorLog.ToString()
                     Return False
                 End If
