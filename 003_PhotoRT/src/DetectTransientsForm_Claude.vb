@@ -10,6 +10,7 @@ Public Class DetectTransientsForm_Claude
 
     Private _cts As CancellationTokenSource
     Private _running As Boolean = False
+    Private _closeRequested As Boolean = False
 
     Private Sub DetectTransientsForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Me.MdiParent = PhotoRT
@@ -97,8 +98,11 @@ Public Class DetectTransientsForm_Claude
 
     Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
         ' Signals the worker so it stops at its next stage check.
+        ' The form closes once the run has ended.
         If _running Then
             _cts?.Cancel()
+            _closeRequested = True
+            Return
         End If
 
         Me.ActiveControl = Nothing
@@ -370,6 +374,10 @@ Public Class DetectTransientsForm_Claude
             SetRunningState(False)
             _cts?.Dispose()
             _cts = Nothing
+            If _closeRequested Then
+                _closeRequested = False
+                btnClose_Click(btnClose, EventArgs.Empty)
+            End If
         End Try
     End Sub
 
