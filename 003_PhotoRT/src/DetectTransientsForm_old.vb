@@ -294,6 +294,7 @@ Public Class DetectTransientsForm_old
 
         Catch ex As Exception
             Call WaitCursor(False)
+            PhotoRT.WriteStatus(Me, ex.Message, True, 1)
         End Try
 
     End Sub
@@ -334,6 +335,7 @@ Public Class DetectTransientsForm_old
                 success = ReferenceFits.LoadFile(referenceFile, False, ErrMessage, True, False)
                 If Not success Then
                     PhotoRT.WriteStatus(Me, ErrMessage, True, 2)
+                    Continue For
                 End If
 
                 Call WaitCursor(True)
@@ -401,6 +403,7 @@ Public Class DetectTransientsForm_old
                     success = ScienceFits.LoadFile(ScienceFilePath, False, ErrMessage, True, False)
                     If Not success Then
                         PhotoRT.WriteStatus(Me, ErrMessage, True, 2)
+                        Continue For
                     End If
 
                     Call WaitCursor(True)
@@ -436,7 +439,7 @@ Public Class DetectTransientsForm_old
 
                         ' Warped successfully
 
-                        Dim warpedFitsPath As String = Path.Combine(ProcessedFitsFolder, Path.GetFileNameWithoutExtension(ScienceFilePath) & "_warped" & Path.GetExtension(ScienceFilePath))
+                        Dim warpedFitsPath As String = Path.Combine(Path.GetDirectoryName(ScienceFilePath), Path.GetFileNameWithoutExtension(ScienceFilePath) & "_warped" & Path.GetExtension(ScienceFilePath))
                         Dim subtractedFitsPath As String = Path.Combine(ProcessedFitsFolder, Path.GetFileNameWithoutExtension(ScienceFilePath) & "_subtracted" & Path.GetExtension(ScienceFilePath))
 
                         Dim sciNameWarped As String = Path.GetFileNameWithoutExtension(warpedFitsPath)
@@ -477,6 +480,7 @@ Public Class DetectTransientsForm_old
 
         Catch ex As Exception
             Call WaitCursor(False)
+            PhotoRT.WriteStatus(Me, ex.Message, True, 2)
         End Try
 
     End Sub
@@ -545,7 +549,6 @@ Public Class DetectTransientsForm_old
         ' JDMID starts at zero, so it ends up as the start JD of the first science image.
         JDMID += JDstart
         Exposure += Expo
-        _ScienceFits.Dispose()
 
         Dim MasterFITSImage As New MyFITS.FITSImage(masterImageFilePath, True)
         
@@ -589,6 +592,7 @@ Public Class DetectTransientsForm_old
             MasterFITSImage.Header.SetKey("FILTER", filt, True, -1)
         End If
 
+        _ScienceFits.Dispose()
         _ScienceFits = Nothing
         
         FitsImage_WriteImage(PhotoRT.PM, MasterFITSImage, 0, masterImageFilePath)
