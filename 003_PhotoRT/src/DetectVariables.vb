@@ -9,7 +9,7 @@ Public Class DetectVariables
                 ' Under Option Compare Text, ID comparisons ignore case. IDs shorter than 10
                 ' characters also need RA and Dec to agree to 5 digits. Longer IDs match on ID
                 ' alone. The first match in list order wins.
-                If C.ID.Length < 10 Then
+                If Len(C.ID) < 10 Then
                     If C.ID = mMeasurement.ID AndAlso NumbersEqualToNdigits(C.RA, mMeasurement.RA, 5) AndAlso NumbersEqualToNdigits(C.Dec, mMeasurement.Dec, 5) Then
                         Candidate = C
                         Exit For
