@@ -663,6 +663,9 @@ Public Module DiffCheck
         Dim nx As Integer, ny As Integer
         Dim loadFlag As Boolean = False
         fits.LoadFile(sigMapPath, False, errMsg, True, loadFlag)
+        If errMsg <> "" OrElse fits.MyFitsImage Is Nothing OrElse fits.MyFitsImage.Image Is Nothing Then
+            Throw New IOException("Cannot load signal map '" & sigMapPath & "': " & errMsg)
+        End If
         img = fits.MyFitsImage.Image
         ' The image is indexed (x, y): dimension 0 runs along x.
         nx = img.GetLength(0)
