@@ -144,7 +144,7 @@ Public Class DiscoverVariablesForm
 
             Return True
         Catch ex As Exception
-            Logger.Log(Logger.LogType.ErrorM, "DiscoverVariablesForm - Initialize failed: " + ex.Message, Nothing)
+            If Logger IsNot Nothing Then Logger.Log(Logger.LogType.ErrorM, "DiscoverVariablesForm - Initialize failed: " + ex.Message, Nothing)
             FormIsLoading = False
             Return False
         End Try
@@ -217,6 +217,9 @@ Public Class DiscoverVariablesForm
             WaitCursor(False)
             ' Any failure while starting puts the mode back to SingleFile.
             PhotoRT.PhotometryMode = FitsFile.ePhotometryMode.SingleFile
+            Discover_Btn.Enabled = True
+            Abort_Btn.Enabled = False
+            PhotoRT.WriteStatus(Me, "Discover variables process could not start: " + ex.Message, False, 1)
         End Try
     End Sub
 
