@@ -131,9 +131,9 @@ Public Class EphemerisCalculatorForm
                 While TransitOCCjd > StartJD : Cycle -= 1 : TransitOCCjd = P0 - Abs(Cycle) * Amp - (Cycle * Cycle) * Amp2 : End While
             End If
             While TransitOCCjd < StartJD : Cycle += 1 : TransitOCCjd = P0 + Cycle * Amp + (Cycle * Cycle) * Amp2 : End While
-            ' TransitOCCjd is reset to P0, but Cycle is not reset, so the end search continues
-            ' from StartCycle.
-            Dim StartCycle As Integer = Cycle : TransitOCCjd = P0
+            ' TransitOCCjd is reset to P0 and Cycle to 0, so the end search starts again from
+            ' the epoch.
+            Dim StartCycle As Integer = Cycle : TransitOCCjd = P0 : Cycle = 0
             If P0 > EndJD Then
                 While TransitOCCjd > EndJD : Cycle -= 1 : TransitOCCjd = P0 - Abs(Cycle) * Amp - (Cycle * Cycle) * Amp2 : End While
             End If
@@ -160,6 +160,7 @@ Public Class EphemerisCalculatorForm
             PhotoRT.PM.WriteMemoryToFile(False) : Call WaitCursor(False)
         Catch ex As Exception
             Call WaitCursor(False)
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
     End Sub
     Private Sub Export_Btn_Click(sender As Object, e As EventArgs) Handles Export_Btn.Click
@@ -192,9 +193,9 @@ Public Class EphemerisCalculatorForm
         Dim StarNameF As String = StarName
         Try
             Dim newStation As PersistentMemory.EphemObject = New PersistentMemory.EphemObject : newStation.Name = StarNameF : newStation.Epoch = Epoch : newStation.E = E : newStation.E2 = E2
-            ' String.Equals is ordinal and case-sensitive, unlike the "=" comparisons in this
-            ' file, which Option Compare Text makes case-insensitive.
-            Dim index As Integer = PhotoRT.PM.EphemerisCalculatorForm.UsedObjects.FindIndex(Function(x) StarNameF.Equals(x.Name))  ' Search for identical StarName in PM List
+            ' The "=" comparison is case-insensitive under Option Compare Text, like the other
+            ' name comparisons in this file.
+            Dim index As Integer = PhotoRT.PM.EphemerisCalculatorForm.UsedObjects.FindIndex(Function(x) StarNameF = x.Name)  ' Search for identical StarName in PM List
             ' Removing the old entry before adding keeps one entry per name, with the latest epoch
             ' and terms.
             If index <> -1 Then PhotoRT.PM.EphemerisCalculatorForm.UsedObjects.RemoveAt(index)   ' Remove identical entry in List. 
