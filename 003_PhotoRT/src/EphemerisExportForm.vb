@@ -67,6 +67,10 @@ Public Class EphemerisExportForm
 
             WaitCursor(False)
 
+            If ParentEphemerisCalculatorForm IsNot Nothing Then
+                ParentEphemerisCalculatorForm.ExportFormVisible = False
+            End If
+
             Me.Dispose()
 
             CollectMemory()
@@ -207,7 +211,7 @@ Public Class EphemerisExportForm
             MsgBox("Export to file completed", MsgBoxStyle.OkOnly, "Result")
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -249,10 +253,10 @@ Public Class EphemerisExportForm
     End Sub
 
     ''' <summary>
-    ''' Runs on Leave, not on every keystroke, so a typed path is stored only when focus leaves the
+    ''' Runs on every change, so a typed path is stored even if focus never leaves the
     ''' box.
     ''' </summary>
-    Private Sub ExportFileName_TB_TextChanged(sender As Object, e As EventArgs) Handles ExportFileName_TB.Leave
+    Private Sub ExportFileName_TB_TextChanged(sender As Object, e As EventArgs) Handles ExportFileName_TB.TextChanged
 
         If FormLoading Then
             Return
