@@ -163,6 +163,7 @@ Partial Public Class ExcelReport
             ' The range starts one row below the target row, so the band labels keep their text
             ' while the catalog magnitudes get the number format.
             RangeObject.NumberFormat = mFormatString
+            ReleaseComObject(RangeObject)
             'First the obs lines
             RangeObject = WS.Range(WS.Cells(Row - CurrExcelRow, 1), WS.Cells(Row, 1))
             ' Column 1 is left-aligned down to Row, which the "Comment" label fills next.
@@ -175,6 +176,7 @@ Partial Public Class ExcelReport
             ' Left alignment runs to the last row of the sheet in columns 1 and 2.
             RangeObject = WS.Range(WS.Cells(Row, 1), WS.Cells(WS.Rows.Count, 2))
             RangeObject.HorizontalAlignment = Excel.XlHAlign.xlHAlignLeft
+            ReleaseComObject(RangeObject)
             Row += 1
 
             Return True
@@ -228,6 +230,7 @@ Partial Public Class ExcelReport
             ' Only the title row is shaded. The header row below is bold only.
             RangeObj.Interior.Color = RGB(173, 216, 230)
             RangeObj.Font.Bold = True
+            ReleaseComObject(RangeObj)
 
             '2nd row, needed for excel line merges later to do the Verification line
             RangeObj = WS.Range(WS.Cells(Row + 1, 1), WS.Cells(Row + 1, TotalNbrCols))
