@@ -310,6 +310,7 @@ Partial Public Class ExcelReport
             For Each col As Int16 In formatGroups
                 ' Each formatted column covers both summary rows, so the average and the deviation
                 ' use the same magnitude format.
+                If FormatRange IsNot Nothing Then ReleaseComObject(FormatRange)
                 FormatRange = WS.Range(WS.Cells(AveRow, col), WS.Cells(AveRow + AveArray.Count - 1, col))
                 FormatRange.NumberFormat = NumFormatString
             Next
