@@ -36,6 +36,7 @@ Partial Public Class ExcelReport
             Dim cr As Excel.Range = WS.Range(WS.Cells(Row, 1), WS.Cells(Row, TotalNbrCols))
             cr.Interior.Color = RGB(173, 216, 230)
             cr.Font.Bold = True
+            ReleaseComObject(cr)
 
             cr = WS.Range(WS.Cells(Row + 1, 1), WS.Cells(Row + 1, TotalNbrCols))
             cr.Font.Bold = True
@@ -75,7 +76,8 @@ Partial Public Class ExcelReport
             Next
             If [cObj] Is Nothing Then
                 Logger.Log(Logger.LogType.ErrorM, "No Excel chart object found", Nothing)
-                Return False
+                r = False
+                GoTo ReleaseAll
             End If
 
             ' Moves the chart five standard rows below the data. With PlotRangeEndRow = 20 the top
@@ -84,7 +86,8 @@ Partial Public Class ExcelReport
 
             If mCreateReportsBGW.CancellationPending = True Then
                 e.Cancel = True
-                GoTo getout
+                r = False
+                GoTo ReleaseAll
             End If
 
             Dim oSeriesCollection As Excel.SeriesCollection = [cObj].Chart.SeriesCollection
@@ -100,7 +103,8 @@ Partial Public Class ExcelReport
             Next
             If oSeries Is Nothing Then
                 Logger.Log(Logger.LogType.ErrorM, "'magnitude' series not found in Excel chart", Nothing)
-                Return False
+                r = False
+                GoTo ReleaseAll
             End If
             oSeries.XValues = MidDateRange
             oSeries.Values = magRange
@@ -112,7 +116,8 @@ Partial Public Class ExcelReport
             For I As Integer = 0 To mStarReport.mGlobalReportInfo.RefStars.Count - 1
                 If mCreateReportsBGW.CancellationPending = True Then
                     e.Cancel = True
-                    GoTo getout
+                    r = False
+                    GoTo ReleaseAll
                 End If
                 Dim s As Excel.Series = [cObj].Chart.SeriesCollection.NewSeries
                 s.Name = "RefStar-" & (I + 1).ToString
@@ -141,7 +146,9 @@ Partial Public Class ExcelReport
                 Dim s As Excel.Series = [cObj].Chart.SeriesCollection.NewSeries
                 If mCreateReportsBGW.CancellationPending = True Then
                     e.Cancel = True
-                    GoTo getout
+                    ReleaseComObject(s)
+                    r = False
+                    GoTo ReleaseAll
                 End If
                 s.Name = "CompStar-" & (I + 1).ToString
                 s.Values = CompStar_MagRanges(I)
@@ -185,9 +192,9 @@ Partial Public Class ExcelReport
             [cObj].Chart.Axes(Excel.XlAxisType.xlCategory, Excel.XlAxisGroup.xlPrimary).MajorTickMark = Excel.XlTickMark.xlTickMarkCross
 
 
-            ' MaximumScale is read here, before the Y limits are assigned below, so it is the
-            ' chart's value at this point.
-            [cObj].Chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).CrossesAt = [cObj].Chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).MaximumScale
+            ' The category axis crosses at the Y maximum computed above, which is assigned to
+            ' the value axis below.
+            [cObj].Chart.Axes(Excel.XlAxisType.xlValue, Excel.XlAxisGroup.xlPrimary).CrossesAt = YAxisMax
 
 
             [cObj].Chart.HasTitle = True
@@ -224,19 +231,20 @@ Partial Public Class ExcelReport
 
             If mCreateReportsBGW.CancellationPending = True Then
                 e.Cancel = True
-                GoTo getout
+                r = False
             End If
 
-            ReleaseComObject([cObj])
+ReleaseAll:
+            ReleaseIfSet([cObj])
             ReleaseComObject(chartsObj)
-            ReleaseComObject(oSeries)
-            ReleaseComObject(CheckStarSeries)
+            ReleaseIfSet(oSeries)
+            ReleaseIfSet(CheckStarSeries)
 
             ReleaseComObject(MidDateRange)
             ReleaseComObject(magRange)
             ReleaseComObject(magerrRange)
             ReleaseComObject(CheckStarRange)
-            ReleaseComObject(oSeriesCollection)
+            ReleaseIfSet(oSeriesCollection)
 
             For Each RefS As Excel.Range In RefStar_MagRanges
                 ReleaseComObject(RefS)
@@ -247,14 +255,14 @@ Partial Public Class ExcelReport
             RefStar_MagRanges.Clear() : RefStar_MagRanges = Nothing
             CompStar_MagRanges.Clear() : CompStar_MagRanges = Nothing
 
-            For Each tmp As Excel.Series In RefStarSeries
+            For Each tmp As Excel.Series In If(RefStarSeries, New List(Of Excel.Series))
                 ReleaseComObject(tmp)
             Next
-            For Each tmp As Excel.Series In CompStarSeries
+            For Each tmp As Excel.Series In If(CompStarSeries, New List(Of Excel.Series))
                 ReleaseComObject(tmp)
             Next
-            RefStarSeries.Clear() : RefStarSeries = Nothing
-            CompStarSeries.Clear() : CompStarSeries = Nothing
+            If RefStarSeries IsNot Nothing Then RefStarSeries.Clear() : RefStarSeries = Nothing
+            If CompStarSeries IsNot Nothing Then CompStarSeries.Clear() : CompStarSeries = Nothing
 
             Return r
 
@@ -329,6 +337,9 @@ getout:
             If values(I) < YAxisMin AndAlso values(I) <> 0 Then YAxisMin = values(I)
             If values(I) > YAxisMAx Then YAxisMAx = values(I)
         Next
+    End Sub
+    Private Sub ReleaseIfSet(o As Object)
+        If o IsNot Nothing Then ReleaseComObject(o)
     End Sub
     Private Sub ReleaseAllComObjects()
         ' The worksheet and workbook are released before the application that owns them.
