@@ -160,13 +160,13 @@ Partial Public Class ExcelReport
                         Threading.Thread.Sleep(1000)
                     End Try
                 End While
-                ' CleanUp runs only after a successful save. Its process kill must not happen
+                ' CleanUp runs only after the save has succeeded or finally failed. Its process kill must not happen
                 ' while the file is still being written.
                 CleanUp()
             Catch ex As Exception
                 Logger.Log(Logger.LogType.ErrorM, "Could not save contents to Excel file: " & ex.Message, Nothing)
                 WaitCursor(False)
-                ReleaseAllComObjects()
+                CleanUp()
                 Return False
             End Try
 
@@ -176,7 +176,7 @@ Partial Public Class ExcelReport
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "Unexpected error in ExcelReport GenerateReport: " & ex.Message, Nothing)
             WaitCursor(False)
-            ReleaseAllComObjects()
+            CleanUp()
             Return False
         End Try
 
