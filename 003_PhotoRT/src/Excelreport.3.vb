@@ -91,7 +91,7 @@ Partial Public Class ExcelReport
 
                 'STATUS
 
-                If ErrorStatusInLine(L, BadRow) Then
+                If ErrorStatusInLine(L, BadRow) AndAlso StatusColumn > 0 Then
                     WS.Cells(Row, StatusColumn).Value = "NOK"
                 End If
                 'FILE
@@ -502,7 +502,7 @@ Partial Public Class ExcelReport
 
                     '-------Untransformed RefStars Mag
                     For i = 0 To mStarReport.mGlobalReportInfo.RefStars.Count - 1
-                        If Base.InvalidDouble(L.RefsMag(i)) Then
+                        If i >= L.RefsMag.Count OrElse Base.InvalidDouble(L.RefsMag(i)) Then
                             BadRow = "Invalid RefStar Mag"
                             LineContents.Add("Invalid")
                             UntrfRefMagValues.Add((i, Double.NaN))
@@ -527,7 +527,7 @@ Partial Public Class ExcelReport
                     GlobalCol += 1
                     '-------Untransformed CompStars Mag
                     For i = 0 To mStarReport.mGlobalReportInfo.CompStars.Count - 1
-                        If Base.InvalidDouble(L.CompsMag(i)) Then
+                        If i >= L.CompsMag.Count OrElse Base.InvalidDouble(L.CompsMag(i)) Then
                             BadRow = "Invalid CompStar Mag"
                             LineContents.Add("Invalid")
                             UntrfCompMagValues.Add((i, Double.NaN))
@@ -541,7 +541,7 @@ Partial Public Class ExcelReport
                 End If
                 '-------RefsMagErr
                 For i As Integer = 0 To mStarReport.mGlobalReportInfo.RefStars.Count - 1
-                    If Base.InvalidDouble(L.RefsMagError(i)) Then
+                    If i >= L.RefsMagError.Count OrElse Base.InvalidDouble(L.RefsMagError(i)) Then
                         BadRow = "Invalid RefStar MagErr"
                         LineContents.Add("Invalid")
                         RefInstrMagErrValues.Add((i, Double.NaN))
@@ -565,7 +565,7 @@ Partial Public Class ExcelReport
                 GlobalCol += 1
                 '-------CompsMagErr
                 For i As Integer = 0 To mStarReport.mGlobalReportInfo.CompStars.Count - 1
-                    If Base.InvalidDouble(L.CompsMagError(i)) Then
+                    If i >= L.CompsMagError.Count OrElse Base.InvalidDouble(L.CompsMagError(i)) Then
                         BadRow = "Invalid CompStar MagErr"
                         LineContents.Add("Invalid")
                         CompInstrMagErrValues.Add((i, Double.NaN))
@@ -610,39 +610,25 @@ Partial Public Class ExcelReport
 
             'MAKE COLUMNS APPROPIATELY FORMATTED-------------
             For Each c As Int16 In FWHMColumns
-                r = WS.Range(WS.Cells(PlotRangeStartRow, c), WS.Cells(PlotRangeStartRow + DataList.Count - 1, c))
-
-                r.NumberFormat = JDFormatString
+                FormatColumnRange(c, PlotRangeStartRow, PlotRangeStartRow + DataList.Count - 1, JDFormatString)
             Next
             For Each c As Int16 In ApertureColumns
-                r = WS.Range(WS.Cells(PlotRangeStartRow, c), WS.Cells(PlotRangeStartRow + DataList.Count - 1, c))
-
-                r.NumberFormat = DoubleFormatString
+                FormatColumnRange(c, PlotRangeStartRow, PlotRangeStartRow + DataList.Count - 1, DoubleFormatString)
             Next
             For Each c As Int16 In SNRColumns
-                r = WS.Range(WS.Cells(PlotRangeStartRow, c), WS.Cells(PlotRangeStartRow + DataList.Count - 1, c))
-
-                r.NumberFormat = SNRFormatString
+                FormatColumnRange(c, PlotRangeStartRow, PlotRangeStartRow + DataList.Count - 1, SNRFormatString)
             Next
             For Each c As Int16 In EccentricityColumns
-                r = WS.Range(WS.Cells(PlotRangeStartRow, c), WS.Cells(PlotRangeStartRow + DataList.Count - 1, c))
-
-                r.NumberFormat = FWHMFormatString
+                FormatColumnRange(c, PlotRangeStartRow, PlotRangeStartRow + DataList.Count - 1, FWHMFormatString)
             Next
             For Each c As Int16 In AirmassColumns
-                r = WS.Range(WS.Cells(PlotRangeStartRow, c), WS.Cells(PlotRangeStartRow + DataList.Count - 1, c))
-
-                r.NumberFormat = AirmassFormatString
+                FormatColumnRange(c, PlotRangeStartRow, PlotRangeStartRow + DataList.Count - 1, AirmassFormatString)
             Next
 
             For Each c As Int16 In MagErrColumns
-                r = WS.Range(WS.Cells(PlotRangeStartRow, c), WS.Cells(PlotRangeStartRow + DataList.Count - 1, c))
-
-                r.NumberFormat = MagErrFormatString
+                FormatColumnRange(c, PlotRangeStartRow, PlotRangeStartRow + DataList.Count - 1, MagErrFormatString)
             Next
 
-
-            Base.ReleaseComObject(r)
 
             ' StatusColumn + 1 is the reason column. It is widened so that messages such as
             ' "Invalid Target MagErr" are readable.
@@ -657,6 +643,16 @@ Partial Public Class ExcelReport
         End Try
 
     End Function
+
+    Private Sub FormatColumnRange(ByVal Col As Int16, ByVal FirstRow As Integer, ByVal LastRow As Integer, ByVal FormatString As String)
+        Dim c1 As Excel.Range = WS.Cells(FirstRow, Col)
+        Dim c2 As Excel.Range = WS.Cells(LastRow, Col)
+        Dim rr As Excel.Range = WS.Range(c1, c2)
+        rr.NumberFormat = FormatString
+        Base.ReleaseComObject(rr)
+        Base.ReleaseComObject(c2)
+        Base.ReleaseComObject(c1)
+    End Sub
 
 
 End Class
