@@ -16,12 +16,13 @@ Public Class FWHMfitter
         GetSeeingLimitsPixels(mImageScaleArcsec, LowerSeeingLimPixels, UpperSeeingLimPixels)
         Dim InputVariable = UpperSeeingLimPixels
         ' The box side is three times the upper seeing limit, made even; e.g. scale 1.5 gives
-        ' Max(15, 10.5) = 15, so 45 before MakeEven.
+        ' Max(15, 10.5) / 1.5 = 10 pixels, so 30 before MakeEven.
         OptimalBoxSize = MakeEven(CInt(InputVariable * 3)) 'need to fit the star with a real boxsize
     End Sub
 
     ''' <summary>
-    ''' Limits are Max(1, 1.2 x scale) and Max(15, 7 x scale); e.g. scale 3 gives 3.6 and 21.
+    ''' Limits are Max(1, 1.2 x scale) and Max(15, 7 x scale) arcseconds, divided by the scale;
+    ''' e.g. scale 3 gives 3.6 and 21 arcseconds, so 1.2 and 7 pixels.
     ''' </summary>
     Public Sub GetSeeingLimitsPixels(ImageScaleArcSec As Double, ByRef LowerLimitPixels As Double, ByRef UpperLimitPixels As Double)
         Dim LowerLimitArcSec As Double
@@ -31,8 +32,8 @@ Public Class FWHMfitter
         LowerLimitArcSec = Max(1, 1.2 * ImageScaleArcSec)
         'upper limit seeing: at least 15, or 7 times the image scale for coarse sampling.
         UpperLimitArcSec = Max(15, 7 * ImageScaleArcSec)
-        LowerLimitPixels = LowerLimitArcSec
-        UpperLimitPixels = UpperLimitArcSec
+        LowerLimitPixels = LowerLimitArcSec / ImageScaleArcSec
+        UpperLimitPixels = UpperLimitArcSec / ImageScaleArcSec
     End Sub
 
 
@@ -143,7 +144,7 @@ Public Class FWHMfitter
             Dim FWHMx As Double = IniialGuess(3)
             Dim FWHMy As Double = IniialGuess(4)
             Dim MoffatAlpha As Double = IniialGuess(5)
-            If FWHMx = OptimalBoxSize OrElse FWHMy = OptimalBoxSize OrElse MoffatAlpha = OptimalBoxSize Then Return -1 'shape cannot be distinguished from noise
+            If FWHMx = OptimalBoxSize * 3 / 4 OrElse FWHMy = OptimalBoxSize * 3 / 4 OrElse MoffatAlpha = OptimalBoxSize * 3 / 4 Then Return -1 'shape cannot be distinguished from noise
 
             ' Moffat FWHM is 2 x sqrt(2^(1/alpha) - 1) x width; e.g. alpha 1.5 gives 2 x
             ' sqrt(0.587) = 1.533.
@@ -176,9 +177,9 @@ Public Class FWHMfitter
         ' centx, centy are also floating point
         ' and return value indicates whether an adequate centroid was found
         Try
-            If x < OptimalBoxSize Or y < OptimalBoxSize Then Return True 'star too close to left or bottom edge of the light frame
-            If x + OptimalBoxSize > ParentFitsFile.HeaderWidth Then Return True 'star too close to right edge of the light frame
-            If y + OptimalBoxSize > ParentFitsFile.HeaderHeight Then Return True 'star too close to top edge of the light frame
+            If x < OptimalBoxSize Or y < OptimalBoxSize Then Return False 'star too close to left or bottom edge of the light frame
+            If x + OptimalBoxSize > ParentFitsFile.HeaderWidth Then Return False 'star too close to right edge of the light frame
+            If y + OptimalBoxSize > ParentFitsFile.HeaderHeight Then Return False 'star too close to top edge of the light frame
             Dim ArraySize As Integer = OptimalBoxSize + 1
             Dim SubImage(0 To ArraySize - 1, 0 To ArraySize - 1) As Double 'the subimage around the star with sidelength OptimalBoxSize
             CreateSubImage(SubImage, x, y)
@@ -215,7 +216,7 @@ Public Class FWHMfitter
                     Next
                 Loop
             Catch ex As Exception
-                Return True ' cannot graph the star
+                Return False ' cannot graph the star
             End Try
 
             Dim NumRows As Integer = SubImage.GetLength(0)
@@ -230,12 +231,12 @@ Public Class FWHMfitter
             Next
 
 
-            Dim SubImageMaxPixelVal As Double = SubImageMaxPix(SubImage, centx, centy)
+            Dim SubImageMaxPixelVal As Double = SubImageMaxPix(SubImage, centy, centx)
             Dim OptimalBoxSizeOver2 As Double = CDbl(OptimalBoxSize) / 2
-            ' Box coordinates start at x - box/2; e.g. x 200.3, box 46, local 22.8 gives 200.3 -
-            ' 23 + 22.8 = 200.1.
-            centx = x - OptimalBoxSizeOver2 + centx
-            centy = y - OptimalBoxSizeOver2 + centy
+            ' Box coordinates start at the rounded x - box/2; e.g. x 200.3, box 46, local 22.8
+            ' gives CInt(177.3) + 22.8 = 199.8.
+            centx = CInt(x - OptimalBoxSizeOver2) + centx
+            centy = CInt(y - OptimalBoxSizeOver2) + centy
 
             ' True when the brightest of the central pixels, after background removal, exceeds the
             ' clipped standard deviation.
