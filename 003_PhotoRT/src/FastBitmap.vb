@@ -26,6 +26,7 @@ Public Class FastBitmap
         Me.bmp = RotateBitmapFast(bmp, Angle)
         LockBitmap()
         ReDim pixels(Me.bmpData.Stride * bmp.Height - 1)
+        Marshal.Copy(bmpData.Scan0, pixels, 0, pixels.Length)
     End Sub
 
     Sub InvertColors(Optional WorkOnModifiedBitmapData As Boolean = True)
@@ -92,7 +93,7 @@ Public Class FastBitmap
 
     Private Sub LockBitmap()
         If Me.IsLocked Then Exit Sub
-        Me.bmpData = Me.bmp.LockBits(New Rectangle(0, 0, Me.bmp.Width, Me.bmp.Height), ImageLockMode.ReadWrite, Me.bmp.PixelFormat)
+        Me.bmpData = Me.bmp.LockBits(New Rectangle(0, 0, Me.bmp.Width, Me.bmp.Height), ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb)
         Me.IsLocked = True
     End Sub
 
