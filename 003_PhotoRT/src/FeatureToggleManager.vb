@@ -3,7 +3,7 @@ Imports Newtonsoft.Json.Linq
 
 Public Class FeatureToggleManager
 
-    Private Shared ReadOnly featureToggles As New Dictionary(Of String, Boolean)
+    Private ReadOnly featureToggles As New Dictionary(Of String, Boolean)
 
     Public Sub New(FTfilePath As String)
         LoadFeatureTogglesFromFile(FTfilePath)
@@ -20,7 +20,8 @@ Public Class FeatureToggleManager
                 Dim value As Boolean = Convert.ToBoolean(prop.Value)
                 featureToggles(key) = value
             Next
-        Catch
+        Catch ex As Exception
+            System.Diagnostics.Trace.TraceError("Failed to load feature toggles from '" & filePath & "': " & ex.ToString())
         End Try
 
     End Sub
