@@ -48,7 +48,7 @@ Public Class FileCompatibilityChecker
             Filter = ""
 
             For Each File In FileList
-                ' Skipped entries still count in FileList.Count, both in the progress total and in
+                ' Skipped entries still count in FileList.Count for the progress total, but not in
                 ' the averaging divisor.
                 If IsSomething(File) = False OrElse File = "" Then Continue For
 
@@ -211,8 +211,8 @@ Public Class FileCompatibilityChecker
             Next File
             ' These are Double divisions, so an empty list gives NaN rather than an exception. For
             ' example, 3 files at -10, -10 and -11 give an AverageTemp of about -10.33.
-            AverageTemp = AverageTemp / FileList.Count
-            AverageExposure = AverageExposure / FileList.Count
+            AverageTemp = AverageTemp / (tempImageCounter - 1)
+            AverageExposure = AverageExposure / (tempImageCounter - 1)
 
             ' The master dark is checked only for a full check of a flat master.
             If MinimalCheck = False AndAlso SuperficialCheck = False AndAlso InString(MasterFileType.ToUpper, "FLAT", True) Then
@@ -263,6 +263,7 @@ Public Class FileCompatibilityChecker
                     WaitCursor(False)
                     Return False
                 End If
+                DarkFile.Dispose()
             End If
             'Successs!
             Return True
