@@ -135,7 +135,7 @@ Public Module FitsBitpixOptimizer
 
         ' Skip scan if caller has supplied the values.
         Dim minMaxProvided As Boolean = knownMin.HasValue AndAlso knownMax.HasValue
-        Dim sourceIsInteger As Boolean = bitpix > 0
+        Dim sourceIsInteger As Boolean = bitpix > 0 AndAlso bscale = Math.Floor(bscale) AndAlso bzero = Math.Floor(bzero)
 
         ' Track physical min/max
         Dim physMinG As Double = If(minMaxProvided, knownMin.Value, Double.PositiveInfinity)
@@ -145,7 +145,7 @@ Public Module FitsBitpixOptimizer
 
         ' -- Decode all pixels into physical doubles while tracking min and max
         If minMaxProvided AndAlso sourceIsInteger Then
-            ' Fast path: only decode, min/max already known, isIntegral is determined by the BITPIX sign.
+            ' Fast path: only decode, min/max already known, isIntegral is determined by the BITPIX sign and whole scaling.
             Parallel.For(0, pixelCount, Sub(i)
                                             data(i) = ReadPhysicalValue(fileBytes, headerLength, i, bytesPerPixel, bitpix, bzero, bscale)
                                         End Sub)
