@@ -78,6 +78,8 @@ Public Class FitsBlinkerForm
             Me.ActiveControl = Nothing
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mFitsBlinkerFormVisible = False
+            _blinkTimer.Stop()
+            _blinkTimer.Dispose()
             CollectMemory()
             Me.Dispose()
             FormLoaded = False
@@ -545,8 +547,12 @@ Public Class FitsBlinkerForm
         Dim cv = CDbl(trkContrast.Value) / 100
         _clim1 = GetPercentileContrastLimits(_raw1, cv, _min1, _max1)
         _clim2 = GetPercentileContrastLimits(_raw2, cv, _min2, _max2)
+        Dim oldImage1 As Bitmap = _image1
+        Dim oldImage2 As Bitmap = _image2
         _image1 = RawToBitmap(_raw1, _clim1(0), _clim1(1), _inverted)
         _image2 = RawToBitmap(_raw2, _clim2(0), _clim2(1), _inverted)
+        If oldImage1 IsNot Nothing Then oldImage1.Dispose()
+        If oldImage2 IsNot Nothing Then oldImage2.Dispose()
         picDisplay.Invalidate()
     End Sub
     ''' <summary>
@@ -694,6 +700,7 @@ Public Class FitsBlinkerForm
         Else
             If Status <> "" Then
                 lblStatus.Text = Status
+                lblStatus.Refresh()
             Else
                 Dim blinkIndicator As String = If(_blinkTimer.Enabled, "  [blinking]", "")
                 lblStatus.Text = $"Showing: {If(_showingFirst, _name1, _name2)}{blinkIndicator}"
