@@ -6,6 +6,7 @@ Imports Newtonsoft.Json
 Public Class FitsPathManager
     Private ReadOnly MappingFile As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "TransientsDetection_FitsPathMapping.json")
     Private _mappings As Dictionary(Of String, String)
+    Private _loadFailed As Boolean
 
     Public Sub New()
         If File.Exists(MappingFile) Then
@@ -13,6 +14,7 @@ Public Class FitsPathManager
                 Dim json As String = File.ReadAllText(MappingFile)
                 _mappings = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(json)
             Catch
+                _loadFailed = True
                 _mappings = New Dictionary(Of String, String)
             End Try
         Else
@@ -40,6 +42,8 @@ Public Class FitsPathManager
 
     ' Saves the mapping table
     Private Sub Save()
+        ' Keep the existing file untouched if it could not be loaded
+        If _loadFailed Then Return
         File.WriteAllText(MappingFile, JsonConvert.SerializeObject(_mappings, Formatting.Indented))
     End Sub
 End Class
