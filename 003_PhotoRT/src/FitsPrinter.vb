@@ -35,7 +35,7 @@ Public Class FitsPrinter
             Using writer As New IO.StreamWriter(mPrintFile)
                 writer.WriteLine(mFitsFile.FileName)
                 writer.WriteLine(" ")
-                writer.Write("   ")
+                writer.Write("    ")
                 For i As Integer = (xpos - boxSize / 2) To (xpos + boxSize / 2)
                     Dim formattedString As String = i.ToString().PadLeft(maxStringLength(runningInt))
                     writer.Write(formattedString)
@@ -46,8 +46,8 @@ Public Class FitsPrinter
                 ' For boxSize 10 with a widest column of 8, this line is 11 × 9 = 99 dashes.
                 writer.WriteLine(New String("-"c, (boxSize + 1) * (maxStringLength.Max + 1)))
                 For j As Integer = (ypos - boxSize / 2) To (ypos + boxSize / 2)
-                    ' Row numbers are padded to 3 characters to line up with the 3-space header
-                    ' indent.
+                    ' Row numbers are padded to 3 characters; with the "|" they line up with the
+                    ' 4-space header indent.
                     Dim formattedString As String = j.ToString().PadLeft(3)
                     writer.Write(formattedString & "|")
                     runningInt = 0
