@@ -25,7 +25,7 @@ Public Class FitsViewer
             Const Pad As Integer = 3
             Dim PadX As Integer = SX(Pad)
             Image_Pnl.Width = Image_PB.Width + Windows.Forms.SystemInformation.VerticalScrollBarWidth + PadX      'this keeps scrollbars in view
-            If Image_Pnl.Width > ClientSize.Width Then Image_Pnl.Width = ClientSize.Width + PadX
+            If Image_Pnl.Width > ClientSize.Width Then Image_Pnl.Width = ClientSize.Width
             ' If Width is 600, ClientSize.Width is 584 and the scrollbar is 17 wide, the shift is
             ' 33. With a 500 wide image and PadX at 3, the form may grow to 536 unless
             ' MinimumSize.Width is larger.
