@@ -42,7 +42,7 @@ Public Class Flatness
         Dim lamda2 As Single = 0.5F * (Qxx + Qyy - CSng(Math.Sqrt((Qxx - Qyy) ^ 2 + 4 * Qxy ^ 2)))
 
         ' Eccentricity (0 for a circle, approaching 1 for a line)
-        Dim Eccentricity As Single = CSng(Math.Sqrt(1 - (lamda2 / lamda1) ^ 2))
+        Dim Eccentricity As Single = CSng(Math.Sqrt(1 - (lamda2 / lamda1)))
 
         Return Eccentricity
     End Function
@@ -96,9 +96,9 @@ Public Class Flatness
             Dim centroidY = CInt(sumY / sumIntensity)
 
             ' Calculate second moments
-            Dim secondMoments = CSng(sumX2 / sumIntensity)
-            Dim secondMoments2 = CSng(sumY2 / sumIntensity)
-            Dim secondMomentsXY = CSng(sumXY / sumIntensity)
+            Dim secondMoments = CSng(sumX2 / sumIntensity - (sumX / sumIntensity - x0) ^ 2)
+            Dim secondMoments2 = CSng(sumY2 / sumIntensity - (sumY / sumIntensity - y0) ^ 2)
+            Dim secondMomentsXY = CSng(sumXY / sumIntensity - (sumX / sumIntensity - x0) * (sumY / sumIntensity - y0))
 
             Return (New Point(centroidX, centroidY), (secondMoments, secondMoments2, secondMomentsXY))
         Else
