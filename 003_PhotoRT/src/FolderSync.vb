@@ -59,7 +59,7 @@ Public Class FolderSync
             AddHandler SyncTimer.Elapsed, AddressOf SyncTimerElapsed
 
         Catch ex As Exception
-
+            Throw
         End Try
 
 
