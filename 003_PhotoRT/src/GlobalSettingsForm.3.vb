@@ -166,7 +166,11 @@ Partial Public Class GlobalSettingsForm
 
     Private Sub Settings_ASTAPexe_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_ASTAPexe_TB.Leave
         If Not FormLoaded Then Exit Sub
-        My.Forms.PhotoRT.PM.MainLevel.ASTAPinstallPath = Settings_ASTAPexe_TB.Text
+        If My.Forms.PhotoRT.PM.MainLevel.SelectedSolverIndex = 4 Then
+            My.Forms.PhotoRT.PM.MainLevel.PlateSolve3installPath = Settings_ASTAPexe_TB.Text
+        Else
+            My.Forms.PhotoRT.PM.MainLevel.ASTAPinstallPath = Settings_ASTAPexe_TB.Text
+        End If
     End Sub
 
     Private Sub ASTAPFileSel_Btn_Click(sender As Object, e As EventArgs) Handles Settings_ASTAPFileSel_Btn.Click
