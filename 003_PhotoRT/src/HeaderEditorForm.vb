@@ -212,6 +212,8 @@ Public Class HeaderEditorForm
       End If
     Catch ex As Exception
       WaitCursor(False)
+      Logger.Log(Logger.LogType.ErrorM, "HeaderEditorForm - UpdateHeader_Btn_Click failed: " & ex.Message, Nothing)
+      MsgBox("Error applying FITS header modifications: " & ex.Message, MsgBoxStyle.Critical, "FITS Header Edit")
     End Try
   End Sub
   ''' <summary>
