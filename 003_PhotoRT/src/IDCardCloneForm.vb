@@ -439,15 +439,15 @@ Public Class IDCardCloneForm
                     ' target converted to a valid file name.
                     Dim FullPath = PhotoRT.DocumentsFolder + "\IDCards\"
                     ' Save the IDCard image as a PNG file
-                    Dim bmp As New Bitmap(ParentIDCardForm.Image_PB.Width, ParentIDCardForm.Image_PB.Height)
+                    Using bmp As New Bitmap(ParentIDCardForm.Image_PB.Width, ParentIDCardForm.Image_PB.Height)
                     Using g As Graphics = Graphics.FromImage(bmp)
                         ParentIDCardForm.Image_PB.DrawToBitmap(bmp, New Rectangle(0, 0, ParentIDCardForm.Image_PB.Width, ParentIDCardForm.Image_PB.Height))
                     End Using
                     Dim ImageFilename = ConvertToValidFileName(IDCardWriter.TargetName, mFalse)
                     ' An exception at any point in the loop goes to the outer Catch. The remaining
-                    ' rows are then skipped and the form stays open without any message.
+                    ' rows are then skipped, a message is shown and the form stays open.
                     bmp.Save(FullPath + ImageFilename + ".png", System.Drawing.Imaging.ImageFormat.Png)
-                    bmp.Dispose()
+                    End Using
 
                 End If
 
@@ -461,6 +461,7 @@ Public Class IDCardCloneForm
             ' Closing raises Form_Close, which clears the parent's IDCardCloneFormVisible flag.
             Me.Close()
         Catch ex As Exception
+            MsgBox("Could not save all ID Cards of the selected stars: " + ex.Message, MsgBoxStyle.Exclamation, "Error")
         End Try
 
     End Sub
