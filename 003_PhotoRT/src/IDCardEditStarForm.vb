@@ -352,8 +352,8 @@ Public Class IDCardEditStarForm
     ''' <summary>
     ''' Accepts exactly three forms after trimming: "-", a bare unsigned decimal, or a decimal, one
     ''' whitespace character and a bracketed decimal. For example, "12.345 (0.021)" gives Mag 12.345
-    ''' and MagError 0.021, and "12.3" gives Mag 12.3 and MagError 0. A sign, an exponent or a comma
-    ''' decimal never matches, so the result is False.
+    ''' and MagError 0.021, and "12.3" gives Mag 12.3 and MagError 0. A sign or an exponent never
+    ''' matches, so the result is False. The culture's decimal separator is read as a dot.
     ''' </summary>
     Public Function ParseMagString(S As String, ByRef Mag As Double, ByRef MagError As Double) As Boolean
         ' Both outputs are zeroed first, so a False result leaves them at 0. Callers ignore them
@@ -363,7 +363,7 @@ Public Class IDCardEditStarForm
         Dim patternMagic As String = "^\d+(\.\d+)?$"       ' Matches pure Magnitude
         Dim patternMagErr As String = "^\d+(\.\d+)?\s\(\d+(\.\d+)?\)$"  ' Matches Magnitude followed by Error in parentheses
         Dim patternMinus As String = "^\-$"                ' Matches a single Minus
-        S = S.Trim()
+        S = S.Trim().Replace(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, ".")
         ' "-" is what ExtMagCheck shows for a missing value. It maps back to 0, which the display
         ' treats as "no magnitude".
         If System.Text.RegularExpressions.Regex.IsMatch(S, patternMinus) Then
@@ -371,15 +371,15 @@ Public Class IDCardEditStarForm
             MagError = 0.0
             Return True
         ElseIf System.Text.RegularExpressions.Regex.IsMatch(S, patternMagic) Then
-            Return Double.TryParse(S, Mag)
+            Return Double.TryParse(S, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Mag)
         ElseIf System.Text.RegularExpressions.Regex.IsMatch(S, patternMagErr) Then
             ' The pattern allows only one whitespace character, so splitting on spaces gives two
             ' parts. If that character is a tab, there is one part and the result is False.
             Dim parts As String() = S.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
             If parts.Length = 2 Then
-                If Double.TryParse(parts(0), Mag) Then
+                If Double.TryParse(parts(0), System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Mag) Then
                     Dim errorPart As String = parts(1).Trim("("c, ")"c)
-                    Return Double.TryParse(errorPart, MagError)
+                    Return Double.TryParse(errorPart, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, MagError)
                 End If
             End If
         End If
