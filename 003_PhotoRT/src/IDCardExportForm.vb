@@ -162,12 +162,13 @@ Public Class IDCardExportForm
         'this sub copies the selected packets to a temp folder
         'when completed, this routine zips up the files in that temp folder to an export zip file.
 
+        Dim TempFolder As String = Nothing
         Try
             Dim ExportZippedIDCards As String = MyFolderSelector("Choose the folder to store the exported ID Cards zip file")
             If IsSomething(ExportZippedIDCards) Then
                 ' A fresh GUID folder under the temp path keeps this staging area apart from other
                 ' exports. Its layout becomes the zip's layout.
-                Dim TempFolder As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString)
+                TempFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString)
                 CreateSubfolderWithPermissionsOfParentFolder(TempFolder)
 
                 Dim NbrExportedIDCards As Integer = 0
@@ -214,8 +215,10 @@ Public Class IDCardExportForm
                 Dim ExportZipFilepath As String = Path.Combine(ExportZippedIDCards, ZipFileName)
                 ' CreateFromDirectory fails if the destination file exists. The name is fixed, so
                 ' an earlier export in that folder is replaced.
-                If System.IO.File.Exists(ExportZipFilepath) Then
-                    System.IO.File.Delete(ExportZipFilepath)
+                If NbrExportedIDCards > 0 Then
+                    If System.IO.File.Exists(ExportZipFilepath) Then
+                        System.IO.File.Delete(ExportZipFilepath)
+                    End If
                 End If
 
                 ' Zipping many cards takes noticeable time, so the status is extended while it
@@ -225,8 +228,10 @@ Public Class IDCardExportForm
                     NbrExportedIDCards_Lbl.Refresh()
                 End If
 
-                ' This also runs when nothing was copied, giving an archive with no entries.
-                ZipFile.CreateFromDirectory(TempFolder, ExportZipFilepath)
+                ' Skipped when nothing was copied, so no archive with no entries is made.
+                If NbrExportedIDCards > 0 Then
+                    ZipFile.CreateFromDirectory(TempFolder, ExportZipFilepath)
+                End If
                 System.IO.Directory.Delete(TempFolder, True)
                 ' Drops the "Creating zip file" suffix.
                 NbrExportedIDCards_Lbl.Text = "ID Cards exported: " & NbrExportedIDCards.ToString
@@ -241,6 +246,13 @@ Public Class IDCardExportForm
             Me.Close()
         Catch ex As Exception
             WaitCursor(False)
+            If TempFolder IsNot Nothing AndAlso Directory.Exists(TempFolder) Then
+                Try
+                    Directory.Delete(TempFolder, True)
+                Catch
+                End Try
+            End If
+            MsgBox("Export to zip file failed: " & ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
             Me.Close()
         End Try
     End Sub
