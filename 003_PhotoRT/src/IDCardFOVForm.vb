@@ -499,18 +499,22 @@ Public Class IDCardFOVForm
             '' initialize listbox and update datagridview combobox with a new instance:
             Dim RefComboBox As New DataGridViewComboBoxCell()
             RefComboBox = DGV.Rows(DGV_RowCounter).Cells(9)
+            RefComboBox.Value = Nothing
+            RefComboBox.Items.Clear()
 
             For Each RefStar As String In RefStarsStrings
                 RefComboBox.Items.Add(RefStar)
             Next
 
             ' With no ref stars, Items(0) throws and the outer Catch ends the row early. The
-            ' remaining cells stay blank and DGV_RowCounter is not advanced, so the next card
-            ' overwrites this row.
+            ' Catch removes the partial row and DGV_RowCounter is not advanced, so the next card
+            ' takes its place.
             RefComboBox.Value = RefComboBox.Items(0)
             DGV.Rows(DGV_RowCounter).Cells(10).Value = CheckStarId
             Dim CompComboBox As New DataGridViewComboBoxCell()
             CompComboBox = DGV.Rows(DGV_RowCounter).Cells(11)
+            CompComboBox.Value = Nothing
+            CompComboBox.Items.Clear()
             For Each CompStar As String In CompStarsStrings
                 CompComboBox.Items.Add(CompStar)
             Next
@@ -524,6 +528,7 @@ Public Class IDCardFOVForm
             DGV_RowCounter += 1
 
         Catch ex As Exception
+            DGV.RowCount = DGV_RowCounter
         End Try
 
     End Sub
@@ -532,7 +537,7 @@ Public Class IDCardFOVForm
     Dim ColSelected As Integer
 
     Private Sub DGV_CellMouseEnter(sender As Object, e As DataGridViewCellEventArgs) Handles DGV.CellMouseEnter
-        DGV.ShowCellToolTips = False
+        DGV.ShowCellToolTips = True
     End Sub
 
     Private Sub DGV_CellMouseDown(sender As Object, e As DataGridViewCellMouseEventArgs) Handles DGV.CellMouseDown
@@ -653,19 +658,18 @@ Public Class IDCardFOVForm
                 Dim png_File_Fullpath_From As String = PhotoRT.IDCardsFolder & "\" & "Inactives" & "\" & TargetName & ".png"
                 Dim png_File_Fullpath_To As String = PhotoRT.IDCardsFolder & "\" & TargetName & ".png"
                 Try
-                    ' The Status cell changes only if the xml move succeeds. MoveFile throws if
-                    ' the target already exists or the source is missing.
+                    ' The Status cell and the stored state change only if the xml move succeeds.
+                    ' MoveFile throws if the target already exists or the source is missing.
                     My.Computer.FileSystem.MoveFile(xml_File_Fullpath_From, xml_File_Fullpath_To)
                     DGV.Rows(RowIndex).Cells(1).Value = "Active"
+                    PhotoRT.mIDCardsMemory.UpdateIDCardState(TargetName, True)
                 Catch ex As Exception
                 End Try
                 Try
                     My.Computer.FileSystem.MoveFile(png_File_Fullpath_From, png_File_Fullpath_To)
                 Catch ex As Exception
                 End Try
-                ' Runs whether or not the moves succeeded. The grid is not repopulated, so
-                ' ListOfMatchingIDCards keeps its old Active flags.
-                PhotoRT.mIDCardsMemory.UpdateIDCardState(TargetName, True)
+                ' The grid is not repopulated, so ListOfMatchingIDCards keeps its old Active flags.
             Next
             WaitCursor(False)
         Catch ex As Exception
@@ -701,13 +705,13 @@ Public Class IDCardFOVForm
                 Try
                     My.Computer.FileSystem.MoveFile(xml_File_Fullpath_To, xml_File_Fullpath_From)
                     DGV.Rows(RowIndex).Cells(1).Value = "Inactive"
+                    PhotoRT.mIDCardsMemory.UpdateIDCardState(TargetName, False)
                 Catch ex As Exception
                 End Try
                 Try
                     My.Computer.FileSystem.MoveFile(png_File_Fullpath_To, png_File_Fullpath_From)
                 Catch ex As Exception
                 End Try
-                PhotoRT.mIDCardsMemory.UpdateIDCardState(TargetName, False)
             Next
             WaitCursor(False)
         Catch ex As Exception
