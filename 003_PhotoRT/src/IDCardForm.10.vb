@@ -17,7 +17,7 @@ Partial Public Class IDCardForm
 			Dim CameraPixelSize_Ymicron As Double
 			If FitsFile.MyFitsImage.Header.GetKeyValue("FOCALLEN") <> "" Then
 				If FitsFile.MyFitsImage.Header.GetKeyComment("FOCALLEN").ToUpper.Contains("INCH") Then
-					TelescopeFocalLengthMm = CDbl(FitsFile.MyFitsImage.Header.GetKeyValue("FOCALLEN")) * 2.54
+					TelescopeFocalLengthMm = CDbl(FitsFile.MyFitsImage.Header.GetKeyValue("FOCALLEN")) * 25.4
 				Else
 					TelescopeFocalLengthMm = CDbl(FitsFile.MyFitsImage.Header.GetKeyValue("FOCALLEN"))
 				End If
@@ -270,7 +270,7 @@ Partial Public Class IDCardForm
 			' Without a card object, the file name comes from the target box and the card is
 			' treated as active, so its files are looked for in the main folder.
 			If IsNothing(mIDCard) Then
-				SafeName = TargetStar_TB.Text
+				SafeName = ConvertToValidFileName(TargetStar_TB.Text, False)
 				Active = True
 			Else
 				SafeName = ConvertToValidFileName(mIDCard.TargetName, False)
