@@ -130,8 +130,8 @@ Partial Public Class IDCardForm
 
                 End Select
 
-                ' The u row is left out whenever its formatted text contains "0.000".
-                If Not umag.Contains("0.000") Then
+                ' The u row is left out when the u magnitude is exactly zero.
+                If CatStar.PCS.umag <> 0D Then
                     NAME1 = AddLine(NAME1, "u mag", umag)
                 End If
 
