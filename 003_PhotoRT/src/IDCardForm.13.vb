@@ -409,6 +409,7 @@ Partial Public Class IDCardForm
                 WaitCursor(False)
                 Return Res
             End If
+            Return True
         Catch ex As Exception
             WaitCursor(False)
             Return False
