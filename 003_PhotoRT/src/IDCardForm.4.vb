@@ -160,8 +160,9 @@ Partial Public Class IDCardForm
                 ListOfCompStars.Add(ps)
             Next
             ' This has its own Try so that a missing check star does not stop the combo boxes from
-            ' being filled. In that case CheckStar_TB keeps its previous text.
+            ' being filled. In that case CheckStar_TB is left empty.
             Try
+                CheckStar_TB.Text = ""
                 Dim ps As FitsFile.PhoransoStar
                 ps = ListOfAAVSOCompStars.Find(Function(s As FitsFile.PhoransoStar) s.Usage = "Chk") '3/13
                 CheckStar_TB.Text = ps.PCS.Id
