@@ -83,8 +83,8 @@ Partial Public Class IDCardForm
                     Dim PStar1 As New FitsFile.PhoransoStar
                     ' -1 marks an image centre and radius not yet computed. They are solved once
                     ' and cached on FitsFile, and the radius is widened by 25%, so 0.5 becomes
-                    ' 0.625. The comparison and check lookups below reuse these values without
-                    ' this test, so this block has to stay ahead of them.
+                    ' 0.625. The comparison and check lookups below repeat this test, since
+                    ' their reference stars may all be chart stars.
                     If FitsFile.ImageCenterRAd = -1 OrElse FitsFile.ImageCenterDEd = -1 OrElse FitsFile.ImageRadiusd = -1 Then
                         FitsFile.Solver.GetImageCenterRAdDEdRadiusd(FitsFile.ImageCenterRAd, FitsFile.ImageCenterDEd, FitsFile.ImageRadiusd)
                         FitsFile.ImageRadiusd *= 1.25
@@ -148,6 +148,10 @@ Partial Public Class IDCardForm
                 ElseIf Catalog = "UCAC4" OrElse Catalog = "APASS DR10" Then
                     If ShowingPngFile Then Continue For
                     Dim PStar1 As New FitsFile.PhoransoStar
+                    If FitsFile.ImageCenterRAd = -1 OrElse FitsFile.ImageCenterDEd = -1 OrElse FitsFile.ImageRadiusd = -1 Then
+                        FitsFile.Solver.GetImageCenterRAdDEdRadiusd(FitsFile.ImageCenterRAd, FitsFile.ImageCenterDEd, FitsFile.ImageRadiusd)
+                        FitsFile.ImageRadiusd *= 1.25
+                    End If
                     PStar1 = FitsFile.PhotometricCatalog.FindNearestCatalogStar(PhotoStarCandidate.RAd, PhotoStarCandidate.DEd, FitsFile.ImageCenterRAd, FitsFile.ImageCenterDEd, FitsFile.ImageRadiusd)
                     If IsSomething(PStar1) Then
                         PStar1.Disabled = PhotoStarCandidate.Disabled
@@ -198,6 +202,10 @@ Partial Public Class IDCardForm
             ElseIf Catalog = "UCAC4" OrElse Catalog = "APASS DR10" Then
                 If Not ShowingPngFile Then
                     Dim PStar1 As New FitsFile.PhoransoStar
+                    If FitsFile.ImageCenterRAd = -1 OrElse FitsFile.ImageCenterDEd = -1 OrElse FitsFile.ImageRadiusd = -1 Then
+                        FitsFile.Solver.GetImageCenterRAdDEdRadiusd(FitsFile.ImageCenterRAd, FitsFile.ImageCenterDEd, FitsFile.ImageRadiusd)
+                        FitsFile.ImageRadiusd *= 1.25
+                    End If
                     PStar1 = FitsFile.PhotometricCatalog.FindNearestCatalogStar(PhotoStarCandidate.RAd, PhotoStarCandidate.DEd, FitsFile.ImageCenterRAd, FitsFile.ImageCenterDEd, FitsFile.ImageRadiusd)
                     If IsSomething(PStar1) Then
                         ListOfCheckStars.Add(PStar1)
@@ -470,6 +478,8 @@ Partial Public Class IDCardForm
             My.Forms.PhotoRT.WriteStatus(Me, "", False, 1)
             SelectReferenceImage_GB.Enabled = False
             Comment_GB.Enabled = False
+            Apply_Btn.Visible = True
+            AAVSOLookUp_Btn.Enabled = True
             MsgBox("Could not retrieve coordinates. Enter them manually" & vbCrLf &
                    "Then press Apply button", MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
