@@ -148,11 +148,11 @@ Partial Public Class IDCardForm
 
     Private Sub ShowAAVSOCompStarSelector_Btn_Click(sender As Object, e As EventArgs) Handles ShowAAVSOCompStarSelector_Btn.Click
         PhotoRT.WriteStatus(Me, "")
-        Buttons_Pnl.Visible = False
         If Me.ListOfAAVSOCompStars.Count = 0 Then
             MsgBox("No AAVSO comparison stars exist for this target. ID Card cannot be created", MsgBoxStyle.Exclamation, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
             Exit Sub
         End If
+        Buttons_Pnl.Visible = False
         ' Only one selector window is kept. If it is already visible, it is brought forward and
         ' the usage tags are not rebuilt.
         If Me.mAAVSOCompStarSelectorFormVisible Then
@@ -180,13 +180,12 @@ Partial Public Class IDCardForm
     End Sub
 
     ''' <summary>
-    ''' Matches with Contains, not equality, so an id that is a substring of another star's id can
-    ''' hit that star. Only the first match in list order gets the usage. With no match, every star
+    ''' Matches the id exactly. Only the first match in list order gets the usage. With no match, every star
     ''' is left unchanged.
     ''' </summary>
     Private Sub SetUsageOfAAVSOstar(id As String, usage As String)
         For Each aavsostar As FitsFile.PhoransoStar In Me.ListOfAAVSOCompStars
-            If aavsostar.PCS.Id.Contains(id) Then
+            If aavsostar.PCS.Id = id Then
                 aavsostar.Usage = usage
                 Exit For
             End If
@@ -365,10 +364,15 @@ Partial Public Class IDCardForm
                     IDCard.VariabilityType = VarType
                     IDCard.Period = Period
                     ' MinMax is split on "-", so "8.5 - 12.0" gives MinMag "8.5" and MaxMag
-                    ' "12.0". A value with no hyphen makes index 1 throw, which lands in the outer
-                    ' Catch, and the card is not saved.
+                    ' "12.0". A value with no hyphen keeps the whole value as MinMag and gives
+                    ' MaxMag "--".
                     IDCard.MinMag = MinMax.Split("-")(0).Trim
-                    IDCard.MaxMag = MinMax.Split("-")(1).Trim
+                    If MinMax.Contains("-") Then IDCard.MaxMag = MinMax.Split("-")(1).Trim Else IDCard.MaxMag = "--"
+                Else
+                    IDCard.VariabilityType = "--"
+                    IDCard.Period = "--"
+                    IDCard.MinMag = "--"
+                    IDCard.MaxMag = "--"
                 End If
             Else
                 'If the target is NOT recorded in VSX and NOT found in the AAVSO chart, put some dummy values in.
@@ -436,11 +440,14 @@ Partial Public Class IDCardForm
                 File.Copy(Me.PngFile.SourceFile, pngName + mTgtStarName + ".png", True)
             Else
                 bmp = New Bitmap(Image_PB.Width, Image_PB.Height)
-                Using g = Graphics.FromImage(bmp)
-                    Image_PB.DrawToBitmap(bmp, New System.Drawing.Rectangle(0, 0, Image_PB.Width, Image_PB.Height))
-                End Using
-                bmp.Save(pngName + mTgtStarName + ".png", System.Drawing.Imaging.ImageFormat.Png)
-                bmp.Dispose()
+                Try
+                    Using g = Graphics.FromImage(bmp)
+                        Image_PB.DrawToBitmap(bmp, New System.Drawing.Rectangle(0, 0, Image_PB.Width, Image_PB.Height))
+                    End Using
+                    bmp.Save(pngName + mTgtStarName + ".png", System.Drawing.Imaging.ImageFormat.Png)
+                Finally
+                    bmp.Dispose()
+                End Try
             End If
         Catch ex As Exception
             'Nothing to do
