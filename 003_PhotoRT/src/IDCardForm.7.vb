@@ -109,6 +109,7 @@ Partial Public Class IDCardForm
 
     Public Function LoadFitsImage(ByVal mFitsFile As String, ByVal PM As PersistentMemory, Optional ByVal AsFitsViewer As Boolean = False, Optional ByVal ShortTrack As Boolean = False) As Boolean
         'Returns TRUE if successful
+        Dim LayoutSuspended As Boolean = False
         Try
             ' Each load builds a new FitsFile, and display settings go in through Init before
             ' LoadFile.
@@ -118,6 +119,7 @@ Partial Public Class IDCardForm
             Dim RetVal As Boolean
             PhotoRT.WriteStatus(Me, "Loading FITS file ...", False, 1)
             Me.SuspendLayout()
+            LayoutSuspended = True
             Dim ErrMsg As String = ""
             RetVal = FitsFile.LoadFile(mFitsFile, True, ErrMsg, True, False)
             If Not RetVal Then
@@ -131,6 +133,7 @@ Partial Public Class IDCardForm
                 End If
                 ' Identification stays disabled while no image has loaded.
                 Me.Identify_GB.Enabled = False
+                Me.ResumeLayout()
                 WaitCursor(False)
                 Return False
             End If
@@ -168,6 +171,7 @@ Partial Public Class IDCardForm
 
         Catch Ex As Exception
             Logger.Log(Logger.LogType.ErrorM, Base.ExtractFileNameFromPath(mFitsFile) & ": " & "LoadFitsImage exception - loading FITS file failed", Nothing)
+            If LayoutSuspended Then Me.ResumeLayout()
             WaitCursor(False)
             Return False
         End Try
@@ -537,7 +541,7 @@ Partial Public Class IDCardForm
                                            ScaledApertureRings_Aperture As Double,
                                            ScaledApertureRings_Gap As Double,
                                            ScaledApertureRings_Annulus As Double)
-        Dim Gold As New System.Drawing.Pen(Color.Red, PenWidth)
+        Using Gold As New System.Drawing.Pen(Color.Red, PenWidth)
         ' Ring colour marks the list: red for reference stars, blue for check stars and orange for
         ' comp stars. The label is the catalog and number.
         For Each T As FitsFile.PhoransoStar In ListOfRefStars
@@ -550,13 +554,14 @@ Partial Public Class IDCardForm
                                             ScaledApertureRings_Annulus,
                                             mCatalog & " " & mDecimalNumber)
         Next
+        End Using
     End Sub
 
     Private Sub DrawRingsAroundAllCheckStars(PenWidth As Single,
                                         ScaledApertureRings_Aperture As Double,
                                         ScaledApertureRings_Gap As Double,
                                         ScaledApertureRings_Annulus As Double)
-        Dim Cyan As New System.Drawing.Pen(Color.DeepSkyBlue, PenWidth)
+        Using Cyan As New System.Drawing.Pen(Color.DeepSkyBlue, PenWidth)
         For Each T As FitsFile.PhoransoStar In ListOfCheckStars
             Dim mCatalog As String : Dim mDecimalNumber As String : Dim mLetter As String
             Base.ExtractPhotometricCatalogAndID_ES(T, mCatalog, mDecimalNumber, mLetter)
@@ -567,13 +572,14 @@ Partial Public Class IDCardForm
                 ScaledApertureRings_Annulus,
                 mCatalog & " " & mDecimalNumber)
         Next
+        End Using
     End Sub
 
     Private Sub DrawRingsAroundAllCompStars(PenWidth As Single,
                 ScaledApertureRings_Aperture As Double,
                 ScaledApertureRings_Gap As Double,
                 ScaledApertureRings_Annulus As Double)
-        Dim SkyBlue As New System.Drawing.Pen(Color.DarkOrange, PenWidth)
+        Using SkyBlue As New System.Drawing.Pen(Color.DarkOrange, PenWidth)
         For Each T As FitsFile.PhoransoStar In ListOfCompStars
             Dim mCatalog As String : Dim mDecimalNumber As String : Dim mLetter As String
             Base.ExtractPhotometricCatalogAndID_ES(T, mCatalog, mDecimalNumber, mLetter)
@@ -584,6 +590,7 @@ Partial Public Class IDCardForm
                                            ScaledApertureRings_Annulus,
                                            mCatalog & " " & mDecimalNumber)
         Next
+        End Using
     End Sub
 
 End Class
