@@ -29,6 +29,7 @@ Partial Public Class IDCardForm
                 Paint_DrawRingsAroundOneCompStar(RefStar.X, RefStar.Y, LabelPen, ScaledApertureRings_Aperture, ScaledApertureRings_Gap, ScaledApertureRings_Annulus, Catalog & " " & ID)
             End If
         Next
+        LabelPen.Dispose()
     End Sub
     Private Sub DrawRingsAroundAllCheckStarsExcept(ByVal StarId As String, ByVal PenWidth As Single, ByVal ScaledApertureRings_Aperture As Double, ByVal ScaledApertureRings_Gap As Double, ByVal ScaledApertureRings_Annulus As Double)
         Dim LabelPen As Pen = New Pen(Color.DeepSkyBlue, PenWidth)
@@ -42,6 +43,7 @@ Partial Public Class IDCardForm
                 Paint_DrawRingsAroundOneCompStar(CheckStar.X, CheckStar.Y, LabelPen, ScaledApertureRings_Aperture, ScaledApertureRings_Gap, ScaledApertureRings_Annulus, Catalog & " " & ID)
             End If
         Next
+        LabelPen.Dispose()
     End Sub
     Private Sub DrawRingsAroundAllCompStarsExcept(ByVal StarId As String, ByVal PenWidth As Single, ByVal ScaledApertureRings_Aperture As Double, ByVal ScaledApertureRings_Gap As Double, ByVal ScaledApertureRings_Annulus As Double)
         Dim LabelPen As Pen = New Pen(Color.DarkOrange, PenWidth)
@@ -56,6 +58,7 @@ Partial Public Class IDCardForm
                 Paint_DrawRingsAroundOneCompStar(CompStar.X, CompStar.Y, LabelPen, ScaledApertureRings_Aperture, ScaledApertureRings_Gap, ScaledApertureRings_Annulus, Catalog & " " & ID)
             End If
         Next
+        LabelPen.Dispose()
     End Sub
     ''' <summary>
     ''' Looks up a sky position by star ID. The first entry whose converted ID occurs anywhere
@@ -216,6 +219,8 @@ Partial Public Class IDCardForm
                         Paint_DrawRingsAroundOneCompStar(AAAVSOTarget.X, AAAVSOTarget.Y, LabelPen_Targets, ScaledApertureRingsDiameter_ApertureX, ScaledApertureRingsDiameter_GapX, ScaledApertureRingsDiameter_AnnulusX, StarLabel)
                     End If
                 Next
+                LabelPen.Dispose()
+                LabelPen_Targets.Dispose()
             End If
 
         Catch ex As Exception
@@ -318,6 +323,7 @@ Partial Public Class IDCardForm
                     EndPoint.X = (Image_PB.Width / 2)
                     EndPoint.Y = (Image_PB.Height / 2) + L
                     FitsImage_VarStarsGraphics.DrawLine(mPenCenter, StartPoint, EndPoint)
+                    mPenCenter.Dispose()
                 Case CrossHairCursor.eCursorType.atPosition
                     Dim mX, mY As Double
                     FitsFile.Solver.RADecDegreesToPixelXY(mCrossHairCursor.RADegrees, mCrossHairCursor.DeclDegrees, mX, mY)
@@ -355,6 +361,7 @@ Partial Public Class IDCardForm
                     EndPoint.X = mX
                     EndPoint.Y = (mY + L)
                     FitsImage_VarStarsGraphics.DrawLine(mPenCenter, StartPoint, EndPoint)
+                    mPenCenter.Dispose()
             End Select
         Catch ex As Exception
         End Try
