@@ -373,7 +373,6 @@ Partial Public Class IDCardForm
                 For Each aform As IDCardForm In My.Application.OpenForms.OfType(Of IDCardForm)()
                     If aform IsNot Me AndAlso aform.OpenedInTransientSearchMode Then
                         aform.TransientCursorSynced = True
-                        OwnerOfSyncedTransientCursor = Nothing
                     End If
                 Next
 
@@ -505,6 +504,7 @@ Partial Public Class IDCardForm
         Catch ex As Exception
             ' The wait cursor is also cleared on failure so it does not stay stuck.
             Base.WaitCursor(False)
+            MsgBox("Calibration could not be completed: " & ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
     End Sub
 
