@@ -59,7 +59,7 @@ Partial Class IDCardImportForm
         '
         'Import_Btn
         '
-        Me.Import_Btn.Location = New System.Drawing.Point(165, 150)
+        Me.Import_Btn.Location = New System.Drawing.Point(165, 173)
         Me.Import_Btn.Name = "Import_Btn"
         Me.Import_Btn.Size = New System.Drawing.Size(75, 23)
         Me.Import_Btn.TabIndex = 13
@@ -102,7 +102,7 @@ Partial Class IDCardImportForm
         Me.GroupBox1.Controls.Add(Me.Skip_RB)
         Me.GroupBox1.Location = New System.Drawing.Point(15, 37)
         Me.GroupBox1.Name = "GroupBox1"
-        Me.GroupBox1.Size = New System.Drawing.Size(225, 92)
+        Me.GroupBox1.Size = New System.Drawing.Size(225, 115)
         Me.GroupBox1.TabIndex = 16
         Me.GroupBox1.TabStop = False
         Me.GroupBox1.Text = "If ID Card already exists in Phoranso"
@@ -132,7 +132,7 @@ Partial Class IDCardImportForm
         'RadioButton4
         '
         Me.RadioButton4.AutoSize = True
-        Me.RadioButton4.Location = New System.Drawing.Point(21, 42)
+        Me.RadioButton4.Location = New System.Drawing.Point(20, 88)
         Me.RadioButton4.Name = "RadioButton4"
         Me.RadioButton4.Size = New System.Drawing.Size(160, 17)
         Me.RadioButton4.TabIndex = 7
@@ -151,7 +151,7 @@ Partial Class IDCardImportForm
         '
         'Import_PB
         '
-        Me.Import_PB.Location = New System.Drawing.Point(15, 135)
+        Me.Import_PB.Location = New System.Drawing.Point(15, 158)
         Me.Import_PB.Name = "Import_PB"
         Me.Import_PB.Size = New System.Drawing.Size(377, 8)
         Me.Import_PB.Style = System.Windows.Forms.ProgressBarStyle.Continuous
@@ -163,7 +163,7 @@ Partial Class IDCardImportForm
         Me.AcceptButton = Me.Import_Btn
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(407, 180)
+        Me.ClientSize = New System.Drawing.Size(407, 203)
         Me.Controls.Add(Me.Import_PB)
         Me.Controls.Add(Me.IDCardsImported_Lbl)
         Me.Controls.Add(Me.ImportFolder_Btn)
