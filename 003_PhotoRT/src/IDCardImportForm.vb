@@ -278,6 +278,7 @@ Public Class IDCardImportForm
                     FinishProgressBar()
                     Exit For
                 End If
+                If ImportAborted Then Exit For
             Next
 
             Base.WaitCursor(False)
@@ -335,7 +336,7 @@ Public Class IDCardImportForm
                             ImportOK = False
                         Else
                             ' Cancel skips this card and sets ImportAborted. The import loops in
-                            ' this form do not read that flag.
+                            ' this form then stop.
                             ImportAborted = True
                             ImportOK = False
                         End If
@@ -474,7 +475,7 @@ Public Class IDCardImportForm
         ' The range starts at 1 and Value starts at 1. For example, with 5 files the bar is full
         ' after 4 steps, and PerformStep holds it at Maximum for the fifth.
         Import_PB.Minimum = 1
-        Import_PB.Maximum = MaxCount
+        Import_PB.Maximum = Math.Max(MaxCount, 1)
         Import_PB.Visible = True
         Import_PB.Step = 1
         Import_PB.ForeColor = Color.LimeGreen       ' For ProgressBarRendererExtender
@@ -541,6 +542,7 @@ Public Class IDCardImportForm
                         SuccessCounter = -1
                         Exit For
                     End If
+                    If ImportAborted Then Exit For
 
                 Next
 
@@ -596,6 +598,8 @@ Public Class IDCardImportForm
         ' something.
         If Base.IsSomething(ImportFolder) Then
             ImportFolder_TB.Text = ImportFolder
+        Else
+            ImportFolder = ImportFolder_TB.Text
         End If
     End Sub
 
