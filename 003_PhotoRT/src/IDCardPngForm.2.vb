@@ -256,9 +256,12 @@ Partial Public Class IDCardPngForm
     ''' </summary>
     Private Sub ShowPngFile(ByVal TheFile As String)
         Try
-            Dim fs As New FileStream(TheFile, FileMode.Open)
-            Dim bm As New Bitmap(fs)
-            fs.Close()
+            Dim bm As Bitmap = Nothing
+            Using fs As New FileStream(TheFile, FileMode.Open)
+                Using src As New Bitmap(fs)
+                    bm = New Bitmap(src)
+                End Using
+            End Using
             Image_PB.Image = bm
 
             ' Scrolls to the centre of the image. For example, a 1200 px wide image in a 400 px
@@ -397,7 +400,7 @@ Partial Public Class IDCardPngForm
         RefStarsAAVSOLbl_TB.Text = LineOfPhotometricStarProperties.Label
         ' A B or V of exactly 0 counts as missing, so no colour index is shown. Otherwise B 12.35
         ' and V 11.80 give 0.55, formatted per the photometry settings.
-        If LineOfPhotometricStarProperties.B = 0 OrElse LineOfPhotometricStarProperties.V = 0 Then
+        If LineOfPhotometricStarProperties.B = 0 OrElse LineOfPhotometricStarProperties.V = 0 OrElse Double.IsNaN(LineOfPhotometricStarProperties.B - LineOfPhotometricStarProperties.V) Then
             RefStarsBmV_TB.Text = "-"
         Else
             RefStarsBmV_TB.Text = (LineOfPhotometricStarProperties.B - LineOfPhotometricStarProperties.V).ToString(MagFormatString)
