@@ -30,7 +30,7 @@ Partial Public Class IDCardPngForm
         CheckStarAAVSOLbl_TB.Text = mIDCard.CheckStar.Label
         ' A zero B or V counts as missing, and the colour index shows "-". Example: B = 12.4567
         ' and V = 11.9 give 0.5567, shown as 0.557.
-        If mIDCard.CheckStar.B = 0 Or mIDCard.CheckStar.V = 0 Then
+        If mIDCard.CheckStar.B = 0 Or mIDCard.CheckStar.V = 0 Or Double.IsNaN(mIDCard.CheckStar.B - mIDCard.CheckStar.V) Then
             CheckStarBmV_TB.Text = "-"
         Else
             CheckStarBmV_TB.Text = Math.Round(mIDCard.CheckStar.B - mIDCard.CheckStar.V, 3).ToString
@@ -136,7 +136,7 @@ Partial Public Class IDCardPngForm
         Dim mStar As APR.PhotometricStar = mIDCard.ListOfCompStars(CompStars_CB.SelectedIndex)
         CompStarsCoordinates_TB.Text = BuildCoordinatesString(mStar.RAd, mStar.DEd)
         CompStarsAAVSOLbl_TB.Text = mStar.Label
-        If mStar.B = 0 Or mStar.V = 0 Then
+        If mStar.B = 0 Or mStar.V = 0 Or Double.IsNaN(mStar.B - mStar.V) Then
             CompStarsBmV_TB.Text = "-"
         Else
             CompStarsBmV_TB.Text = Math.Round(mStar.B - mStar.V, 3).ToString
@@ -341,7 +341,7 @@ Partial Public Class IDCardPngForm
     End Function
 
     Private Sub AddImage_Btn_Click(sender As Object, e As EventArgs) Handles AddImage_Btn.Click
-        ' Any exception ends the handler silently, with no message shown.
+        ' Any exception ends the handler and its message is shown.
         Try
             Dim imgFitler As String = "Png files (*.png)|*.png"
             Dim SourceFile As String = CStr(MyFileSelector(False, imgFitler, "", False, ""))
@@ -363,7 +363,7 @@ Partial Public Class IDCardPngForm
                 MsgBox("Image successfully stored", vbOKOnly, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, vbOKOnly, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
     End Sub
 
@@ -431,7 +431,7 @@ Partial Public Class IDCardPngForm
                     If S.SZ <> 0 Then outputString.AppendLine("   SZ: " & ExtMagCheck(S, "SZ"))
                     ' B-V here is formatted with mFormat and is not rounded first. The form
                     ' instead rounds it to 3 decimals.
-                    If S.B <> 0 AndAlso S.V <> 0 Then outputString.AppendLine("   B-V: " & (S.B - S.V).ToString(mFormat))
+                    If S.B <> 0 AndAlso S.V <> 0 AndAlso Not Double.IsNaN(S.B - S.V) Then outputString.AppendLine("   B-V: " & (S.B - S.V).ToString(mFormat))
                     outputString.AppendLine()
                     c += 1
                 Next
@@ -442,15 +442,17 @@ Partial Public Class IDCardPngForm
                 If IsSomething(mIDCard.CheckStar.Label) Then outputString.AppendLine("   AAVSO label: " & mIDCard.CheckStar.Label)
                 outputString.AppendLine("   RA: " & mIDCard.CheckStar.RAd.ToString & " [" & PrettyPrintRA(Hours_Double_To_HHMMSS_String(mIDCard.CheckStar.RAd / 15, 2), True, 2) & "]")
                 outputString.AppendLine("   DEC: " & mIDCard.CheckStar.DEd.ToString & " [" & PrettyPrintDeg(Hours_Double_To_HHMMSS_String(mIDCard.CheckStar.DEd, 2), True, 2) & "]")
+                If mIDCard.CheckStar.U <> 0 Then outputString.AppendLine("   U: " & ExtMagCheck(mIDCard.CheckStar, "U"))
                 If mIDCard.CheckStar.B <> 0 Then outputString.AppendLine("   B: " & ExtMagCheck(mIDCard.CheckStar, "B"))
                 If mIDCard.CheckStar.V <> 0 Then outputString.AppendLine("   V: " & ExtMagCheck(mIDCard.CheckStar, "V"))
                 If mIDCard.CheckStar.R <> 0 Then outputString.AppendLine("   R: " & ExtMagCheck(mIDCard.CheckStar, "R"))
                 If mIDCard.CheckStar.I <> 0 Then outputString.AppendLine("   I: " & ExtMagCheck(mIDCard.CheckStar, "I"))
+                If mIDCard.CheckStar.SU <> 0 Then outputString.AppendLine("   SU: " & ExtMagCheck(mIDCard.CheckStar, "SU"))
                 If mIDCard.CheckStar.SG <> 0 Then outputString.AppendLine("   SG: " & ExtMagCheck(mIDCard.CheckStar, "SG"))
                 If mIDCard.CheckStar.SR <> 0 Then outputString.AppendLine("   SR: " & ExtMagCheck(mIDCard.CheckStar, "SR"))
                 If mIDCard.CheckStar.SI <> 0 Then outputString.AppendLine("   SI: " & ExtMagCheck(mIDCard.CheckStar, "SI"))
                 If mIDCard.CheckStar.SZ <> 0 Then outputString.AppendLine("   SZ: " & ExtMagCheck(mIDCard.CheckStar, "SZ"))
-                If mIDCard.CheckStar.B <> 0 AndAlso mIDCard.CheckStar.V <> 0 Then outputString.AppendLine("   B-V: " & (mIDCard.CheckStar.B - mIDCard.CheckStar.V).ToString(mFormat))
+                If mIDCard.CheckStar.B <> 0 AndAlso mIDCard.CheckStar.V <> 0 AndAlso Not Double.IsNaN(mIDCard.CheckStar.B - mIDCard.CheckStar.V) Then outputString.AppendLine("   B-V: " & (mIDCard.CheckStar.B - mIDCard.CheckStar.V).ToString(mFormat))
                 outputString.AppendLine()
                 ' The counter is reset so comp stars are numbered from 1 independently of ref
                 ' stars.
@@ -474,7 +476,7 @@ Partial Public Class IDCardPngForm
                     If S.SR <> 0 Then outputString.AppendLine("   SR: " & ExtMagCheck(S, "SR"))
                     If S.SI <> 0 Then outputString.AppendLine("   SI: " & ExtMagCheck(S, "SI"))
                     If S.SZ <> 0 Then outputString.AppendLine("   SZ: " & ExtMagCheck(S, "SZ"))
-                    If S.B <> 0 AndAlso S.V <> 0 Then outputString.AppendLine("   B-V: " & (S.B - S.V).ToString(mFormat))
+                    If S.B <> 0 AndAlso S.V <> 0 AndAlso Not Double.IsNaN(S.B - S.V) Then outputString.AppendLine("   B-V: " & (S.B - S.V).ToString(mFormat))
                     outputString.AppendLine()
                     c += 1
                 Next
@@ -493,7 +495,7 @@ Partial Public Class IDCardPngForm
                 MsgBox("ID Card successfully saved to file " & RemoveFileExtension(targetFile), vbOKOnly, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion)
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, vbOKOnly, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
     End Sub
 
