@@ -119,10 +119,13 @@ Public Class IDCardSettingsForm
             Case 1
                 MagTrans_None_RB.Checked = True
             Case 2
+                MagTrans_None_RB.Checked = False
                 MagTrans_BVRI_RB.Checked = True
             Case 3
+                MagTrans_None_RB.Checked = False
                 MagTrans_griz_RB.Checked = True
             Case 4
+                MagTrans_None_RB.Checked = False
                 MagTrans_APASS_RB.Checked = True
         End Select
 
@@ -157,8 +160,8 @@ Public Class IDCardSettingsForm
             ' Above 30 resets to 20, not 30, and below 5 becomes 5; 45 gives 20 and 3 gives 5.
             ' CInt rounds fractional input, so 7.6 is stored as 8. Non-numeric text is replaced
             ' but not saved, so the stored value stays as before.
-            If CInt(Settings_DSSsizeArcmin_TB.Text) > 30 Then Settings_DSSsizeArcmin_TB.Text = "20"
-            If CInt(Settings_DSSsizeArcmin_TB.Text) < 5 Then Settings_DSSsizeArcmin_TB.Text = "5"
+            If Math.Round(CDbl(Settings_DSSsizeArcmin_TB.Text)) > 30 Then Settings_DSSsizeArcmin_TB.Text = "20"
+            If Math.Round(CDbl(Settings_DSSsizeArcmin_TB.Text)) < 5 Then Settings_DSSsizeArcmin_TB.Text = "5"
             PhotoRT.PM.MainLevel.DSSsizeArcmin = CInt(Settings_DSSsizeArcmin_TB.Text)
             PhotoRT.PM.WriteMemoryToFile(False)
         End If
@@ -173,8 +176,8 @@ Public Class IDCardSettingsForm
             Settings_DSSsizePixels_TB.Text = "1200"
         Else
             ' Above 2000 resets to 1200; below 200 becomes 200.
-            If CInt(Settings_DSSsizePixels_TB.Text) > 2000 Then Settings_DSSsizePixels_TB.Text = "1200"
-            If CInt(Settings_DSSsizePixels_TB.Text) < 200 Then Settings_DSSsizePixels_TB.Text = "200"
+            If Math.Round(CDbl(Settings_DSSsizePixels_TB.Text)) > 2000 Then Settings_DSSsizePixels_TB.Text = "1200"
+            If Math.Round(CDbl(Settings_DSSsizePixels_TB.Text)) < 200 Then Settings_DSSsizePixels_TB.Text = "200"
             PhotoRT.PM.MainLevel.DSSsizePixels = CInt(Settings_DSSsizePixels_TB.Text)
             PhotoRT.PM.WriteMemoryToFile(False)
         End If
