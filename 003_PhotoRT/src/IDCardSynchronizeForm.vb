@@ -64,6 +64,7 @@ Public Class IDCardSynchronizeForm
         End If
     End Sub
     Private Sub Start_Btn_Click(sender As Object, e As EventArgs) Handles Start_Btn.Click
+        Dim savedCards = PhotoRT.mIDCardsMemory.IDCardDict.ToList()
         Try
             If NbrIDCards <= 0 Then
                 MsgBox("No ID Cards present in " + SyncFolderPath, vbCritical, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
@@ -95,6 +96,7 @@ Public Class IDCardSynchronizeForm
                 End If
             Next
             SyncDirInfo = New DirectoryInfo(SyncFolderPath & "\Inactives")
+            If SyncDirInfo.Exists Then
             For Each SyncFile As FileInfo In SyncDirInfo.GetFiles("*.xml")
                 mIDCardReader = New IDCardReader
                 mIDCardReader.ReadIDCardFromFolder(SyncFile.FullName)
@@ -111,6 +113,7 @@ Public Class IDCardSynchronizeForm
                     Application.DoEvents()  '    Do this at every StepSize
                 End If
             Next
+            End If
             ' Fills the bar regardless of how many steps were performed.
             IDCardsLoader_PB.Value = CInt(NbrIDCards)
             IDCardsLoader_PB.Refresh()
@@ -122,7 +125,11 @@ Public Class IDCardSynchronizeForm
             MsgBox("Variable Star Database has been synchronized with " + SyncFolderPath, MsgBoxStyle.Information, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
         Catch ex As Exception
             WaitCursor(False)
-
+            PhotoRT.mIDCardsMemory.IDCardDict.Clear()
+            For Each savedCard In savedCards
+                PhotoRT.mIDCardsMemory.IDCardDict.Add(savedCard.Key, savedCard.Value)
+            Next
+            MsgBox(ex.Message, vbCritical, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
