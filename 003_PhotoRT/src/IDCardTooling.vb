@@ -72,16 +72,21 @@ Public Class IDCardReaderFast
 
         Dim currentPos As Double = -1
         Dim currentMaginfo As Double = -1
+        ' Set when a ReadElementContent call has already moved the reader to the next node.
+        Dim skipRead As Boolean = False
 
         Using reader As XmlReader = XmlReader.Create(filePath)
-            While reader.Read()
+            While skipRead OrElse reader.Read()
+                skipRead = False
                 If reader.NodeType = XmlNodeType.Element Then
+                    skipRead = True
                     ' Option Compare Text makes these Select Case matches case-insensitive, but
                     ' the StartsWith prefix checks below stay case-sensitive.
                     Select Case reader.Name
 
                         Case "AAVSOinfo", "CompStarsInfo", "ClosingInfo"
                             currentSection = reader.Name
+                            skipRead = False
 
                         Case "TargetName"
                             card.TargetName = reader.ReadElementContentAsString()
@@ -157,6 +162,7 @@ Public Class IDCardReaderFast
                             card.NbrCompStars = reader.ReadElementContentAsInt()
 
                         Case Else
+                            skipRead = False
 
                             If reader.Name.StartsWith("RefStar-") Then
                                 ' Only the name prefix marks a new star. The number after the dash
@@ -178,6 +184,7 @@ Public Class IDCardReaderFast
                             Else
                                 Dim fieldName As String = reader.Name
                                 Dim value As String = reader.ReadElementContentAsString()
+                                skipRead = True
 
                                 ' Same priority as for coordinates: ref star, then comp star, then
                                 ' check star. With none open, the value is discarded.
