@@ -233,7 +233,7 @@ Imports System.IO
 
     ''' <summary>
     ''' Loads active cards, then inactive ones, optionally filters them by the star list, resolves
-    ''' duplicates and fills the shared dictionary. On failure the dictionary is left unassigned.
+    ''' duplicates and fills the shared dictionary. On failure a dictionary that was never assigned is set empty.
     ''' </summary>
     Public Sub InitializeIDCardsMemory()
         ' Initialize the PhotoRT.mIDCardsMemory class if it hasn't been already at startup, looking in the proper folder for 
@@ -253,9 +253,9 @@ Imports System.IO
             If Not MasterMode Then
                 Dim serializer As New XmlSerializer(GetType(List(Of String)))
                 ' In non-Master mode the setting is a path to an XML List(Of String). If the file
-                ' is missing or unreadable, the exception jumps to the Catch and IDCardDict is not
-                ' assigned.
-                Using fileStream As New FileStream(PhotoRT.PM.MainLevel.LatestVariableStarsDatabase, FileMode.Open)
+                ' is missing or unreadable, the exception jumps to the Catch and IDCardDict keeps
+                ' its value, or is set empty if it had none.
+                Using fileStream As New FileStream(PhotoRT.PM.MainLevel.LatestVariableStarsDatabase, FileMode.Open, FileAccess.Read)
                     ' Deserialize List(Of String) from the XML file
                     mMasterDBList = CType(serializer.Deserialize(fileStream), List(Of String))
                 End Using
@@ -372,6 +372,7 @@ Imports System.IO
             DebugLogger.DebugLog_Add(GMN("InitializeIDCardsMemory"), "out")
         Catch ex As Exception
             DebugLogger.DebugLog_Add(GMN("InitializeIDCardsMemory"), "out + ex " & ex.Message)
+            If IsNothing(PhotoRT.mIDCardsMemory.IDCardDict) Then PhotoRT.mIDCardsMemory.IDCardDict = New Dictionary(Of String, IDCard)
             If Not PhotoRT.BatchMode Then PhotoRT.mSplashScreen.mClose()  ' something went wrong - close the splash screen
         End Try
     End Sub
