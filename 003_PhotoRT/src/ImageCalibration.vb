@@ -202,9 +202,10 @@ Public Class ImageCalibration
                             Dim CalibratedFile As FITSImage
                             Dim CalibStatus As String = ""
 
-                            If CalibrationBase.CalibrateOneImage(CalibrateImage, CalibratedFilesFolderName, mGlobalVars,
+                            Dim CalibrationSucceeded As Boolean = CalibrationBase.CalibrateOneImage(CalibrateImage, CalibratedFilesFolderName, mGlobalVars,
                                 BiasImageFullPath, DarkImageFullPath, FlatImageFullPath, mGlobalVars.CalibrationMethod,
-                                mGlobalVars.CustomCalibrationMethod, CalibratedFile, False, CalibStatus, BGWorker, e) Then
+                                mGlobalVars.CustomCalibrationMethod, CalibratedFile, False, CalibStatus, BGWorker, e)
+                            If CalibrationSucceeded Then
                                 MyMessage = RawImageFile & ": calibration succeeded (" & CalibrationBase.CalibStatusToLong(CalibStatus) & ")"
                                 If BGWSupplied Then
                                     Logger.Log(Logger.LogType.ProgressM, MyMessage, Nothing)
@@ -230,7 +231,7 @@ Public Class ImageCalibration
                             ' A solving failure is handled here. The image stays calibrated and
                             ' the loop continues.
                             Try
-                                If SolveDuringCalibration Then
+                                If SolveDuringCalibration AndAlso CalibrationSucceeded Then
                                     ' The calibrated file is reopened from its saved path before
                                     ' solving, rather than reusing the object in memory.
                                     CalibratedFile = New FITSImage(CalibratedFile.FullFileName, Nothing, True, True, True, True)
@@ -250,7 +251,6 @@ Public Class ImageCalibration
                                     End If
                                 End If
                             Catch ex1 As Exception
-                                TimeKeeper.Photometry_Stop()
                                 ParentCalibrateFilesForm.BgwReportProgress(CalibrateFilesForm.Recipient.Status2_TB,
                                                                            "Solving of calibrated image " & RawImageFile & " - FAILED" & vbCrLf & ex1.Message)
                                 MyMessage = RawImageFile & ": solving failed"
