@@ -17,8 +17,8 @@ Partial Public Class ImageMathForm
             Dim Scalar As Double = CDbl(Image_Scalar_TB.Text)
             Dim FITSoutfile As FITSImage, FName As String
             ' With Option Compare Text these string cases match regardless of case. If nothing
-            ' matches, FITSoutfile stays Nothing, the header step throws, and the Catch only
-            ' restores the cursor without any message.
+            ' matches, FITSoutfile stays Nothing, the header step throws, and the Catch restores
+            ' the cursor, logs the error and shows it to the user.
             Select Case Image_MathOperator_CB.SelectedItem
                 Case "Add scalar"
                     FName = PhotoRT.TempDocumentsFolder & "\Math_AddScalar.fit"
@@ -64,6 +64,8 @@ Partial Public Class ImageMathForm
             WaitCursor(False)
         Catch ex As Exception
             WaitCursor(False)
+            Logger.Log(Logger.LogType.ErrorM, "ImageMathForm - Image_Calculate_Btn_Click failed: " & ex.Message)
+            MsgBox("Image math failed: " & ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
@@ -183,6 +185,8 @@ Partial Public Class ImageMathForm
             WaitCursor(False)
         Catch ex As Exception
             WaitCursor(False)
+            Logger.Log(Logger.LogType.ErrorM, "ImageMathForm - Images_Calculate_Btn_Click failed: " & ex.Message)
+            MsgBox("Image math failed: " & ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
