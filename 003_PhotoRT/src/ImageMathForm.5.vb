@@ -67,7 +67,7 @@ Partial Public Class ImageMathForm
 
             ' Only Mean and Median divide each image by its own level. With mean 2000, a pixel of
             ' 3000 becomes 1.5. The UI disables this option for Sum and Sigma Mean.
-            If AdvancedFolder_Normalize_CB.Checked Then
+            If AdvancedFolder_Normalize_CB.Checked AndAlso (AdvancedFolder_MathOperator_CB.SelectedItem = "Mean" OrElse AdvancedFolder_MathOperator_CB.SelectedItem = "Median") Then
                 FileName = FileName & "_Normalized_" & ToPaddedString(AdvancedFolder_FileCounter) & ".fit"
                 ' Normalize the image to their Mean or Median
                 For i As Integer = 0 To FileNames.Count - 1
@@ -222,6 +222,7 @@ Partial Public Class ImageMathForm
             If fitsfile1.Filter(Filter) Then
                 Img_mean_combined.Header.SetKey("FILTER", Filter, True, -1)
             End If
+            fitsfile1.Dispose()
             fitsfile1 = Nothing
 
             Base.FitsImage_WriteImage(PhotoRT.PM, Img_mean_combined, 0, FileName)
@@ -381,6 +382,7 @@ Partial Public Class ImageMathForm
                 aFITSImage.Header.AddKey("HISTORY", " ", BinningMethod_CB.SelectedItem + s + " binning", -1)
 
                 Base.FitsImage_WriteImage(PhotoRT.PM, aFITSImage, 0, newfilename)
+                ff.Dispose()
 
                 PhotoRT.WriteStatus(Me, "Binning completed of file " + Base.ExtractFileNameFromPath(filename), False, 2)
             Next
