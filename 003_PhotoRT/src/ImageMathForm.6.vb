@@ -58,7 +58,7 @@ Module ImageRotation
             RotationAngle = (If(RotationAngle > Math.PI, RotationAngle - 2 * Math.PI, RotationAngle))
             ' -999.0E+99 is the value CalculateRotationAngle returns on failure. In that case
             ' Nothing is returned instead of an image.
-            If RotationAngle <> -999.0E+99 Then Return RotateImageArray(mFitsIm.Image, RotationAngle)
+            If RotationAngle <> -999.0E+99 Then Return RotateImageArray(mFitsIm.Image, RotationAngle * 180.0 / Math.PI)
 
             Return Nothing
         Catch ex As Exception
