@@ -96,6 +96,9 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
             ' exsSci point.
             Dim okRef As Boolean = Base.RunPExtractorProcess(Ref_resamp, 1.5, 1.5, False)
             Dim okSci As Boolean = Base.RunPExtractorProcess(Sci_resamp, 1.5, 1.5, False)
+            If Not okRef OrElse Not okSci Then
+                Throw New Exception("PExtractor failed on the resampled frames")
+            End If
 
             ' ---- Pattern-match alignment -------------------------------------
             ' If the median offset exceeds 0.05 px, the science CRPIX is shifted,
@@ -116,7 +119,7 @@ Public Class ImageSubtractionTest_Swarp_Hotpants
                 RunSwarp(swarpExe, Sci_pv, Sci_resamp, inHeadRef)
                 ' PExtractor runs again so Sci_resamp.exs describes the re-resampled frame
                 ' that the second CheckAlignment reads from exsSci.
-                Base.RunPExtractorProcess(Sci_resamp, 1.5, 1.5, False)
+                If Not Base.RunPExtractorProcess(Sci_resamp, 1.5, 1.5, False) Then Throw New Exception("PExtractor failed on the resampled science frame")
                 Result1 = DiffCheck.CheckAlignment(
                     exsRef, exsSci,
                     2.0, 3.0, 1.7, 0.25,
