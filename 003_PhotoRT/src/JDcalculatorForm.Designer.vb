@@ -286,7 +286,7 @@ Partial Class JDcalculatorForm
         '
         Me.ToJD_Btn.Image = My.Resources.Resources.down_arrow
         Me.ToJD_Btn.Location = New System.Drawing.Point(84, 128)
-        Me.FromJD_Btn.Margin = New System.Windows.Forms.Padding(4, 4, 4, 4)
+        Me.ToJD_Btn.Margin = New System.Windows.Forms.Padding(4, 4, 4, 4)
         Me.ToJD_Btn.Name = "ToJD_Btn"
         Me.ToJD_Btn.Size = New System.Drawing.Size(45, 42)
         Me.ToJD_Btn.TabIndex = 16
