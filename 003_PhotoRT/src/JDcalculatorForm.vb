@@ -141,7 +141,9 @@ Public Class JDcalculatorForm
         Dim UT As DateTime
         UT = DateFromJD(InternalJD)
 
-        ' Year and month are not rewritten here because the day-fraction view never changes them.
+        ' Year and month are rewritten too, so every field shows the stored JD.
+        Year_TB.Text = UT.Year
+        Month_TB.Text = UT.Month
         Hour_TB.Text = UT.Hour
         Min_TB.Text = UT.Minute
         Sec_TB.Text = UT.Second
@@ -162,6 +164,8 @@ Public Class JDcalculatorForm
         TempDayFraction += (UT.Second / 60.0 / 60.0 / 24.0)
         TempDayFraction += UT.Day
 
+        Year_TB.Text = UT.Year
+        Month_TB.Text = UT.Month
         Day_TB.Text = Math.Round(TempDayFraction, PhotoRT.PM.MainLevel.TimeSignificantDigits)
         ' The hour, minute and second boxes are emptied because their value now lives in the day
         ' fraction.
@@ -205,9 +209,9 @@ Public Class JDcalculatorForm
     Private Sub Year_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Year_TB.Leave
         If Not IsNumeric(Year_TB.Text) Then
             Year_TB.Text = DateTime.Now.ToUniversalTime.Year
-        ElseIf (CInt(Year_TB.Text)) < 0 Then
+        ElseIf (CDbl(Year_TB.Text)) < 0 Then
             Year_TB.Text = DateTime.Now.ToUniversalTime.Year
-        ElseIf (CInt(Year_TB.Text)) >= 3000 Then
+        ElseIf (CDbl(Year_TB.Text)) >= 3000 Then
             Year_TB.Text = DateTime.Now.ToUniversalTime.Year
         End If
     End Sub
@@ -215,9 +219,9 @@ Public Class JDcalculatorForm
     Private Sub Month_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Month_TB.Leave
         If Not IsNumeric(Month_TB.Text) Then
             Month_TB.Text = DateTime.Now.ToUniversalTime.Month
-        ElseIf CInt(Month_TB.Text) < 1 Then
+        ElseIf CDbl(Month_TB.Text) < 1 Then
             Month_TB.Text = DateTime.Now.ToUniversalTime.Month
-        ElseIf CInt(Month_TB.Text) > 12 Then
+        ElseIf CDbl(Month_TB.Text) > 12 Then
             Month_TB.Text = DateTime.Now.ToUniversalTime.Month
         End If
     End Sub
@@ -238,9 +242,9 @@ Public Class JDcalculatorForm
     Private Sub Hour_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Hour_TB.Leave
         If Not IsNumeric(Hour_TB.Text) Then
             Hour_TB.Text = DateTime.Now.ToUniversalTime.Hour
-        ElseIf CInt(Hour_TB.Text) < 0 Then
+        ElseIf CDbl(Hour_TB.Text) < 0 Then
             Hour_TB.Text = DateTime.Now.ToUniversalTime.Hour
-        ElseIf CInt(Hour_TB.Text) > 23 Then
+        ElseIf CDbl(Hour_TB.Text) > 23 Then
             Hour_TB.Text = DateTime.Now.ToUniversalTime.Hour
         End If
     End Sub
@@ -248,9 +252,9 @@ Public Class JDcalculatorForm
     Private Sub Min_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Min_TB.Leave
         If Not IsNumeric(Min_TB.Text) Then
             Min_TB.Text = DateTime.Now.ToUniversalTime.Minute
-        ElseIf CInt(Min_TB.Text) < 0 Then
+        ElseIf CDbl(Min_TB.Text) < 0 Then
             Min_TB.Text = DateTime.Now.ToUniversalTime.Minute
-        ElseIf CInt(Min_TB.Text) > 59 Then
+        ElseIf CDbl(Min_TB.Text) > 59 Then
             Min_TB.Text = DateTime.Now.ToUniversalTime.Minute
         End If
     End Sub
