@@ -111,8 +111,9 @@ Public Class LightCurveBroker
                             Dim obs As New BrokerObs
                             obs.StarMag = line2.CompsMag.Item(i)
                             obs.StarMagError = line2.CompsMagError.Item(i)
+                            Dim compId As String = line2.CompsNames.Item(i)
                             item.CompStars.Add(obs)
-                            item.CompStarsIds.Add(line2.CompsNames.Item(i))
+                            item.CompStarsIds.Add(compId)
                         Catch ex As Exception
 
                         End Try
