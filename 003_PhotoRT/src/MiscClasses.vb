@@ -29,14 +29,18 @@ Public Class CheckBoxColoredSquare
         'Delete background
         pevent.Graphics.FillRectangle(BackBrush, 0, 0, Me.Width, Me.Height)
         If Me.Checked And Me.Enabled Then 'check box checked and enabled
-            pevent.Graphics.DrawString(Chr(&HFC), New Font("Wingdings", Me.Font.Size, FontStyle.Bold), Brushes.Black, New Rectangle(0, ControlSize \ 10, ControlSize, ControlSize), Fmt)
-            pevent.Graphics.FillRectangle(New SolidBrush(SquareColor), New Rectangle(0, 0, ControlSize - 1, ControlSize - 1))
+            Using CheckFont As New Font("Wingdings", Me.Font.Size, FontStyle.Bold), SquareBrush As New SolidBrush(SquareColor)
+                pevent.Graphics.DrawString(Chr(&HFC), CheckFont, Brushes.Black, New Rectangle(0, ControlSize \ 10, ControlSize, ControlSize), Fmt)
+                pevent.Graphics.FillRectangle(SquareBrush, New Rectangle(0, 0, ControlSize - 1, ControlSize - 1))
+            End Using
             pevent.Graphics.DrawString(Me.Text, Me.Font, Brushes.Black, ControlSize, 0)
         ElseIf Me.Enabled Then 'check box unchecked and enabled
             pevent.Graphics.DrawRectangle(Pens.Black, New Rectangle(1, 1, ControlSize - 3, ControlSize - 3))
             pevent.Graphics.DrawString(Me.Text, Me.Font, Brushes.Black, ControlSize, 0)
         ElseIf Me.Checked And Not Me.Enabled Then 'check box checked and disabled
-            pevent.Graphics.DrawString(Chr(&HFC), New Font("Wingdings", Me.Font.Size, FontStyle.Bold), Brushes.Gray, New Rectangle(0, ControlSize \ 10, ControlSize, ControlSize), Fmt)
+            Using CheckFont As New Font("Wingdings", Me.Font.Size, FontStyle.Bold)
+                pevent.Graphics.DrawString(Chr(&HFC), CheckFont, Brushes.Gray, New Rectangle(0, ControlSize \ 10, ControlSize, ControlSize), Fmt)
+            End Using
             pevent.Graphics.DrawRectangle(Pens.Black, New Rectangle(0, 0, ControlSize - 1, ControlSize - 1))
             pevent.Graphics.DrawString(Me.Text, Me.Font, Brushes.Gray, ControlSize, 0)
         Else 'check box unchecked and disabled
