@@ -277,10 +277,12 @@ Partial Public Class NewIDCardManagerForm
                     '   If so, make sure that it won't get stretched to the actual DGV width, but instead change the form width
                     '   to the DGV width needed to display all columns:
                     AdaptFormWidthToDGVWidth()
-                    ' The path is remembered only after the load call returns, and is stored even
-                    ' if that load reported an invalid database.
-                    PhotoRT.PM.MainLevel.LatestVariableStarsDatabase = openFileDialog1.FileName
-                    PhotoRT.PM.WriteMemoryToFile(False)
+                    ' The path is remembered only after the load call returns, and only if that
+                    ' load did not report an invalid database.
+                    If Not mDatabaseLoadFailed Then
+                        PhotoRT.PM.MainLevel.LatestVariableStarsDatabase = openFileDialog1.FileName
+                        PhotoRT.PM.WriteMemoryToFile(False)
+                    End If
                     ' The recent-files entry holds the folder and name without the .xml extension.
                     ' For example, C:\Data\Mira.xml is stored as C:\Data\Mira.
                     MRUFileList.AddFile(IO.Path.Combine(IO.Path.GetDirectoryName(openFileDialog1.FileName), IO.Path.GetFileNameWithoutExtension(openFileDialog1.FileName)))
@@ -290,15 +292,17 @@ Partial Public Class NewIDCardManagerForm
 
         End Try
     End Sub
+    Private mDatabaseLoadFailed As Boolean = False
     Private Function LoadDatabaseIDCards(FilePath As String, Optional SkipBindings As Boolean = False) As List(Of IDCard)
         Try
+            mDatabaseLoadFailed = False
             Dim IDCardCollection As List(Of String)
             Base.WaitCursor(True)
             ' A database file is an XML list of target names only. The cards themselves are always
             ' read from the IDCards folder and its Inactives subfolder.
             Dim DeSerializer = New System.Xml.Serialization.XmlSerializer(GetType(List(Of String)))
             ' FileMode.Open requires the file to exist. A missing file ends up in the Catch below.
-            Using FS As FileStream = New FileStream(FilePath, FileMode.Open)
+            Using FS As FileStream = New FileStream(FilePath, FileMode.Open, FileAccess.Read)
                 IDCardCollection = DirectCast(DeSerializer.Deserialize(FS), List(Of String))
             End Using
             Dim ActivePath As String = IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards")
@@ -328,6 +332,7 @@ Partial Public Class NewIDCardManagerForm
             Base.WaitCursor(False)
             Return Nothing
         Catch ex As Exception
+            mDatabaseLoadFailed = True
             Base.WaitCursor(False)
             MsgBox(FilePath + " is not a valid Phoranso database", MsgBoxStyle.Exclamation,
                    "Phoranso " + Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
@@ -396,15 +401,20 @@ Partial Public Class NewIDCardManagerForm
             Dim Serializer As Xml.Serialization.XmlSerializer
             Serializer = New Xml.Serialization.XmlSerializer(GetType(List(Of String)))
 
-            ' FileMode.Create truncates any existing file. After File > New the path is empty, so
-            ' this throws and the save is silently skipped.
-            Using FS As FileStream = New FileStream(PhotoRT.PM.MainLevel.LatestVariableStarsDatabase, FileMode.Create)
-                Serializer.Serialize(FS, IDCardsToStoreName)
-            End Using
+            ' FileMode.Create truncates any existing file. The master database has no file of its
+            ' own, so nothing is written for it. After File > New the path is empty, so this
+            ' throws and the failure is reported below.
+            If PhotoRT.PM.MainLevel.LatestVariableStarsDatabase <> "Master" Then
+                Using FS As FileStream = New FileStream(PhotoRT.PM.MainLevel.LatestVariableStarsDatabase, FileMode.Create)
+                    Serializer.Serialize(FS, IDCardsToStoreName)
+                End Using
+            End If
             Base.WaitCursor(False)
         Catch ex As Exception
             Base.WaitCursor(False)
             ' Didn't save
+            MsgBox("The database could not be saved: " + ex.Message, MsgBoxStyle.Exclamation,
+                   "Phoranso " + Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
