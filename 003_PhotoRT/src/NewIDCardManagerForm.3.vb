@@ -64,7 +64,7 @@ Partial Public Class NewIDCardManagerForm
                 End If
             End Using
         Catch ex As Exception
-
+            MsgBox("Saving the database failed: " + ex.Message, MsgBoxStyle.Exclamation, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
     End Sub
 
@@ -102,7 +102,7 @@ Partial Public Class NewIDCardManagerForm
                 End If
             End Using
         Catch ex As Exception
-
+            MsgBox("Merging the databases failed: " + ex.Message, MsgBoxStyle.Exclamation, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
     End Sub
 
@@ -230,9 +230,9 @@ Partial Public Class NewIDCardManagerForm
 
                     If Not OriginalDatabaseFileName = "Master" Then
                         ' If the name-list file cannot be read, the outer Catch ends the import
-                        ' silently. Files already copied into the IDCards folders remain, and the
+                        ' with a message. Files already copied into the IDCards folders remain, and the
                         ' grid is not refreshed.
-                        Using fs As New FileStream(OriginalDatabaseFileName, FileMode.Open)
+                        Using fs As New FileStream(OriginalDatabaseFileName, FileMode.Open, FileAccess.Read)
                             mDatabaseListActivesFilesOrig = CType(xs.Deserialize(fs), List(Of String))
                         End Using
                     Else
@@ -249,11 +249,11 @@ Partial Public Class NewIDCardManagerForm
 
                     Dim FolderActive1 As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Phoranso", "IDCards")
                     Dim mIDCards1 As List(Of IDCard) = IDCardReaderFast.LoadAllIDCardsParallel(FolderActive1)
-                    mIDCards1.RemoveAll(Function(card) mDatabaseListActivesFilesNew.Any(Function(fileName) String.Equals(fileName, card.TargetName, StringComparison.OrdinalIgnoreCase)))
+                    mIDCards1.RemoveAll(Function(card) Not mDatabaseListActivesFilesNew.Any(Function(fileName) String.Equals(fileName, card.TargetName, StringComparison.OrdinalIgnoreCase)))
 
                     Dim FolderInactive1 As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Phoranso", "IDCards", "Inactives")
                     Dim mIDCards2 As List(Of IDCard) = IDCardReaderFast.LoadAllIDCardsParallel(FolderInactive1)
-                    mIDCards2.RemoveAll(Function(card) mDatabaseListActivesFilesNew.Any(Function(fileName) String.Equals(fileName, card.TargetName, StringComparison.OrdinalIgnoreCase)))
+                    mIDCards2.RemoveAll(Function(card) Not mDatabaseListActivesFilesNew.Any(Function(fileName) String.Equals(fileName, card.TargetName, StringComparison.OrdinalIgnoreCase)))
                     ' Cards read from the Inactives folder are flagged inactive in memory,
                     ' whatever their files say.
                     mIDCards2.ForEach(Sub(card) card.Active = False)
@@ -268,7 +268,7 @@ Partial Public Class NewIDCardManagerForm
             End If
 
         Catch ex As Exception
-
+            MsgBox("Import of ID Cards failed: " + ex.Message, vbOKOnly, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
     End Sub
     ''' <summary>
@@ -362,8 +362,8 @@ Partial Public Class NewIDCardManagerForm
 
                         'export XML file with ID Card
                         ExportFileXML = ExportFolder + "\" + DescriptiveName + ".xml"
-                        ' A missing source XML throws here. The Catch only resets the cursor, so
-                        ' rows before it stay exported and no message is shown.
+                        ' A missing source XML throws here. The Catch resets the cursor and shows
+                        ' a message; rows before it stay exported.
                         File.Copy(ExportFolderXML, ExportFileXML, True)
 
                         'export plate file image file
@@ -401,12 +401,14 @@ Partial Public Class NewIDCardManagerForm
             End If
         Catch ex As Exception
             Base.WaitCursor(False)
+            MsgBox("Export of ID Cards failed: " + ex.Message, vbOKOnly, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
 
     End Sub
 
     Private Sub fileExportToZipFileItem_Click(sender As Object, e As System.EventArgs)
         'export all *SELECTED* ID Cards in current database to a zip file in a user-chosen folder
+        Dim TempFolder As String = Nothing
         Try
             If DGV2.SelectedRows.Count = 0 Then
                 Exit Sub
@@ -415,7 +417,7 @@ Partial Public Class NewIDCardManagerForm
             Dim ExportFolder As String = MyFolderSelector("Choose the folder to store the exported ID Cards zip file")
             If IsSomething(ExportFolder) Then
                 Base.WaitCursor(True)
-                Dim TempFolder As String = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString)
+                TempFolder = Path.Combine(Path.GetTempPath, Guid.NewGuid.ToString)
                 Base.CreateSubfolderWithPermissionsOfParentFolder(TempFolder)
                 For Each row As DataGridViewRow In DGV2.SelectedRows.Cast(Of DataGridViewRow).OrderBy(Function(r) r.Index)
                     'find IDCard matching this row
@@ -479,6 +481,13 @@ Partial Public Class NewIDCardManagerForm
             End If
         Catch ex As Exception
             Base.WaitCursor(False)
+            If TempFolder IsNot Nothing AndAlso Directory.Exists(TempFolder) Then
+                Try
+                    Directory.Delete(TempFolder, True)
+                Catch
+                End Try
+            End If
+            MsgBox("Export of ID Cards failed: " + ex.Message, vbOKOnly, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
 
     End Sub
@@ -512,8 +521,10 @@ Partial Public Class NewIDCardManagerForm
 
             AdaptFormWidthToDGVWidth()
 
-            PhotoRT.PM.MainLevel.LatestVariableStarsDatabase = FileName
-            PhotoRT.PM.WriteMemoryToFile(False)
+            If Not mDatabaseLoadFailed Then
+                PhotoRT.PM.MainLevel.LatestVariableStarsDatabase = FileName
+                PhotoRT.PM.WriteMemoryToFile(False)
+            End If
 
             'put file at top of list
             MRUFileList.AddFile(FileName)
@@ -594,7 +605,7 @@ Partial Public Class NewIDCardManagerForm
                         'add to clipboard
                         RefStarsClipboard = New List(Of APR.PhotometricStar)
                         RefStarsClipboard.Add(aRefStar)
-                        Exit Sub
+                        Exit For
                     End If
                 Next
             End If
@@ -619,7 +630,7 @@ Partial Public Class NewIDCardManagerForm
                 'find ID Card selected
                 Dim anIDCardX As IDCard = PhotoRT.mIDCardsMemory.IDCardDict(TargetName)
                 'add to clipboard
-                RefStarsClipboard = anIDCardX.ListOfRefStars
+                RefStarsClipboard = If(anIDCardX.ListOfRefStars Is Nothing, Nothing, anIDCardX.ListOfRefStars.ToList)
             End If
             UpdateMenuStripItems(False)
         Catch ex As Exception
