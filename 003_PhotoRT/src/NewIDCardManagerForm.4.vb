@@ -31,14 +31,14 @@ Partial Public Class NewIDCardManagerForm
                         ExtractPhotometricCatalogAndID(iterCompStar, mcat, mid)
                         mid = mcat & " " & UCAC4IdConverter(mid)
                         ' With Option Compare Text this object-to-string test ignores letter case.
-                        ' Only the first matching comp star is copied, and Return leaves the
-                        ' handler at once.
+                        ' Only the first matching comp star is copied, and Exit For ends the
+                        ' search.
                         If CurrentCompStarClicked = mid Then
                             ' A fresh one-star list replaces any earlier clipboard content, so a
                             ' later paste adds or replaces with this star alone.
                             CompStarsClipboard = New List(Of PhotometricStar)
                             CompStarsClipboard.Add(iterCompStar)
-                            Return
+                            Exit For
                         End If
                     Next
                 Else
@@ -64,7 +64,7 @@ Partial Public Class NewIDCardManagerForm
                     ' This copies the card's whole comp star list. An empty list is still a
                     ' clipboard, and a replace-paste of it leaves the target cards with no comp
                     ' stars.
-                    CompStarsClipboard = currentIDCard.ListOfCompStars
+                    CompStarsClipboard = If(currentIDCard.ListOfCompStars Is Nothing, Nothing, currentIDCard.ListOfCompStars.ToList)
                 Else
                     'just leave the clipboard as is!
                 End If
@@ -545,8 +545,8 @@ Partial Public Class NewIDCardManagerForm
                     If Item >= 0 Then
                         Dim row As IDCard = TryCast(bs(Item), IDCard)
 
-                        ' Clearing sets the list to Nothing rather than to an empty list.
-                        row.ListOfRefStars = Nothing
+                        ' Clearing sets the list to an empty list.
+                        row.ListOfRefStars = New List(Of PhotometricStar)
                         UpdateIDCardOnFile(row, True)
                     End If
                 Next
@@ -555,7 +555,7 @@ Partial Public Class NewIDCardManagerForm
                 If Item >= 0 Then
                     Dim row As IDCard = TryCast(bs(Item), IDCard)
 
-                    row.ListOfRefStars = Nothing
+                    row.ListOfRefStars = New List(Of PhotometricStar)
                     UpdateIDCardOnFile(row, True)
                 End If
             End If
@@ -697,8 +697,8 @@ Partial Public Class NewIDCardManagerForm
                     If Item >= 0 Then
                         Dim row As IDCard = TryCast(bs(Item), IDCard)
 
-                        ' Clearing sets the list to Nothing rather than to an empty list.
-                        row.ListOfCompStars = Nothing
+                        ' Clearing sets the list to an empty list.
+                        row.ListOfCompStars = New List(Of PhotometricStar)
                         UpdateIDCardOnFile(row, True)
                     End If
                 Next
@@ -707,7 +707,7 @@ Partial Public Class NewIDCardManagerForm
                 If Item >= 0 Then
                     Dim row As IDCard = TryCast(bs(Item), IDCard)
 
-                    row.ListOfCompStars = Nothing
+                    row.ListOfCompStars = New List(Of PhotometricStar)
                     UpdateIDCardOnFile(row, True)
                 End If
             End If
