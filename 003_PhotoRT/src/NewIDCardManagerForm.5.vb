@@ -154,10 +154,15 @@ Partial Public Class NewIDCardManagerForm
             Dim filenameNotActive As String = $"{FoldernameNotActive}.xml"
 
             ' File swap
-            IO.File.Move(filenameActive, filenameNotActive)
+            Try
+                IO.File.Move(filenameActive, filenameNotActive)
+            Catch ex As Exception
+                If IO.File.Exists(filenameActive) Then card.Active = Not Active
+                Exit Sub
+            End Try
             ' The .xml moves first. If its move throws (missing source, or File.Move finding an
-            ' existing destination), the .png is not moved. The Catch hides this from the caller,
-            ' which still reports the change as made.
+            ' existing destination), the .png is not moved and, where the .xml stayed in the
+            ' source folder, the card's Active flag is restored so it matches where the files are.
             IO.File.Move(PNGfilenameActive, PNGfilenameNotActive)
         Catch ex As Exception
         End Try
@@ -454,6 +459,10 @@ Partial Public Class NewIDCardManagerForm
                             If Not Found Then
                                 Continue For
                             End If
+                            If card.TargetStar.ID <> "" Then
+                                card.Designation = card.TargetStar.ID
+                                UpdateIDCardOnFile(card, True)
+                            End If
                             If card.TargetStar.ID = "" Then
                                 ' Request AUID
                                 Dim URL As String = "https://vsx.aavso.org/index.php?view=detail.requestauid&oid=" & tmpOID
@@ -507,6 +516,7 @@ Partial Public Class NewIDCardManagerForm
                         ' empty designation still counts as missing, so the card can be retried
                         ' later.
                         card.Designation = card.TargetStar.ID
+                        If card.TargetStar.ID <> "" Then UpdateIDCardOnFile(card, False)
                         If card.TargetStar.ID = "" Then
                             ' Request AUID
                             Dim URL As String = "https://vsx.aavso.org/index.php?view=detail.requestauid&oid=" & tmpOID
