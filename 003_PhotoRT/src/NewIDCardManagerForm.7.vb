@@ -218,9 +218,9 @@ Partial Public Class NewIDCardManagerForm
                 Case "AUID"
                     SortIDCards(Of String)(Function(c) c.Designation)
                 Case "Ref Stars"
-                    SortIDCards(Of String)(Function(c) c.ListOfRefStars(0).ID)
+                    SortIDCards(Of String)(Function(c) If(c.ListOfRefStars.Count > 0, c.ListOfRefStars(0).ID, ""))
                 Case "Check Star"
-                    SortIDCards(Of String)(Function(c) c.CheckStar.ID)
+                    SortIDCards(Of String)(Function(c) If(c.CheckStar Is Nothing, "", c.CheckStar.ID))
                 Case "Comp Stars"
                     ' Cards with no comparison stars sort as an empty string.
                     SortIDCards(Of String)(Function(c) If(c.ListOfCompStars.Count > 0, c.ListOfCompStars(0).ID, ""))
@@ -382,7 +382,7 @@ Partial Public Class NewIDCardManagerForm
         If Not ColumnFilteringEnabled Then Exit Sub
 
         ' Paint Capability - A Filter symbol for columns that can be filtered
-        If e.RowIndex = -1 Then
+        If e.RowIndex = -1 AndAlso e.ColumnIndex >= 0 Then
             Dim column = DGV2.Columns(e.ColumnIndex)
             ' Paint the cell background
             e.PaintBackground(e.CellBounds, True)
@@ -412,7 +412,9 @@ Partial Public Class NewIDCardManagerForm
 
                 ' Draw the checkbox symbol next to the text
                 Dim iconPos As New Point(textPos.X + textSize.Width + 4, textPos.Y)
-                TextRenderer.DrawText(e.Graphics, symbol, New Font(e.CellStyle.Font, FontStyle.Bold), iconPos, Color.DarkRed)
+                Using boldFont As New Font(e.CellStyle.Font, FontStyle.Bold)
+                    TextRenderer.DrawText(e.Graphics, symbol, boldFont, iconPos, Color.DarkRed)
+                End Using
             End If ' filterable column
 
             ' Mark the event as handled
