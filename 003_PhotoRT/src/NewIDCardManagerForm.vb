@@ -136,7 +136,7 @@ Partial Public Class NewIDCardManagerForm
     End Sub
 
     Private Sub Form_Close(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-        ' Exceptions are swallowed so a failed save never cancels closing.
+        ' Exceptions are reported but never cancel closing.
         Try
             Base.WaitCursor(False)
 
@@ -150,6 +150,7 @@ Partial Public Class NewIDCardManagerForm
             Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
+            MessageBox.Show("Error saving ID Cards memory: " & ex.Message)
         End Try
     End Sub
 
@@ -292,8 +293,9 @@ Partial Public Class NewIDCardManagerForm
             ' rebinds the grid.
             Me.Refresh()
         Catch ex As Exception
-            ' Errors only go to debug output, leaving the form with whatever setup had finished.
+            ' Errors go to debug output and are passed on so initialization stops.
             Debug.Print(ex.Message)
+            Throw
         End Try
     End Sub
 
@@ -353,7 +355,7 @@ Partial Public Class NewIDCardManagerForm
 
     ' Function to update and save an ID Card to file
     Private Sub UpdateIDCardOnFile(ByVal card As IDCard, Optional SkipUpdateBindings As Boolean = False)
-        ' Any failure, including a failed save, is swallowed without a message.
+        ' Any failure, including a failed save, is reported in a message.
         Try
             Dim idCardWriter As New IDCardWriter()
             Dim filePath = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso\IDCards")
@@ -373,6 +375,7 @@ Partial Public Class NewIDCardManagerForm
                 UpdateBindings()
             End If
         Catch ex As Exception
+            MessageBox.Show("Error saving ID Card: " & ex.Message)
         End Try
     End Sub
 
