@@ -367,9 +367,8 @@ Public Class ObsSet
     ''' deletes all observations from this obsset
     ''' </summary>    
     Public Sub DeleteObs()
-        ' ReDim obs(0) leaves a one-element array holding a default Observation rather than an
-        ' empty array.
-        ReDim Me.obs(0)
+        ' An empty array is left, so NbrObs reports 0.
+        Me.obs = New Observation() {}
     End Sub
 
     Public Sub ToggleActive(JDstart As Double, JDend As Double, MagStart As Double, MagEnd As Double, Optional Override As Boolean = False, Optional OverrideToActive As Boolean = False)
