@@ -61,7 +61,7 @@ Public Class ObsSetPropertiesForm
     ''' <summary>
     ''' The colour boxes are created here, before the fields are filled, because
     ''' CopyValuesFromObsSetToForm selects their items. Any exception skips the remaining steps
-    ''' without a message.
+    ''' and is reported in a message box.
     ''' </summary>
     Public Sub Initialize(mParentObsWinForm As ObsWindowForm, mObsSet As ObsSet)
         Try
@@ -88,6 +88,7 @@ Public Class ObsSetPropertiesForm
             BrightErrColor_Lbl.Enabled = MagColor_CB.Enabled
             PhotoRT.PM.ReadMemoryFromFile()
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -115,6 +116,7 @@ Public Class ObsSetPropertiesForm
                 ListOfObsSets.StarName = ActiveObsSet.StarName
             Next
         Catch ex As Exception
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
@@ -148,6 +150,8 @@ Public Class ObsSetPropertiesForm
             TotalObs_TB.Text = CStr(NbrTotalObs)
             FormLoading = False
         Catch ex As Exception
+            FormLoading = False
+            MessageBox.Show(ex.Message)
         End Try
     End Sub
 
