@@ -419,9 +419,8 @@ Public Class ObsWindow
                     RefStarsObsSetList(RefIndex).obs(ObsIndex).FitsFilePath = TargetStar(ObsSetIndex).FitsFilePath
                     RefStarsObsSetList(RefIndex).obs(ObsIndex).ObsCode = "Ref star: " & RefStarsObsSetList(RefIndex).StarName
                     RefStarsObsSetList(RefIndex).AdaptMinMaxJD(TargetStar(ObsSetIndex).JDMidExp)
-                    ' The range is widened with item 0's magnitude for this ref star, not the
-                    ' magnitude stored just above.
-                    RefStarsObsSetList(RefIndex).AdaptMinMaxMag(RefStarObs.StarMag)
+                    ' The range is widened with the magnitude stored just above.
+                    RefStarsObsSetList(RefIndex).AdaptMinMaxMag(TargetStar(ObsSetIndex).RefStars(RefIndex).StarMag)
                 Next
                 ReDim Preserve RefStarsObsSetList(RefIndex).obs(ObsIndex)
 
@@ -1353,9 +1352,9 @@ Public Class ObsWindow
         ' StopElement closes it.
         SaveObsSets(NewWinID)
 
-        WaitCursor(True)
+        WaitCursor(False)
 
-        WaitCursor(True)
+        WaitCursor(False)
 
         ' Cleared before the element is closed, so HaveContentsChanged reports False right after a
         ' save.
