@@ -440,20 +440,21 @@ Public Class ObsWindowForm
 
             ' Get size of form interior area without the window borders
             Dim r As New Rectangle(border, top, clipwidth, clipheight)
-            Dim bn As New Bitmap(clipwidth, clipheight)
+            Dim bn As Bitmap
 
             ' Clip image using r (to remove borders)
             bn = bm.Clone(r, bm.PixelFormat)
             bm.Dispose()
 
             ' Draw black border
-            Dim g As Graphics = Graphics.FromImage(bn)
-            ' Lines are drawn on the last row and column (clipwidth - 1, clipheight - 1) so they
-            ' fall inside the bitmap.
-            g.DrawLine(New Pen(Brushes.Black, 1.0F), New Point(0, 0), New Point(clipwidth, 0))
-            g.DrawLine(New Pen(Brushes.Black, 1.0F), New Point(clipwidth - 1, 0), New Point(clipwidth - 1, clipheight))
-            g.DrawLine(New Pen(Brushes.Black, 1.0F), New Point(clipwidth - 1, clipheight - 1), New Point(0, clipheight - 1))
-            g.DrawLine(New Pen(Brushes.Black, 1.0F), New Point(0, clipheight), New Point(0, 0))
+            Using g As Graphics = Graphics.FromImage(bn), BorderPen As New Pen(Brushes.Black, 1.0F)
+                ' Lines are drawn on the last row and column (clipwidth - 1, clipheight - 1) so they
+                ' fall inside the bitmap.
+                g.DrawLine(BorderPen, New Point(0, 0), New Point(clipwidth, 0))
+                g.DrawLine(BorderPen, New Point(clipwidth - 1, 0), New Point(clipwidth - 1, clipheight))
+                g.DrawLine(BorderPen, New Point(clipwidth - 1, clipheight - 1), New Point(0, clipheight - 1))
+                g.DrawLine(BorderPen, New Point(0, clipheight), New Point(0, 0))
+            End Using
             Return bn
 
         Catch
@@ -1246,9 +1247,11 @@ Public Class ObsWindowForm
 
             ' Paints a 5-pixel strip, in the chart's background color, just right of the plot. It
             ' needs ChartAreaGraphics from Chart_Paint and does nothing before the first paint.
-            ChartAreaGraphics.FillRectangle(
-                New SolidBrush(Chart1.BackColor),
-                New Rectangle(DataPicture_Width, 1, 5, DataPicture_Height))
+            Using ClipBrush As New SolidBrush(Chart1.BackColor)
+                ChartAreaGraphics.FillRectangle(
+                    ClipBrush,
+                    New Rectangle(DataPicture_Width, 1, 5, DataPicture_Height))
+            End Using
 
         Catch ex As Exception
             PhoransothrowError(ex, False)
@@ -1367,8 +1370,8 @@ Public Class ObsWindowForm
                 ' Peranso isn't installed
                 MsgBox("This operation requires the Peranso software, which is not installed on your PC", vbCritical, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
             End If
-        Catch
-            Exit Sub
+        Catch ex As Exception
+            MsgBox(ex.Message, vbCritical, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
@@ -1394,7 +1397,8 @@ Public Class ObsWindowForm
             ZipArchive_DeleteObsWinsFile(PeransoDataFile)
             WaitCursor(False)
         Catch
-            Exit Sub
+            WaitCursor(False)
+            Throw
         End Try
     End Sub
 
@@ -1412,6 +1416,7 @@ Public Class ObsWindowForm
             LayoutFileWriter.StopElement()
         Catch ex As Exception
             WaitCursor(False)
+            Throw
         End Try
     End Sub
 
@@ -1486,6 +1491,7 @@ Public Class ObsWindowForm
                 MouseButtonIsDown = Not MouseButtonIsDown
                 While MouseButtonIsDown
                     ScrollLeft()
+                    Application.DoEvents()
                 End While
             End If
         Catch
@@ -1531,6 +1537,7 @@ Public Class ObsWindowForm
                 MouseButtonIsDown = Not MouseButtonIsDown
                 While MouseButtonIsDown
                     ScrollRight()
+                    Application.DoEvents()
                 End While
             End If
         Catch
@@ -1573,6 +1580,7 @@ Public Class ObsWindowForm
                 MouseButtonIsDown = Not MouseButtonIsDown
                 While MouseButtonIsDown
                     ScrollUp()
+                    Application.DoEvents()
                 End While
             End If
         Catch
@@ -1615,6 +1623,7 @@ Public Class ObsWindowForm
                 MouseButtonIsDown = Not MouseButtonIsDown
                 While MouseButtonIsDown
                     ScrollDown()
+                    Application.DoEvents()
                 End While
             End If
 
