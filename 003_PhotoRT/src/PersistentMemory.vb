@@ -46,10 +46,12 @@ Public Class PersistentMemory
     Public Sub ReadMemoryFromFile()
         ' Every exception is swallowed and the caller gets no sign of failure. Sections loaded
         ' before the failure keep their new values, and later sections keep their old ones.
+        ' Values are parsed under en-US, matching the writer, and the caller's culture is restored.
+        Dim PreviousCulture As CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Try
-            ' The lock name belongs to this method alone. It serialises only concurrent
-            ' ReadMemoryFromFile calls across processes; the write and temp-file methods take
-            ' differently named locks.
+            Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
+            ' The read, write and temp-file methods all take this same named lock, so they
+            ' exclude one another across processes and threads.
             Using mutex As New CrossProcessMutex("Phoranso_PM_ReadMemoryFromFile", -1)
                 ' The field itself is changed here, so a later non-forced write also targets the
                 ' fallback file.
@@ -76,6 +78,8 @@ Public Class PersistentMemory
             End Using
         Catch ex As Exception
 
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = PreviousCulture
         End Try
     End Sub
     ''' <summary>
@@ -84,9 +88,9 @@ Public Class PersistentMemory
     ''' </summary>
     Public Sub ReadMemoryFromTempFile(TempFile As String)
         Try
-            ' Its own lock name, separate from the main read, so it excludes only other
-            ' ReadMemoryFromTempFile calls.
-            Using mutex As New CrossProcessMutex("Phoranso_PM_ReadMemoryFromTempFile", -1)
+            ' Shares the lock name of the main read, so it excludes every other settings read
+            ' or write.
+            Using mutex As New CrossProcessMutex("Phoranso_PM_ReadMemoryFromFile", -1)
                 ' TempFile is used as given, with no existence check or fallback.
                 SettingsReader.LoadConnect(TempFile)
                 ReadMemory_MainLevel()
@@ -121,9 +125,9 @@ Public Class PersistentMemory
             ' thread's current culture, so values round-trip when that culture formats numbers the
             ' same way.
             Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
-            ' Named separately from the read and temp-file locks, so it excludes only other
-            ' WriteMemoryToFile calls.
-            Using mutex As New CrossProcessMutex("Phoranso_PM_WriteMemoryToFile", -1)
+            ' Shares the lock name of the read and temp-file methods, so it excludes every other
+            ' settings read or write.
+            Using mutex As New CrossProcessMutex("Phoranso_PM_ReadMemoryFromFile", -1)
                 ' When not Forced, an empty path or a file that does not exist falls back to
                 ' PhoransoSettings.xml in the documents folder.
                 If Not Forced Then
@@ -172,9 +176,9 @@ Public Class PersistentMemory
     Public Sub WriteMemoryToTempFile(TempFile As String)
         Try
             Threading.Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("en-US")
-            ' Its own lock name, distinct from the main write, so it excludes only other
-            ' WriteMemoryToTempFile calls.
-            Using mutex As New CrossProcessMutex("Phoranso_PM_WriteMemoryToTempFile", -1)
+            ' Shares the lock name of the main read and write, so it excludes every other
+            ' settings read or write.
+            Using mutex As New CrossProcessMutex("Phoranso_PM_ReadMemoryFromFile", -1)
                 SettingsWriter.Initialize(TempFile)
                 SettingsWriter.SaveConnect()
                 WriteMemory_MainLevel()
