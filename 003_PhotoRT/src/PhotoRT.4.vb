@@ -66,6 +66,7 @@ Partial Public Class PhotoRT
         ' Scale factors relative to 96 DPI; for example, 144 DPI gives 1.5.
         ScaleX = g.DpiX / 96
         ScaleY = g.DpiY / 96
+        g.Dispose()
 
         ' Batch mode skips cursors, the cursor manager, MRU and window geometry.
         If Not BatchMode Then
@@ -178,10 +179,12 @@ Partial Public Class PhotoRT
         IDCardsFolder = DocumentsFolder & "\IDCards"
         TempDocumentsFolder = DocumentsFolder & "\Temp"
 
-        ' Errors such as a missing folder are ignored. The folders are recreated below, so Temp
-        ' exists again afterwards.
+        ' Errors such as a missing folder are ignored. Only the subfolders of Temp are removed
+        ' here; the folders are created below if missing.
         Try
-            Directory.Delete(Path.Combine(FileIO.SpecialDirectories.MyDocuments, ProductName, "Temp"), True)
+            For Each subDir As String In Directory.GetDirectories(Path.Combine(FileIO.SpecialDirectories.MyDocuments, ProductName, "Temp"))
+                Directory.Delete(subDir, True)
+            Next
         Catch ex As Exception
         End Try
 
@@ -476,7 +479,7 @@ Partial Public Class PhotoRT
                     ElseIf mResult = Nothing Then
                         mResult = "Incorrect UCAC4 catalog. Please contact us for Technical Support"
                     End If
-                    MsgBox(mResult, MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical Or MsgBoxStyle.Question, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
+                    MsgBox(mResult, MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
                 End If
                 CheckPresenceMandatorySoftware = False
             End If
