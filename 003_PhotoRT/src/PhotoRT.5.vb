@@ -45,7 +45,7 @@ Partial Public Class PhotoRT
         ElseIf TypeOf mForm Is ImageMathForm Then
             AssignImageMathForm(mForm, ImageMathForm)
         ElseIf TypeOf mForm Is CalibrateFilesForm Then
-            AssignCalibrateFilesForm(mForm, ImageMathForm)
+            AssignCalibrateFilesForm(mForm, mForm)
         ElseIf TypeOf mForm Is PhotometryForm Then
             AssignPhotometryForm(mForm, PhotometryForm)
         ElseIf TypeOf mForm Is IDCardCloneForm Then
@@ -475,6 +475,10 @@ Partial Public Class PhotoRT
             Call Wait(0.5)
         Catch MyEx As Exception
             Call WaitCursor(False)
+            If IsSomething(FvForm) AndAlso Not FvForm.IsDisposed Then
+                FvForm.Close()
+            End If
+            MsgBox("The FITS file could not be opened: " & MyEx.Message, MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
 
     End Sub
@@ -537,7 +541,7 @@ Partial Public Class PhotoRT
             End If
 
         Catch ex As Exception
-            'ignore errors
+            MsgBox("The FITS file could not be saved: " & ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
