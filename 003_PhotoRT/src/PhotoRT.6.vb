@@ -82,6 +82,7 @@ Partial Public Class PhotoRT
 
         Catch ex As Exception
             e2 = ex
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
@@ -115,6 +116,7 @@ Partial Public Class PhotoRT
 
         Catch ex As Exception
             e2 = ex
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
@@ -180,6 +182,7 @@ Partial Public Class PhotoRT
             mIDCardsImportForm.Show()
         Catch ex As Exception
             e2 = ex
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
@@ -256,6 +259,7 @@ Partial Public Class PhotoRT
 
         Catch ex As Exception
             e2 = ex
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
@@ -585,6 +589,7 @@ Partial Public Class PhotoRT
             ' Any failure while reading or building the lists lands here. The cursor is reset so
             ' the application is not left showing a wait cursor.
             WaitCursor(False)
+            MsgBox(e2.Message, MsgBoxStyle.Exclamation, "Phoranso " & Base.ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
 
     End Sub
@@ -610,6 +615,7 @@ Partial Public Class PhotoRT
 
         Catch ex As Exception
             e2 = ex
+            If JDcalculatorForm Is Nothing OrElse Not JDcalculatorForm.Visible Then JDcalculatorFormVisible = False
         End Try
     End Sub
 
@@ -636,6 +642,7 @@ Partial Public Class PhotoRT
 
         Catch ex As Exception
             e2 = ex
+            If EphemerisForm Is Nothing OrElse Not EphemerisForm.Visible Then EphemerisFormVisible = False
         End Try
     End Sub
 
@@ -774,9 +781,9 @@ Partial Public Class PhotoRT
             ' below.
             mSplashScreen.StartPosition = FormStartPosition.Manual
             ' The window is centred horizontally on the main window's width. Vertically it sits
-            ' above centre, by the splash height divided by 1.2. With Width 1200, Top 100, Height
-            ' 800 and a 400x300 splash: X = 600 - 200 = 400 and Y = 100 + 400 - 250 = 250.
-            Dim t As New Point(CInt(Me.Width / 2 - mSplashScreen.Width / 2), CInt(Me.Top + Me.Height / 2 - mSplashScreen.Height / 1.2))
+            ' above centre, by the splash height divided by 1.2. With Left 0, Width 1200, Top 100, Height
+            ' 800 and a 400x300 splash: X = 0 + 600 - 200 = 400 and Y = 100 + 400 - 250 = 250.
+            Dim t As New Point(CInt(Me.Left + Me.Width / 2 - mSplashScreen.Width / 2), CInt(Me.Top + Me.Height / 2 - mSplashScreen.Height / 1.2))
             mSplashScreen.Location = t
             mSplashScreen.AboutMode = True
             ' Set before Show as well, as in ShowSplashScreen.
