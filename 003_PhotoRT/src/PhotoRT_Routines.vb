@@ -265,12 +265,13 @@ Partial Public Class PhotoRT
                 ' The chosen path is remembered before the file is written, so the next export
                 ' starts from this folder even if saving fails.
                 PM.MainLevel.ExportObsFilePath = ChooseDirDialog.FileName
-                Dim mBitMap As Bitmap = mObsWinForm.CopyChartAndLabelsToBmp()
-                mBitMap.Save(ChooseDirDialog.FileName, ImageFormat.Png)
-                mBitMap.Dispose()
+                Using mBitMap As Bitmap = mObsWinForm.CopyChartAndLabelsToBmp()
+                    mBitMap.Save(ChooseDirDialog.FileName, ImageFormat.Png)
+                End Using
                 MsgBox("Image saved to png file", MsgBoxStyle.OkOnly, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
             End If
         Catch ex As Exception
+            MsgBox("Image could not be saved to png file: " + ex.Message, MsgBoxStyle.Exclamation, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
