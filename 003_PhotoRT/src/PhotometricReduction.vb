@@ -505,9 +505,9 @@ Public Class PhotometricReduction
                 Return Step5_DiscoverVariables(mListOfMatchingIDCards(0), PM)
             End If
 
-            ' AllTargetStarsFailing is not reset here. It keeps its initial value or the value
-            ' left by Step6 or Step7, and any card whose aperture calculations succeed sets it to
-            ' False.
+            ' AllTargetStarsFailing is reset here so the result reflects only this pass, and any
+            ' card whose aperture calculations succeed sets it to False.
+            AllTargetStarsFailing = True
             For Each mIDCard As IDCard In mListOfMatchingIDCards
                 If UserAborted Then Return False
 
@@ -542,6 +542,7 @@ Public Class PhotometricReduction
     Private Function Step5_DiscoverVariables(mIDCard As IDCard, PM As PersistentMemory) As Boolean
         Try
             mFitsFile.PhotometryMode = FitsFile.ePhotometryMode.DiscoverVariables
+            DiscoverVariables_MeasurementsList.Clear()
 
             If Not InitAperturePhotometryReducer_MyAPR(PM) Then Return False
 
@@ -987,9 +988,8 @@ Public Class PhotometricReduction
 
             For Each mIDCard In mListOfMatchingIDCards
                 ' The card found here feeds the sky-brightness and limiting-magnitude calculation.
-                ' Indexing ListOfRefStars(0) throws on a card with no ref stars, which fails Step6
-                ' through its catch.
-                If mIDCard.ListOfRefStars(0).ApertureResults.Count > 0 Then
+                ' Cards with no ref stars are skipped.
+                If mIDCard.ListOfRefStars.Count > 0 AndAlso mIDCard.ListOfRefStars(0).ApertureResults.Count > 0 Then
                     mIDCardToReportDefaultStarApertureRadius = mIDCard
                     Exit For
                 End If
@@ -1019,6 +1019,7 @@ Public Class PhotometricReduction
 
     Private Function Step6_DiscoverVariables(PM As PersistentMemory) As Boolean
         Try
+            Dim mSucceededMeasurements As New List(Of DiscoverVariables_Measurement)
             For Each mDiscoverVariables_Measurement In DiscoverVariables_MeasurementsList
 
                 If UserAborted Then Return False
@@ -1041,9 +1042,11 @@ Public Class PhotometricReduction
 
                     mDiscoverVariables_Measurement.Mag = mIDCard.TargetStar.PhotometryResults(0).MagMeas
                     mDiscoverVariables_Measurement.MagError = mIDCard.TargetStar.PhotometryResults(0).MagError
+                    mSucceededMeasurements.Add(mDiscoverVariables_Measurement)
                 Catch ex As Exception
                 End Try
             Next
+            DiscoverVariables_MeasurementsList = mSucceededMeasurements
 
             Return True
         Catch ex As Exception
@@ -1294,6 +1297,8 @@ Public Class PhotometricReduction
             WaitCursor(False)
             PM.MainLevel.ApertureRings_Aperture = initialDefaultStarApertureRadius
             Return False
+        Finally
+            PM.MainLevel.ApertureRings_Aperture = initialDefaultStarApertureRadius
         End Try
     End Function
 
