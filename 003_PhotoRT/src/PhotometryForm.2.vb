@@ -55,7 +55,8 @@ Partial Public Class PhotometryForm
             PhotoRT.PM.MainLevel.SelectedSolverVersionNbr = GetSelectedSolverVersionNbr(PhotoRT.PM)
             FormIsLoading = False
         Catch ex As Exception
-
+            PhotoRT.Logger.Log(Logger.LogType.ErrorM, "PhotometryForm - Form loading failed: " & ex.Message)
+            FormIsLoading = False
         End Try
     End Sub
 
