@@ -235,6 +235,8 @@ Public Class IDCardWindowTests
             Main.PM.MainLevel.VSXMaxMag = 17     'the limit the program's settings start with
             Card.OverlayToolStrip_ShowVarStars_CB.Checked = False
             Card.OverlayToolStrip_ShowVarStars_CB.Checked = True
+            ' Asked again (as a second catalog load does), the variables already held count as retrieved.
+            Assert.True(Card.RetrieveVSXVarsInFOV())
 
             ' Clone lists the image's other variables; the chosen one gets a card with SS Cyg's stars.
             Handler(Card, "CloneIDCard_Btn_Click")
@@ -297,5 +299,21 @@ Public Class IDCardWindowTests
         Stats.Close()
         Application.DoEvents()
         Assert.False(Viewer.IDCardStatsFormVisible)
+    End Sub
+
+    <Fact>
+    Public Sub ImageStatistics_OfAFocalLengthInInches_GiveThePixelScaleOfItsMillimetres()
+        ' FOCALLEN 40 inches is 1016 mm: 5 micron pixels give 1.02"/pixel.
+        Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                   20", "NAXIS2  =                   10",
+                                 "FOCALLEN=                   40 / [inches] Focal length", "XPIXSZ  =                  5.0", "YPIXSZ  =                  5.0", "XBINNING=                    1", "YBINNING=                    1", "END"}
+        Dim FileName As String = Path.Combine(Folder, "statsinch.fits")
+        File.WriteAllBytes(FileName, Text.Encoding.ASCII.GetBytes(String.Concat(Cards.Select(Function(c) c.PadRight(80))).PadRight(2880)).Concat(Enumerable.Range(0, 2880).Select(Function(i) CByte(i Mod 100))).ToArray)
+        Main.OpenFITSimage(FileName)
+        Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Last
+        Viewer.PopUpMenuItemHandler(New ToolStripMenuItem("Image statistics..."))
+        Dim Stats As IDCardStatsForm = Viewer.IDCardStatsForm
+        Assert.Equal("1.02x1.02", Stats.PixelScale_TB.Text)
+        Stats.Close()
+        Application.DoEvents()
     End Sub
 End Class
