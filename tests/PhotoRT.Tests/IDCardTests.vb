@@ -336,6 +336,41 @@ Public Class IDCardTests
     End Sub
 
     <Fact>
+    Public Sub Synchronize_OfASyncFolderWithoutInactives_LoadsItsCards()
+        Dim SyncFolder As String = Path.Combine(Folder, "SyncActivesOnly")
+        Dim Card As IDCard = WriteCard("SYN Alone", 52, 7, SyncFolder)
+        Main.PM.MainLevel.SyncFolderPath = SyncFolder
+        ClickMenu(Main, "SynchronizeIDCardToolStripMenuItem_Click")
+        Using Answer As New ModalAnswerer
+            Click(Main.mSynchronizeIDCardsForm.Start_Btn)
+            Assert.Equal("Variable Star Database has been synchronized with " & SyncFolder, Answer.Said.Single)
+        End Using
+        Application.DoEvents()
+        Assert.Equal({Summary(Card)}, Main.mIDCardsMemory.IDCardDict.Values.Select(AddressOf Summary))
+    End Sub
+
+    <Fact>
+    Public Sub Manager_ImportFromFolder_ListsTheImportedCardWithTheOthers()
+        Dim Source As String = Path.Combine(Folder, "ManagerImport")
+        ForgetCards("IMP One")
+        WriteCard("IMP One", 40, 20, Source)
+        Main.PM.MainLevel.LatestVariableStarsDatabase = "Master"
+        Dim Manager As NewIDCardManagerForm = OpenManager()
+        Try
+            Dim Menus As MenuStrip = CType(Member(Manager, "MenuStrip1"), MenuStrip)
+            Using Answer As New ModalAnswerer, Choose As New FolderAnswerer(Source)
+                MenuItem(Menus.Items, "File", "Import ID Cards", "From folder...").PerformClick()
+                Assert.Equal("Successfully imported 1 ID Cards in current Variable Star Database", Answer.Said.Single)
+            End Using
+            Assert.True(File.Exists(Path.Combine(Main.IDCardsFolder, "IMP One.xml")))
+            Dim Shown As String() = CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Select(Function(c) c.TargetName).ToArray
+            Assert.Subset(New HashSet(Of String)(Shown), New HashSet(Of String)({"IMP One", "MGR Alpha", "MGR Beta", "MGR Gamma"}))
+        Finally
+            Manager.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CardsMatchingFOV_OfAnImageWithWCS_ListTheCardsWhoseStarsAreInIt_AndSwitchThemOnAndOff()
         ' A 10' field at RA 150, Dec 30 with its WCS in the header; two cards inside it (one inactive), one beside it.
         Dim Image As String = Path.Combine(Folder, "fov.fits")

@@ -282,6 +282,23 @@ Public Class IDCardWindowTests
     End Sub
 
     <Fact>
+    Public Sub Settings_DSSSizeTooLongForANumberBox_IsSetBackAndKept()
+        ClickMenu(Main, "SettingsToolStripMenuItem3_Click")
+        Dim Settings As IDCardSettingsForm = Main.mIDCardSettingsForm
+        ' Sizes typed with many digits are above the limits like any other: set back, and kept.
+        Settings.Settings_DSSsizeArcmin_TB.Text = "99999999999"
+        Handler(Settings, "Settings_DSSsizeArcmin_TB_TextChanged")
+        Assert.Equal("20", Settings.Settings_DSSsizeArcmin_TB.Text)
+        Assert.Equal(20, Main.PM.MainLevel.DSSsizeArcmin)
+        Settings.Settings_DSSsizePixels_TB.Text = "99999999999"
+        Handler(Settings, "Settings_DSSsizePixels_TB_TextChanged")
+        Assert.Equal("1200", Settings.Settings_DSSsizePixels_TB.Text)
+        Assert.Equal(1200, Main.PM.MainLevel.DSSsizePixels)
+        Settings.Close()
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
     Public Sub ImageStatistics_GiveThePixelScaleOfTheHeader_AndRecalculateATypedFocalLength()
         ' A 20x10 8-bit image whose header holds its telescope and camera.
         Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                   20", "NAXIS2  =                   10",
