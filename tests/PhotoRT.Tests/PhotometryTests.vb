@@ -193,6 +193,30 @@ Public Class PhotometryTests
     End Sub
 
     <Fact>
+    Public Sub CSVReportRowsKeepTheHeadersColumnsWhenACompStarIsMissingFromAFrame()
+        Dim Night = PrepareField(Root)
+        ' Frame 3 without its first comparison star (FITS 300,140): the sky alone there.
+        Using fs As New FileStream(Path.Combine(Night, "frame03.fits"), FileMode.Open)
+            For y = 140 - 12 To 140 + 12
+                For x = 300 - 12 To 300 + 12
+                    fs.Position = 2880 + 2 * ((y - 1) * Width + x - 1)
+                    Dim s = CShort(Sky - 32768)
+                    fs.WriteByte(CByte((s >> 8) And &HFF)) : fs.WriteByte(CByte(s And &HFF))
+                Next
+            Next
+        End Using
+        Using Answerer As New ModalAnswerer
+            Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}))
+        End Using
+
+        ' Every row has the header's cells; a row: file, target, JD, magnitude, ...
+        Dim Csv = File.ReadAllLines(Directory.GetFiles(Night, "*.csv", SearchOption.AllDirectories).Single)
+        Dim Cells = Csv(0).Split(","c).Length
+        Assert.All(Csv.Skip(1), Sub(l) Assert.Equal(Cells, l.Split(","c).Length))
+        AssertFollowsSetMagnitudes(Csv.Skip(1).Select(Function(l) l.Split(","c).Skip(2).ToArray), False)
+    End Sub
+
+    <Fact>
     Public Sub PhotometryWindowRunWritesTheReportsChosenInReportSettings()
         Dim Night = PrepareField(Root)
         RunLicenceCheck()
