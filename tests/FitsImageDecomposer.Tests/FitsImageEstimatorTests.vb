@@ -40,4 +40,16 @@ Public Class FitsImageEstimatorTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub TwoTouchingStarsAreFoundEachAtItsOwnPlace()
+        ' 7 px apart: their wings join into one component with two peaks, which is split.
+        Dim stars = {{50.0, 40.0, 2000.0}, {57.0, 40.0, 2000.0}}
+        Dim found = New FitsImageEstimator(SyntheticImage(stars), 3.0).GetObjectCentroids().OrderBy(Function(c) c.CenterX).ToArray()
+        Assert.Equal(2, found.Length)
+        For i = 0 To 1
+            Assert.InRange(found(i).CenterX, stars(i, 0) - 1, stars(i, 0) + 1)
+            Assert.InRange(found(i).CenterY, stars(i, 1) - 1, stars(i, 1) + 1)
+        Next
+    End Sub
+
 End Class

@@ -115,6 +115,25 @@ Public Class ApertureAndExcelTests
     End Sub
 
     <Fact>
+    Public Sub ManualApertureFinderKeepsAClickNearTheEdgeWhereItIs()
+        Dim Card = OpenCardOnFrame()
+        Try
+            ClickMenu(Main, "ManualToolStripMenuItem_Click")
+            Dim Finder = Card.mStarApertureSelectorForm
+            ' A click 10 pixels in from the image's left edge, halfway up, far from every star: no
+            ' centroid can be fitted so near the edge, and the clicked pixel stays the centroid.
+            Dim X = CInt(9 * Card.FitsFile.ScaleFactor), Y = CInt(199 * Card.FitsFile.ScaleFactor)
+            GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.Image_PB, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
+            Dim XY = Finder.StarCentroid_Lbl.Text.Split({"X:", "Y:"}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) Double.Parse(v)).ToArray
+            Assert.InRange(XY(0), 9.0, 11.0)
+            Assert.InRange(XY(1), 199.0, 202.0)
+            Finder.Close()
+        Finally
+            Card.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AIAssistedApertureFinderShowsABrightFieldStarWithItsOptimalRadius()
         Dim Card = OpenCardOnFrame()
         Try

@@ -180,6 +180,48 @@ Public Class DiscoveryTests
     End Sub
 
     <Fact>
+    Public Sub DetectVariables_OnThreeRingsetsMeasuresEachStarOnceAnImageAndRingset()
+        PrepareSettings()
+        Dim Night = Path.Combine(Root, "night")
+        Directory.CreateDirectory(Night)
+        Dim VarMags() As Double = {12.0, 12.3, 12.6}
+        For i = 0 To VarMags.Length - 1
+            SyntheticField.WriteFrame(Path.Combine(Night, "frame" & i & ".fits"), VarMags(i), 2460371.4 + i * 0.01, i + 1)
+        Next
+        SyntheticField.WriteUCAC4Zones(Path.Combine(Root, "ucac4"))
+        Main.PM.MainLevel.SelectedPhotometricCatalogIndex = 1
+        Main.PM.MainLevel.UCAC4ReferencePath = Path.Combine(Root, "ucac4")
+        ' Photometry settings: multiple ringsets, 4 to 6 pixels in steps of 1.
+        Main.PM.MainLevel.MultipleRingsetsEnabled = True
+        Main.PM.MainLevel.MultipleRingsetsFromPixels = 4
+        Main.PM.MainLevel.MultipleRingsetsToPixels = 6
+        Main.PM.MainLevel.MultipleRingsetsStepSize = 1
+        Dim CardsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards")
+        Directory.CreateDirectory(Path.Combine(CardsFolder, "Inactives"))
+        SyntheticField.WriteIDCard(Path.Combine(CardsFolder, "SYN_VAR_DV.xml"))
+        Main.mIDCardsMemory = New IDCardsMemory(CardsFolder, New Logger)
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+
+        Using Answerer As New ModalAnswerer
+            ClickMenu(Main, "DiscoverVariablesToolStripMenuItem_Click")
+            Dim Discover = Main.DiscoverVariablesForm
+            Try
+                Discover.ScienceImagesFolder_TB.Text = Night
+                Discover.Discover_Btn.PerformClick()
+                Assert.True(WaitFor(Function() Discover.Discover_Btn.Enabled, 600))
+            Finally
+                Discover.Close()
+                File.Delete(Path.Combine(CardsFolder, "SYN_VAR_DV.xml"))
+            End Try
+        End Using
+
+        ' "<id>  RA ...  Stetson L <L>  (<n> images)": the variable, first, measured 3 images x 3 ringsets.
+        Dim Lines = File.ReadAllLines(Directory.GetFiles(Night, "PhoransoPhotometryLog_*").Single).Where(Function(l) l.Contains("Stetson L")).ToList
+        Assert.NotEmpty(Lines)
+        Assert.EndsWith("(9 images)", Lines(0))
+    End Sub
+
+    <Fact>
     Public Sub DetectTransients_FindsTheNewStarAtItsPosition()
         PrepareSettings()
         Dim Folder = Path.Combine(Root, "transients")
