@@ -270,6 +270,11 @@ Public Class FitsImageTests
             Next
             Assert.True(Colours.Count > 2)
         End Using
+        ' A place where no file can be written (a read-only system folder): the user is told so.
+        Using Answer As New ModalAnswerer With {.FileName = "/proc/lightcurve.png"}
+            Choose("RightClick_CopyImageToPngFile")
+            Assert.Contains(Answer.Said, Function(s) s.StartsWith("Image could not be saved to png file"))
+        End Using
         Form.Close()
     End Sub
 

@@ -90,6 +90,26 @@ Public Class StartTests
         Assert.True(Directory.Exists(Path.Combine(Documents, "IDCards", "Inactives")))
     End Sub
 
+    <Fact>
+    Public Sub Start_WithTheDebugLogOn_WritesTheSystemHeaderAndLaterLines()
+        ' The start's debug log (DebugLog_Init in the main window's Load), switched on by a Log.txt in
+        ' the settings folder, as a user does for support. Here there is no Windows processor key.
+        Dim Folder As String = CStr(GetType(Global.PhotoRT.PhotoRT).Assembly.GetType("PhotoRT.DebugLogger").GetField("BaseFolder", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing))
+        Directory.CreateDirectory(Folder)
+        Dim Switch As String = Path.Combine(Folder, "Log.txt")
+        File.WriteAllText(Switch, "")
+        Try
+            DebugLogger.DebugLog_Init()
+            DebugLogger.DebugLog_Add("StartTests", "after the header")
+            Dim Log As String = File.ReadAllText(DebugLogger.GetDebugLogFilePath())
+            Assert.Contains("Operating system: ", Log)
+            Assert.Contains("Phoranso version: ", Log)
+            Assert.Contains("> StartTests: after the header", Log)
+        Finally
+            File.Delete(Switch)
+        End Try
+    End Sub
+
 End Class
 
 <CollectionDefinition("Start", DisableParallelization:=True)>
