@@ -64,6 +64,33 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub PlateSolve3Path_LeavingItsBox_KeepsTheASTAPPath()
+        Dim Main As Global.PhotoRT.PhotoRT = ProgramWindows.Main
+        Dim Window As GlobalSettingsForm = OpenSettingsWindow()
+        Dim Solver As Integer = Main.PM.MainLevel.SelectedSolverIndex
+        Dim ASTAPPath As String = Main.PM.MainLevel.ASTAPinstallPath
+        Dim PlateSolve3Path As String = Main.PM.MainLevel.PlateSolve3installPath
+        ' A solver that is not installed is said so in a message box: answered.
+        Dim Answer As New ModalAnswerer
+        Try
+            Main.PM.MainLevel.ASTAPinstallPath = "C:\ASTAP\astap.exe"
+            Main.PM.MainLevel.PlateSolve3installPath = "C:\PlateSolve3\PlateSolve3.exe"
+            ' PlateSolve3 (4) shares the path box with ASTAP (0) and shows its own path in it.
+            Window.Settings_Solver_CB.SelectedIndex = 4
+            Assert.Equal("C:\PlateSolve3\PlateSolve3.exe", Window.Settings_ASTAPexe_TB.Text)
+            Enter(Window.Settings_ASTAPexe_TB, "C:\PlateSolve3\PlateSolve3.81.exe")
+            Assert.Equal("C:\ASTAP\astap.exe", Main.PM.MainLevel.ASTAPinstallPath)
+            Assert.Equal("C:\PlateSolve3\PlateSolve3.81.exe", Main.PM.MainLevel.PlateSolve3installPath)
+        Finally
+            Main.PM.MainLevel.ASTAPinstallPath = ASTAPPath
+            Main.PM.MainLevel.PlateSolve3installPath = PlateSolve3Path
+            Window.Settings_Solver_CB.SelectedIndex = Solver
+            Window.Close()
+            Answer.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NonNumericCoefficient_IsRefused_AndTheStoredValueKept()
         Dim Main As Global.PhotoRT.PhotoRT = ProgramWindows.Main
         Dim Window As GlobalSettingsForm = OpenSettingsWindow()

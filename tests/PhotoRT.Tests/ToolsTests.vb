@@ -250,6 +250,53 @@ Public Class ToolsTests
     End Sub
 
     <Fact>
+    Public Sub EphemerisCalculator_ListsOnlyTheMinimaBeforeTheEnd()
+        ClickMenu(Main, "EphemerisCalculatorTSMI_Click")
+        Dim Ephem As EphemerisCalculatorForm = Main.EphemerisForm
+        Try
+            ' Epoch 2460000.5, period 0.75 d: 2024-03-01 14h (JD 2460371.083) to 18h (2460371.25) lies
+            ' between the minima at 2460371.0 and 2460371.75, so none is listed.
+            Ephem.StarName_TB.Text = "TEST EA" : Ephem.Epoch_TB.Text = "2460000.5" : Ephem.E_TB.Text = "0.75" : Ephem.E2_TB.Text = "0"
+            Ephem.StartDate_DTP.Value = New Date(2024, 3, 1) : Ephem.StartTime_DTP.Value = New Date(2024, 3, 1, 14, 0, 0)
+            Ephem.EndDate_DTP.Value = New Date(2024, 3, 1) : Ephem.EndTime_DTP.Value = New Date(2024, 3, 1, 18, 0, 0)
+            Ephem.Calc_Btn.PerformClick()
+            Assert.Equal(0, Ephem.DGV.RowCount)
+
+            ' The same period with the epoch at the end, 2024-03-04 0h (JD 2460373.5), counted
+            ' back from 03-01 0h (2460370.5): cycles -4..-1.
+            Ephem.Epoch_TB.Text = "2460373.5"
+            Ephem.StartDate_DTP.Value = New Date(2024, 3, 1) : Ephem.StartTime_DTP.Value = New Date(2024, 3, 1, 0, 0, 0)
+            Ephem.EndDate_DTP.Value = New Date(2024, 3, 4) : Ephem.EndTime_DTP.Value = New Date(2024, 3, 4, 0, 0, 0)
+            Ephem.Calc_Btn.PerformClick()
+            Dim Listed As String() = Enumerable.Range(0, Ephem.DGV.RowCount).Select(Function(r) CStr(Ephem.DGV.Rows(r).Cells(2).Value)).ToArray
+            Assert.Equal({"2460370.500000", "2460371.250000", "2460372.000000", "2460372.750000"}, Listed)
+        Finally
+            Ephem.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub EphemerisCalculator_ExportWindowClosedWithoutExporting_OpensAgain()
+        ClickMenu(Main, "EphemerisCalculatorTSMI_Click")
+        Dim Ephem As EphemerisCalculatorForm = Main.EphemerisForm
+        Try
+            Ephem.StarName_TB.Text = "TEST EA" : Ephem.Epoch_TB.Text = "2460000.5" : Ephem.E_TB.Text = "0.75" : Ephem.E2_TB.Text = "0"
+            Ephem.StartDate_DTP.Value = New Date(2024, 3, 1) : Ephem.StartTime_DTP.Value = New Date(2024, 3, 1, 0, 0, 0)
+            Ephem.EndDate_DTP.Value = New Date(2024, 3, 4) : Ephem.EndTime_DTP.Value = New Date(2024, 3, 4, 0, 0, 0)
+            Ephem.Calc_Btn.PerformClick()
+            Ephem.Export_Btn.PerformClick()
+            Dim First As EphemerisExportForm = Ephem.ExportForm
+            First.Close()
+            Ephem.Export_Btn.PerformClick()
+            Assert.NotSame(First, Ephem.ExportForm)
+            Assert.True(Ephem.ExportForm.Visible)
+            Ephem.ExportForm.Close()
+        Finally
+            Ephem.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub DownloadUCAC4FromGoogleDrive_LinksToTheFolderOfTheSetting()
         Dim Port As Integer = FreePort()
         Dim Server As Process = StartStandIn("GoogleDrive", Port, Nothing)
