@@ -507,7 +507,7 @@ Validate3naxes:
       If GetKeyValue("FOCALLEN") <> "" Then
         Dim pk As String = GetKeyComment("FOCALLEN") '1000   /[inches] Focal Length (inches)
         If pk.ToUpper.Contains("INCH") Then
-          Dim focn As Double = GetKeyValue("FOCALLEN") * 2.54
+          Dim focn As Double = GetKeyValue("FOCALLEN") * 25.4
           UpdateKeyValue("FOCALLEN", focn.ToString, "FOCALLEN converted to mm. Modified by Phoranso")
           FitsModified = True
         End If
