@@ -341,6 +341,58 @@ Public Class ImageProcessingWindowTests
     End Sub
 
     <Fact>
+    Public Sub ImageMath_FolderSum_WithNormalizeLeftCheckedFromMean_IsNotNamedNormalized()
+        ' Normalize checked under Mean, then the operator switched to Sum (which only disables the box):
+        ' Sum normalizes nothing, so the sum of the two frames is written under a plain Sum name.
+        Dim Source As String = Path.Combine(Folder, "sumnorm")
+        Dim Destination As String = Path.Combine(Folder, "sumnorm_out")
+        For i As Integer = 0 To 1
+            Dim Level As Integer = 10 * (i + 1)
+            ImageProcessingTests.WriteFrame(Path.Combine(Source, "img" & i & ".fit"), Function(x, y) Level + x + 20 * y)
+        Next
+        Main.PM.Calibration.AdvancedFolderSource = Source
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Window.AdvancedFolder_DestinationFolder_TB.Text = Destination
+            Window.AdvancedFolder_CombinedFileName_TB.Text = "night"
+            Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Mean"
+            Window.AdvancedFolder_Normalize_CB.Checked = True
+            Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Sum"
+            Window.AdvancedFolder_Stack_CB.Checked = False
+            Window.AdvancedFolder_RemoveHotPixels_CB.Checked = False
+            Window.AdvancedFolder_Grouping_UD.Value = 2
+            Handler(Window, "AdvancedFolder_Calculate_Btn_Click")
+
+            Assert.Equal({"night_Image_Sum_0001.fit"}, Directory.GetFiles(Destination).Select(Function(f) Path.GetFileName(f)))
+            Dim Result As New FITSImage(Path.Combine(Destination, "night_Image_Sum_0001.fit"))
+            Assert.Equal(10 + 20 + 2 * (5 + 20 * 7), Result.Image(5, 7), 3)
+        Finally
+            Window.AdvancedFolder_Normalize_CB.Checked = False
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImageMath_ScalarOnAFileThatIsNotFits_SaysWhy()
+        ' A text file picked as the image: the math cannot read it, and the user is told so.
+        Dim NotFits As String = Path.Combine(Folder, "scalar", "notes.fit")
+        Directory.CreateDirectory(Path.GetDirectoryName(NotFits))
+        File.WriteAllText(NotFits, "observing notes")
+        Dim Window As ImageMathForm = OpenImageMath()
+        Try
+            Window.Image_TB.Text = NotFits
+            Window.Image_Scalar_TB.Text = "2"
+            Window.Image_MathOperator_CB.SelectedItem = "Add scalar"
+            Using Answer As New ModalAnswerer
+                Handler(Window, "Image_Calculate_Btn_Click")
+                Assert.StartsWith("Image math failed", Answer.Said.Single)
+            End Using
+        Finally
+            Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub CalibrateFiles_MasterFlat_FromFlatsLessBiasAndScaledDark()
         ' Bias 100; 60 s dark 700 (10 a second); 2 s flats of 1000 and 2000 times the response (0.8 left,
         ' 1.2 right) plus bias and 20 of dark. Less bias and the dark scaled to 2 s, each flat divided by its
@@ -422,6 +474,57 @@ Public Class ImageProcessingWindowTests
             Assert.Equal("BDF", Calibrated.Header.GetKeyValue("CALSTAT"))
         Finally
             Window.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CalibrateFiles_AMissingMaster_FailsTheImage_WithoutASolvingError()
+        ' The group's master dark has gone, and the user keeps it in the group when asked: the light's
+        ' calibration fails, and with solving on, that failure is all the log says of it (no solving was tried).
+        Dim Masters As String = Path.Combine(Folder, "gone_masters")
+        Dim Dark As String = Path.Combine(Masters, "MasterDark.fit")
+        ImageProcessingTests.WriteFrame(Dark, Function(x, y) 110, "Dark Frame")
+        ImageProcessingTests.WriteFrame(Path.Combine(Masters, "MasterFlat.fit"), Function(x, y) If(x < 8, 2000, 3000), "Flat Field", 2)
+        Dim Raw As String = Path.Combine(Folder, "gone_raw")
+        ImageProcessingTests.WriteFrame(Path.Combine(Raw, "light1.fit"), Function(x, y) 110 + 400 * If(x < 8, 0.8, 1.2))
+
+        ClickMenu(Main, "CalibrateFiles_TSMI_Click")
+        Dim Window As CalibrateFilesForm = Main.CalibrateFilesForm
+        Try
+            Using Answer As New ModalAnswerer
+                For Each Master As String In Directory.GetFiles(Masters).OrderBy(Function(f) f)
+                    Answer.FileName = Master
+                    Handler(Window, "AddMasterImages_Btn_Click")
+                Next
+                Window.CalibrationGroupName_TB.Text = "GoneGroup"
+                Handler(Window, "SaveCalibrationGroup_Btn_Click")
+            End Using
+            File.Delete(Dark)
+            Using Answer As New ModalAnswerer With {.Answer = "No"}
+                Handler(Window, "CF_LoadCalibrationGroup_Btn_Click")
+                Dim Selector As CalibrationGroupSelectorForm = Window.CalibrationGroupSelector
+                Selector.CalibrationGroups_LB.SelectedItem = "GoneGroup"
+                Handler(Selector, "Open_Btn_Click")
+                Assert.Contains("no longer exists", Answer.Said.Single)
+
+                Window.RawImagesFolder_TB.Text = Raw
+                Window.CalibratedFilesFolder_TB.Text = "Calibrated"
+                Window.MasterFilesFolder_TB.Text = "Masterfiles"
+                Window.StandardCalibration_RB.Checked = True
+                Window.SolveDuringCalibration_CB.Checked = True
+                Handler(Window, "Calibrate_Btn_Click")
+                Assert.True(WaitFor(Function() Window.Calibrate_Btn.Enabled, 60))
+                Handler(Window, "ShowLogFile_Btn_Click")
+            End Using
+
+            Dim Log As String = File.ReadAllText(Directory.GetFiles(Raw, "ZentatiaPhotometryLog_*").Single)
+            Assert.Contains("light1.fit: calibration failed", Log)
+            Assert.DoesNotContain("solving failed", Log)
+        Finally
+            Window.SolveDuringCalibration_CB.Checked = False
+            Window.Close()
+            ' The dark back in place, so that the next window loading this group finds it.
+            ImageProcessingTests.WriteFrame(Dark, Function(x, y) 110, "Dark Frame")
         End Try
     End Sub
 
