@@ -260,6 +260,8 @@ Public Class AstrometryNetSolver_ansvr
                             End If
                         End If
 
+                        ' The timed wait does not wait for the output reader; this one does.
+                        solverProcess.WaitForExit()
                         solverProcess.CancelOutputRead()
                         RemoveHandler solverProcess.OutputDataReceived, outputHandler
 
