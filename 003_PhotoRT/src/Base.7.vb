@@ -155,9 +155,9 @@ Partial Module Base
                 Swap(raLow, raHigh)
             End If
             ' Three decimals is 0.001 deg, about 3.6 arcsec.
-            aavsoURL &= "&fromra=" & raLow.ToString("0.000") & "&tora=" & raHigh.ToString("0.000")
+            aavsoURL &= "&fromra=" & raLow.ToString("0.000", CultureInfo.InvariantCulture) & "&tora=" & raHigh.ToString("0.000", CultureInfo.InvariantCulture)
 
-            aavsoURL &= "&fromdec=" & DEdegMin.ToString("0.000") & "&todec=" & DEdegMax.ToString("0.000")
+            aavsoURL &= "&fromdec=" & DEdegMin.ToString("0.000", CultureInfo.InvariantCulture) & "&todec=" & DEdegMax.ToString("0.000", CultureInfo.InvariantCulture)
 
             ' MagUpperLimit
             ' Max allowed is 18 in AAVSO server
