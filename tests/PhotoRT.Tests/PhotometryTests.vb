@@ -356,6 +356,19 @@ Public Class PhotometryTests
     End Sub
 
     ''' <summary>
+    ''' The apparent place that the airmass of the reports starts from: theta Persei (J2000 2h44m11.986s
+    ''' +49 13' 42.48", moved by its proper motion) on JD 2462088.69 is at 2h46m14.390s +49 21' 07.45"
+    ''' (Meeus, Astronomical Algorithms, example 23.a), within 2" in RA and 1" in Dec.
+    ''' </summary>
+    <Fact>
+    Public Sub AirmassPrecessionGivesTheApparentPlaceOfTheStar()
+        Dim RAh, DEd As Double
+        Assert.True(New Global.PhotoRT.Airmass().Precession(2451545.0, (41.0499417 + 0.0041196) / 15, 49.2284667 - 0.0007177, 2462088.69, RAh, DEd))
+        Assert.InRange((RAh * 15 - 41.5599583) * 3600, -2, 2)
+        Assert.InRange((DEd - 49.3520694) * 3600, -1, 1)
+    End Sub
+
+    ''' <summary>
     ''' Each line (JD, magnitude, ...) gives the magnitude set for its frame, one line a frame: every frame, or in
     ''' trial mode the random 5 to 7 of the 8 frames that the program's trial rule keeps in its reports.
     ''' </summary>

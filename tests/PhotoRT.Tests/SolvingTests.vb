@@ -235,15 +235,40 @@ Public Class SolvingTests
     <Fact>
     Public Sub AstapSolvesStarFieldToItsCatalogPositions()
         Dim stars As List(Of Double()) = Nothing
-        Dim ff = NewFitsFile(NewFolder(), stars)
+        Dim folder = NewFolder()
+        Dim ff = NewFitsFile(folder, stars)
         ff.PM.MainLevel.SelectedSolverIndex = 0     'ASTAP (stubs/ASTAP), at the path set in the settings
         ff.PM.MainLevel.ASTAPinstallPath = Path.Combine(AppContext.BaseDirectory, "astap.exe")
         ff.PM.MainLevel.SNRforStarDetection = 10
+        ' A file of the user's beside the image.
+        File.WriteAllText(Path.Combine(folder, "observations.csv"), "JD,MAG")
 
         Assert.True(ff.Solve(Nothing), ff.SolveError)
 
         AssertHeaderCentre(ff)
         AssertStarsAtCatalogPositions(ff, stars)
+        Assert.True(File.Exists(Path.Combine(folder, "observations.csv")))
+    End Sub
+
+    <Fact>
+    Public Sub AstapBlindSolvesOneImageAfterAnother()
+        Dim stars As List(Of Double()) = Nothing
+        Dim Images = {NewFitsFile(NewFolder(), stars).FileName, NewFitsFile(NewFolder(), stars).FileName}
+        ' ASTAP chosen in Settings at its path, its blind solve searching 10 degrees around the field.
+        Dim PM = DefaultInstance.PM
+        PM.MainLevel.SelectedSolverIndex = 0 : PM.MainLevel.PhotoRTdecides = True
+        PM.MainLevel.ASTAPinstallPath = Path.Combine(AppContext.BaseDirectory, "astap.exe")
+        PM.MainLevel.SNRforStarDetection = 10
+        PM.MainLevel.Blind_ASTAP_ApproxRADegrees = CenterRA : PM.MainLevel.Blind_ASTAP_ApproxDecDegrees = CenterDec
+        PM.MainLevel.Blind_ASTAP_MaxSearchRadiusDegrees = 10
+        PM.MainLevel.WcslibSupported = Base.IsWcslibSupported()
+
+        ' The second blind solve runs as the first did, with no message that one is still running.
+        For Each Image In Images
+            Dim ff = SolveInImageWindow(Image, "Blind Solve image")
+            Assert.True(ff.IsBlindSolved)
+            AssertStarsAtCatalogPositions(ff, stars)
+        Next
     End Sub
 
     <Fact>
