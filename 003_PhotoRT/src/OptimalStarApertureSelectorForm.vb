@@ -300,11 +300,12 @@ Public Class OptimalStarApertureSelectorForm
             Dim Y As String = Math.Round(mMeasuredStar.CentroidY, 1).ToString
             ' A whole rounded value prints without a decimal, so ".0" is added to keep one decimal
             ' shown, e.g. 458 → "458.0".
-            If Not X.Contains(".") Then
-                X &= ".0"
+            Dim sep As String = Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator
+            If Not X.Contains(sep) Then
+                X &= sep & "0"
             End If
-            If Not Y.Contains(".") Then
-                Y &= ".0"
+            If Not Y.Contains(sep) Then
+                Y &= sep & "0"
             End If
             StarCentroid_Lbl.Text = "X: " & X & "  Y: " & Y
             If maxRadius = 0 Then maxRadius = 15
