@@ -246,12 +246,7 @@ Public Class IDCardExportForm
             Me.Close()
         Catch ex As Exception
             WaitCursor(False)
-            If TempFolder IsNot Nothing AndAlso Directory.Exists(TempFolder) Then
-                Try
-                    Directory.Delete(TempFolder, True)
-                Catch
-                End Try
-            End If
+            SafeDeleteDir(TempFolder)
             MsgBox("Export to zip file failed: " & ex.Message, MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
             Me.Close()
         End Try

@@ -481,12 +481,7 @@ Partial Public Class NewIDCardManagerForm
             End If
         Catch ex As Exception
             Base.WaitCursor(False)
-            If TempFolder IsNot Nothing AndAlso Directory.Exists(TempFolder) Then
-                Try
-                    Directory.Delete(TempFolder, True)
-                Catch
-                End Try
-            End If
+            SafeDeleteDir(TempFolder)
             MsgBox("Export of ID Cards failed: " + ex.Message, vbOKOnly, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion)
         End Try
 
