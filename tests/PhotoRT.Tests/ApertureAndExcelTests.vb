@@ -95,6 +95,12 @@ Public Class ApertureAndExcelTests
         Return Card
     End Function
 
+    ' A click on the card's image at (X, Y) in the picture's pixels; returns the finder's centroid (FITS pixels).
+    Private Function ClickForCentroid(Card As IDCardForm, X As Integer, Y As Integer) As Double()
+        GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.Image_PB, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
+        Return Card.mStarApertureSelectorForm.StarCentroid_Lbl.Text.Split({"X:", "Y:"}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) Double.Parse(v)).ToArray
+    End Function
+
     <Fact>
     Public Sub ManualApertureFinderFindsTheClickedStarAndItsOptimalRadius()
         Dim Card = OpenCardOnFrame()
@@ -104,9 +110,8 @@ Public Class ApertureAndExcelTests
             ' A click on the image 2 pixels left of and above the variable, which shows at (199, 199)
             ' from the image's corner (FITS 200,200), hands the pixel to the finder.
             Dim At = CInt(197 * Card.FitsFile.ScaleFactor)
-            GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.Image_PB, {New MouseEventArgs(MouseButtons.Left, 1, At, At, 0)})
             ' The centroid (FITS pixels) is the star's, not the clicked pixel.
-            Dim XY = Finder.StarCentroid_Lbl.Text.Split({"X:", "Y:"}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) Double.Parse(v)).ToArray
+            Dim XY = ClickForCentroid(Card, At, At)
             Assert.All(XY, Sub(v) Assert.InRange(v, 199.5, 200.5))
             Finder.Close()
         Finally
@@ -122,9 +127,7 @@ Public Class ApertureAndExcelTests
             Dim Finder = Card.mStarApertureSelectorForm
             ' A click 10 pixels in from the image's left edge, halfway up, far from every star: no
             ' centroid can be fitted so near the edge, and the clicked pixel stays the centroid.
-            Dim X = CInt(9 * Card.FitsFile.ScaleFactor), Y = CInt(199 * Card.FitsFile.ScaleFactor)
-            GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Card.Image_PB, {New MouseEventArgs(MouseButtons.Left, 1, X, Y, 0)})
-            Dim XY = Finder.StarCentroid_Lbl.Text.Split({"X:", "Y:"}, StringSplitOptions.RemoveEmptyEntries).Select(Function(v) Double.Parse(v)).ToArray
+            Dim XY = ClickForCentroid(Card, CInt(9 * Card.FitsFile.ScaleFactor), CInt(199 * Card.FitsFile.ScaleFactor))
             Assert.InRange(XY(0), 9.0, 11.0)
             Assert.InRange(XY(1), 199.0, 202.0)
             Finder.Close()

@@ -132,19 +132,18 @@ Public Class DiscoveryTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub DetectVariables_RanksTheVariableFirstAndTheConstantStarsLow()
-        PrepareSettings()
+    ' Runs Discovery > Detect variables over frames of the synthetic field (the variable at VarMags), with
+    ' the variable's ID card as the template of ref and comparison stars; Said gets what the program said.
+    ' Returns the log's star lines: "<id>  RA <ra>  Dec <dec>  mean mag <m>  Stetson L <L>  (<n> images)".
+    Private Function RunDetectVariables(VarMags As Double(), Said As List(Of String)) As List(Of String)
         Dim Night = Path.Combine(Root, "night")
         Directory.CreateDirectory(Night)
-        Dim VarMags() As Double = {12.0, 12.3, 12.6, 12.9, 12.45}
         For i = 0 To VarMags.Length - 1
             SyntheticField.WriteFrame(Path.Combine(Night, "frame" & i & ".fits"), VarMags(i), 2460371.4 + i * 0.01, i + 1)
         Next
         SyntheticField.WriteUCAC4Zones(Path.Combine(Root, "ucac4"))
         Main.PM.MainLevel.SelectedPhotometricCatalogIndex = 1
         Main.PM.MainLevel.UCAC4ReferencePath = Path.Combine(Root, "ucac4")
-        ' The variable's ID card serves as the template of ref and comparison stars.
         Dim CardsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards")
         Directory.CreateDirectory(Path.Combine(CardsFolder, "Inactives"))
         SyntheticField.WriteIDCard(Path.Combine(CardsFolder, "SYN_VAR_DV.xml"))
@@ -158,17 +157,25 @@ Public Class DiscoveryTests
                 Discover.ScienceImagesFolder_TB.Text = Night
                 Discover.Discover_Btn.PerformClick()
                 Assert.True(WaitFor(Function() Discover.Discover_Btn.Enabled, 600))
-                ' The catalogue check asks, in this mode, whether to go on with fewer advised comparison
-                ' stars (the answer goes on); nothing else is said.
-                Assert.All(Answerer.Said, Sub(m) Assert.StartsWith("Too few CompStars", m))
+                Said.AddRange(Answerer.Said)
             Finally
                 Discover.Close()
                 File.Delete(Path.Combine(CardsFolder, "SYN_VAR_DV.xml"))
             End Try
         End Using
+        Return File.ReadAllLines(Directory.GetFiles(Night, "PhoransoPhotometryLog_*").Single).Where(Function(l) l.Contains("Stetson L")).ToList
+    End Function
 
-        ' The log lists the stars, most variable first: "<id>  RA <ra>  Dec <dec>  mean mag <m>  Stetson L <L>  (<n> images)".
-        Dim Lines = File.ReadAllLines(Directory.GetFiles(Night, "PhoransoPhotometryLog_*").Single).Where(Function(l) l.Contains("Stetson L")).ToList
+    <Fact>
+    Public Sub DetectVariables_RanksTheVariableFirstAndTheConstantStarsLow()
+        PrepareSettings()
+        Dim Said As New List(Of String)
+        Dim Lines = RunDetectVariables({12.0, 12.3, 12.6, 12.9, 12.45}, Said)
+        ' The catalogue check asks, in this mode, whether to go on with fewer advised comparison
+        ' stars (the answer goes on); nothing else is said.
+        Assert.All(Said, Sub(m) Assert.StartsWith("Too few CompStars", m))
+
+        ' The log lists the stars, most variable first.
         Dim Field = Function(Line As String, Name As String) Double.Parse(Line.Substring(Line.IndexOf(Name) + Name.Length + 1).Split(" "c)(0), Globalization.CultureInfo.InvariantCulture)
         Assert.True(Lines.Count >= SyntheticField.Stars.GetLength(0) - 1, String.Join(vbLf, Lines))
         Dim RA, Dec As Double
@@ -182,41 +189,13 @@ Public Class DiscoveryTests
     <Fact>
     Public Sub DetectVariables_OnThreeRingsetsMeasuresEachStarOnceAnImageAndRingset()
         PrepareSettings()
-        Dim Night = Path.Combine(Root, "night")
-        Directory.CreateDirectory(Night)
-        Dim VarMags() As Double = {12.0, 12.3, 12.6}
-        For i = 0 To VarMags.Length - 1
-            SyntheticField.WriteFrame(Path.Combine(Night, "frame" & i & ".fits"), VarMags(i), 2460371.4 + i * 0.01, i + 1)
-        Next
-        SyntheticField.WriteUCAC4Zones(Path.Combine(Root, "ucac4"))
-        Main.PM.MainLevel.SelectedPhotometricCatalogIndex = 1
-        Main.PM.MainLevel.UCAC4ReferencePath = Path.Combine(Root, "ucac4")
         ' Photometry settings: multiple ringsets, 4 to 6 pixels in steps of 1.
         Main.PM.MainLevel.MultipleRingsetsEnabled = True
         Main.PM.MainLevel.MultipleRingsetsFromPixels = 4
         Main.PM.MainLevel.MultipleRingsetsToPixels = 6
         Main.PM.MainLevel.MultipleRingsetsStepSize = 1
-        Dim CardsFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Phoranso", "IDCards")
-        Directory.CreateDirectory(Path.Combine(CardsFolder, "Inactives"))
-        SyntheticField.WriteIDCard(Path.Combine(CardsFolder, "SYN_VAR_DV.xml"))
-        Main.mIDCardsMemory = New IDCardsMemory(CardsFolder, New Logger)
-        Main.mIDCardsMemory.InitializeIDCardsMemory()
-
-        Using Answerer As New ModalAnswerer
-            ClickMenu(Main, "DiscoverVariablesToolStripMenuItem_Click")
-            Dim Discover = Main.DiscoverVariablesForm
-            Try
-                Discover.ScienceImagesFolder_TB.Text = Night
-                Discover.Discover_Btn.PerformClick()
-                Assert.True(WaitFor(Function() Discover.Discover_Btn.Enabled, 600))
-            Finally
-                Discover.Close()
-                File.Delete(Path.Combine(CardsFolder, "SYN_VAR_DV.xml"))
-            End Try
-        End Using
-
-        ' "<id>  RA ...  Stetson L <L>  (<n> images)": the variable, first, measured 3 images x 3 ringsets.
-        Dim Lines = File.ReadAllLines(Directory.GetFiles(Night, "PhoransoPhotometryLog_*").Single).Where(Function(l) l.Contains("Stetson L")).ToList
+        Dim Lines = RunDetectVariables({12.0, 12.3, 12.6}, New List(Of String))
+        ' The variable, first, measured 3 images x 3 ringsets.
         Assert.NotEmpty(Lines)
         Assert.EndsWith("(9 images)", Lines(0))
     End Sub

@@ -318,11 +318,8 @@ Public Class IDCardTests
         Main.PM.WriteMemoryToFile(False)
     End Sub
 
-    <Fact>
-    Public Sub Synchronize_LoadsTheCardsOfTheSyncFolderIntoTheDatabase()
-        Dim SyncFolder As String = Path.Combine(Folder, "Sync")
-        Dim Cards As IDCard() = {WriteCard("SYN One", 50, 5, SyncFolder), WriteCard("SYN Two", 51, 6, Path.Combine(SyncFolder, "Inactives"))}
-        Cards(1).Active = False
+    ' Variable ID Card > Synchronize with SyncFolder, through its Start button; the program says it is done.
+    Private Sub SynchronizeWith(SyncFolder As String)
         Main.PM.MainLevel.SyncFolderPath = SyncFolder
         ClickMenu(Main, "SynchronizeIDCardToolStripMenuItem_Click")
         Using Answer As New ModalAnswerer
@@ -330,6 +327,14 @@ Public Class IDCardTests
             Assert.Equal("Variable Star Database has been synchronized with " & SyncFolder, Answer.Said.Single)
         End Using
         Application.DoEvents()
+    End Sub
+
+    <Fact>
+    Public Sub Synchronize_LoadsTheCardsOfTheSyncFolderIntoTheDatabase()
+        Dim SyncFolder As String = Path.Combine(Folder, "Sync")
+        Dim Cards As IDCard() = {WriteCard("SYN One", 50, 5, SyncFolder), WriteCard("SYN Two", 51, 6, Path.Combine(SyncFolder, "Inactives"))}
+        Cards(1).Active = False
+        SynchronizeWith(SyncFolder)
         Assert.True(Main.mSynchronizeIDCardsForm.IsDisposed)
         Assert.Equal({"SYN One", "SYN Two"}, Main.mIDCardsMemory.IDCardDict.Keys.OrderBy(Function(k) k).ToArray)
         Assert.Equal(Cards.Select(AddressOf Summary), Main.mIDCardsMemory.IDCardDict.Values.OrderBy(Function(c) c.TargetName).Select(AddressOf Summary))
@@ -339,13 +344,7 @@ Public Class IDCardTests
     Public Sub Synchronize_OfASyncFolderWithoutInactives_LoadsItsCards()
         Dim SyncFolder As String = Path.Combine(Folder, "SyncActivesOnly")
         Dim Card As IDCard = WriteCard("SYN Alone", 52, 7, SyncFolder)
-        Main.PM.MainLevel.SyncFolderPath = SyncFolder
-        ClickMenu(Main, "SynchronizeIDCardToolStripMenuItem_Click")
-        Using Answer As New ModalAnswerer
-            Click(Main.mSynchronizeIDCardsForm.Start_Btn)
-            Assert.Equal("Variable Star Database has been synchronized with " & SyncFolder, Answer.Said.Single)
-        End Using
-        Application.DoEvents()
+        SynchronizeWith(SyncFolder)
         Assert.Equal({Summary(Card)}, Main.mIDCardsMemory.IDCardDict.Values.Select(AddressOf Summary))
     End Sub
 

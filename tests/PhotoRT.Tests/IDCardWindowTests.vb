@@ -298,16 +298,22 @@ Public Class IDCardWindowTests
         Application.DoEvents()
     End Sub
 
-    <Fact>
-    Public Sub ImageStatistics_GiveThePixelScaleOfTheHeader_AndRecalculateATypedFocalLength()
-        ' A 20x10 8-bit image whose header holds its telescope and camera.
+    ' Opens a 20x10 8-bit image whose header holds its telescope (the FOCALLEN card given) and camera,
+    ' and its Image statistics window; returns the image's window.
+    Private Function OpenImageStatistics(FileName As String, FocalLengthCard As String) As IDCardForm
         Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                   20", "NAXIS2  =                   10",
-                                 "FOCALLEN=                 1000", "XPIXSZ  =                  5.0", "YPIXSZ  =                  5.0", "XBINNING=                    1", "YBINNING=                    1", "END"}
-        Dim FileName As String = Path.Combine(Folder, "stats.fits")
+                                 FocalLengthCard, "XPIXSZ  =                  5.0", "YPIXSZ  =                  5.0", "XBINNING=                    1", "YBINNING=                    1", "END"}
+        FileName = Path.Combine(Folder, FileName)
         File.WriteAllBytes(FileName, Text.Encoding.ASCII.GetBytes(String.Concat(Cards.Select(Function(c) c.PadRight(80))).PadRight(2880)).Concat(Enumerable.Range(0, 2880).Select(Function(i) CByte(i Mod 100))).ToArray)
         Main.OpenFITSimage(FileName)
         Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Last
         Viewer.PopUpMenuItemHandler(New ToolStripMenuItem("Image statistics..."))
+        Return Viewer
+    End Function
+
+    <Fact>
+    Public Sub ImageStatistics_GiveThePixelScaleOfTheHeader_AndRecalculateATypedFocalLength()
+        Dim Viewer As IDCardForm = OpenImageStatistics("stats.fits", "FOCALLEN=                 1000")
         Dim Stats As IDCardStatsForm = Viewer.IDCardStatsForm
         Assert.Equal("1.03x1.03", Stats.PixelScale_TB.Text)
         Stats.TeleFocalLengthMm_TB.Text = "500"
@@ -321,14 +327,7 @@ Public Class IDCardWindowTests
     <Fact>
     Public Sub ImageStatistics_OfAFocalLengthInInches_GiveThePixelScaleOfItsMillimetres()
         ' FOCALLEN 40 inches is 1016 mm: 5 micron pixels give 1.02"/pixel.
-        Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                   20", "NAXIS2  =                   10",
-                                 "FOCALLEN=                   40 / [inches] Focal length", "XPIXSZ  =                  5.0", "YPIXSZ  =                  5.0", "XBINNING=                    1", "YBINNING=                    1", "END"}
-        Dim FileName As String = Path.Combine(Folder, "statsinch.fits")
-        File.WriteAllBytes(FileName, Text.Encoding.ASCII.GetBytes(String.Concat(Cards.Select(Function(c) c.PadRight(80))).PadRight(2880)).Concat(Enumerable.Range(0, 2880).Select(Function(i) CByte(i Mod 100))).ToArray)
-        Main.OpenFITSimage(FileName)
-        Dim Viewer As IDCardForm = Main.ListOfIDCardForms.Last
-        Viewer.PopUpMenuItemHandler(New ToolStripMenuItem("Image statistics..."))
-        Dim Stats As IDCardStatsForm = Viewer.IDCardStatsForm
+        Dim Stats As IDCardStatsForm = OpenImageStatistics("statsinch.fits", "FOCALLEN=                   40 / [inches] Focal length").IDCardStatsForm
         Assert.Equal("1.02x1.02", Stats.PixelScale_TB.Text)
         Stats.Close()
         Application.DoEvents()

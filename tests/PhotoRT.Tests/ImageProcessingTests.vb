@@ -321,6 +321,10 @@ Public Class ImageProcessingWindowTests
         Try
             Window.AdvancedFolder_DestinationFolder_TB.Text = Destination
             Window.AdvancedFolder_CombinedFileName_TB.Text = "night"
+            ' Normalize checked under Mean, then Sum (which only disables the box): Sum normalizes
+            ' nothing, so the files get plain Sum names.
+            Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Mean"
+            Window.AdvancedFolder_Normalize_CB.Checked = True
             Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Sum"
             Window.AdvancedFolder_Stack_CB.Checked = False
             Window.AdvancedFolder_RemoveHotPixels_CB.Checked = False
@@ -335,37 +339,6 @@ Public Class ImageProcessingWindowTests
                 Assert.Equal(Expected(g)(0), Result.Image(5, 7), 3)
                 Assert.Equal(Expected(g)(1), CDbl(Result.Header.GetKeyValue("EXPOSURE")))
             Next
-        Finally
-            Window.Close()
-        End Try
-    End Sub
-
-    <Fact>
-    Public Sub ImageMath_FolderSum_WithNormalizeLeftCheckedFromMean_IsNotNamedNormalized()
-        ' Normalize checked under Mean, then the operator switched to Sum (which only disables the box):
-        ' Sum normalizes nothing, so the sum of the two frames is written under a plain Sum name.
-        Dim Source As String = Path.Combine(Folder, "sumnorm")
-        Dim Destination As String = Path.Combine(Folder, "sumnorm_out")
-        For i As Integer = 0 To 1
-            Dim Level As Integer = 10 * (i + 1)
-            ImageProcessingTests.WriteFrame(Path.Combine(Source, "img" & i & ".fit"), Function(x, y) Level + x + 20 * y)
-        Next
-        Main.PM.Calibration.AdvancedFolderSource = Source
-        Dim Window As ImageMathForm = OpenImageMath()
-        Try
-            Window.AdvancedFolder_DestinationFolder_TB.Text = Destination
-            Window.AdvancedFolder_CombinedFileName_TB.Text = "night"
-            Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Mean"
-            Window.AdvancedFolder_Normalize_CB.Checked = True
-            Window.AdvancedFolder_MathOperator_CB.SelectedItem = "Sum"
-            Window.AdvancedFolder_Stack_CB.Checked = False
-            Window.AdvancedFolder_RemoveHotPixels_CB.Checked = False
-            Window.AdvancedFolder_Grouping_UD.Value = 2
-            Handler(Window, "AdvancedFolder_Calculate_Btn_Click")
-
-            Assert.Equal({"night_Image_Sum_0001.fit"}, Directory.GetFiles(Destination).Select(Function(f) Path.GetFileName(f)))
-            Dim Result As New FITSImage(Path.Combine(Destination, "night_Image_Sum_0001.fit"))
-            Assert.Equal(10 + 20 + 2 * (5 + 20 * 7), Result.Image(5, 7), 3)
         Finally
             Window.AdvancedFolder_Normalize_CB.Checked = False
             Window.Close()
