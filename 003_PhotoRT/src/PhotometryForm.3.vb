@@ -388,9 +388,16 @@ Partial Public Class PhotometryForm
             ' The worker receives the snapshot, not the live form controls.
             mPhotometryBGW.RunWorkerAsync(mVarsToBePassedToBGW)
 		Catch ex As Exception
-			' On failure only the cursor and the single-file mode are restored.
+			' On failure the cursor, the single-file mode and the controls are restored.
 			WaitCursor(False)
             PhotoRT.PhotometryMode = FitsFile.ePhotometryMode.SingleFile
+            Abort_Btn.Enabled = False
+            OutputResults_GB.Enabled = True
+            InputSet_GB.Enabled = True
+            Photometry_Btn.Enabled = True
+            Options_GB.Enabled = True
+            LogFile_Btn.Enabled = True
+            PhotoRT.WriteStatus(Me, "Photometry could not be started: " & ex.Message, False, 1)
         End Try
 	End Sub
 
@@ -422,6 +429,8 @@ Partial Public Class PhotometryForm
                 Return False
             End If
         Catch ex As Exception
+            Logger.Log(Logger.LogType.ErrorM, "Unexpected error in PhotometryFolder: " & ex.Message, Nothing)
+            Return False
         End Try
     End Function
 
@@ -690,7 +699,7 @@ Partial Public Class PhotometryForm
             Return
         End If
 
-        If fileName.Contains(mGlobalVars.MasterFilesSubfolderTB) Then
+        If Not String.IsNullOrEmpty(mGlobalVars.MasterFilesSubfolderTB) AndAlso fileName.Contains(mGlobalVars.MasterFilesSubfolderTB) Then
             Return
         End If
 
