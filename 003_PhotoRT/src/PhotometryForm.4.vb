@@ -60,6 +60,7 @@ Partial Public Class PhotometryForm
 
                     ' The active IDCards folder is tried first, then its Inactives subfolder.
                     ' Read errors are swallowed here.
+                    mIDCard = Nothing
                     Dim IDCardFilePath As String = ConvertToValidFileName(IDCardFolderPath & "\" & report.TargetName & ".xml", False)
                     Try
                         mIDCard = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(IDCardFilePath)
@@ -75,8 +76,8 @@ Partial Public Class PhotometryForm
 
                     ' One target whose reference, comparison or check stars differ from its ID
                     ' card discards the whole memory. Every image is then treated as
-                    ' unprocessed.
-                    If Not IdenticalRefCheckCompStars(mIDCard, report) Then
+                    ' unprocessed. A target whose ID card cannot be read is not compared.
+                    If IsSomething(mIDCard) AndAlso Not IdenticalRefCheckCompStars(mIDCard, report) Then
                         ReportGenerator.mListOfAllReports.Clear()
                         mListOfSuccessfullyProcessedImages.Clear()
                         Return False
@@ -110,11 +111,10 @@ Partial Public Class PhotometryForm
                     If Not PhotSucceeded Then Exit For
                 Next
             Else
-                ' The aperture tolerance is ApertureRings_Gap on either side of the target
-                ' value.
+                ' The FWHM factor must match the current setting.
                 PhotSucceeded = mListOfSuccessfullyProcessedImages.Any(
                     Function(x) x.ImagePath = ShortFileName AndAlso
-                                InBetween(x.StarAperture, mGlobalVars.PM.MainLevel.StarApertureFWHMfactor - mGlobalVars.PM.MainLevel.ApertureRings_Gap, mGlobalVars.PM.MainLevel.StarApertureFWHMfactor + mGlobalVars.PM.MainLevel.ApertureRings_Gap) AndAlso
+                                x.FWHMfactor = mGlobalVars.PM.MainLevel.StarApertureFWHMfactor AndAlso
                                 x.Gap = mGlobalVars.PM.MainLevel.ApertureRings_Gap AndAlso
                                 x.Annulus = mGlobalVars.PM.MainLevel.ApertureRings_Annulus)
             End If
@@ -140,7 +140,7 @@ Partial Public Class PhotometryForm
             Else
                 FailedAtLeastOnce = mListOfFailedImages.Any(
                     Function(x) x.ImagePath = ShortFileName AndAlso
-                                InBetween(x.StarAperture, mGlobalVars.PM.MainLevel.StarApertureFWHMfactor - mGlobalVars.PM.MainLevel.ApertureRings_Gap, mGlobalVars.PM.MainLevel.StarApertureFWHMfactor + mGlobalVars.PM.MainLevel.ApertureRings_Gap) AndAlso
+                                x.FWHMfactor = mGlobalVars.PM.MainLevel.StarApertureFWHMfactor AndAlso
                                 x.Gap = mGlobalVars.PM.MainLevel.ApertureRings_Gap AndAlso
                                 x.Annulus = mGlobalVars.PM.MainLevel.ApertureRings_Annulus)
             End If
@@ -149,7 +149,7 @@ Partial Public Class PhotometryForm
             ' entries for this image are dropped.
             If PhotSucceeded AndAlso FailedAtLeastOnce Then
                 mListOfFailedImages.RemoveAll(Function(x) x.ImagePath = ShortFileName AndAlso
-                                InBetween(x.StarAperture, mGlobalVars.PM.MainLevel.StarApertureFWHMfactor - mGlobalVars.PM.MainLevel.ApertureRings_Gap, mGlobalVars.PM.MainLevel.StarApertureFWHMfactor + mGlobalVars.PM.MainLevel.ApertureRings_Gap) AndAlso
+                                x.FWHMfactor = mGlobalVars.PM.MainLevel.StarApertureFWHMfactor AndAlso
                                 x.Gap = mGlobalVars.PM.MainLevel.ApertureRings_Gap AndAlso
                                 x.Annulus = mGlobalVars.PM.MainLevel.ApertureRings_Annulus)
                 Return SucceededInAtLeastOneCase
@@ -163,16 +163,16 @@ Partial Public Class PhotometryForm
             Return SucceededInAtLeastOneCase
 
         Catch ex As Exception
-            ' Any exception, including a missing ID card reaching the star comparison, gives
-            ' "unknown", and the image is processed again.
+            ' Any exception gives "unknown", and the image is processed again.
             Return False
         End Try
 
     End Function
 
     ''' <summary>
-    ''' Compares the star counts, the check star ID and the catalog name. mIDCard must not be
-    ''' Nothing.
+    ''' Compares the star counts, the check star ID and the catalog name, and finds each card
+    ''' reference and comparison star in the report, in the catalog name and ID form the report
+    ''' writer stores (ExtractPhotometricCatalogAndID). mIDCard must not be Nothing.
     ''' </summary>
     Private Function IdenticalRefCheckCompStars(mIDCard As IDCard, mReport As ReportingEngine.TargetStarReport) As Boolean
         If mIDCard.ListOfRefStars.Count <> mReport.mGlobalReportInfo.RefStars.Count Then Return False
@@ -181,13 +181,17 @@ Partial Public Class PhotometryForm
         If mIDCard.CheckStar.Origin.ToString <> mReport.mGlobalReportInfo.CheckStar.PhotometricCatalogName Then Return False
 
         For Each RefStar In mIDCard.ListOfRefStars
-            Dim Res As Boolean = mIDCard.ListOfRefStars.Any(Function(x) x.ID = RefStar.ID AndAlso
-                                             x.Origin = RefStar.Origin)
+            Dim CatalogName As String = Nothing, CatalogID As String = Nothing
+            ExtractPhotometricCatalogAndID(RefStar, CatalogName, CatalogID)
+            Dim Res As Boolean = mReport.mGlobalReportInfo.RefStars.Any(Function(x) x.PhotometricCatalogID = CatalogID AndAlso
+                                             x.PhotometricCatalogName = CatalogName)
             If Not Res Then Return False
         Next
         For Each CompStar In mIDCard.ListOfCompStars
-            Dim Res As Boolean = mIDCard.ListOfCompStars.Any(Function(x) x.ID = CompStar.ID AndAlso
-                                             x.Origin = CompStar.Origin)
+            Dim CatalogName As String = Nothing, CatalogID As String = Nothing
+            ExtractPhotometricCatalogAndID(CompStar, CatalogName, CatalogID)
+            Dim Res As Boolean = mReport.mGlobalReportInfo.CompStars.Any(Function(x) x.PhotometricCatalogID = CatalogID AndAlso
+                                             x.PhotometricCatalogName = CatalogName)
             If Not Res Then Return False
         Next
 
@@ -290,19 +294,14 @@ Partial Public Class PhotometryForm
                     If ContainsFitsFiles(folder) Then Res.Add(folder)
                 End If
             Next
-            ' An empty subfolder name makes the pattern a bare backslash, which any full path
-            ' contains.
-            If Not FolderName.Contains("\" & mGlobalVars.CalibratedImagesSubfolderTB) AndAlso
-                Not FolderName.Contains("\" & mGlobalVars.CalibratedImagesSubfolderTB & "\Memory") Then
-                If ContainsFitsFiles(FolderName) Then Res.Add(FolderName)
-            End If
-            If Not FolderName.Contains("\" & mGlobalVars.MasterFilesSubfolderTB) AndAlso
-                Not FolderName.Contains("\" & mGlobalVars.MasterFilesSubfolderTB & "\Memory") Then
+            ' An empty subfolder name is not tested, since its pattern would be a bare
+            ' backslash, which any full path contains.
+            If Not (mGlobalVars.CalibratedImagesSubfolderTB <> "" AndAlso FolderName.Contains("\" & mGlobalVars.CalibratedImagesSubfolderTB)) AndAlso
+                Not (mGlobalVars.MasterFilesSubfolderTB <> "" AndAlso FolderName.Contains("\" & mGlobalVars.MasterFilesSubfolderTB)) Then
                 If ContainsFitsFiles(FolderName) Then Res.Add(FolderName)
             End If
 
-            ' FolderName can be added by both checks above, and Distinct removes that
-            ' duplicate.
+            ' Distinct removes any duplicate paths.
             Return (From c As String In Res
                     Select c).Distinct.ToList
 
