@@ -35,6 +35,10 @@ Partial Public Class PhotometryForm
         Base.WaitCursor(True)
 
         AllReportingFolders = GetSubFoldersWithMemoryContents(mReportingFolder)
+        If AllReportingFolders Is Nothing Then
+            Base.WaitCursor(False)
+            Exit Sub
+        End If
 
         For Each ReportingFolder In AllReportingFolders
             If mCreateReportsBGW.CancellationPending = True Then
@@ -54,8 +58,7 @@ Partial Public Class PhotometryForm
                 If mReportingEngine.mListOfAllReports.Count = 0 Then
                     CreateReportsBgwReportProgress(CreateReportsRecipient.Status_TB, "ERROR: No valid report entries found. Rerun your photometry")
                     Logger.Log(Logger.LogType.ErrorM, "No valid report entries found. Rerun your photometry", Nothing)
-                    Base.WaitCursor(False)
-                    Exit Sub
+                    Continue For
                 End If
                 If mCreateReportsBGW.CancellationPending = True Then
                     e.Cancel = True
@@ -153,6 +156,7 @@ Partial Public Class PhotometryForm
                     'Calculate new Times values for AAVSO and ZALVONOR reports
                     Dim myBJDconverter As New BJD
                     Dim arrBJD() As Double
+                    Dim AllBJD As New List(Of Double())
                     For Each Star In mReportingEngine.mListOfAllReports
                         If mCreateReportsBGW.CancellationPending = True Then
                             e.Cancel = True
@@ -176,9 +180,12 @@ Partial Public Class PhotometryForm
                             Base.WaitCursor(False)
                             Exit Sub
                         End Try
-                        Exit For
+                        AllBJD.Add(arrBJD)
                     Next
+                    Dim StarIndex As Integer = 0
                     For Each Star In mReportingEngine.mListOfAllReports
+                        arrBJD = AllBJD(StarIndex)
+                        StarIndex += 1
                         ' The loop runs backwards so RemoveAt does not shift indexes that are
                         ' still to be visited. Lines whose BJD came back NaN are dropped instead
                         ' of being given a time.
@@ -202,7 +209,7 @@ Partial Public Class PhotometryForm
                 Dim OptimalApertureRadius As Double = Double.NaN
                 Dim OptimalApertureRadiusSuccess = False
                 ' The optimal radius is only computed when at least 5 ringsets exist.
-                If CreateOptimalApertureRadiusReport = True AndAlso NbrMultipleRingsetValues >= 5 Then
+                If CreateOptimalApertureRadiusReport = True AndAlso NbrMultipleRingsetValues >= 5 AndAlso mReportingEngine.mListOfAllReports.Count > 0 Then
                     'Do the optimal aperture radius calculation
                     CreateReportsBgwReportProgress(CreateReportsRecipient.Status_TB, "Creating Aperture Radius report...")
                     Logger.Log(Logger.LogType.ProgressM, "Creating Aperture Radius report...", Nothing)
@@ -373,6 +380,7 @@ Partial Public Class PhotometryForm
                 Base.WaitCursor(False)
             End Try
         Next
+        Base.WaitCursor(False)
     End Sub
     ''' <summary>
     ''' Returns the Memory folders under FolderName that hold at least one report file. Returns
@@ -467,7 +475,8 @@ Partial Public Class PhotometryForm
                 CreateLightCurveWindows()
             End If
         Catch ex As Exception
-            Exit Try
+            Logger.Log(Logger.LogType.ErrorM, "Light curves could not be shown: " & ex.Message, Nothing)
+            MsgBox("Light curves could not be shown: " & ex.Message, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
     Private Sub SelectTargetStarsFromSelector(mListOfActiveTargetStars As List(Of String), ApertureRingset As LightCurveBroker.ApRingset)
