@@ -79,10 +79,11 @@ Partial Public Class PhotometryForm
         End Function
 
         Public Overloads Function GetHashCode(obj As ImageDescriptor) As Integer Implements IEqualityComparer(Of ImageDescriptor).GetHashCode
-            ' The hash is built from the same five fields as Equals, so descriptors identical in
+            ' The hash is built from the same five fields as Equals, the path hashed with the
+            ' culture and options Option Compare Text compares it with, so descriptors equal in
             ' every field share a hash. Joining the values without separators can make different
             ' descriptors collide, which only costs a bucket because Equals decides.
-            Return (obj.ImagePath & obj.StarAperture.ToString & obj.Gap.ToString & obj.Annulus.ToString & obj.FWHMfactor.ToString).GetHashCode
+            Return TextCompareHash(obj.ImagePath) Xor (obj.StarAperture.ToString & obj.Gap.ToString & obj.Annulus.ToString & obj.FWHMfactor.ToString).GetHashCode
         End Function
     End Class
 
@@ -131,11 +132,20 @@ Partial Public Class PhotometryForm
         End Function
 
         Public Overloads Function GetHashCode(obj As TargetStarDescriptor) As Integer Implements IEqualityComparer(Of TargetStarDescriptor).GetHashCode
-            ' The hash is built from the same fields as Equals, joined without separators, so a
-            ' collision is settled by Equals.
-            Return (obj.TargetName & obj.StarAperture.ToString & obj.Gap.ToString & obj.Annulus.ToString & obj.FWHMfactor.ToString).GetHashCode
+            ' The hash is built from the same fields as Equals, the name hashed as Option Compare
+            ' Text compares it, the numbers joined without separators, so a collision is settled
+            ' by Equals.
+            Return TextCompareHash(obj.TargetName) Xor (obj.StarAperture.ToString & obj.Gap.ToString & obj.Annulus.ToString & obj.FWHMfactor.ToString).GetHashCode
         End Function
     End Class
+
+    ''' <summary>
+    ''' Hash of a string that agrees with Option Compare Text's "=", which compares with the current
+    ''' culture ignoring case, kana type and width, and treats Nothing as "".
+    ''' </summary>
+    Private Shared Function TextCompareHash(Value As String) As Integer
+        Return Globalization.CultureInfo.CurrentCulture.CompareInfo.GetHashCode(If(Value, ""), Globalization.CompareOptions.IgnoreCase Or Globalization.CompareOptions.IgnoreKanaType Or Globalization.CompareOptions.IgnoreWidth)
+    End Function
 
 #End Region
 
@@ -155,8 +165,9 @@ Partial Public Class PhotometryForm
 
             ' We need to run the MainSub to create the LightCurve MainLevel structure
             Dim NewObsWin As ObsWindow = CreateNewObsWindowAndForm(Me.Text, ConnectedTargetStar, True, True)
+            If Not IsSomething(NewObsWin) Then Throw New Exception("The light curve window could not be created")
             ' The window is listed before drawing, so it stays listed even if drawing later throws
-            ' and the error is swallowed below.
+            ' and the error is reported below.
             ListOfConnectedObsWins.Add(NewObsWin)
 
             ' Set all the CreationDay to Today because we use VSO and do not care of the sorting out the date of the observing night.
@@ -181,7 +192,8 @@ Partial Public Class PhotometryForm
             NewObsWin.DrawLightCurve(ListToSort)
 
         Catch ex As Exception
-
+            WaitCursor(False)
+            MsgBox("Light curve of " & ConnectedTargetStar.TargetName & " could not be shown: " & ex.Message, MsgBoxStyle.Exclamation Or MsgBoxStyle.OkOnly, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
 
     End Sub
@@ -347,21 +359,22 @@ Partial Public Class PhotometryForm
     End Sub
 
     Private Sub ScienceImagesFolder_Btn_Click(sender As Object, e As EventArgs) Handles ScienceImagesFolder_Btn.Click
-        Dim chooser As New CommonOpenFileDialog()
-        chooser.InitialDirectory = GetExistingParentFolder(PhotoRT.PM.MainLevel.LatestOpenPath)
-        chooser.IsFolderPicker = True
-        chooser.Title = "Select folder where your science FITS images are stored"
-        chooser.Multiselect = False
-        If chooser.ShowDialog = CommonFileDialogResult.Ok Then  'The user selected a folder
-            ' The warning is shown before the folder is accepted and saved.
-            DisplayCloudStorageWarning(chooser.FileNames(0))
-            ScienceImagesFolder_TB.Text = chooser.FileNames(0)
-            ' The folder is saved both as the latest open path and as the science folder, then
-            ' written to disk.
-            PhotoRT.PM.MainLevel.LatestOpenPath = ScienceImagesFolder_TB.Text
-            PhotoRT.PM.PhotometryForm.ScienceImagesFolder = ScienceImagesFolder_TB.Text
-            PhotoRT.PM.WriteMemoryToFile(False)
-        End If
+        Using chooser As New CommonOpenFileDialog()
+            chooser.InitialDirectory = GetExistingParentFolder(PhotoRT.PM.MainLevel.LatestOpenPath)
+            chooser.IsFolderPicker = True
+            chooser.Title = "Select folder where your science FITS images are stored"
+            chooser.Multiselect = False
+            If chooser.ShowDialog = CommonFileDialogResult.Ok Then  'The user selected a folder
+                ' The warning is shown before the folder is accepted and saved.
+                DisplayCloudStorageWarning(chooser.FileNames(0))
+                ScienceImagesFolder_TB.Text = chooser.FileNames(0)
+                ' The folder is saved both as the latest open path and as the science folder, then
+                ' written to disk.
+                PhotoRT.PM.MainLevel.LatestOpenPath = ScienceImagesFolder_TB.Text
+                PhotoRT.PM.PhotometryForm.ScienceImagesFolder = ScienceImagesFolder_TB.Text
+                PhotoRT.PM.WriteMemoryToFile(False)
+            End If
+        End Using
     End Sub
 
     Private Sub Settings_btn_Click(sender As Object, e As EventArgs) Handles Settings_btn.Click

@@ -7,7 +7,7 @@ namespace Microsoft.WindowsAPICodePack.Dialogs
 {
     public enum CommonFileDialogResult { None = 0, Ok = 1, Cancel = 2 }
 
-    public class CommonOpenFileDialog
+    public class CommonOpenFileDialog : System.IDisposable
     {
         public string InitialDirectory { get; set; }
         public bool IsFolderPicker { get; set; }
@@ -37,5 +37,8 @@ namespace Microsoft.WindowsAPICodePack.Dialogs
             }
             return CommonFileDialogResult.Ok;
         }
+
+        /// <summary>Each ShowDialog disposes its own WinForms dialog, so nothing is held between calls.</summary>
+        public void Dispose() { }
     }
 }
