@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports System.Globalization
 Imports System.Windows.Forms
 Imports System.Text.RegularExpressions
 Imports System.Drawing
@@ -72,9 +73,9 @@ Public Class PhotometryFormSelectorForm
         End Try
     End Function
     ''' <summary>
-    ''' Each entry reads "name  (aperture - gap - annulus)", for example "V1  (5 - 3 - 10)".
-    ''' OK_Btn_Internal parses this format back, so both must change together. Entries already in
-    ''' the list are skipped.
+    ''' Each entry reads "name  (aperture - gap - annulus)", for example "V1  (5 - 3 - 10)", with a
+    ''' dot as decimal separator in any culture. OK_Btn_Internal parses this format back, so both
+    ''' must change together. Entries already in the list are skipped.
     ''' </summary>
     Private Sub ListBox_Initialize()
         Try
@@ -93,9 +94,9 @@ Public Class PhotometryFormSelectorForm
                             ApertureRingset.ApertureMaxPixels Step ApertureRingset.ApertureStepSize
 
                         formattedString = targetStar & "  (" _
-                            & pixel.ToString() & " - " _
-                            & ApertureRingset.GapPixels.ToString() & " - " _
-                            & ApertureRingset.AnnulusPixels.ToString() & ")"
+                            & pixel.ToString(CultureInfo.InvariantCulture) & " - " _
+                            & ApertureRingset.GapPixels.ToString(CultureInfo.InvariantCulture) & " - " _
+                            & ApertureRingset.AnnulusPixels.ToString(CultureInfo.InvariantCulture) & ")"
 
                         If Not ListBox1.Items.Contains(formattedString) Then _
                                                         ListBox1.Items.Add(formattedString)
@@ -105,9 +106,9 @@ Public Class PhotometryFormSelectorForm
                     ' The aperture slot holds the factor instead of pixels, for example "V1
                     ' (2.5xFWHM - 3 - 10)".
                     formattedString = targetStar & "  (" _
-                        & ApertureRingset.FWHMFactor.ToString() & "xFWHM - " _
-                        & ApertureRingset.GapPixels.ToString() & " - " _
-                        & ApertureRingset.AnnulusPixels.ToString() & ")"
+                        & ApertureRingset.FWHMFactor.ToString(CultureInfo.InvariantCulture) & "xFWHM - " _
+                        & ApertureRingset.GapPixels.ToString(CultureInfo.InvariantCulture) & " - " _
+                        & ApertureRingset.AnnulusPixels.ToString(CultureInfo.InvariantCulture) & ")"
 
                     If Not ListBox1.Items.Contains(formattedString) Then _
                         ListBox1.Items.Add(formattedString)
@@ -115,9 +116,9 @@ Public Class PhotometryFormSelectorForm
                 Else
 
                     formattedString = targetStar & "  (" _
-                        & ApertureRingset.AperturePixels.ToString() & " - " _
-                        & ApertureRingset.GapPixels.ToString() & " - " _
-                        & ApertureRingset.AnnulusPixels.ToString() & ")"
+                        & ApertureRingset.AperturePixels.ToString(CultureInfo.InvariantCulture) & " - " _
+                        & ApertureRingset.GapPixels.ToString(CultureInfo.InvariantCulture) & " - " _
+                        & ApertureRingset.AnnulusPixels.ToString(CultureInfo.InvariantCulture) & ")"
 
                     If Not ListBox1.Items.Contains(formattedString) Then _
                         ListBox1.Items.Add(formattedString)
@@ -161,11 +162,12 @@ Public Class PhotometryFormSelectorForm
     End Sub
 
     Private Sub OK_Btn_Internal()
+        Dim addedStars As New List(Of PhotometryForm.TargetStarDescriptor)
         Try
             ' check for running photometry calculations
             If IsSomething(ParentPhotometryForm.mPhotometryBGW) AndAlso
                ParentPhotometryForm.mPhotometryBGW.IsBusy AndAlso
-               ListBox1.SelectedItems.Count >= 10 Then
+               ListBox1.SelectedItems.Count > 10 Then
                 Dim result = MsgBox("We recommend to limit the amount of light curves to max 10 when Photometry calculations are ongoing. Do you still want to proceed?", MsgBoxStyle.YesNo, "Zentatia " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
                 If (result = vbNo) Then
                     Return
@@ -197,9 +199,10 @@ Public Class PhotometryFormSelectorForm
                         regexMatchingPattern = "\(\s*(\d+(?:\.\d+)?)\s*-\s*\d+(?:\.\d+)?\s*-\s*\d+(?:\.\d+)?\s*\)"
 
                         Dim match = Regex.Match(item.ToString(), regexMatchingPattern)
-                        ' The captured text becomes a Double through implicit conversion. An empty
-                        ' capture makes the conversion throw, which skips all remaining items.
-                        starApparature = match.Groups(1).Value
+                        ' The captured text is read with a dot as the decimal separator, as the list
+                        ' writes it. An empty capture makes the parse throw, which skips all
+                        ' remaining items and tells the user.
+                        starApparature = Double.Parse(match.Groups(1).Value, CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -213,18 +216,18 @@ Public Class PhotometryFormSelectorForm
                 If isFwhmVariant Then
                     regexMatchingPattern = "(\d+(\.\d+)?)xFWHM"
                     match2 = Regex.Match(innerParenthesesString, regexMatchingPattern)
-                    fwhmFactor = match2.Groups(1).Value
+                    fwhmFactor = Double.Parse(match2.Groups(1).Value, CultureInfo.InvariantCulture)
                 End If
 
                 ' Takes the middle field and the last field: "V1  (5 - 3 - 10)" gives gap 3 and
                 ' annulus 10.
                 regexMatchingPattern = "\(\s*[^-]+-\s*([^-\s]+)\s*-\s*[^-]+\)"
                 Dim match1 = Regex.Match(item.ToString(), regexMatchingPattern)
-                gap = match1.Groups(1).Value
+                gap = Double.Parse(match1.Groups(1).Value, CultureInfo.InvariantCulture)
 
                 regexMatchingPattern = "\(\s*[^-]+-\s*[^-]+\s*-\s*([^)\s]+)\s*\)"
                 match1 = Regex.Match(item.ToString(), regexMatchingPattern)
-                annulus = match1.Groups(1).Value
+                annulus = Double.Parse(match1.Groups(1).Value, CultureInfo.InvariantCulture)
 
                 Dim targetStar As New PhotometryForm.TargetStarDescriptor
                 With targetStar
@@ -238,6 +241,7 @@ Public Class PhotometryFormSelectorForm
                 ' This method only appends, so pressing OK again adds the same stars a second
                 ' time.
                 ParentPhotometryForm.mSelectedTargetStars.Add(targetStar)
+                addedStars.Add(targetStar)
             Next
 
             ' Charts open only after every selected item has been parsed. The dialog stays open
@@ -245,6 +249,10 @@ Public Class PhotometryFormSelectorForm
             ParentPhotometryForm.CreateLightCurveWindows()
 
         Catch ex As Exception
+            For Each addedStar In addedStars
+                ParentPhotometryForm.mSelectedTargetStars.Remove(addedStar)
+            Next
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Zentatia " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
         End Try
     End Sub
 
