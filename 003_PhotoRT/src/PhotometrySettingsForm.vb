@@ -7,6 +7,8 @@ Public Class PhotometrySettingsForm
 
     Public mFilterKeywordMappingFormVisible As Boolean = False
 
+    Private mToolTip As System.Windows.Forms.ToolTip
+
     Private Sub Form_Loading(sender As Object, e As System.EventArgs) Handles Me.Load
 
         Me.MdiParent = PhotoRT
@@ -49,6 +51,11 @@ Public Class PhotometrySettingsForm
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mPhotometrySettingsFormVisible = False
 
+            If mToolTip IsNot Nothing Then
+                mToolTip.Dispose()
+                mToolTip = Nothing
+            End If
+
             Call Base.CollectMemory()
 
             ' close the form now
@@ -56,7 +63,7 @@ Public Class PhotometrySettingsForm
             Application.DoEvents()
 
         Catch ex As Exception
-
+            PhotoRT.mPhotometrySettingsFormVisible = False
         End Try
 
     End Sub
@@ -174,11 +181,12 @@ Public Class PhotometrySettingsForm
             Settings_StarApertureFWHMfactor_TB.Text = "1.0"
         End If
 
-        ' A new ToolTip is created on every switch to FWHM mode. It appears at the label's right
-        ' edge for 8000 ms.
+        ' One ToolTip is created on the first switch to FWHM mode and reused. It appears at the
+        ' label's right edge for 8000 ms.
         If Settings_StarApertureFWHM_RB.Checked Then
-            Dim mToolTip As System.Windows.Forms.ToolTip
-            mToolTip = New System.Windows.Forms.ToolTip()
+            If mToolTip Is Nothing Then
+                mToolTip = New System.Windows.Forms.ToolTip()
+            End If
             mToolTip.Show("Star aperture uses the average FWHM of stars in the FITS image." & Chr(13) + Chr(10) & "Enable 'Optimize FWHM' in File Settings to limit stars included" & Chr(13) + Chr(10) & "in FWHM calculations and to speed up photometry", Settings_StarApertureFWHM_Lbl, Settings_StarApertureFWHM_Lbl.Width, 0, 8000)
         End If
 
@@ -273,11 +281,13 @@ Public Class PhotometrySettingsForm
         Else
             FormLoaded = False
 
-            Settings_StarAperturePix_RB.Checked = True
-            PhotoRT.PM.MainLevel.StarAperturePix_RBChecked = True
+            If Not Settings_StarApertureFWHM_RB.Checked Then
+                Settings_StarAperturePix_RB.Checked = True
+                PhotoRT.PM.MainLevel.StarAperturePix_RBChecked = True
 
-            Settings_StarApertureFWHM_RB.Checked = False
-            PhotoRT.PM.MainLevel.StarApertureFWHM_RBChecked = False
+                Settings_StarApertureFWHM_RB.Checked = False
+                PhotoRT.PM.MainLevel.StarApertureFWHM_RBChecked = False
+            End If
 
             FormLoaded = True
         End If
@@ -507,8 +517,9 @@ Public Class PhotometrySettingsForm
     Private Sub Settings_Pedestal_TB_TextChanged(sender As System.Object, e As System.EventArgs) Handles Settings_Pedestal_TB.Leave
         If Not FormLoaded Then Exit Sub
 
-        ' Non-numeric text shows "0" but leaves the model's pedestal unchanged and unsaved.
-        If Not IsNumeric(Settings_Pedestal_TB.Text) Then
+        ' Non-numeric text, or a number beyond the Integer range, shows "0" but leaves the model's
+        ' pedestal unchanged and unsaved.
+        If Not IsNumeric(Settings_Pedestal_TB.Text) OrElse Math.Round(CDbl(Settings_Pedestal_TB.Text)) > Integer.MaxValue OrElse Math.Round(CDbl(Settings_Pedestal_TB.Text)) < Integer.MinValue Then
             Settings_Pedestal_TB.Text = "0"
         Else
             ' CInt rounds fractional text to the nearest integer, halves to even: "2.5" stores 2
