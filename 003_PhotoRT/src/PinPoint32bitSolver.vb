@@ -48,6 +48,7 @@ Public Class PinPoint32bitSolver
                 StartInfo.FileName = ApplicationInstallFolder & "PhoransoPP32.exe"
                 StartInfo.Arguments = """" & "Connect" & """" & " " & """" & ParentFitsFile.FileName & """"
                 SolvingCompleted = False
+                SolvingProcess.Dispose()
                 SolvingProcess = New Process()
                 SolvingProcess.StartInfo = StartInfo
                 ' Exited is raised only with this set. Without it SolvingCompleted never turns
@@ -97,8 +98,9 @@ Public Class PinPoint32bitSolver
     End Function
 
     Public Overrides Function VersionNbr() As String
-        ' If this instance is already connected, Connect returns at once without running the
-        ' helper, so no new result file is written.
+        ' Cleared so that Connect runs the helper again even on a connected instance, writing
+        ' the result file the version is read from.
+        IsConnected = False
         If Not Connect(False) Then Return "Failed to connect"
 
         Dim PinPointResultFile As String = Path.GetDirectoryName(ParentFitsFile.FileName) & "\" & "PinPoint32result.txt"  'Had to put the result file in Phoranso's FITS directory because of problem with access rights
@@ -150,6 +152,7 @@ Public Class PinPoint32bitSolver
                     ' this flag and clears it on every exit it reaches past that point.
                     If PhotoRT.BlindSolveIsRunning Then
                         MsgBox("PinPoint does not allow to run multiple Blind solves in parallel", MsgBoxStyle.Exclamation, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
+                        WaitCursor(False)
                         Return False
                     End If
 
@@ -215,6 +218,7 @@ Public Class PinPoint32bitSolver
                 StartInfo.Arguments &= Photometry.ToString()
                 StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 SolvingCompleted = False
+                SolvingProcess.Dispose()
                 SolvingProcess = New Process()
                 SolvingProcess.StartInfo = StartInfo
                 SolvingProcess.EnableRaisingEvents = True
@@ -271,14 +275,20 @@ Public Class PinPoint32bitSolver
                                 ' empty file passes.
                                 If result <> "Solved" Then
                                     ErrorMessage = result
+                                    WaitCursor(False)
+                                    EnableAbortButton(False)
                                     Return False
                                 End If
                             Loop
                         End Using
                     Catch ex As Exception
+                        WaitCursor(False)
+                        EnableAbortButton(False)
                         Return False
                     End Try
                 Else
+                    WaitCursor(False)
+                    EnableAbortButton(False)
                     Return False
                 End If
 
@@ -331,6 +341,7 @@ Public Class PinPoint32bitSolver
                 StartInfo.Arguments &= Photometry.ToString()
                 StartInfo.WindowStyle = ProcessWindowStyle.Hidden
                 SolvingCompleted = False
+                SolvingProcess.Dispose()
                 SolvingProcess = New Process()
                 SolvingProcess.StartInfo = StartInfo
                 SolvingProcess.EnableRaisingEvents = True
