@@ -234,14 +234,20 @@ Public Class PinPoint64bitSolver
                                 OutLine = sr.ReadLine()
                                 If OutLine <> "Solved" Then
                                     ErrorMessage = OutLine
+                                    Base.WaitCursor(False)
+                                    EnableAbortButton(False)
                                     Return False
                                 End If
                             Loop
                         End Using
                     Catch ex As Exception
+                        Base.WaitCursor(False)
+                        EnableAbortButton(False)
                         Return False
                     End Try
                 Else
+                    Base.WaitCursor(False)
+                    EnableAbortButton(False)
                     Return False
                 End If
                 Try
