@@ -59,15 +59,17 @@ Public Class PngFile
                 rectF1, GraphicsUnit.Pixel)
             End Using
 
-            mFastBitMap = New FastBitmap(croppedImage)
+            Dim croppedFastBitmap As FastBitmap = New FastBitmap(croppedImage)
+            mFastBitMap = croppedFastBitmap
 
             ' now, the image must be transformed
             ' 1 - maybe scale and rotate
             ScaledWidth = CInt(Me.PngImage.Width * Me.ScaleFactor)
             ScaledHeight = CInt(Me.PngImage.Height * Me.ScaleFactor)
             mFastBitMap = New FastBitmap(New Bitmap(Me.PngImage, New Size(ScaledWidth, ScaledHeight)))
-            ' 180 degrees is always added, so a RotationAngle of 0 turns the picture upside down
-            ' and 90 turns it by 270.
+            croppedFastBitmap.Dispose() ' disposes croppedImage too
+            ' 180 degrees is always added, and FastBitmap.Rotate turns 0 and 360 by 180 but leaves
+            ' 180 as is, so a RotationAngle of 0 shows the picture upright and 180 upside down.
             mFastBitMap.Rotate(Me.RotationAngle + 180)
 
 
