@@ -60,8 +60,10 @@ Public Class PopUpMenu
 
     Private Sub MenuItem_Clicked(sender As Object, e As EventArgs)
         Try
-            If TypeOf ParentControl Is IDCardForm OrElse TypeOf ParentControl Is FitsViewer Then
+            If TypeOf ParentControl Is IDCardForm Then
                 ParentControl = DirectCast(ParentControl, IDCardForm)
+            ElseIf TypeOf ParentControl Is FitsViewer Then
+                ParentControl = DirectCast(ParentControl, FitsViewer)
             ElseIf TypeOf ParentControl Is ImageMathForm Then
                 ParentControl = DirectCast(ParentControl, ImageMathForm)
             Else
@@ -70,6 +72,7 @@ Public Class PopUpMenu
             ' Receives the clicked ToolStripMenuItem; this call also runs after the message box.
             ParentControl.PopUpMenuItemHandler(sender)
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Menu error")
         End Try
     End Sub
 
