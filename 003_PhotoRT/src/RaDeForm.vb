@@ -111,9 +111,9 @@ Public Class RaDeForm
     End Sub
 
     Private Function IsStringWithTwoDoubles(inputString As String) As Boolean
-        ' Matches two plain decimals separated by exactly one space. A plus sign, an exponent, a
-        ' comma decimal separator or extra spaces do not match.
-        Dim pattern As String = "^-?\d+(\.\d+)? -?\d+(\.\d+)?$" ' Regular expression pattern
+        ' Matches two plain decimals separated by exactly one space, with a point or comma decimal
+        ' separator. A plus sign, an exponent or extra spaces do not match.
+        Dim pattern As String = "^-?\d+([.,]\d+)? -?\d+([.,]\d+)?$" ' Regular expression pattern
         Dim regex As New Text.RegularExpressions.Regex(pattern) ' Create a Regex object
         Return regex.IsMatch(inputString) ' Return the match result
     End Function
@@ -166,7 +166,7 @@ Public Class RaDeForm
 
             Dim FailReason = ""
             Dim str = PhotoRT.PM.IDCard.RaDePosition_StarName
-            If IsDeepSkyObject Then
+            If IsDeepSkyObject AndAlso InStr(str, ";") = 0 Then
                 Dim ra, de As Double
                 Dim GotIt As Boolean
                 Try
@@ -189,13 +189,14 @@ Public Class RaDeForm
                     str = ra.ToString & " " & de.ToString
                 End If
             End If
-            If (Not IsDeepSkyObject) AndAlso Not ConvertStarname(str, FailReason) Then
+            If (Not IsDeepSkyObject OrElse InStr(str, ";") > 0) AndAlso Not ConvertStarname(str, FailReason) Then
                 If FailReason = "AAVSOLookUp" Then
                     MsgBox("Star name not resolved in AAVSO VSX, nor SIMBAD", vbCritical, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
                 Else
                     MsgBox("Invalid position. When entering sexagesimal coordinates make sure to leave out the symbols", vbCritical, "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
                 End If
                 Call WaitCursor(False)
+                OKoperationOngoing = False
                 Exit Sub
             End If
             PhotoRT.PM.IDCard.RaDePosition_StarName = str
