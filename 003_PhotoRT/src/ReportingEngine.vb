@@ -156,7 +156,8 @@ Public Class ReportingEngine
                     mRL.RefsTrfMag.Add(Double.NaN)
                     mRL.RefsIntensity.Add(mStar.ApertureResults(0).Intensity)
                 Catch ex As Exception
-
+                    ' Keep the value lists aligned with RefsNames when a result is missing.
+                    PadWithNaN(mRL.RefsNames.Count, mRL.RefsMag, mRL.RefsMagError, mRL.RefsInstrMag, mRL.RefsTrfMag, mRL.RefsIntensity)
                 End Try
             Next
 
@@ -176,7 +177,8 @@ Public Class ReportingEngine
                             mRL.CompsTrfMag.Add(Double.NaN)
                             mRL.CompsIntensity.Add(mStar.ApertureResults(0).Intensity)
                         Catch ex As Exception
-
+                            ' Keep the value lists aligned with CompsNames when a result is missing.
+                            PadWithNaN(mRL.CompsNames.Count, mRL.CompsMag, mRL.CompsMagError, mRL.CompsInstrMag, mRL.CompsTrfMag, mRL.CompsIntensity)
                         End Try
                     Catch ex As Exception
 
@@ -1090,6 +1092,15 @@ Public Class ReportingEngine
         Return MAD * 1.4826 ' Scale factor for normal distribution
     End Function
 
+    ' Helper that appends NaN until each list holds n items.
+    Private Sub PadWithNaN(n As Integer, ParamArray lists() As List(Of Double))
+        For Each list In lists
+            While list.Count < n
+                list.Add(Double.NaN)
+            End While
+        Next
+    End Sub
+
     ' Helper function to calculate the median of a list of doubles
     Private Function Median(values As List(Of Double)) As Double
         ' The list must not be empty: with n = 0 the even branch indexes -1 and throws, which is
@@ -1163,8 +1174,8 @@ Public Class ReportingEngine
         ' This Function reads the reporting engine memory contents from a file
         ' If the file is not found, it searches the Memory folder for a matching file pattern.
         Try
-            ' Uses its own mutex name, separate from the one in WriteReportingMemoryToFile.
-            Using processMutex As New CrossProcessMutex("Phoranso_ReportingEngine_ReadReportingMemoryFromFile", -1)
+            ' Uses the same mutex name as WriteReportingMemoryToFile.
+            Using processMutex As New CrossProcessMutex("Phoranso_ReportingEngine_WriteReportingMemoryToFile", -1)
                 Dim strPhoransoReportingMemoryFile As String = PhotometryBase.BuildReportingMemoryFileName(SubFolder, PM)
 
                 ' Check if file exists; if not, search for closest match
