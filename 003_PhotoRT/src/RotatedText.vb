@@ -65,6 +65,7 @@ Public Class RotatedText
         ' use radians.
         g.RotateTransform(_rotationAngle)
         g.DrawString(Text, Font, br, 0, 0)
+        br.Dispose()
         ' The transform is reset so it does not carry over into later drawing on this Graphics.
         g.ResetTransform()
     End Sub
