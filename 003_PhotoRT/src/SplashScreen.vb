@@ -29,6 +29,7 @@ Public Class SplashScreen
             gr_Dest.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
             gr_Dest.PixelOffsetMode = Drawing2D.PixelOffsetMode.HighQuality
             gr_Dest.DrawImage(My.Resources.SplashScreen, New Rectangle(0, 0, Width, Height))
+            gr_Dest.Dispose()
 
             BackgroundImage = newImage
 
