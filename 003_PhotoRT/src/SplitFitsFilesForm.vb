@@ -63,9 +63,6 @@ Public Class SplitFitsFilesForm
             ' The visibility flag is cleared so the main window no longer treats this dialog as
             ' open.
             PhotoRT.mSplitFitsFilesFormVisible = False
-            Me.Dispose()
-
-            Application.DoEvents()
 
             ' Settings are written on close so the last folders and method survive a restart.
             PhotoRT.PM.WriteMemoryToFile(False)
@@ -243,7 +240,9 @@ Public Class SplitFitsFilesForm
             End If
 
         Catch ex As Exception
+            Split_PB.Hide()
             WaitCursor(False)
+            MsgBox("Splitting of color FITS images failed: " & ex.Message)
         End Try
 
     End Sub
