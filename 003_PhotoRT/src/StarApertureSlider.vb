@@ -15,6 +15,7 @@ Public Class StarApertureSlider
     Private TextBoxOptimal As TextBox
     Private ButtonReset As Button
     Private Tooltip As ToolTip
+    Private updatingText As Boolean
 
     Public Sub New()
         Text = "Optimal Aperture Selector"
@@ -71,14 +72,17 @@ Public Class StarApertureSlider
         ' 5.5 = 4.05.
         Dim Optimal As Double = L - delta + position * ((U + delta) - (L - delta))
         LabelOptimal.Text = "Optimal = " & Optimal.ToString("F2") & " px"
-        ' This fires TextChanged, which writes the value back to the trackbar. That handler never
-        ' calls this method, so the round trip ends there.
+        ' This fires TextChanged, which skips writing the rounded value back to the trackbar while
+        ' updatingText is set.
+        updatingText = True
         TextBoxOptimal.Text = Optimal.ToString("F2")
+        updatingText = False
         TrackBarOptimal.Invalidate() ' Triggert Paint event
     End Sub
 
     Private Sub TextBoxOptimal_TextChanged(sender As Object, e As EventArgs)
         Dim val As Double
+        If updatingText Then Return
         If Double.TryParse(TextBoxOptimal.Text, val) Then
             ' Clamping keeps the computed Value within 0..Maximum, which TrackBar requires.
             ' Unparsable text changes nothing.
@@ -135,9 +139,9 @@ Public Class StarApertureSlider
         Dim arrowY As Integer = 10
         Dim triangleHeight As Integer = 8
         Dim arrowPoints As Point() = {
-            New Point(arrowX, 0),
-            New Point(arrowX - triangleHeight \ 2, -arrowY),
-            New Point(arrowX + triangleHeight \ 2, -arrowY)
+            New Point(arrowX, arrowY),
+            New Point(arrowX - triangleHeight \ 2, 0),
+            New Point(arrowX + triangleHeight \ 2, 0)
         }
         g.FillPolygon(Brushes.Black, arrowPoints)
     End Sub
