@@ -33,8 +33,8 @@ Public Class StarFitter
                 For j = -CInt(subImageSize / 2) To CInt(subImageSize / 2 - 1)
                     ' Pixels outside these bounds are filled with 0, so a star near the edge still
                     ' gets a full window.
-                    If (i + subImageCenterX > 0) AndAlso (i + subImageCenterX) < mFitsFile.HeaderWidth AndAlso
-                        (j + subImageCenterY > 0) AndAlso (j + subImageCenterY) < mFitsFile.HeaderHeight Then
+                    If (i + subImageCenterX >= 0) AndAlso (i + subImageCenterX) < mFitsFile.HeaderWidth AndAlso
+                        (j + subImageCenterY >= 0) AndAlso (j + subImageCenterY) < mFitsFile.HeaderHeight Then
                         subImage(CInt(i + subImageSize / 2), CInt(j + subImageSize / 2)) = mFitsFile.GetImageValueDouble((i + subImageCenterX), (j + subImageCenterY))
                     Else
                         subImage(CInt(i + subImageSize / 2), CInt(j + subImageSize / 2)) = 0
@@ -86,7 +86,7 @@ Public Class StarFitter
             Next
 
             For Each pixel In pixelValues
-                Dim pixelValue As Integer = pixel.Item3
+                Dim pixelValue As Double = pixel.Item3
                 sumX += pixel.Item1 * pixelValue
                 sumY += pixel.Item2 * pixelValue
                 sumTotal += pixelValue
@@ -103,7 +103,7 @@ Public Class StarFitter
 
             Dim sumSquaredDifferences As Double = 0
             For Each pixel In pixelValues
-                Dim pixelValue As Integer = pixel.Item3
+                Dim pixelValue As Double = pixel.Item3
                 sumX += pixel.Item1 * pixelValue
                 sumY += pixel.Item2 * pixelValue
                 sumTotal += pixelValue
