@@ -253,6 +253,9 @@ Public Class TorvirenPhotometryImportForm
                             WaitCursor(False)
                             Return SequencesImported
                         End If
+' Reached again after an unparsable line and when a usage points past the comparison lines. In
+' both cases the lists are cleared and CurrentLine is parsed as a fresh target.
+Retry:
                         ' CheckStar is reset to Nothing. A target without a "CK" usage therefore
                         ' passes Nothing to WriteIDCardXmlFile, whose catch returns False, and no
                         ' card is written.
@@ -260,9 +263,6 @@ Public Class TorvirenPhotometryImportForm
                         CompStars.Clear()
                         CheckStar = Nothing
 
-' Reached again after an unparsable line and when a usage points past the comparison lines. In
-' both cases CurrentLine is parsed as a fresh target.
-Retry:
                         Dim TargetStar As LPTargetStar = New LPTargetStar
                         success = ReadTargetStar(TargetStar, CurrentLine)
                         If Not success Then
@@ -273,6 +273,7 @@ Retry:
                                 Return SequencesImported
                             End If
                             CurrentLine = LPReader.ReadLine
+                            If Not IsSomething(CurrentLine) Then Exit While
                             GoTo Retry
                         End If
                         FirstTargetLine = False
@@ -721,14 +722,14 @@ Retry:
 
         ''' <summary>
         ''' Only an exactly empty field counts as missing and maps to 0. A field of spaces reaches
-        ''' CDbl and throws.
+        ''' the parse and throws.
         ''' </summary>
         Private Function MagCheck(ByVal Mag As String) As Double
             If Mag = "" Then
                 Return 0
             Else
-                ' CDbl parses with the current culture's decimal separator.
-                Return CDbl(Mag)
+                ' The export file writes a decimal point, so it is parsed whatever the culture.
+                Return Double.Parse(Mag, Globalization.CultureInfo.InvariantCulture)
             End If
         End Function
     End Class
