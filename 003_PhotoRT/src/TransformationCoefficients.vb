@@ -2,6 +2,7 @@ Option Compare Text
 
 Imports System.IO
 Imports System.ComponentModel
+Imports System.Globalization
 
 Public Class TransformationCoefficients
 
@@ -88,9 +89,9 @@ Public Class TransformationCoefficients
                             Dim coefName As String = parts(0).Trim()
                             Dim coefValue As Double
 
-                            ' Parsed with the current culture's number format; values that fail to
+                            ' Parsed with the invariant culture's number format; values that fail to
                             ' parse are skipped without error.
-                            If Double.TryParse(parts(1).Trim(), coefValue) Then
+                            If Double.TryParse(parts(1).Trim(), NumberStyles.Float, CultureInfo.InvariantCulture, coefValue) Then
 
                                 If coefName.Contains("_") Then
                                     MagnitudeCoefficients(coefName) = coefValue
