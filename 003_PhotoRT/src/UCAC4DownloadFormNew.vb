@@ -49,13 +49,10 @@ Public Class UCAC4DownloadFormNew
     Private Sub Close_Click(sender As Object, e As EventArgs) Handles MyBase.FormClosing
 
         Try
+            cts?.Cancel()
             PhotoRT.PM.WriteMemoryToFile(False)
 
             Call CollectMemory()
-
-            MyBase.Dispose()
-
-            Application.DoEvents()
 
         Catch ex As Exception
 
@@ -256,6 +253,8 @@ Public Class UCAC4DownloadFormNew
         Dim Success As Boolean
         Dim MaxRetries As Integer
         Dim donwnload_cancelled_by_user As Boolean = False
+        Dim failedFiles As New List(Of String)
+        Dim lastError As String = ""
         Dim overallBytesDownloaded As Long
 
         ' Step A: Collect the list of all files first.
@@ -469,6 +468,7 @@ Public Class UCAC4DownloadFormNew
                     Catch op As OperationCanceledException
                         ' The user pressed Abort
                         donwnload_cancelled_by_user = True
+                        If File.Exists(savePath) Then File.Delete(savePath)
                         ' This leaves the retry loop, and the token check at the top of the For
                         ' loop then ends the run.
                         Exit While
@@ -476,11 +476,16 @@ Public Class UCAC4DownloadFormNew
                     Catch ex As Exception
                         ' Clean up a partial file if it exists
                         If File.Exists(savePath) Then File.Delete(savePath)
+                        lastError = ex.Message
                         ' This waits 1 second before the next attempt and blocks this pool thread
                         ' meanwhile.
                         Thread.Sleep(1000)
                     End Try
                 End While
+
+                If Not Success AndAlso Not donwnload_cancelled_by_user Then
+                    failedFiles.Add(fileData.FileName & ": " & lastError)
+                End If
 
             End If
 
@@ -488,17 +493,20 @@ Public Class UCAC4DownloadFormNew
 
         ' Done / Cancelled
         ' All files are downloaded or the user decided to skip any remaining files
+        Try
         Invoke(Sub()
 
+                   If Not donwnload_cancelled_by_user AndAlso failedFiles.Count = 0 Then
                    ' Update's the MainLevel's UCAC4 reference path
                    PhotoRT.PM.MainLevel.UCAC4ReferencePath = localBase
-                   ' This runs for both completed and aborted runs, so the reference path is
-                   ' recorded either way.
+                   ' This runs only for completed runs, so the reference path is recorded
+                   ' only when every file arrived.
                    PhotoRT.PM.WriteMemoryToFile(False)
 
                    ' Upadte the UCAC4 Reference file location textbox, if it is visible
                    If PhotoRT.mGlobalSettingsFormVisible Then
                        PhotoRT.mGlobalSettingsForm.Settings_UCAC4ReferenceFolder_TB.Text = localBase
+                   End If
                    End If
 
                    PhotoRT.Logger.ResumeExecution()
@@ -509,6 +517,12 @@ Public Class UCAC4DownloadFormNew
                                        "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion(),
                                        MessageBoxButtons.OK,
                                        MessageBoxIcon.Warning)
+                   ElseIf failedFiles.Count > 0 Then
+
+                       MessageBox.Show(Me, "UCAC4 installation incomplete. Files not downloaded (" & failedFiles.Count & "):" & Environment.NewLine & String.Join(Environment.NewLine, Linq.Enumerable.Take(failedFiles, 10)),
+                                       "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion(),
+                                       MessageBoxButtons.OK,
+                                       MessageBoxIcon.Error)
                    Else
 
                        MessageBox.Show(Me, "UCAC4 installation completed on " + localBase,
@@ -520,11 +534,13 @@ Public Class UCAC4DownloadFormNew
                    OK_Btn.Enabled = True
                    Abort_Btn.Enabled = False
 
-                   ' Close raises FormClosing, which writes the settings file again and disposes
+                   ' Close raises FormClosing, which writes the settings file, and then disposes
                    ' the form.
                    Me.Close()
 
                End Sub)
+        Catch ex As Exception When IsDisposed
+        End Try
 
     End Sub
 
