@@ -36,9 +36,6 @@ Public Class UCAC4DownloadFromGoogleDriveForm
             PhotoRT.PM.WriteMemoryToFile(False)
             ' force garbage collection cleanup for this child window
             Base.CollectMemory()
-
-            MyBase.Dispose()
-            Application.DoEvents()
         Catch ex As Exception
 
         End Try
