@@ -110,8 +110,8 @@ Public Class VirtualSolver
 
             Return True
         Catch ex As Exception
-            ' The list was cleared first, so after a failure it holds only the stars accepted
-            ' before the failing line.
+            ' After a failure the list is emptied, so no partial set of stars is kept.
+            ParentFitsFile.ListOfExtractedStars.Clear()
             Return False
         End Try
     End Function
