@@ -178,7 +178,7 @@ Public Class WCSAutoSolver
             End If
 
             If IsNothing(wcsas.WCS_Solution.CD_Matrix) Then
-                Return False
+                isSolved = False
 
             ElseIf wcsas.WCS_Solution.GetCDi_j(1, 1) = 0 AndAlso wcsas.WCS_Solution.GetCDi_j(1, 2) = 0 AndAlso wcsas.WCS_Solution.GetCDi_j(2, 1) = 0 AndAlso wcsas.WCS_Solution.GetCDi_j(2, 2) = 0 Then
                 isSolved = False
