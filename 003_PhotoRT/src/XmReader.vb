@@ -127,8 +127,8 @@ Public Class XmReader
 
     ''' <summary>
     ''' Counterpart of XmWriter.Save. It dispatches on the exact runtime type name, so subclassed
-    ''' controls are not restored. An empty or non-numeric stored value makes CInt or CBool throw,
-    ''' and nothing here catches it.
+    ''' controls are not restored. An empty or non-numeric stored value makes CInt, CDec or CBool
+    ''' throw, and nothing here catches it.
     ''' </summary>
     Public Sub Load(ByVal AttrName As String, ByRef AttrCtl As Windows.Forms.Control)
         Dim rType As Type = AttrCtl.GetType
@@ -149,9 +149,9 @@ Public Class XmReader
             CType(AttrCtl, ComboBox).SelectedIndex = CInt(LoadAttribute(AttrName)) : Exit Sub
         End If
         If CtlName = "numericupdown" Then
-            ' The stored Decimal text is rounded by CInt, so "2.5" restores as 2. A value outside
+            ' The stored Decimal text is converted by CDec, so "2.5" restores as 2.5. A value outside
             ' Minimum..Maximum throws.
-            CType(AttrCtl, NumericUpDown).Value = CInt(LoadAttribute(AttrName)) : Exit Sub
+            CType(AttrCtl, NumericUpDown).Value = CDec(LoadAttribute(AttrName)) : Exit Sub
         End If
         Dim dummy As String = "a"
         dummy = dummy
