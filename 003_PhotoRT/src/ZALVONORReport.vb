@@ -51,6 +51,8 @@ Public Class ZALVONORReport
             ' Have we clicked on the CANCEL button?
             If mCreateReportsBGW.CancellationPending = True Then
                 e.Cancel = True
+                Base.WaitCursor(False)
+                ReportWriter.Close()
                 Exit Function
             End If
 
@@ -424,17 +426,20 @@ Public Class ZALVONORReport
 
                 ' Cycle through the RefStars
                 For x As Integer = 1 To mStarReport.mGlobalReportInfo.RefStars.Count
-                    ' The Try catches a RefsMag list shorter than RefStars. This Continue For, and
-                    ' the one below it, moves to the next reference star rather than the next
-                    ' observation, so only that column is not written.
+                    ' The Try catches a RefsMag or RefsTrfMag list shorter than RefStars. A missing
+                    ' or invalid magnitude prints "na", as for the comp stars, so later columns keep
+                    ' their place.
                     Try
-                        If Base.InvalidDouble(mReportLine.RefsMag(x - 1)) Then Continue For
+                        If Base.InvalidDouble(mReportLine.RefsMag(x - 1)) OrElse (TransformedMagsReport AndAlso Base.InvalidDouble(mReportLine.RefsTrfMag(x - 1))) Then
+                            TextLine = TextLine & "na" & ZALVONORDelimiter
+                            Continue For
+                        End If
                     Catch ex As Exception
+                        TextLine = TextLine & "na" & ZALVONORDelimiter
                         Continue For
                     End Try
 
                     If TransformedMagsReport = True Then
-                        If Base.InvalidDouble(mReportLine.RefsTrfMag(x - 1)) Then Continue For
                         TextLine = TextLine & Base.AddTrailingZeroesFrac(Math.Round(mReportLine.RefsTrfMag(x - 1), MagPrecision), MagPrecision) & ZALVONORDelimiter
                     Else
                         TextLine = TextLine & Base.AddTrailingZeroesFrac(Math.Round(mReportLine.RefsMag(x - 1), MagPrecision), MagPrecision) & ZALVONORDelimiter
@@ -460,9 +465,12 @@ Public Class ZALVONORReport
                         TextLine = TextLine & "na" & ZALVONORDelimiter
                     Else
                         If TransformedMagsReport = True Then
-                            ' This Continue For skips only this comparison column.
-                            If Base.InvalidDouble(mReportLine.CompsTrfMag(x - 1)) Then Continue For
-                            TextLine = TextLine & Base.AddTrailingZeroesFrac(Math.Round(mReportLine.CompsTrfMag(x - 1), MagPrecision), MagPrecision) & ZALVONORDelimiter
+                            ' An invalid transformed magnitude also prints "na" in this column.
+                            If Base.InvalidDouble(mReportLine.CompsTrfMag(x - 1)) Then
+                                TextLine = TextLine & "na" & ZALVONORDelimiter
+                            Else
+                                TextLine = TextLine & Base.AddTrailingZeroesFrac(Math.Round(mReportLine.CompsTrfMag(x - 1), MagPrecision), MagPrecision) & ZALVONORDelimiter
+                            End If
                         Else
                             TextLine = TextLine & Base.AddTrailingZeroesFrac(Math.Round(mReportLine.CompsMag(x - 1), MagPrecision), MagPrecision) & ZALVONORDelimiter
                         End If
