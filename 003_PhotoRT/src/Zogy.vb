@@ -416,11 +416,11 @@ Public Class Zogy
         Dim corner(,) As Double = New Double(targetDim0 - 1, targetDim1 - 1) {}
         For i As Integer = 0 To dim0 - 1
             For j As Integer = 0 To dim1 - 1
-                ' The peak lands at [0,0], and offsets are stored negated modulo the target size.
-                ' For example, with cx = 10 and targetDim0 = 64, i = 11 goes to 63 and i = 9 goes
-                ' to 1.
-                Dim ix As Integer = ((cx - i) Mod targetDim0 + targetDim0) Mod targetDim0
-                Dim iy As Integer = ((cy - j) Mod targetDim1 + targetDim1) Mod targetDim1
+                ' The peak lands at [0,0], and offsets are stored modulo the target size.
+                ' For example, with cx = 10 and targetDim0 = 64, i = 11 goes to 1 and i = 9 goes
+                ' to 63.
+                Dim ix As Integer = ((i - cx) Mod targetDim0 + targetDim0) Mod targetDim0
+                Dim iy As Integer = ((j - cy) Mod targetDim1 + targetDim1) Mod targetDim1
                 ' The += means stamp pixels that wrap onto the same cell add together. This
                 ' happens when the stamp is larger than the target grid.
                 corner(ix, iy) += psfStamp(i, j) / stampSum
