@@ -10,7 +10,8 @@ Public Class ObsWinPropertiesForm
     ''' <summary>
     ''' Inside this class this field hides the inherited Form.BackColor, so Me.BackColor means this
     ''' field. It holds the user-style colour, and Form_Apply uses it whenever neither Windows nor
-    ''' Classic style is checked. Until a colour dialog is confirmed it keeps its default value.
+    ''' Classic style is checked. It is taken from the parent when user style is detected, and
+    ''' replaced when a colour dialog is confirmed.
     ''' </summary>
     Private BackColor As Color
     Private TicsColor_CB As ColorComboBox
@@ -123,6 +124,7 @@ Public Class ObsWinPropertiesForm
             ElseIf ParentObsWinForm.Chart1.BackColor = Color.FromArgb(255, 255, 255, 255) Then
                 Style_Classic_RB.Checked = True
             Else
+                Me.BackColor = ParentObsWinForm.Chart1.BackColor
                 Style_Own_RB.Checked = True
             End If
 
@@ -221,12 +223,14 @@ Public Class ObsWinPropertiesForm
     End Sub
 
     ''' <summary>
-    ''' Setting Style_Own_RB here raises its CheckedChanged handler when it was not already checked,
-    ''' and that handler clicks this button again. If the dialog is cancelled, the previous colour
+    ''' Style_Own_RB is set here with its CheckedChanged handler detached, so that handler does not
+    ''' click this button again. If the dialog is cancelled, the previous colour
     ''' stays and the custom colours are not written to file.
     ''' </summary>
     Private Sub Style_Color_Btn_Click(sender As Object, e As EventArgs) Handles Style_Color_Btn.Click
+        RemoveHandler Style_Own_RB.CheckedChanged, AddressOf Style_Own_RB_CheckedChanged
         Style_Own_RB.Checked = True
+        AddHandler Style_Own_RB.CheckedChanged, AddressOf Style_Own_RB_CheckedChanged
         Dim ColorDialog As New ColorDialog()
         ColorDialog.AnyColor = True
         ColorDialog.FullOpen = False
@@ -469,20 +473,22 @@ Public Class ObsWinPropertiesForm
         End Try
     End Sub
     ''' <summary>
-    ''' The order matters. Defaults are loaded into the parent, the dialog is refilled from the
-    ''' parent, then Form_FullView runs, then Apply writes the dialog back. The axis boxes are read
-    ''' before Form_FullView, and Apply always sets zoom mode, so the range written back is the one
-    ''' from before the full view. Font dialogs picked earlier are still set, so Apply puts those
-    ''' fonts back on top of the defaults.
+    ''' The order matters. Defaults are loaded into the parent, fonts picked earlier are dropped,
+    ''' Form_FullView runs, the dialog is refilled from the parent, then Apply writes the dialog
+    ''' back. The axis boxes are read after Form_FullView, so the range written back is the full view.
     ''' </summary>
     Private Sub LoadDefault_Btn_Click(sender As Object, e As EventArgs) Handles LoadDefault_Btn.Click
         Try
             ParentObsWinForm.ParentObsWin.LoadDefault()
             GridInitialized = False
             IndicatorsInitialized = False
+            TitleFontD = Nothing
+            XAxisTitleFontD = Nothing
+            YAxisTitleFontD = Nothing
+            MouseLabelFontD = Nothing
 
-            UpdateForm()
             ParentObsWinForm.Form_FullView()
+            UpdateForm()
             Apply_Btn.PerformClick()
 
         Catch ex As Exception
