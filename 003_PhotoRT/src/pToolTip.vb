@@ -40,7 +40,7 @@ Public Class pToolTip
 
     Protected Overrides Sub OnPaintBackground(ByVal e As System.Windows.Forms.PaintEventArgs)
         MyBase.OnPaintBackground(e)
-        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(0, 0, SX(ClientSize.Width) - 1, SY(ClientSize.Height) - 1))
+        e.Graphics.DrawRectangle(Pens.Black, New Rectangle(0, 0, ClientSize.Width - 1, ClientSize.Height - 1))
     End Sub
 
     Public Sub pShow()
