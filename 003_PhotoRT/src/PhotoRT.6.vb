@@ -539,13 +539,14 @@ Partial Public Class PhotoRT
                     ' the label shows the factor instead of a pixel size, e.g. "RR Lyr (2.5xFWHM -
                     ' 3 - 6)". A fixed aperture would give "RR Lyr (8 - 3 - 6)".
                     If LocalReport.mGlobalReportInfo.Aperture.Pixels = -1.0 Then
-                        TempStarNameWithAperture += LocalReport.mGlobalReportInfo.ApertureFWHMfactor.ToString & "xFWHM"
+                        TempStarNameWithAperture += LocalReport.mGlobalReportInfo.ApertureFWHMfactor.ToString(Globalization.CultureInfo.InvariantCulture) & "xFWHM"
                     Else
-                        TempStarNameWithAperture += LocalReport.mGlobalReportInfo.Aperture.Pixels.ToString
+                        TempStarNameWithAperture += LocalReport.mGlobalReportInfo.Aperture.Pixels.ToString(Globalization.CultureInfo.InvariantCulture)
                     End If
-                    ' The label is closed as "(aperture - gap - annulus)". Identical labels from
+                    ' The label is closed as "(aperture - gap - annulus)", with a dot as decimal
+                    ' separator in any culture, as the selector reads it. Identical labels from
                     ' different reports collapse into one entry in the Distinct step below.
-                    TempStarNameWithAperture += " - " & LocalReport.mGlobalReportInfo.Gap.Pixels.ToString & " - " & LocalReport.mGlobalReportInfo.SkyAnnulus.Pixels.ToString & ")"
+                    TempStarNameWithAperture += " - " & LocalReport.mGlobalReportInfo.Gap.Pixels.ToString(Globalization.CultureInfo.InvariantCulture) & " - " & LocalReport.mGlobalReportInfo.SkyAnnulus.Pixels.ToString(Globalization.CultureInfo.InvariantCulture) & ")"
                     TempStarList.Add(TempStarNameWithAperture)
                     Dim TempTargetDescriptor As New PhotometryForm.TargetStarDescriptor
                     TempTargetDescriptor.TargetName = LocalReport.TargetName
