@@ -166,7 +166,7 @@ Public Class PersistentMemory
                 SettingsWriter.SaveDisconnect()
             End Using
         Catch ex As Exception
-
+            If Not PhotoRT.BatchMode Then MsgBox("The settings could not be saved to " & PhoransoSettingsFile & ": " & ex.Message, MsgBoxStyle.Exclamation)
         End Try
     End Sub
     ''' <summary>
