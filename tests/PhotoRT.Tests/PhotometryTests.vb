@@ -213,6 +213,10 @@ Public Class PhotometryTests
         Dim Csv = File.ReadAllLines(Directory.GetFiles(Night, "*.csv", SearchOption.AllDirectories).Single)
         Dim Cells = Csv(0).Split(","c).Length
         Assert.All(Csv.Skip(1), Sub(l) Assert.Equal(Cells, l.Split(","c).Length))
+        ' Frame 3's row: the first comparison star's cell empty, the second one (V 12.8) in its own column.
+        Dim Header = Csv(0).Split(","c).ToList, Row3 = Csv.Single(Function(l) l.StartsWith("frame03")).Split(","c)
+        Assert.Equal("", Row3(Header.IndexOf("Comp-1 Mag")))
+        Assert.InRange(Double.Parse(Row3(Header.IndexOf("Comp-2 Mag")), Globalization.CultureInfo.InvariantCulture), 12.75, 12.85)
         AssertFollowsSetMagnitudes(Csv.Skip(1).Select(Function(l) l.Split(","c).Skip(2).ToArray), False)
     End Sub
 
@@ -352,6 +356,9 @@ Public Class PhotometryTests
         ClickMenu(Main, "SettingsToolStripMenuItem1_Click")
         Assert.Equal(9D, Main.mPhotometrySettingsForm.Settings_Gap_UD.Value)
         Assert.True(Main.mPhotometrySettingsForm.Settings_MultipleRingsets_CB.Checked)
+        ' From multiple ringsets to an FWHM aperture: the FWHM choice stays.
+        Main.mPhotometrySettingsForm.Settings_StarApertureFWHM_RB.PerformClick()
+        Assert.True(Main.mPhotometrySettingsForm.Settings_StarApertureFWHM_RB.Checked AndAlso Main.PM.MainLevel.StarApertureFWHM_RBChecked)
         Main.mPhotometrySettingsForm.Close()
     End Sub
 
