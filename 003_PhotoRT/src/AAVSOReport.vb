@@ -369,17 +369,18 @@ Public Class AAVSOReport
                         OutputLine &= "|" & "CREFMAG=" & AddTrailingZeroesFrac(Math.Round(mReportLineInfo.RefsMag(0), nbrMagDecimals), nbrMagDecimals)
                         OutputLine &= "|" & "CREFERR=" & AddTrailingZeroesFrac(Math.Round(mReportLineInfo.RefsMagError(0), nbrMagDecimals), nbrMagDecimals)
                     Else
-                        ' Ensemble CMAGINS and CREFMAG are plain averages, e.g. instrumental -8.2
-                        ' and -8.4 give CMAGINS=-8.3. No CREFERR is written in ensemble mode.
+                        ' Ensemble CMAGINS and CREFMAG are plain averages of the valid values, e.g.
+                        ' instrumental -8.2 and -8.4 give CMAGINS=-8.3; a reference star missing
+                        ' from the frame is left out. No CREFERR is written in ensemble mode.
                         Dim CMagIns As Double = 0, CRefMag As Double = 0
-                        For Each d As Double In mReportLineInfo.RefsInstrMag
+                        For Each d As Double In mReportLineInfo.RefsInstrMag.Where(Function(x) Not InvalidDouble(x))
                             CMagIns += d
                         Next
-                        For Each d As Double In mReportLineInfo.RefsMag
+                        For Each d As Double In mReportLineInfo.RefsMag.Where(Function(x) Not InvalidDouble(x))
                             CRefMag += d
                         Next
-                        CMagIns = CMagIns / mReportLineInfo.RefsInstrMag.Count
-                        CRefMag = CRefMag / mReportLineInfo.RefsMag.Count
+                        CMagIns = CMagIns / mReportLineInfo.RefsInstrMag.Where(Function(x) Not InvalidDouble(x)).Count
+                        CRefMag = CRefMag / mReportLineInfo.RefsMag.Where(Function(x) Not InvalidDouble(x)).Count
 
                         OutputLine &= "|" & "CMAGINS=" & AddTrailingZeroesFrac(Math.Round(CMagIns, nbrMagDecimals), nbrMagDecimals)
                         OutputLine &= "|" & "CREFMAG=" & AddTrailingZeroesFrac(Math.Round(CRefMag, nbrMagDecimals), nbrMagDecimals)
