@@ -44,8 +44,11 @@ Public Class IDCardWindowTests
         Dim Target As String = "Target#SS Cyg#SS Cyg#000-BCP-220#X1#x#21 42 42.8#+43 35 09.9" & String.Concat(Enumerable.Repeat("#", 10)) & "#" & String.Join("#", Usage) & "#this is a comment"
         Dim Comp As Func(Of String, String, String, String, String) =
             Function(Name, Label, Ra, V) $"Comparison#{Name}#{Label}#{Ra}#+43 34 30.0#12.5#{V}#11.9#11.6##c####13.0#12.2#11.8#11.7"
+        ' Before it, a record whose check star points past its one comparison line: it is dropped, and
+        ' its reference star stays out of the card.
+        Dim Dropped As String = Target.Replace(String.Join("#", Usage), "R#########CK")
         Dim SeqFile As String = Path.Combine(Folder, "sequences.txt")
-        File.WriteAllLines(SeqFile, {Target, Comp("000-BCP-301", "119", "21 42 47.0", "11.870"), Comp("000-BCP-302", "124", "21 42 30.0", "12.401"), Comp("000-BCP-303", "130", "21 42 36.0", "13.010")})
+        File.WriteAllLines(SeqFile, {Dropped, Comp("000-BCP-304", "140", "21 42 40.0", "14.010"), Target, Comp("000-BCP-301", "119", "21 42 47.0", "11.870"), Comp("000-BCP-302", "124", "21 42 30.0", "12.401"), Comp("000-BCP-303", "130", "21 42 36.0", "13.010")})
         Main.PM.LPImportForm.LPExportFilePath = SeqFile
         ClickMenu(Main, "ImportTorvirenPhotometryStarSequences_TSMI_Click")
         Dim Form As TorvirenPhotometryImportForm = CType(Member(Main, "mTorvirenPhotometryImportForm"), TorvirenPhotometryImportForm)
