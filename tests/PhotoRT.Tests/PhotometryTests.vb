@@ -273,7 +273,20 @@ Public Class PhotometryTests
     <Fact>
     Public Sub PlotLightCurvesFromMemoryShowsTheVariable()
         Dim Night = PrepareField(Root)
-        Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}))
+        Dim Params As New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}
+        ' A 6 pixel aperture, wider than the FWHM factor plus the gap.
+        Dim Aperture = Main.PM.MainLevel.ApertureRings_Aperture, Out = Console.Out, Said As New StringWriter
+        Main.PM.MainLevel.ApertureRings_Aperture = 6
+        Try
+            Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
+            ' A second run over the night takes every frame from the first run's memory.
+            Console.SetOut(Said)
+            Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
+        Finally
+            Console.SetOut(Out)
+            Main.PM.MainLevel.ApertureRings_Aperture = Aperture
+        End Try
+        Assert.Equal(VarMags.Length, Said.ToString.Split(CChar(vbLf)).Count(Function(l) l.Contains("photometry succeeded (from memory)")))
         Main.BatchMode = False
         Using Answerer As New ModalAnswerer
             ' Tools > Plot Light curves from Memory...: the run's memory file, then the selector's OK.
