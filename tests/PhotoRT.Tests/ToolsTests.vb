@@ -334,8 +334,26 @@ Public Class ToolsTests
 
     <Fact>
     Public Sub DownloadUCAC4FromFTPServer_InstallsTheCatalogueTheProgramReads()
+        ' A mirror that lists a zone file it cannot send (a broken link): the user is told, and the folder is not taken for the catalogue.
+        Dim Broken As String = Path.Combine(Path.GetTempPath(), "PhotoRT.UCAC4." & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(Broken, "UCAC4", "u4b")) : Directory.CreateDirectory(Path.Combine(Broken, "UCAC4", "u4i"))
+        Process.Start("ln", "-s /nonexistent " & Path.Combine(Broken, "UCAC4", "u4b", "z001")).WaitForExit()
         Dim Port As Integer = FreePort()
-        Dim Server As Process = StartStandIn("FTPServer", Port, Nothing)
+        Dim Server As Process = StartStandIn("FTPServer", Port, Broken)
+        Try
+            Main.PM.MainLevel.DownloadFTPServer = "ftp://127.0.0.1:" & Port
+            ClickMenu(Main, "DownloadedUCAC4Catalog_FromFTPServerToolStripMenuItem_Click")
+            Using Answer As New ModalAnswerer
+                Main.UCAC4installationForm.OK_Btn.PerformClick()
+                Assert.True(WaitFor(Function() Main.UCAC4installationForm.IsDisposed, 60))
+                Assert.StartsWith("UCAC4 installation incomplete. Files not downloaded (1):", Answer.Said.Single)
+            End Using
+            Assert.NotEqual(Main.DocumentsFolder & "\UCAC4", Main.PM.MainLevel.UCAC4ReferencePath)
+        Finally
+            Server.Kill()
+        End Try
+        Port = FreePort()
+        Server = StartStandIn("FTPServer", Port, Nothing)
         Try
             Main.PM.MainLevel.DownloadFTPServer = "ftp://127.0.0.1:" & Port
             ClickMenu(Main, "DownloadedUCAC4Catalog_FromFTPServerToolStripMenuItem_Click")
