@@ -61,7 +61,7 @@ Public Class XmWriter
     Public Sub SaveAttribute(ByVal ElementString As String, ByVal TheVal As Object)
         Try
             ' TheVal is converted to String by VB. Enums become their number and Decimals use
-            ' current-culture text, which CInt in XmReader parses with the same culture.
+            ' current-culture text, which CDec in XmReader parses with the same culture.
             XmW.WriteElementString(ElementString, TheVal)
         Catch ex As Exception
             PhoransothrowError(ex, False)
