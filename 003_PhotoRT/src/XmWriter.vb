@@ -23,7 +23,8 @@ Public Class XmWriter
             XmW.WriteStartDocument()
             SaveElement("Settings")
         Catch ex As Exception
-            PhoransothrowError(ex, True)
+            ' A file that can't be created is the caller's to report.
+            Throw
         End Try
     End Sub
 
