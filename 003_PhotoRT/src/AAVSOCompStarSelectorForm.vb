@@ -52,9 +52,7 @@ Public Class AAVSOCompStarSelectorForm
             ' Tells the parent form that this dialog is no longer open. Initialize set the flag to
             ' True.
             ParentIDCardForm.mAAVSOCompStarSelectorFormVisible = False
-            Me.Dispose()
             mClosing = True
-            Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
 

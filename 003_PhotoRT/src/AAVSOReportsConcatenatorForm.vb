@@ -48,7 +48,6 @@ Public Class AAVSOReportsConcatenatorForm
             ' Clears the flag that Initialize sets, so the main window sees the dialog as closed.
             ' Any exception during tidy-up is ignored.
             PhotoRT.mAAVSOReportsConcatenatorVisible = False
-            Me.Dispose()
             Call Base.CollectMemory()
         Catch ex As Exception
 

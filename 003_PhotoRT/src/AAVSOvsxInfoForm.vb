@@ -44,16 +44,11 @@ Public Class AAVSOvsxInfoForm
 
     'Manually closing this form
     Private Sub Close_int()
-        ' The visibility flag and the memory file are written before Dispose, while the form is
-        ' still valid.
+        ' The visibility flag and the memory file are written while the form is still valid.
         Try
             WaitCursor(False)
             PhotoRT.AAVSOvsxInfoFormVisible = False
             PhotoRT.PM.WriteMemoryToFile(False)
-
-            'Resource cleanup. It will call the Dispose method Protected Overrides Sub Dispose(ByVal disposing As Boolean)  where you can do your extra cleanup.
-            Me.Dispose()
-            Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
         End Try
@@ -80,7 +75,7 @@ Public Class AAVSOvsxInfoForm
     End Function
 
     Private Sub Close_Btn_Click(sender As Object, e As EventArgs) Handles Close_Btn.Click
-        Close_int()
+        Close()
     End Sub
 
     Private Sub AAVSOLookUp_Btn_Click(sender As Object, e As EventArgs) Handles AAVSOLookUp_Btn.Click

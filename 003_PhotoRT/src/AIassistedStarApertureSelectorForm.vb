@@ -64,7 +64,6 @@ Public Class AIassistedStarApertureSelectorForm
             FaintImage_PB.Dispose()
             ModerateImage_PB.Dispose()
             BrightImage_PB.Dispose()
-            MyBase.Dispose()
             Base.CollectMemory()
         Catch ex As System.Exception
         End Try

@@ -46,10 +46,6 @@ Public Class AdjustSubtractionParametersForm
             PhotoRT.mAdjustSubtractionParametersFormVisible = False
 
             Call CollectMemory()
-            Dispose()
-            FormLoaded = False
-            Application.DoEvents()
-            FormLoaded = True
 
         Catch ex As Exception
         End Try

@@ -49,7 +49,6 @@ Public Class ApertureToolForm
             WaitCursor(False)
             ParentIDCardForm.ApertureToolFormVisible = False
 
-            MyBase.Dispose()
             CollectMemory()
         Catch ex As Exception
         End Try

@@ -75,8 +75,7 @@ Public Class CalibrateFilesForm
         Me.BringToFront()
     End Sub
     ''' <summary>
-    ''' Control values are copied to PM before Me.Dispose removes the controls, and PM is then
-    ''' written to file.
+    ''' Control values are copied to PM, and PM is then written to file.
     ''' </summary>
     Private Sub Form_Close(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         Try
@@ -106,7 +105,6 @@ Public Class CalibrateFilesForm
             Catch ex As Exception
             End Try
             PhotoRT.CalibrateFilesFormVisible = False
-            Me.Dispose()
             PhotoRT.PM.WriteMemoryToFile(False)
             Base.CollectMemory()
         Catch ex As Exception

@@ -47,8 +47,6 @@ Public Class CalibrationGroupSelectorForm
                 ParentCalibrateFilesForm.CalibrationGroupSelectorVisible = False
             End If
 
-            Dispose()
-            Application.DoEvents()
             ' Settings are written to file each time the dialog closes.
             My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
             CollectMemory()
@@ -126,8 +124,8 @@ Public Class CalibrationGroupSelectorForm
             ParentPhotometryForm.SetCalibrationGroup(CalibrationGroupToLoad)
         End If
 
-        ' Closing runs Form_Close, which clears the parent's visibility flag and disposes this
-        ' form.
+        ' Closing runs Form_Close, which clears the parent's visibility flag, and then disposes
+        ' this form.
         Close()
     End Sub
     Private Sub Delete_Btn_Click(sender As Object, e As EventArgs) Handles Delete_Btn.Click

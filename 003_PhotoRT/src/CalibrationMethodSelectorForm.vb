@@ -41,9 +41,6 @@ Public Class CalibrationMethodSelectorForm
 
             My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
 
-            Dispose()
-
-            Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
             MessageBox.Show("The calibration selection could not be saved to the Settings file: " & ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)

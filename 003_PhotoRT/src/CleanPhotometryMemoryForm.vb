@@ -39,9 +39,8 @@ Public Class CleanPhotometryMemoryForm
     Private Sub Form_Close(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         Try
             WaitCursor(False)
-            ' Cleared before Dispose so the main window no longer treats this dialog as open.
+            ' Cleared so the main window no longer treats this dialog as open.
             PhotoRT.CleanPhotometryMemoryFormVisible = False
-            Me.Dispose()
             CollectMemory()
         Catch ex As Exception
 

@@ -40,13 +40,11 @@ Public Class CrossHairCursorForm
         Me.BringToFront()
     End Sub
     ''' <summary>
-    ''' Closing disposes the form itself and then forces a collection. The wait cursor is reset in
-    ''' case it was left on.
+    ''' Closing forces a collection. The wait cursor is reset in case it was left on.
     ''' </summary>
     Private Sub Form_Close(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles MyBase.FormClosing
         Try
             Base.WaitCursor(False)
-            Dispose()
             CollectMemory()
         Catch ex As Exception
         End Try

@@ -71,10 +71,6 @@ Public Class DetectTransientsForm_old
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mDetectTransientsFormVisible = False
             Call CollectMemory()
-            MyBase.Dispose()
-            FormLoaded = False
-            Application.DoEvents()
-            FormLoaded = True
         Catch ex As Exception
         End Try
 

@@ -102,9 +102,6 @@ Public Class DiscoverVariablesForm
 
             Base.CollectMemory()
 
-            Me.Dispose()
-            System.Windows.Forms.Application.DoEvents()
-
         Catch ex As Exception
             ' do nothing
         End Try

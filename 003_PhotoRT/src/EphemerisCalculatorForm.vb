@@ -39,7 +39,7 @@ Public Class EphemerisCalculatorForm
             Call WaitCursor(False)
             ' Clearing this flag lets the main form know a new calculator window is needed.
             PhotoRT.EphemerisFormVisible = False
-            Me.Dispose() : Call CollectMemory()
+            Call CollectMemory()
         Catch ex As Exception
         End Try
     End Sub

@@ -71,8 +71,6 @@ Public Class EphemerisExportForm
                 ParentEphemerisCalculatorForm.ExportFormVisible = False
             End If
 
-            Me.Dispose()
-
             CollectMemory()
 
         Catch ex As Exception

@@ -34,14 +34,11 @@ Public Class FilterMappingForm
 	End Sub
 
 	Private Sub Form_Close(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
-		' When the user clicks the "X" to close this form, we don't want to "Close" it (which just hides it); rather, we need to Dispose of it.
-		' So we call "Dispose" here, not "MyBase.Hide", "MyBase.Close", etc.
 		Try
 			WaitCursor(False)
 			' Clears the flag that Initialize set, so the parent settings form knows this window
 			' is gone.
 			ParentPhotometrySettingsForm.mFilterKeywordMappingFormVisible = False
-			Me.Dispose()
 			CollectMemory()
 		Catch ex As Exception
 		End Try

@@ -70,9 +70,6 @@ Public Class FitsBlinkerForm
     Private Sub Control_Click(ByVal sender As Object, ByVal e As EventArgs)
         Me.BringToFront()
     End Sub
-    ''' <summary>
-    ''' FormLoaded is False during DoEvents, so events processed there do not save settings.
-    ''' </summary>
     Private Sub Close_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.FormClosing
         Try
             Me.ActiveControl = Nothing
@@ -81,10 +78,6 @@ Public Class FitsBlinkerForm
             _blinkTimer.Stop()
             _blinkTimer.Dispose()
             CollectMemory()
-            Me.Dispose()
-            FormLoaded = False
-            System.Windows.Forms.Application.DoEvents()
-            FormLoaded = True
         Catch ex As Exception
         End Try
     End Sub

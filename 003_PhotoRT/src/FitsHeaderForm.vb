@@ -59,9 +59,7 @@ Public Class FitsHeaderForm
         Try
             WaitCursor(False)
             ParentIDCardForm.FitsHeaderFormVisible = False
-            Me.Dispose()
             mClosing = True
-            Application.DoEvents()
             CollectMemory()
         Catch : End Try
     End Sub

@@ -52,8 +52,6 @@ Public Class HeaderEditorForm
       WaitCursor(False)
       PhotoRT.HeaderEditorFormVisible = False
       PhotoRT.PM.WriteMemoryToFile(False)
-      Me.Dispose()
-      Application.DoEvents()
       CollectMemory()
     Catch ex As Exception
     End Try

@@ -91,7 +91,6 @@ Public Class IDCardCloneForm
             ' This flag is set in Initialize and cleared here, so the parent knows whether a clone
             ' form is open.
             ParentIDCardForm.IDCardCloneFormVisible = mFalse
-            Me.Dispose()
             mClosing = mTrue
 
             CollectMemory()

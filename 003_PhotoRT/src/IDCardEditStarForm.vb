@@ -32,13 +32,11 @@ Public Class IDCardEditStarForm
         BringToFront()
     End Sub
     ''' <summary>
-    ''' Unregisters from the parent and then disposes. An exception here, such as a missing parent,
-    ''' is swallowed and also skips Dispose.
+    ''' Unregisters from the parent. An exception here, such as a missing parent, is swallowed.
     ''' </summary>
     Private Sub Close_Click(sender As Object, e As System.EventArgs) Handles Me.FormClosing
         Try
             ParentIDCardForm.CloseEditStarForm(Me)
-            Me.Dispose()
         Catch ex As Exception
 
         End Try
@@ -271,8 +269,8 @@ Public Class IDCardEditStarForm
             Star.PCS.zmag = StarDescriptor.SZMag : Star.PCS.z_sig = StarDescriptor.SZMagErr
             ' The parent receives the star after its PCS fields are updated.
             ParentIDCardForm.ApplyEditIDCardChanges(Star, StarType)
-            ' Close raises FormClosing, which unregisters this form from the parent and disposes
-            ' it.
+            ' Close raises FormClosing, which unregisters this form from the parent, and then
+            ' disposes it.
             Close()
         Catch ex As Exception
 

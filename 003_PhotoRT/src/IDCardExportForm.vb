@@ -40,7 +40,6 @@ Public Class IDCardExportForm
         Try
             PhotoRT.PM.WriteMemoryToFile(False)
             CollectMemory()
-            MyBase.Dispose()
         Catch ex As Exception
 
         End Try

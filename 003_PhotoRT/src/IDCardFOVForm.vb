@@ -61,7 +61,6 @@ Public Class IDCardFOVForm
             WaitCursor(False)
             ' Tells the parent form this window is gone.
             ParentIDCardForm.FOVFormVisible = False
-            Me.Dispose()
             mClosing = True
             CollectMemory()
         Catch ex As Exception

@@ -74,9 +74,7 @@ Public Class IDCardImportForm
 
             PhotoRT.mIDCardsImportFormVisible = False
 
-            Me.Dispose()
             ImportAborted = True
-            Application.DoEvents()
 
             ' Collect memory
             Base.CollectMemory()

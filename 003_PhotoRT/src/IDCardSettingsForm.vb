@@ -50,8 +50,6 @@ Public Class IDCardSettingsForm
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mIDCardSettingsFormVisible = False
             Call Base.CollectMemory()
-            MyBase.Dispose()
-            Application.DoEvents()
         Catch ex As Exception
 
         End Try

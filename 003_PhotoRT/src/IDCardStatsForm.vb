@@ -42,7 +42,6 @@ Public Class IDCardStatsForm
         Try
             Base.WaitCursor(False)
             ParentIDCardForm.IDCardStatsFormVisible = False
-            Me.Dispose()
         Catch ex As Exception
         End Try
     End Sub

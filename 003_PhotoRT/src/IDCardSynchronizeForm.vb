@@ -38,7 +38,6 @@ Public Class IDCardSynchronizeForm
         Try
             WaitCursor(False)
             PhotoRT.mSynchronizeIDCardsFormVisible = False
-            Dispose()
         Catch ex As Exception
 
         End Try
@@ -120,7 +119,7 @@ Public Class IDCardSynchronizeForm
             ' Reached only when both folders loaded without an exception.
             PhotoRT.mIDCardsMemory.SaveToFile()
             WaitCursor(False)
-            ' Close runs Form_Close, which disposes the form before the confirmation is shown.
+            ' Close runs Form_Close and disposes the form before the confirmation is shown.
             Me.Close()
             MsgBox("Variable Star Database has been synchronized with " + SyncFolderPath, MsgBoxStyle.Information, "Phoranso " + ConvertPhoransoProductVersionToAutoUpdaterVersion())
         Catch ex As Exception

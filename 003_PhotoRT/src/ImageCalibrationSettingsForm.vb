@@ -34,8 +34,6 @@ Public Class ImageCalibrationSettingsForm
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mImageCalibrationSettingsFormVisible = False
             CollectMemory()
-            Me.Dispose()
-            Application.DoEvents()
         Catch ex As Exception
 
         End Try

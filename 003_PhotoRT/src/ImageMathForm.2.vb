@@ -46,10 +46,7 @@ Partial Public Class ImageMathForm
             Me.ActiveControl = Nothing '// this will trigger the Leave event on the active text box if its value has changed
             WaitCursor(False)
             PhotoRT.ImageMathFormVisible = False
-            ' Read before Me.Dispose below, while TabControl1 still exists.
             PhotoRT.PM.Calibration.ImageMathLastOpenTabIndex = TabControl1.SelectedIndex
-            Me.Dispose()
-            Application.DoEvents()
             ' Runs after the ActiveControl reset above, so values stored by Leave handlers such as
             ' the scalar box are included in the file.
             PhotoRT.PM.WriteMemoryToFile(False)

@@ -38,7 +38,6 @@ Public Class JDcalculatorForm
             'Set the flag that indicates this form is NOT open
             PhotoRT.JDcalculatorFormVisible = False
 
-            Me.Dispose()
             Call CollectMemory()
         Catch ex As Exception
 

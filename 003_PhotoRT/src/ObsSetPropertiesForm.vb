@@ -36,8 +36,6 @@ Public Class ObsSetPropertiesForm
     Private Sub Form_Close(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         PhotoRT.PM.WriteMemoryToFile(False)
         ParentObsWinForm.ObsSetPropertiesFormVisible = False
-        Me.Dispose()
-        Application.DoEvents()
         Base.CollectMemory()
     End Sub
 

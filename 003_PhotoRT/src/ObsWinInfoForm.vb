@@ -30,12 +30,10 @@ Public Class ObsWinInfoForm
         Me.BringToFront()
     End Sub
     ''' <summary>
-    ''' The parent flag is cleared before Dispose, so it is reset even if Dispose or CollectMemory
-    ''' throws.
+    ''' The parent flag is cleared first, so it is reset even if CollectMemory throws.
     ''' </summary>
     Private Sub Form_Close(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing
         ParentObsWinForm.ObsWinInfoFormVisible = False
-        Dispose()
         Base.CollectMemory()
     End Sub
     Private Sub Form_MouseClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles MyBase.MouseClick

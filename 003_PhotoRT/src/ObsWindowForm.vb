@@ -243,7 +243,6 @@ Public Class ObsWindowForm
 
             PhotoRT.ObsWins.RemoveAll(Function(win) (win).Key = Base.SimplifiedCaption(Me.Text))
             ObsToolTip = Nothing
-            MyBase.Dispose()
             CollectMemory()
 
         Catch ex As Exception

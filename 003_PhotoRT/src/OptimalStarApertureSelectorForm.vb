@@ -104,7 +104,6 @@ Public Class OptimalStarApertureSelectorForm
             mMasterBitmap?.Dispose()
             mCroppedBitmap?.Dispose()
             Image_PB.Image?.Dispose()
-            Me.Dispose()
             CollectMemory()
             PhotoRT.PM.WriteMemoryToFile(False)
         Catch ex As Exception

@@ -138,8 +138,6 @@ Partial Public Class PhotometryForm
             If mCalibrationMethodSelectorFormVisible Then
                 mCalibrationMethodSelectorForm.Close()
             End If
-            Me.Dispose()
-            System.Windows.Forms.Application.DoEvents()
         Catch ex As Exception
 
         End Try

@@ -40,7 +40,6 @@ Public Class PhotometryFormSelectorForm
             ' Clears the flag that Initialize sets on the parent. Any exception here is swallowed,
             ' so the form still closes.
             ParentPhotometryForm.PhotometrySelectorFormVisible = False
-            Me.Dispose()
             Base.CollectMemory()
         Catch ex As Exception
         End Try

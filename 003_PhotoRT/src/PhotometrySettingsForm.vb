@@ -58,10 +58,6 @@ Public Class PhotometrySettingsForm
 
             Call Base.CollectMemory()
 
-            ' close the form now
-            Me.Dispose()
-            Application.DoEvents()
-
         Catch ex As Exception
             PhotoRT.mPhotometrySettingsFormVisible = False
         End Try

@@ -37,10 +37,6 @@ Public Class ReportsSettingsForm
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mReportsSettingsFormVisible = False
             Call CollectMemory()
-            Me.Dispose()
-            Me.FormLoaded = False
-            Application.DoEvents()
-            Me.FormLoaded = True ' without this it will error when the form loads the second time
         Catch ex As Exception
 
         End Try

@@ -47,9 +47,7 @@ Public Class SolverResultsForm
             WaitCursor(False)
             ' Clearing the flag tells the parent ID card form this dialog is gone.
             ParentIDCardForm.mSolverResultsFormVisible = False
-            MyBase.Dispose()
             mClosing = True
-            Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
         End Try
@@ -59,7 +57,7 @@ Public Class SolverResultsForm
     ''' Escape also lands here, since this button is the form's CancelButton.
     ''' </summary>
     Private Sub Close_Btn_Click(sender As Object, e As EventArgs) Handles Close_Btn.Click
-        CloseForm()
+        Close()
     End Sub
 
     Private Sub Form_Activate(sender As Object, e As EventArgs) Handles Me.Activated

@@ -46,8 +46,6 @@ Public Class StarLimitSuggestionForm
         Try
             WaitCursor(False)
             ParentSettingsForm.StarLimitSuggestionVisible = False
-            Me.Dispose()
-            Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
         End Try

@@ -56,8 +56,6 @@ Public Class TorvirenPhotometryImportForm
             PhotoRT.PM.LPImportForm.LPExportFilePath = ExportFile_TB.Text
             PhotoRT.PM.WriteMemoryToFile(False)
             PhotoRT.mTorvirenPhotometryImportFormVisible = False
-            Dispose()
-            Application.DoEvents()
             CollectMemory()
         Catch ex As Exception
 

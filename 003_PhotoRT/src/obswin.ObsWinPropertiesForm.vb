@@ -52,7 +52,6 @@ Public Class ObsWinPropertiesForm
     ''' </summary>
     Private Sub Form_Close(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ParentObsWinForm.ObsWinPropertiesFormVisible = False
-        Me.Dispose()
         CollectMemory()
     End Sub
 
