@@ -43,6 +43,14 @@ Partial Public Class PhotometryForm
         Catch ex As Exception
 
         End Try
+        RestoreAfterRun()
+    End Sub
+
+    ''' <summary>
+    ''' Gives the controls back and restores the cursor and the single-file mode, after a run or a
+    ''' run that could not start.
+    ''' </summary>
+    Private Sub RestoreAfterRun()
         Abort_Btn.Enabled = False
         OutputResults_GB.Enabled = True
         InputSet_GB.Enabled = True
@@ -389,14 +397,7 @@ Partial Public Class PhotometryForm
             mPhotometryBGW.RunWorkerAsync(mVarsToBePassedToBGW)
 		Catch ex As Exception
 			' On failure the cursor, the single-file mode and the controls are restored.
-			WaitCursor(False)
-            PhotoRT.PhotometryMode = FitsFile.ePhotometryMode.SingleFile
-            Abort_Btn.Enabled = False
-            OutputResults_GB.Enabled = True
-            InputSet_GB.Enabled = True
-            Photometry_Btn.Enabled = True
-            Options_GB.Enabled = True
-            LogFile_Btn.Enabled = True
+            RestoreAfterRun()
             PhotoRT.WriteStatus(Me, "Photometry could not be started: " & ex.Message, False, 1)
         End Try
 	End Sub
