@@ -32,12 +32,12 @@ Public Class RotatedText
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
         Dim g As Graphics
         Dim br As Drawing.Brush
-        Dim strsz As Double
-        Dim strhsz As Double
+        Dim textWidth As Double
+        Dim textHeight As Double
         Dim trueAngle As Double
 
-        strsz = e.Graphics.MeasureString(Text, Font).Width
-        strhsz = e.Graphics.MeasureString(Text, Font).Height
+        textWidth = e.Graphics.MeasureString(Text, Font).Width
+        textHeight = e.Graphics.MeasureString(Text, Font).Height
 
         ' VB Mod keeps the sign, so -90 stays -90; 450 becomes 90, or pi/2 radians.
         trueAngle = (_rotationAngle Mod 360) / 180 * Math.PI
@@ -48,18 +48,18 @@ Public Class RotatedText
             ' Each quadrant pairs a positive range with its negative equivalent. Values of 360 and
             ' above or below -360 reach the last branch.
             If (_rotationAngle >= 0 AndAlso _rotationAngle < 90) Or (_rotationAngle < -270 AndAlso _rotationAngle >= -360) Then
-                g.TranslateTransform(CInt(Math.Sin(trueAngle) * strhsz), 0)
+                g.TranslateTransform(CInt(Math.Sin(trueAngle) * textHeight), 0)
             ElseIf (_rotationAngle >= 90 AndAlso _rotationAngle < 180) Or (_rotationAngle < -180 AndAlso _rotationAngle >= -270) Then
-                g.TranslateTransform(ClientRectangle.Width, CInt(strhsz - Math.Sin(trueAngle) * strhsz))
+                g.TranslateTransform(ClientRectangle.Width, CInt(textHeight - Math.Sin(trueAngle) * textHeight))
             ElseIf (_rotationAngle >= 180 AndAlso _rotationAngle < 270) Or (_rotationAngle < -90 AndAlso _rotationAngle >= -180) Then
-                g.TranslateTransform(ClientRectangle.Width + CInt(Math.Sin(trueAngle) * strhsz), ClientRectangle.Height)
+                g.TranslateTransform(ClientRectangle.Width + CInt(Math.Sin(trueAngle) * textHeight), ClientRectangle.Height)
             Else
-                g.TranslateTransform(0, ClientRectangle.Height - CInt(Math.Cos(trueAngle) * strhsz))
+                g.TranslateTransform(0, ClientRectangle.Height - CInt(Math.Cos(trueAngle) * textHeight))
             End If
         Else
             ' Shifts the origin so the rotated text's centre lands on the client centre. At 0
-            ' degrees this is ((Width - strsz) / 2, (Height - strhsz) / 2).
-            g.TranslateTransform(CInt((ClientRectangle.Width + strhsz * Math.Sin(trueAngle) - strsz * Math.Cos(trueAngle)) / 2), CInt((ClientRectangle.Height - strhsz * Math.Cos(trueAngle) - strsz * Math.Sin(trueAngle)) / 2))
+            ' degrees this is ((Width - textWidth) / 2, (Height - textHeight) / 2).
+            g.TranslateTransform(CInt((ClientRectangle.Width + textHeight * Math.Sin(trueAngle) - textWidth * Math.Cos(trueAngle)) / 2), CInt((ClientRectangle.Height - textHeight * Math.Cos(trueAngle) - textWidth * Math.Sin(trueAngle)) / 2))
         End If
         ' RotateTransform takes degrees, so the raw angle is passed here while Sin and Cos above
         ' use radians.
