@@ -8,19 +8,19 @@ Public Class pToolTip
     Public Sub SetLabel(ByVal mLabel As String)
         Dim NewDimension As Size
         Dim measured As Size = Nothing
-        Dim dim1 As Integer = -1
-        Dim ntimes As Integer
-        Dim llines As String()
+        Dim maxLineWidth As Integer = -1
+        Dim lineCount As Integer
+        Dim textLines As String()
 
         NewDimension = Nothing
         Label1.Text = mLabel
-        ' Split on vbLf yields one more piece than there are line feeds, so ntimes equals the
+        ' Split on vbLf yields one more piece than there are line feeds, so lineCount equals the
         ' number of lines; the width is that of the widest line.
-        ntimes = CharCount(mLabel, vbLf) + 1
-        llines = mLabel.Split(vbLf)
-        For n = 0 To llines.Count - 1
-            measured = TextRenderer.MeasureText(llines(n), Label1.Font)
-            If measured.Width > dim1 Then dim1 = measured.Width
+        lineCount = CharCount(mLabel, vbLf) + 1
+        textLines = mLabel.Split(vbLf)
+        For n = 0 To textLines.Count - 1
+            measured = TextRenderer.MeasureText(textLines(n), Label1.Font)
+            If measured.Width > maxLineWidth Then maxLineWidth = measured.Width
         Next n
         ' The first call shows the form off-screen at the scaled position; Show takes the front,
         ' so the active window is raised again afterwards.
@@ -34,7 +34,7 @@ Public Class pToolTip
 
         ' Height allows one extra line of padding below the text; with Top 7, font height 13 and 2
         ' lines this gives 7 + 13 * 3 = 46.
-        NewDimension = New Size(dim1 + SX(10), Label1.Top + Label1.Font.Height * (ntimes + 1))
+        NewDimension = New Size(maxLineWidth + SX(10), Label1.Top + Label1.Font.Height * (lineCount + 1))
         Size = NewDimension
     End Sub
 
