@@ -131,9 +131,7 @@ Partial Public Class GlobalSettingsForm
         Settings_ObserverName_TB.Text = PhotoRT.PM.MainLevel.ObserverName
         Settings_Notes_TB.Text = PhotoRT.PM.MainLevel.Notes
         Settings_AAVSOobsCode_TB.Text = PhotoRT.PM.MainLevel.AAVSOObsCode
-        Dim latitudeDeg As Double = PhotoRT.PM.MainLevel.ObserverLatitude
         Settings_Latitude_TB.Text = PrettyPrintDeg(Hours_Double_To_HHMMSS_String(PhotoRT.PM.MainLevel.ObserverLatitude, 1), True, 1)
-        Dim longitudeDeg As Double = PhotoRT.PM.MainLevel.ObserverLongitude
         Settings_Longitude_TB.Text = PrettyPrintDeg(Hours_Double_To_HHMMSS_String(PhotoRT.PM.MainLevel.ObserverLongitude, 1), True, 1)
         Settings_FlipLongitudeSign.Checked = PhotoRT.PM.MainLevel.FlipLongitudeSign
 
