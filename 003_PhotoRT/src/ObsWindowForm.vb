@@ -2408,24 +2408,24 @@ Public Class ObsWindowForm
             If Not ObservationToolTipAllowed Then Exit Sub
             If ObsToolTip.ToolTipIsVisible Then Exit Sub
 
-            Dim mTTT As String = ""
+            Dim TipText As String = ""
             Dim NbrLines As Short = 0
 
-            ToolTipBuildText(MouseLabel, mTTT, NbrLines)
+            ToolTipBuildText(MouseLabel, TipText, NbrLines)
 
             ' Creates and displays the tooltip.
-            ObsToolTip.Show(mTTT, MouseX, MouseY, Nothing, Chart1)
+            ObsToolTip.Show(TipText, MouseX, MouseY, Nothing, Chart1)
         Catch ex As Exception
             PhoransothrowError(ex, False)
         End Try
     End Sub
 
-    Private Sub ToolTipBuildText(MouseLabel As String, ByRef mTTT As String, ByRef NbrLines As Short)
+    Private Sub ToolTipBuildText(MouseLabel As String, ByRef TipText As String, ByRef NbrLines As Short)
         Try
             Dim s() As String = MouseLabel.Split(",")
             ' Mid drops the leading "[" of the tag.
             Dim jd As Double = CDbl(Mid(s(0), 2))
-            mTTT = "Time: " + Math.Round(jd, PhotoRT.PM.MainLevel.TimeSignificantDigits).ToString + vbNewLine
+            TipText = "Time: " + Math.Round(jd, PhotoRT.PM.MainLevel.TimeSignificantDigits).ToString + vbNewLine
             Dim TimeStringBackup As CultureInfo = Thread.CurrentThread.CurrentCulture
             Try
 
@@ -2438,10 +2438,10 @@ Public Class ObsWindowForm
                     ' fraction. Mid then drops the leading digit. For jd 2458123.25, this gives
                     ' 0.75 and ".75000" with five digits.
                     Dim JDFracStr As String = AddTrailingZeroesFrac(Math.Round(Frac(jd) + 0.5, PhotoRT.PM.MainLevel.TimeSignificantDigits), PhotoRT.PM.MainLevel.TimeSignificantDigits)
-                    mTTT += "Cal. date: " + CalDateStr + Mid(JDFracStr, 2) + vbNewLine
+                    TipText += "Cal. date: " + CalDateStr + Mid(JDFracStr, 2) + vbNewLine
                 Else
                     Thread.CurrentThread.CurrentCulture = CultureInfo.CreateSpecificCulture("ja-JP")
-                    mTTT += "Cal. date: " + DateFromJD(jd).ToString + vbNewLine
+                    TipText += "Cal. date: " + DateFromJD(jd).ToString + vbNewLine
                 End If
                 ' The thread culture is restored on both paths. Otherwise every later number
                 ' formatting on the UI thread would stay Japanese.
@@ -2449,19 +2449,19 @@ Public Class ObsWindowForm
 
             Catch
                 Thread.CurrentThread.CurrentCulture = TimeStringBackup
-                mTTT += "Cal. date: ---" + vbNewLine
+                TipText += "Cal. date: ---" + vbNewLine
             End Try
             If Strings.Right(s(1), 1) = "]" Then s(1) = StringRemoveLastChar(s(1))
-            mTTT += "Brightness: " + s(1)
+            TipText += "Brightness: " + s(1)
             ' Line count is 3 for time, date and brightness. It becomes 4 when an obs code follows
             ' and 5 when a file name follows as well.
             NbrLines = 3
             If s.Count > 3 Then
-                mTTT += (vbNewLine + s(2).Trim) + vbNewLine
-                mTTT += StringRemoveLastChar(ExtractFileNameFromPath(s(3))).Trim + vbNewLine
+                TipText += (vbNewLine + s(2).Trim) + vbNewLine
+                TipText += StringRemoveLastChar(ExtractFileNameFromPath(s(3))).Trim + vbNewLine
                 NbrLines = 5
             ElseIf s.Count = 3 Then
-                mTTT += (vbNewLine + s(2).Trim)
+                TipText += (vbNewLine + s(2).Trim)
                 NbrLines = 4
             End If
         Catch
