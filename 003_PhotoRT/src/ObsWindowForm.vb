@@ -850,8 +850,8 @@ Public Class ObsWindowForm
             ' case-insensitive because of Option Compare Text.
             If Strings.Left(MouseLabel.Text, 12) = "[MouseLabel:" Then MouseLabel.Text = ""
             Dim msr As Size = TextRenderer.MeasureText(MouseLabel.Text, MouseLabel.Font)
-            MouseLabel.Left = ClientSize.Width - msr.Width - CInt(MouseLabelOffsetFromRightBorder)
-            MouseLabel.Top = ClientSize.Height - msr.Height - CInt(MouseLabelOffsetFromBottomBorder)
+            MouseLabel.Left = ClientSize.Width - msr.Width - MouseLabelOffsetFromRightBorder
+            MouseLabel.Top = ClientSize.Height - msr.Height - MouseLabelOffsetFromBottomBorder
 
         Catch
             Exit Sub
@@ -1762,7 +1762,7 @@ Public Class ObsWindowForm
                 ' it cannot be cleared this way.
                 Dim x As String = InputBox("Enter new title", "Change title label", TitleLabel.Text)
                 If x.Length <> 0 Then
-                    TitleLabel.Text = CStr(x)
+                    TitleLabel.Text = x
                     DrawTitleLabel()
                     ' Contents have changed - no need to redraw obsform
                     TellParentObsWinContentsHaveChanged()
@@ -1834,7 +1834,7 @@ Public Class ObsWindowForm
                 Me.Select()
                 Dim x As String = InputBox("Enter new X axis unit label", "Change X axis unit label", XAxisTitleLabelPrefix)
                 If x.Length <> 0 Then
-                    XAxisTitleLabelPrefix = CStr(x)
+                    XAxisTitleLabelPrefix = x
                     DrawXAxisTitleLabel(ParentObsWin.GetXAxisMinOvershootValue, ParentObsWin.GetXAxisMaxOvershootValue)
                 End If
                 ' Contents have changed - no need to redraw obsform
@@ -1904,7 +1904,7 @@ Public Class ObsWindowForm
                 Me.Select()
                 Dim x As String = InputBox("Enter new Y axis unit label", "Change Y axis unit label", YAxisTitleLabelPrefix)
                 If x.Length <> 0 Then
-                    YAxisTitleLabelPrefix = CStr(x)
+                    YAxisTitleLabelPrefix = x
                     DrawYAxisTitleLabel()
                 End If
                 ' Contents have changed - no need to redraw obsform     
@@ -2363,8 +2363,8 @@ Public Class ObsWindowForm
 
             msr = TextRenderer.MeasureText(MouseLabel.Text, MouseLabel.Font)
 
-            MouseLabel.Left = ClientSize.Width - msr.Width - CInt(MouseLabelOffsetFromRightBorder)
-            MouseLabel.Top = ClientSize.Height - msr.Height - CInt(MouseLabelOffsetFromBottomBorder)
+            MouseLabel.Left = ClientSize.Width - msr.Width - MouseLabelOffsetFromRightBorder
+            MouseLabel.Top = ClientSize.Height - msr.Height - MouseLabelOffsetFromBottomBorder
 
         Catch
             Exit Sub
@@ -2509,7 +2509,7 @@ Public Class ObsWindowForm
 
     Public Property DataPicture_Top As Integer
         Get
-            Return CInt(Chart1.Top)
+            Return Chart1.Top
         End Get
         Set(value As Integer)
             Chart1.Top = value
@@ -2519,7 +2519,7 @@ Public Class ObsWindowForm
 
     Public Property DataPicture_Left As Integer
         Get
-            Return CInt(Chart1.Left)
+            Return Chart1.Left
         End Get
         Set(value As Integer)
             Chart1.Left = value
