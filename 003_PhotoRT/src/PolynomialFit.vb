@@ -31,8 +31,7 @@ Public Class PolynomialFit
             ' The matrix is changed in place.
             Dim coeff As Double() = GaussianElimination(a)
 
-            Dim GaussianCoeff As List(Of Double) = coeff.ToList
-            Return GaussianCoeff
+            Return coeff.ToList
         Catch ex As Exception
         End Try
     End Function
