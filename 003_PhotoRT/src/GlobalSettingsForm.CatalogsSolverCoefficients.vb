@@ -75,7 +75,7 @@ Partial Public Class GlobalSettingsForm
     ''' Radio buttons fire CheckedChanged on both the button losing the check and the one gaining
     ''' it. The APASS flag follows both, but the catalog index changes only on check.
     ''' </summary>
-    Private Sub Settings_UseAPASSDR10_CB_CheckedChanged(sender As Object, e As EventArgs) Handles Settings_APASSDR10Reference_RB.CheckedChanged
+    Private Sub Settings_APASSDR10Reference_RB_CheckedChanged(sender As Object, e As EventArgs) Handles Settings_APASSDR10Reference_RB.CheckedChanged
         If Not FormLoaded Then Exit Sub
         My.Forms.PhotoRT.PM.MainLevel.UseAPASSDR10 = Settings_APASSDR10Reference_RB.Checked
         If Settings_APASSDR10Reference_RB.Checked Then

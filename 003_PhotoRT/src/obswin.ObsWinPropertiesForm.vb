@@ -348,19 +348,19 @@ Public Class ObsWinPropertiesForm
             Exit Sub
         End If
     End Sub
-    Private Sub XAxisScale_Min_TB_TextChanged_1(sender As Object, e As EventArgs) Handles XAxisScale_Min_TB.MouseDown
+    Private Sub XAxisScale_Min_TB_MouseDown(sender As Object, e As EventArgs) Handles XAxisScale_Min_TB.MouseDown
         Me.BringToFront()
     End Sub
 
-    Private Sub XAxisScale_Max_TB_TextChanged_1(sender As Object, e As EventArgs) Handles XAxisScale_Max_TB.MouseDown
+    Private Sub XAxisScale_Max_TB_MouseDown(sender As Object, e As EventArgs) Handles XAxisScale_Max_TB.MouseDown
         Me.BringToFront()
     End Sub
 
-    Private Sub YAxisScale_Min_TB_TextChanged_1(sender As Object, e As EventArgs) Handles YAxisScale_Min_TB.MouseDown
+    Private Sub YAxisScale_Min_TB_MouseDown(sender As Object, e As EventArgs) Handles YAxisScale_Min_TB.MouseDown
         Me.BringToFront()
     End Sub
 
-    Private Sub YAxisScale_Max_TB_TextChanged_1(sender As Object, e As EventArgs) Handles YAxisScale_Max_TB.MouseDown
+    Private Sub YAxisScale_Max_TB_MouseDown(sender As Object, e As EventArgs) Handles YAxisScale_Max_TB.MouseDown
         Me.BringToFront()
     End Sub
 #End Region
