@@ -252,7 +252,7 @@ Public Class UCAC4DownloadFormNew
 
         Dim Success As Boolean
         Dim MaxRetries As Integer
-        Dim donwnload_cancelled_by_user As Boolean = False
+        Dim download_cancelled_by_user As Boolean = False
         Dim failedFiles As New List(Of String)
         Dim lastError As String = ""
         Dim overallBytesDownloaded As Long
@@ -261,7 +261,7 @@ Public Class UCAC4DownloadFormNew
         Dim DirectoriesToList As String() = {"/UCAC4/", "/UCAC4/u4b/", "/UCAC4/u4i/"}
         Dim allFiles As New List(Of (RemotePath As String, FileName As String))
 
-        Dim Displayi As Boolean
+        Dim FileProgressIsMarquee As Boolean
 
         Try
 
@@ -316,7 +316,7 @@ Public Class UCAC4DownloadFormNew
         End Try
 
         overallBytesDownloaded = 0
-        Displayi = False
+        FileProgressIsMarquee = False
 
         ' Loop over each file
         For Each fileData In allFiles
@@ -324,7 +324,7 @@ Public Class UCAC4DownloadFormNew
             Dim fileSize As Long
 
             If token.IsCancellationRequested Then
-                donwnload_cancelled_by_user = True
+                download_cancelled_by_user = True
                 Exit For
             End If
 
@@ -337,7 +337,7 @@ Public Class UCAC4DownloadFormNew
                 If fileData.FileName = "z001" Then
                     ' From z001 until z900 the per-file bar runs as a marquee and its percentages
                     ' are suppressed. This depends on z001 being listed before z900.
-                    Displayi = True
+                    FileProgressIsMarquee = True
                     Invoke(Sub()
                                pbFileProgress.Style = ProgressBarStyle.Marquee
 
@@ -345,7 +345,7 @@ Public Class UCAC4DownloadFormNew
                 End If
 
                 If fileData.FileName = "z900" Then
-                    Displayi = False
+                    FileProgressIsMarquee = False
 
                     Invoke(Sub()
                                pbFileProgress.Style = ProgressBarStyle.Continuous
@@ -361,7 +361,7 @@ Public Class UCAC4DownloadFormNew
                 ' ------------------------------------------------------------------
                 ' 2. Reset the per-file progress bar
                 ' ------------------------------------------------------------------
-                If Not Displayi Then
+                If Not FileProgressIsMarquee Then
                     Invoke(Sub() pbFileProgress.Value = 0)
                 End If
 
@@ -440,7 +440,7 @@ Public Class UCAC4DownloadFormNew
                                                        If fileSize > 0 Then
                                                            ' Percent complete for this single file
                                                            Dim filePercent = CInt((fileBytesDownloaded / CDbl(fileSize)) * 100)
-                                                           If Not Displayi Then
+                                                           If Not FileProgressIsMarquee Then
                                                                pbFileProgress.Value = Math.Min(100, filePercent)
                                                            End If
                                                        End If
@@ -467,7 +467,7 @@ Public Class UCAC4DownloadFormNew
 
                     Catch op As OperationCanceledException
                         ' The user pressed Abort
-                        donwnload_cancelled_by_user = True
+                        download_cancelled_by_user = True
                         If File.Exists(savePath) Then File.Delete(savePath)
                         ' This leaves the retry loop, and the token check at the top of the For
                         ' loop then ends the run.
@@ -483,7 +483,7 @@ Public Class UCAC4DownloadFormNew
                     End Try
                 End While
 
-                If Not Success AndAlso Not donwnload_cancelled_by_user Then
+                If Not Success AndAlso Not download_cancelled_by_user Then
                     failedFiles.Add(fileData.FileName & ": " & lastError)
                 End If
 
@@ -496,7 +496,7 @@ Public Class UCAC4DownloadFormNew
         Try
         Invoke(Sub()
 
-                   If Not donwnload_cancelled_by_user AndAlso failedFiles.Count = 0 Then
+                   If Not download_cancelled_by_user AndAlso failedFiles.Count = 0 Then
                    ' Update's the MainLevel's UCAC4 reference path
                    PhotoRT.PM.MainLevel.UCAC4ReferencePath = localBase
                    ' This runs only for completed runs, so the reference path is recorded
@@ -511,7 +511,7 @@ Public Class UCAC4DownloadFormNew
 
                    PhotoRT.Logger.ResumeExecution()
 
-                   If donwnload_cancelled_by_user Then
+                   If download_cancelled_by_user Then
 
                        MessageBox.Show(Me, "Download aborted by user",
                                        "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion(),
