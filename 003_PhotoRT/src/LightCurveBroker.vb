@@ -32,8 +32,7 @@ Public Class LightCurveBroker
             ' aperture of that many pixels with FWHM off. Under Option Compare Text the name test
             ' ignores case. Returns Nothing on an exception and an empty list when nothing
             ' matches.
-            Dim ListOfObs = (From item As BrokerItem In ListOfBrokerObs Where item.TargetStarName = ConnectedTargetStar.TargetName AndAlso item.ApertureRingset.GapPixels = ConnectedTargetStar.Gap AndAlso item.ApertureRingset.AnnulusPixels = ConnectedTargetStar.Annulus AndAlso ((ConnectedTargetStar.StarAperture = -1 AndAlso item.ApertureRingset.FWHMEnabled AndAlso item.ApertureRingset.FWHMFactor = ConnectedTargetStar.FWHMfactor) OrElse (ConnectedTargetStar.StarAperture <> -1 AndAlso item.ApertureRingset.AperturePixels = ConnectedTargetStar.StarAperture AndAlso Not item.ApertureRingset.FWHMEnabled))).ToList
-            Return ListOfObs
+            Return (From item As BrokerItem In ListOfBrokerObs Where item.TargetStarName = ConnectedTargetStar.TargetName AndAlso item.ApertureRingset.GapPixels = ConnectedTargetStar.Gap AndAlso item.ApertureRingset.AnnulusPixels = ConnectedTargetStar.Annulus AndAlso ((ConnectedTargetStar.StarAperture = -1 AndAlso item.ApertureRingset.FWHMEnabled AndAlso item.ApertureRingset.FWHMFactor = ConnectedTargetStar.FWHMfactor) OrElse (ConnectedTargetStar.StarAperture <> -1 AndAlso item.ApertureRingset.AperturePixels = ConnectedTargetStar.StarAperture AndAlso Not item.ApertureRingset.FWHMEnabled))).ToList
 
         Catch ex As Exception
             Return Nothing

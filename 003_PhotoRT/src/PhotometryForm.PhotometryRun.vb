@@ -724,8 +724,7 @@ Partial Public Class PhotometryForm
             Dim MemoryFilesSubFolder As String = ScienceFilePath & "\Memory"
             Dim OutputStarListFileName As String = RemoveFileExtension(ExtractFileNameFromPath(ScienceFileName))
             Dim PpFileExists As Boolean = My.Computer.FileSystem.FileExists(MemoryFilesSubFolder & "\" & OutputStarListFileName & ".exs2") OrElse My.Computer.FileSystem.FileExists(MemoryFilesSubFolder & "\" & OutputStarListFileName & ".exs")
-            Dim WcsFileExists As Boolean = PpFileExists AndAlso My.Computer.FileSystem.FileExists(MemoryFilesSubFolder & "\" & OutputStarListFileName & ".wcs")
-            Return WcsFileExists
+            Return PpFileExists AndAlso My.Computer.FileSystem.FileExists(MemoryFilesSubFolder & "\" & OutputStarListFileName & ".wcs")
         Catch
             Return False
         End Try

@@ -495,8 +495,7 @@ Partial Public Class PhotometryForm
         Dim trimmedPath As String = FolderPath.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar)
         Dim lastComponent As String = Path.GetFileName(trimmedPath)
         If String.Equals(lastComponent, "Memory", StringComparison.OrdinalIgnoreCase) Then
-            Dim parentDirectory As String = Path.GetDirectoryName(trimmedPath)
-            Return parentDirectory
+            Return Path.GetDirectoryName(trimmedPath)
         Else
             Return FolderPath
         End If

@@ -1350,9 +1350,7 @@ Public Class ReportingEngine
             If MemFile2Apertures.Count = 0 Then Return False ' should never happen
 
             ' Test if all MemFileApertures1 are inside ...2 and if they are then return true; otherwise return false.
-            Dim MemFile1Inside2 As Boolean = MemFile1Apertures.All(Function(value) MemFile2Apertures.Contains(value))
-
-            Return MemFile1Inside2
+            Return MemFile1Apertures.All(Function(value) MemFile2Apertures.Contains(value))
         Catch ex As Exception
             Return False
         End Try
