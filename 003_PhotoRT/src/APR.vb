@@ -399,7 +399,7 @@ Public Class APR
                         MaxSkyPixelValue = Data.Max
                         ' sort dta ascending
 
-                        Dim DataInBackG() As Double = Data.Select(Function(x) CDbl(x)).ToArray
+                        Dim DataInBackG() As Double = Data.ToArray
 
                         Dim meanSkyLevel As Double = DataInBackG.Average()
                         Dim SkyMedian = (From row In DataInBackG
@@ -499,7 +499,7 @@ Public Class APR
                             TargetStarIntensity += StarPixValue - mApertureResult.BackgroundLevel
                             PixCount += 1
                         ElseIf (distanceToCenter <= ApertureRadiusFurthest) Then
-                            PartialPixIntensity = FindIntensityFactor(CInt(xPixel), CInt(yPixel), X0, Y0, ARingSet.iAperture(ExtractedStar))
+                            PartialPixIntensity = FindIntensityFactor(xPixel, yPixel, X0, Y0, ARingSet.iAperture(ExtractedStar))
                             ' PixCount adds fractional areas, so IntensitySurface is the effective
                             ' aperture area in pixels, not a whole-pixel count.
                             PixCount += PartialPixIntensity
