@@ -402,14 +402,14 @@ Public Class PhotometricReduction
 
 
             Dim allKeyNames() As String = mFitsFile.MyFitsImage.Header.GetAllKeyNames()
-            Dim MirrorFileAtting As String
+            Dim historyValue As String
             Dim listOfKeysWithHistoryAsValue As New List(Of Integer) From {}
             ' HISTORY can repeat, so every key index with that name is collected. The = here is
             ' case-insensitive under Option Compare Text.
             listOfKeysWithHistoryAsValue = allKeyNames.Select(Function(value, index) New With {index, value}).Where(Function(x) x.value = "HISTORY").Select(Function(x) x.index).ToList
             For Each i In listOfKeysWithHistoryAsValue
-                MirrorFileAtting = mFitsFile.GetKeyValue(i).ToUpper
-                If MirrorFileAtting.Contains("EXTRACT BAYER PLANE") Then Return True
+                historyValue = mFitsFile.GetKeyValue(i).ToUpper
+                If historyValue.Contains("EXTRACT BAYER PLANE") Then Return True
             Next
 
             Return False

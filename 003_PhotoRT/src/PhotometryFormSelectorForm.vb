@@ -174,7 +174,7 @@ Public Class PhotometryFormSelectorForm
             End If
 
             Dim targetName As String
-            Dim starApparature As Double
+            Dim starAperture As Double
             Dim gap As Double
             Dim annulus As Double
             Dim fwhmFactor As Double
@@ -187,7 +187,7 @@ Public Class PhotometryFormSelectorForm
                     targetName = item.ToString.Substring(0, item.IndexOf("(")).Trim
                     ' -1 marks an aperture that is derived from the FWHM factor rather than given
                     ' in pixels.
-                    starApparature = -1
+                    starAperture = -1
                     isFwhmVariant = True
                 Else
                     regexMatchingPattern = "^[^(]+\([^-]+-[^-]+-[^)]+\)$"
@@ -201,7 +201,7 @@ Public Class PhotometryFormSelectorForm
                         ' The captured text is read with a dot as the decimal separator, as the list
                         ' writes it. An empty capture makes the parse throw, which skips all
                         ' remaining items and tells the user.
-                        starApparature = Double.Parse(match.Groups(1).Value, CultureInfo.InvariantCulture)
+                        starAperture = Double.Parse(match.Groups(1).Value, CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -231,7 +231,7 @@ Public Class PhotometryFormSelectorForm
                 Dim targetStar As New PhotometryForm.TargetStarDescriptor
                 With targetStar
                     .TargetName = targetName
-                    .StarAperture = starApparature
+                    .StarAperture = starAperture
                     .Gap = gap
                     .Annulus = annulus
                     .FWHMfactor = fwhmFactor
