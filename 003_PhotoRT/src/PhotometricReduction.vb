@@ -92,7 +92,7 @@ Public Class PhotometricReduction
             ' Text does not make this match case-insensitive.
             If ex.Message.Contains("aborted by user") Then
                 If SilentMode = False Then
-                    PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                    PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
                     UserAborted = True
                 End If
                 Logger.Log(Logger.LogType.ProgressM, "Photometry of FITS file " & ShortFileName & " aborted by user")
@@ -130,7 +130,7 @@ Public Class PhotometricReduction
 
     Private Function LoadFitsSolveExtractCatalogInfo(ByVal FileName As String, PM As PersistentMemory, Optional SilentMode As Boolean = False) As Boolean
         Try
-            If SilentMode = False Then PhotometryBGW.ReportProgress(1, "Loading FITS file " & ShortFileName & "...")
+            If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, "Loading FITS file " & ShortFileName & "...")
             Dim FileConvertedToGrayscale As Boolean = False
 
 
@@ -142,7 +142,7 @@ Public Class PhotometricReduction
                 Return False
             End If
 
-            If SilentMode = False Then PhotometryBGW.ReportProgress(2, "Solving FITS file ...")
+            If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.StatusAppend_TB, "Solving FITS file ...")
             If FileConvertedToGrayscale Then Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": Bayer file converted to grayscale image")
             If UserAborted Then Return False
 
@@ -157,7 +157,7 @@ Public Class PhotometricReduction
                     Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": solving succeeded")
                 End If
 
-                If SilentMode = False Then PhotometryBGW.ReportProgress(2, "Extracting stars ...")
+                If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.StatusAppend_TB, "Extracting stars ...")
                 success = mFitsFile.LoadExtractedStars()
                 If UserAborted Then Return False
             Else
@@ -249,7 +249,7 @@ Public Class PhotometricReduction
         Catch ex As Exception
             If ex.Message.Contains("aborted by user") Then
                 Logger.Log(Logger.LogType.ProgressM, "Photometry of FITS file " & ShortFileName & " aborted by user")
-                PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
             Else
                 Logger.Log(Logger.LogType.ErrorM, "Unexpected error in ExtractRAdDEd with file " & ShortFileName & ": " & ex.Message)
             End If
@@ -264,7 +264,7 @@ Public Class PhotometricReduction
 
             Dim NotSolvedErrorMessage = ""
 
-            If SilentMode = False Then PhotometryBGW.ReportProgress(2, "Searching IDCards for matching Target stars...")
+            If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.StatusAppend_TB, "Searching IDCards for matching Target stars...")
             mListOfMatchingIDCards = New List(Of IDCard)
             ' Matching uses the image center and size from Step2 plus the solver. Reasons for
             ' unmatched cards collect in NotSolvedErrorMessage and are deduplicated below.
@@ -283,7 +283,7 @@ Public Class PhotometricReduction
             If mListOfMatchingIDCards.Count = 0 Then
                 NotSolvedErrorMessage = RemoveDuplicateLines(NotSolvedErrorMessage)
                 If NotSolvedErrorMessage = "" Then NotSolvedErrorMessage = "No matching ID Cards found"
-                If SilentMode = False Then PhotometryBGW.ReportProgress(2, "Error: " & NotSolvedErrorMessage)
+                If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.StatusAppend_TB, "Error: " & NotSolvedErrorMessage)
                 Logger.Log(Logger.LogType.ErrorM, ShortFileName & ": " & NotSolvedErrorMessage)
                 Return False
             End If
@@ -479,7 +479,7 @@ Public Class PhotometricReduction
             Return True
         Catch ex As Exception
             If ex.Message.Contains("aborted by user") Then
-                PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
                 Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": photometry aborted by user")
             Else
                 Logger.Log(Logger.LogType.ErrorM, "Unexpected error in ExtractFitsHeaderInfo with file " & ShortFileName & ": " & ex.Message)
@@ -494,7 +494,7 @@ Public Class PhotometricReduction
         Try
             If UserAborted Then Return False
             If Step8Needed Then Return True
-            If SilentMode = False Then PhotometryBGW.ReportProgress(2, "Performing aperture photometry...")
+            If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.StatusAppend_TB, "Performing aperture photometry...")
 
             If Not InitAperturePhotometryReducer_MyAPR(PM) Then Return False
             If UserAborted Then Return False
@@ -848,7 +848,7 @@ Public Class PhotometricReduction
             DebugLogger.DebugLog_Add(GMN("PerformApertureCalculations"), "out + ex: " & ex.Message)
             If ex.Message.Contains("aborted by user") Then
                 Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": photometry aborted by user")
-                If SilentMode = False Then PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
             Else
                 Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": aperture calculations failed. Check your image")
             End If
@@ -944,7 +944,7 @@ Public Class PhotometricReduction
         Try
             If UserAborted Then Return False
             If Step8Needed Then Return True
-            If SilentMode = False Then PhotometryBGW.ReportProgress(2, "Performing magnitude calculations...")
+            If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.StatusAppend_TB, "Performing magnitude calculations...")
             If mFitsFile.PhotometryMode = FitsFile.ePhotometryMode.DiscoverVariables Then
                 Return Step6_DiscoverVariables(PM)
             End If
@@ -998,7 +998,7 @@ Public Class PhotometricReduction
 
             If Not MyAPR.SkyBrightnessLimitingMag(mIDCardToReportDefaultStarApertureRadius, mFitsFile.Solver.ImageScaleArcSec, mPhotometryGlobalResult) Then
                 If MyAPR.ErrorMessage.Contains("aborted by user") Then
-                    If SilentMode = False Then PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                    If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
                     Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": photometry aborted by user")
                 Else
                     Logger.Log(Logger.LogType.ErrorM, "Unexpected error while performing magnitude calculations: " & MyAPR.ErrorMessage)
@@ -1100,7 +1100,7 @@ Public Class PhotometricReduction
             ' ZeroPointError from the target's first aperture result.
             If Not MyAPR.GlobalMasterSNRandZeroPointError(mTargetStar, mPhotometryGlobalResult) Then
                 If MyAPR.ErrorMessage.Contains("aborted by user") Then
-                    If SilentMode = False Then PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                    If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
                     Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": photometry aborted by user")
                 Else
                     If Not MyAPR.ErrorMessage = "" Then Logger.Log(Logger.LogType.ErrorM, ShortFileName & ": " & MyAPR.ErrorMessage)
@@ -1113,7 +1113,7 @@ Public Class PhotometricReduction
             ' to the ref, check and comp stars.
             If Not MyAPR.MagValuesForStar(mTargetStar.TargetStar, mPhotometryGlobalResult, mTargetStar.TargetStar.ApertureResults(0).BaseMag, mTargetStar.TargetStar.ApertureResults(0).ZeroPointError) Then
                 If MyAPR.ErrorMessage.Contains("Aborted by user") Then
-                    If SilentMode = False Then PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                    If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
                     Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": photometry aborted by user")
                 Else
                     If mFitsFile.PhotometryMode = FitsFile.ePhotometryMode.DiscoverVariables Then
@@ -1148,7 +1148,7 @@ Public Class PhotometricReduction
             Return True
         Catch ex As Exception
             If ex.Message.Contains("aborted by user") Then
-                If SilentMode = False Then PhotometryBGW.ReportProgress(1, ShortFileName & ": Aborted by user")
+                If SilentMode = False Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.Status_TB, ShortFileName & ": Aborted by user")
                 Logger.Log(Logger.LogType.ProgressM, ShortFileName & ": photometry aborted by user")
             Else
                 Logger.Log(Logger.LogType.ErrorM, "Unexpected error in PerformMagCalculationsOnTargetStar: " & ex.Message)
@@ -1202,7 +1202,7 @@ Public Class PhotometricReduction
                                 .FWHMEnabled = PM.MainLevel.StarApertureFWHM_RBChecked
                             End With
                             If Not PM.MainLevel.MultipleRingsetsEnabled Then LightCurveBrokerItem.ApertureRingset.AperturePixels = PM.MainLevel.ApertureRings_Aperture
-                            If Not BatchMode Then PhotometryBGW.ReportProgress(5, LightCurveBrokerItem) ' send LightCurveBrokerItem to LightCurveImusPanel
+                            If Not BatchMode Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.LCBroker, LightCurveBrokerItem) ' send LightCurveBrokerItem to LightCurveImusPanel
                         End If
                     End If
 
@@ -1242,7 +1242,7 @@ Public Class PhotometricReduction
     Private Function Step7_DiscoverVariables(PM As PersistentMemory) As Boolean
         Try
             For Each mDiscoverVariables_Measurement In DiscoverVariables_MeasurementsList
-                If Not BatchMode Then PhotometryBGW.ReportProgress(9, mDiscoverVariables_Measurement)
+                If Not BatchMode Then PhotometryBGW.ReportProgress(PhotometryForm.PhotometryRecipient.DVBroker, mDiscoverVariables_Measurement)
             Next
 
             Return True

@@ -99,7 +99,7 @@ Partial Public Class PhotometryForm
 	Private Sub PhotometryBGW_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles mPhotometryBGW.ProgressChanged
         Try
             Select Case e.ProgressPercentage
-                Case 1 
+                Case PhotometryRecipient.Status_TB 
 
                     'this is a global status used to show the progress of the whole photometry process, 
                     'so it also includes issues encountered when solving the images and then when clicking on the notification to update the list of comparison stars
@@ -109,9 +109,9 @@ Partial Public Class PhotometryForm
                     ' above is a String method and stays case-sensitive.
                     If e.UserState = "Photometry finished" Then CreateReports_Btn.Enabled = True
 
-                Case 2
+                Case PhotometryRecipient.StatusAppend_TB
                     PhotoRT.WriteStatusAppend(Me, e.UserState, False, 1)
-                Case 3
+                Case PhotometryRecipient.Progress_GB
                     If PhotoRT.BatchMode Then Exit Sub
                     Dim mNbrImagesProcessed As NbrImagesProcessed = CType(e.UserState, NbrImagesProcessed)
                     ImagesProcessed_TB.Text = mNbrImagesProcessed.NbrImagesSuccessfullyProcessed
@@ -156,7 +156,7 @@ Partial Public Class PhotometryForm
                         End If
                     End If
 
-                Case 7 'from PhotometricReducer.DonePerformingPhotometry_Notification
+                Case PhotometryRecipient.GenerateReports 'from PhotometricReducer.DonePerformingPhotometry_Notification
                     ' The same worker is reused. If it is still busy, RunWorkerAsync throws
                     ' InvalidOperationException, the outer Catch drops it, and no second report
                     ' run starts.
@@ -168,7 +168,7 @@ Partial Public Class PhotometryForm
                     mCreateReportsBGW.RunWorkerAsync(e.UserState)
 
 
-                Case 5
+                Case PhotometryRecipient.LCBroker
                     ' While a light curve is being created, or in batch mode, these messages are
                     ' discarded, not queued.
                     If LightCurveCreationOngoing Or PhotoRT.BatchMode Then Exit Sub
@@ -222,12 +222,12 @@ Partial Public Class PhotometryForm
                             Next
                         End Using
                     End If
-                Case 9
+                Case PhotometryRecipient.DVBroker
                     Using mMutex As New CrossProcessMutex("Phoranso_PhotometryForm_ProgressChangedDVBroker", -1)
                         Dim mMeas As PhotometricReduction.DiscoverVariables_Measurement = e.UserState
                         mDiscoverVariables.AddMeasurement(mMeas)
                     End Using
-                Case 6 'used to update the fitsfilewindow for the currently processed image
+                Case PhotometryRecipient.FitsWindow 'used to update the fitsfilewindow for the currently processed image
                     Dim mData As FitsWindowProgressData = TryCast(e.UserState, FitsWindowProgressData)
                     ' A non-empty MyString is a new image path to load. An empty one means
                     ' redrawing the last saved path with the star overlays, which needs an earlier
@@ -259,7 +259,7 @@ Partial Public Class PhotometryForm
 
                         Wait(0.5, False)
                     End If
-                Case 8
+                Case PhotometryRecipient.EnableAbortBtn
                     Abort_Btn.Enabled = True
                     Photometry_Btn.Enabled = False
             End Select

@@ -513,7 +513,7 @@ Public Class ReportingEngine
                     ' The window handle is taken before generation, so the Excel process can be
                     ' ended afterwards even if both reports fail.
                     Dim hWnd As IntPtr = mExcelReport.ExcelApp.Hwnd 'This handle will be used to project a process if need be at the end of the report creation
-                    mCreateReportsBGW.ReportProgress(1, "  > Excel report creation started ...")
+                    mCreateReportsBGW.ReportProgress(PhotometryForm.CreateReportsRecipient.Status_TB, "  > Excel report creation started ...")
                     Logger.Log(PhotoRT.Logger.LogType.ProgressM, "  > Excel report creation started ...", Nothing)
                     If Not mExcelReport.GenerateReport(mStarReport,
                                                        "Excel",
@@ -528,7 +528,7 @@ Public Class ReportingEngine
                     End If
 
                     If mStarReport.mGlobalReportInfo.TransformedMagsCalculated Then
-                        mCreateReportsBGW.ReportProgress(1, "  > Excel TC report creation started ...")
+                        mCreateReportsBGW.ReportProgress(PhotometryForm.CreateReportsRecipient.Status_TB, "  > Excel TC report creation started ...")
                         Logger.Log(PhotoRT.Logger.LogType.ProgressM, "  > Excel TransCorr report creation started ...", Nothing)
                         If Not mExcelReport.GenerateReport(mStarReport,
                                                            "Excel TransCorr",
