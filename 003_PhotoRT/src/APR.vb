@@ -484,7 +484,7 @@ Public Class APR
                     ' GetImageValueDouble gives 9.99E+101 for a position this code treats as off
                     ' the image. The sum still runs to the end, but any such pixel rejects the
                     ' whole measurement after the loop.
-                    If StarPixValue = 9.99E+101 Then
+                    If StarPixValue = ErrorConst Then
                         impactOfStarPixelIsUnknown = True
                     Else
                         If StarPixValue > MaxPixelValue Then
@@ -539,7 +539,7 @@ Public Class APR
             '--- star flatness
             Dim Treshold As Double = (mApertureResult.MaxPixelValue - mApertureResult.BackgroundLevel) / 4 + mApertureResult.BackgroundLevel
             mApertureResult.Flatness = CalculateStarFlatness(X0, Y0, CInt(ARingSet.iAperture(ExtractedStar)), Treshold)
-            If mApertureResult.Flatness = 9.99E+101 Then
+            If mApertureResult.Flatness = ErrorConst Then
                 Return False
             End If
             '---------------------
@@ -1457,7 +1457,7 @@ Public Class APR
             Return (COUNTER_AREA / (AREASIZE * 2))
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "FindIntensityFactor failed: " & ex.Message, Nothing)
-            Return 9.99E+101
+            Return ErrorConst
         End Try
     End Function
 
@@ -1494,7 +1494,7 @@ Public Class APR
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "CalculateStarFlatness failed: " & ex.Message, Nothing)
             ' 9.99E+101 is the failure value IntensityValues checks Flatness against.
-            Return 9.99E+101
+            Return ErrorConst
         End Try
     End Function
 
@@ -1583,7 +1583,7 @@ Public Class APR
             Return FlatnessObj.CalculateFlatness(xo, yo, r1)
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "CalculateStarFlatness failed: " & ex.Message, Nothing)
-            Return 9.99E+101
+            Return ErrorConst
         End Try
     End Function
 #End Region
