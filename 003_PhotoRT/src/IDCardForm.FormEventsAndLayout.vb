@@ -249,18 +249,18 @@ Partial Public Class IDCardForm
     End Sub
 
     Private Function FindNearestVSXStar(RAd As Double, DEd As Double) As FitsFile.VSXStar
-        Dim MindSep As Double
+        Dim MinSep As Double
         Dim Sep As Double
         Dim NearestStar As FitsFile.VSXStar = Nothing
 
         ' The large start value lets the first star always win. With an empty ListOfVSXStars the
         ' result is Nothing. On equal separations the earlier star is kept.
-        MindSep = 9.99E+101
+        MinSep = 9.99E+101
         For Each VSXStar As FitsFile.VSXStar In FitsFile.ListOfVSXStars
             Sep = AngularSeparation(VSXStar.RA, VSXStar.Dec, RAd, DEd)
-            If Sep < MindSep Then
+            If Sep < MinSep Then
                 NearestStar = VSXStar
-                MindSep = Sep
+                MinSep = Sep
             End If
         Next
 

@@ -113,11 +113,11 @@ Partial Public Class IDCardForm
                                 ShowCatalogStarToolTip(CatalogStar, e.X, e.Y)
                                 UpdateLegendWhileMouseMoves_Partial(ScaledMouseX_ZeroRot, ScaledMouseY_ZeroRot)
                             Else    ' we are not near any catalog star - maybe we are near an AAVSO comp star?
-                                Dim NeaerAAVSOCompStar As New FitsFile.PhoransoStar
+                                Dim NearestAAVSOCompStar As New FitsFile.PhoransoStar
                                 ' Reset so that the result of the earlier searches cannot satisfy
                                 ' the AAVSO comparison star test.
                                 MinDistSqrd = 10000
-                                If PhotoRT.PM.IDCard.ShowAAVSOCompStars Then NeaerAAVSOCompStar = FindNearestAAVSOCompStar(ScaledMouseX_ZeroRot, ScaledMouseY_ZeroRot, MinDistSqrd)
+                                If PhotoRT.PM.IDCard.ShowAAVSOCompStars Then NearestAAVSOCompStar = FindNearestAAVSOCompStar(ScaledMouseX_ZeroRot, ScaledMouseY_ZeroRot, MinDistSqrd)
                                 If MinDistSqrd < (ScaledMinDistancePix() * 1.2) Then ' we are pointing at an AAVSO comp star
 
                                     TotalSNR = -1
@@ -125,7 +125,7 @@ Partial Public Class IDCardForm
                                     StarHFD = -1
 
                                     Dim AavsoCompat1stArgument As New FitsFile.PhoransoStar
-                                    AavsoCompat1stArgument = NeaerAAVSOCompStar
+                                    AavsoCompat1stArgument = NearestAAVSOCompStar
                                     UpdateLegendWhileMouseMoves_Full(AavsoCompat1stArgument, TotalSNR, StarFWHM, StarHFD, ScaledMouseX_ZeroRot, ScaledMouseY_ZeroRot)       ' create the chart legend when the mouse is moving
                                     ShowCatalogStarToolTip(AavsoCompat1stArgument, e.X, e.Y)
 

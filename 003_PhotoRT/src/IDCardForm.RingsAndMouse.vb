@@ -211,12 +211,12 @@ Partial Public Class IDCardForm
                         Paint_DrawRingsAroundOneCompStar(RegularTargetStar.X, RegularTargetStar.Y, LabelPen_Targets, ScaledApertureRingsDiameter_ApertureX, ScaledApertureRingsDiameter_GapX, ScaledApertureRingsDiameter_AnnulusX, StarLabel)
                     End If
                 Next
-                For Each AAAVSOTarget In ListOfAAVSOTargetStars
+                For Each AAVSOTarget In ListOfAAVSOTargetStars
                     If (Not TargetStarBlinkingMode) Then
                         Dim Catalog, ID, RefCatalog As String
-                        ExtractPhotometricCatalogAndID_ES(AAAVSOTarget, Catalog, ID, RefCatalog)
+                        ExtractPhotometricCatalogAndID_ES(AAVSOTarget, Catalog, ID, RefCatalog)
                         StarLabel = Catalog & " " & ID
-                        Paint_DrawRingsAroundOneCompStar(AAAVSOTarget.X, AAAVSOTarget.Y, LabelPen_Targets, ScaledApertureRingsDiameter_ApertureX, ScaledApertureRingsDiameter_GapX, ScaledApertureRingsDiameter_AnnulusX, StarLabel)
+                        Paint_DrawRingsAroundOneCompStar(AAVSOTarget.X, AAVSOTarget.Y, LabelPen_Targets, ScaledApertureRingsDiameter_ApertureX, ScaledApertureRingsDiameter_GapX, ScaledApertureRingsDiameter_AnnulusX, StarLabel)
                     End If
                 Next
                 LabelPen.Dispose()

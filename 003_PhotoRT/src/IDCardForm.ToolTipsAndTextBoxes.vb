@@ -598,9 +598,9 @@ Partial Public Class IDCardForm
         Try
             If OpenInEditMode = True Then Exit Sub
             If Not ((FormStatus <> eFormStatus.AAVSOChartLoadCompleted) AndAlso (FormStatus <> eFormStatus.FitsImageLoadCompleted)) OrElse (FormStatus = eFormStatus.StarIdentificationCompleted) Then
-                originaDECValue = DEC_TB.Text
+                originalDECValue = DEC_TB.Text
                 ' Declination is already in degrees, so unlike RA it takes no factor of 15.
-                DEC_TB.Text = RAorDECsexagesimalTodegrees(originaDECValue)
+                DEC_TB.Text = RAorDECsexagesimalTodegrees(originalDECValue)
             End If
         Catch ex As Exception
         End Try
@@ -609,9 +609,9 @@ Partial Public Class IDCardForm
 
     Private Sub DEC_TB_MouseLeave(sender As Object, e As EventArgs) Handles DEC_TB.MouseLeave
         If OpenInEditMode = True Then Exit Sub
-        If IsSomething(originaDECValue) Then
+        If IsSomething(originalDECValue) Then
             If Not ((FormStatus <> eFormStatus.AAVSOChartLoadCompleted) AndAlso (FormStatus <> eFormStatus.FitsImageLoadCompleted)) OrElse (FormStatus = eFormStatus.StarIdentificationCompleted) Then
-                DEC_TB.Text = originaDECValue
+                DEC_TB.Text = originalDECValue
             End If
         End If
     End Sub

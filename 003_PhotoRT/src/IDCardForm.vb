@@ -114,6 +114,6 @@ Partial Public Class IDCardForm
     Private SelectedAAVSOCompStar As FitsFile.PhoransoStar
 
     Private originalRAValue As String
-    Private originaDECValue As String
+    Private originalDECValue As String
 
 End Class
