@@ -439,13 +439,13 @@ Public Class AAVSOCompStarSelectorForm
             Dim SelectedRow As Int16
             SelectedRow = e.RowIndex
             If None_RB.Checked Then
-                ParentIDCardForm.CompStarSetUage(DGV.Rows(SelectedRow).Cells(7).Value, "")
+                ParentIDCardForm.CompStarSetUsage(DGV.Rows(SelectedRow).Cells(7).Value, "")
             ElseIf RefStars_RB.Checked Then
-                ParentIDCardForm.CompStarSetUage(DGV.Rows(SelectedRow).Cells(7).Value, "R")
+                ParentIDCardForm.CompStarSetUsage(DGV.Rows(SelectedRow).Cells(7).Value, "R")
             ElseIf CheckStar_RB.Checked Then
-                ParentIDCardForm.CompStarSetUage(DGV.Rows(SelectedRow).Cells(7).Value, "Chk")
+                ParentIDCardForm.CompStarSetUsage(DGV.Rows(SelectedRow).Cells(7).Value, "Chk")
             Else
-                ParentIDCardForm.CompStarSetUage(DGV.Rows(SelectedRow).Cells(7).Value, "C")
+                ParentIDCardForm.CompStarSetUsage(DGV.Rows(SelectedRow).Cells(7).Value, "C")
             End If
             ' Repopulating rewrites every row. The scroll position is saved here and restored
             ' afterwards so the clicked row stays in view.

@@ -118,7 +118,7 @@ Partial Public Class IDCardForm
     ''' Only one star may hold "Chk", so any current check star is cleared before the new usage is
     ''' set. Option Compare Text makes these string tests case-insensitive.
     ''' </summary>
-    Public Sub CompStarSetUage(ByVal mAuid As String, ByVal mUsage As String)
+    Public Sub CompStarSetUsage(ByVal mAuid As String, ByVal mUsage As String)
         Try
             Dim ps As FitsFile.PhoransoStar
             If mUsage = "Chk" Then
