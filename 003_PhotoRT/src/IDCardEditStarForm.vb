@@ -108,7 +108,7 @@ Public Class IDCardEditStarForm
         Public SZcalc As Boolean
         Public CatalogSource As String
         Public Comment As String
-        Public SelectedForPhotomery As Boolean
+        Public SelectedForPhotometry As Boolean
     End Class
     ''' <summary>
     ''' Copies every field from Star.PCS into the descriptor. Exceptions are swallowed, so fields
@@ -127,7 +127,7 @@ Public Class IDCardEditStarForm
             StarDescriptor.AAVSOLabel = Star.PCS.Label
             StarDescriptor.Comment = Star.PCS.Comment
             ' The checkbox means "used", which is the inverse of Disabled. Apply inverts it back.
-            StarDescriptor.SelectedForPhotomery = Not Star.Disabled
+            StarDescriptor.SelectedForPhotometry = Not Star.Disabled
             StarDescriptor.UMag = Star.PCS.BigUmag
             StarDescriptor.BMag = Star.PCS.Bmag
             StarDescriptor.VMag = Star.PCS.Vmag
@@ -177,7 +177,7 @@ Public Class IDCardEditStarForm
             RefStars_TB.Text = CatalogSource & " " & StarDescriptor.Name
             RefStarsAAVSOLbl_TB.Text = StarDescriptor.AAVSOLabel
             RefStarsComment_TB.Text = StarDescriptor.Comment
-            RefStarsSelectedForPhotometry_CB.Checked = StarDescriptor.SelectedForPhotomery
+            RefStarsSelectedForPhotometry_CB.Checked = StarDescriptor.SelectedForPhotometry
             RefStarsCoordinates_TB.Text = BuildCoordinatesString(StarDescriptor.RAd, StarDescriptor.DEd)
             Dim sMagFormat As String = BuildMagFormatString(PhotoRT.PM)
             ' A zero B or V means no value, so no colour index is shown. For example, B 12.80 and
@@ -256,7 +256,7 @@ Public Class IDCardEditStarForm
     Private Sub Apply_Btn_Click(sender As Object, e As System.EventArgs) Handles Apply_Btn.Click
         Try
             Star.PCS.Comment = StarDescriptor.Comment
-            Star.Disabled = Not StarDescriptor.SelectedForPhotomery
+            Star.Disabled = Not StarDescriptor.SelectedForPhotometry
             Star.PCS.BigUmag = StarDescriptor.UMag : Star.PCS.BigU_sig = StarDescriptor.UMagErr
             Star.PCS.Bmag = StarDescriptor.BMag : Star.PCS.B_sig = StarDescriptor.BMagErr
             Star.PCS.Vmag = StarDescriptor.VMag : Star.PCS.V_sig = StarDescriptor.VMagErr
@@ -358,7 +358,7 @@ Public Class IDCardEditStarForm
         ' in that case.
         Mag = 0.0
         MagError = 0.0
-        Dim patternMagic As String = "^\d+(\.\d+)?$"       ' Matches pure Magnitude
+        Dim patternMag As String = "^\d+(\.\d+)?$"       ' Matches pure Magnitude
         Dim patternMagErr As String = "^\d+(\.\d+)?\s\(\d+(\.\d+)?\)$"  ' Matches Magnitude followed by Error in parentheses
         Dim patternMinus As String = "^\-$"                ' Matches a single Minus
         S = S.Trim().Replace(System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator, ".")
@@ -368,7 +368,7 @@ Public Class IDCardEditStarForm
             Mag = 0.0
             MagError = 0.0
             Return True
-        ElseIf System.Text.RegularExpressions.Regex.IsMatch(S, patternMagic) Then
+        ElseIf System.Text.RegularExpressions.Regex.IsMatch(S, patternMag) Then
             Return Double.TryParse(S, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, Mag)
         ElseIf System.Text.RegularExpressions.Regex.IsMatch(S, patternMagErr) Then
             ' The pattern allows only one whitespace character, so splitting on spaces gives two
@@ -551,7 +551,7 @@ Public Class IDCardEditStarForm
     ''' holds.
     ''' </summary>
     Private Sub RefStarsSelectedForPhotometry_CB_CheckedChanged(sender As Object, e As EventArgs) Handles RefStarsSelectedForPhotometry_CB.CheckedChanged
-        StarDescriptor.SelectedForPhotomery = RefStarsSelectedForPhotometry_CB.Checked
+        StarDescriptor.SelectedForPhotometry = RefStarsSelectedForPhotometry_CB.Checked
     End Sub
 
 End Class

@@ -343,8 +343,8 @@ Partial Public Class IDCardPngForm
     Private Sub AddImage_Btn_Click(sender As Object, e As EventArgs) Handles AddImage_Btn.Click
         ' Any exception ends the handler and its message is shown.
         Try
-            Dim imgFitler As String = "Png files (*.png)|*.png"
-            Dim SourceFile As String = CStr(MyFileSelector(False, imgFitler, "", False, ""))
+            Dim imgFilter As String = "Png files (*.png)|*.png"
+            Dim SourceFile As String = CStr(MyFileSelector(False, imgFilter, "", False, ""))
             If IsSomething(SourceFile) Then
                 ' The image is named after the star name text box. Cards that are not active keep
                 ' their image in the Inactives subfolder.
