@@ -83,7 +83,7 @@ Public Class IDCardFOVForm
     Private Sub Form_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         ' Setting Height raises Resize again. On that second pass the value is already within the
         ' limit, so Height does not change and no further event follows.
-        Me.Height = CInt(Min(Me.Height, SY(550)))
+        Me.Height = Min(Me.Height, SY(550))
 
         Dim BTHeight As Integer = SystemInformation.BorderSize.Height + SystemInformation.FrameBorderSize.Height + SystemInformation.CaptionHeight + SY(6)
 

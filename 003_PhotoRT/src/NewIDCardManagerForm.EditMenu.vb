@@ -16,7 +16,7 @@ Partial Public Class NewIDCardManagerForm
             Dim Item As Integer = DGV2.CurrentRow.Index
             ' The clicked cell value is read before the index check and stays fixed while the
             ' card's stars are searched.
-            Dim CurrentCompStarClicked As Object = CType(DGV2.CurrentRow.Cells("Comp Stars").Value, Object)
+            Dim CurrentCompStarClicked As Object = DGV2.CurrentRow.Cells("Comp Stars").Value
             If Item >= 0 Then
                 Dim row As IDCard = TryCast(bs(Item), IDCard)
                 Dim targetname As String = row.TargetName
@@ -470,7 +470,7 @@ Partial Public Class NewIDCardManagerForm
 
                         ' The star to remove is read from the current row, not from selRow, so one
                         ' star ID taken from the focused card is removed from every selected card.
-                        Dim CurrentRefStarClicked As Object = CType(DGV2.CurrentRow.Cells("Ref Stars").Value, Object)
+                        Dim CurrentRefStarClicked As Object = DGV2.CurrentRow.Cells("Ref Stars").Value
                         Dim NewListOfRefStars As New List(Of PhotometricStar)
                         For Each iterRefStar As PhotometricStar In row.ListOfRefStars
                             'get catalog ID
@@ -499,7 +499,7 @@ Partial Public Class NewIDCardManagerForm
                 If Item >= 0 Then
                     Dim row As IDCard = TryCast(bs(Item), IDCard)
 
-                    Dim CurrentRefStarClicked As Object = CType(DGV2.CurrentRow.Cells("Ref Stars").Value, Object)
+                    Dim CurrentRefStarClicked As Object = DGV2.CurrentRow.Cells("Ref Stars").Value
                     Dim NewListOfRefStars As New List(Of PhotometricStar)
                     For Each iterRefStar As PhotometricStar In row.ListOfRefStars
                         'get catalog ID
@@ -626,7 +626,7 @@ Partial Public Class NewIDCardManagerForm
 
                         ' As with ref stars, the ID comes from the current row and is removed from
                         ' each selected card.
-                        Dim CurrentCompStarClicked As Object = CType(DGV2.CurrentRow.Cells("Comp Stars").Value, Object)
+                        Dim CurrentCompStarClicked As Object = DGV2.CurrentRow.Cells("Comp Stars").Value
                         Dim NewListOfCompStars As New List(Of PhotometricStar)
                         For Each iterCompStar As PhotometricStar In row.ListOfCompStars
                             'get catalog ID
@@ -654,7 +654,7 @@ Partial Public Class NewIDCardManagerForm
                 If Item >= 0 Then
                     Dim row As IDCard = TryCast(bs(Item), IDCard)
 
-                    Dim CurrentCompStarClicked As Object = CType(DGV2.CurrentRow.Cells("Comp Stars").Value, Object)
+                    Dim CurrentCompStarClicked As Object = DGV2.CurrentRow.Cells("Comp Stars").Value
                     Dim NewListOfCompStars As New List(Of PhotometricStar)
                     For Each iterCompStar As PhotometricStar In row.ListOfCompStars
                         'get catalog ID
