@@ -395,8 +395,7 @@ Public Class IDCardCloneForm
                 IDCardWriter.TargetStarBmV = 0.0
                 IDCardWriter.Comment = ParentIDCardForm.Comment_TB.Text
                 Dim AUID_Offline As String, OID_Offline As String
-                Dim mRes As Boolean = AAVSO_GetAUIDandOID(IDCardWriter.TargetName, AUID_Offline, OID_Offline)
-                If mRes Then IDCardWriter.Designation = AUID_Offline
+                If AAVSO_GetAUIDandOID(IDCardWriter.TargetName, AUID_Offline, OID_Offline) Then IDCardWriter.Designation = AUID_Offline
                 Dim fVSXVar As FitsFile.VSXStar = ParentIDCardForm.FitsFile.FindVSXVar(DGV.Rows(RowCounter).Cells(0).Value)
                 If IsSomething(fVSXVar) Then
                     IDCardWriter.VariabilityType = fVSXVar.VariabilityType

@@ -535,8 +535,7 @@ Public Class IDCardImportForm
                     If Not System.IO.Path.GetExtension(TheFile).ToUpper = ".XML" Then Continue For
 
                     ProcessedCounter += 1
-                    Dim result As Boolean = ImportOneXMLFile(TheFile, SuccessCounter, ProcessedCounter)
-                    If Not result Then
+                    If Not ImportOneXMLFile(TheFile, SuccessCounter, ProcessedCounter) Then
                         SuccessCounter = -1
                         Exit For
                     End If
