@@ -34,7 +34,7 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
     Public CatalogName As String
 
     Private Logger As New Logger
-    Private la As New XmWriter
+    Private XmlFileWriter As New XmWriter
     Private RefStarCounter As Int16, CompStarCounter As Int16
 
     ''' <summary>
@@ -70,15 +70,15 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
             ' decimal separator. It changes the culture of the whole current thread and stays in
             ' effect after this returns.
             System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
-            la.Initialize(PathAndFileName)
-            la.SaveConnect()
+            XmlFileWriter.Initialize(PathAndFileName)
+            XmlFileWriter.SaveConnect()
             ' Sections are written in this order: target data, star counts, the stars themselves,
             ' then closing data. The counts come before the stars they describe.
             WriteAAVSOInfo()
             WriteCompStarsInfo()
             WriteCompStars()
             WriteOtherInfo()
-            la.SaveDisconnect()
+            XmlFileWriter.SaveDisconnect()
             Return True
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "SaveIDCard exception: " & ex.Message, Nothing)
@@ -94,8 +94,8 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
         Try
 
             System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
-            la.Initialize(xmlFilePath)
-            la.SaveConnect()
+            XmlFileWriter.Initialize(xmlFilePath)
+            XmlFileWriter.SaveConnect()
             Me.TargetName = mIDCard.TargetName
             Me.RAd = mIDCard.GetRAd
             Me.DEd = mIDCard.GetDEd
@@ -115,7 +115,7 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
             WriteCompStarsInfo()
             WriteCompStars()
             WriteOtherInfo()
-            la.SaveDisconnect()
+            XmlFileWriter.SaveDisconnect()
             Return True
         Catch ex As Exception
             ' Unlike the first overload, a failure here returns False without logging.
@@ -133,8 +133,8 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
         Try
 
             System.Threading.Thread.CurrentThread.CurrentCulture = System.Globalization.CultureInfo.CreateSpecificCulture("en-US")
-            la.Initialize(xmlFilePath)
-            la.SaveConnect()
+            XmlFileWriter.Initialize(xmlFilePath)
+            XmlFileWriter.SaveConnect()
             Me.TargetName = mIDCard.TargetName
             Me.RAd = mIDCard.GetRAd
             Me.DEd = mIDCard.GetDEd
@@ -160,7 +160,7 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
             WriteCompStarsInfo()
             WriteCompStars()
             WriteOtherInfo()
-            la.SaveDisconnect()
+            XmlFileWriter.SaveDisconnect()
             Return True
         Catch ex As Exception
             Return False
@@ -172,38 +172,38 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
         ' With Resume Next, a failing attribute is skipped and writing goes on. Errors raised here
         ' never reach the Catch in SaveIDCard.
         On Error Resume Next
-        la.SaveElement("AAVSOinfo")
-        la.SaveAttribute("TargetName", TargetName)
-        la.SaveAttribute("RA", RAd)
-        la.SaveAttribute("DE", DEd)
-        la.SaveAttribute("Designation", Designation)
-        la.SaveAttribute("ChartID", ChartID)
-        la.SaveAttribute("VarType", VariabilityType)
-        la.SaveAttribute("MinMag", MinMag)
-        la.SaveAttribute("MaxMag", MaxMag)
-        la.SaveAttribute("Period", Period)
-        la.SaveAttribute("Comment", Comment)
-        la.StopElement()
+        XmlFileWriter.SaveElement("AAVSOinfo")
+        XmlFileWriter.SaveAttribute("TargetName", TargetName)
+        XmlFileWriter.SaveAttribute("RA", RAd)
+        XmlFileWriter.SaveAttribute("DE", DEd)
+        XmlFileWriter.SaveAttribute("Designation", Designation)
+        XmlFileWriter.SaveAttribute("ChartID", ChartID)
+        XmlFileWriter.SaveAttribute("VarType", VariabilityType)
+        XmlFileWriter.SaveAttribute("MinMag", MinMag)
+        XmlFileWriter.SaveAttribute("MaxMag", MaxMag)
+        XmlFileWriter.SaveAttribute("Period", Period)
+        XmlFileWriter.SaveAttribute("Comment", Comment)
+        XmlFileWriter.StopElement()
     End Sub
 
     Private Sub WriteOtherInfo()
         On Error Resume Next
-        la.SaveElement("ClosingInfo")
-        la.SaveAttribute("TargetStarBmV", TargetStarBmV.ToString)
+        XmlFileWriter.SaveElement("ClosingInfo")
+        XmlFileWriter.SaveAttribute("TargetStarBmV", TargetStarBmV.ToString)
         ' CreationDate is taken from the current Julian date, converted back to a date.
-        la.SaveAttribute("CreationDate", Base.DateFromJD(Base.JDNow()).ToString)
-        la.SaveAttribute("CreatedWith", "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
-        la.StopElement()
+        XmlFileWriter.SaveAttribute("CreationDate", Base.DateFromJD(Base.JDNow()).ToString)
+        XmlFileWriter.SaveAttribute("CreatedWith", "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion())
+        XmlFileWriter.StopElement()
     End Sub
 
     Private Sub WriteCompStarsInfo()
         On Error Resume Next
-        la.SaveElement("CompStarsInfo")
+        XmlFileWriter.SaveElement("CompStarsInfo")
         ' The counts are the full list sizes and include stars marked Disabled.
-        la.SaveAttribute("NbrCheckStars", ListOfCheckStars.Count)
-        la.SaveAttribute("NbrRefStars", ListOfRefStars.Count)
-        la.SaveAttribute("NbrCompStars", ListOfCompStars.Count)
-        la.StopElement()
+        XmlFileWriter.SaveAttribute("NbrCheckStars", ListOfCheckStars.Count)
+        XmlFileWriter.SaveAttribute("NbrRefStars", ListOfRefStars.Count)
+        XmlFileWriter.SaveAttribute("NbrCompStars", ListOfCompStars.Count)
+        XmlFileWriter.StopElement()
     End Sub
 
     Private Sub WriteCompStars()
@@ -249,191 +249,191 @@ Public Class IDCardWriter ' This is to write XML AAVSO ID cards
         ' with its error and calc flag.
         ComputeMissingMagnitudes(mCompStar.PCS)
         Select Case Usage
-            Case "C" : CompStarCounter += 1 : la.SaveElement("CompStar-" & CompStarCounter.ToString)
-            Case "R" : RefStarCounter += 1 : la.SaveElement("RefStar-" & RefStarCounter.ToString)
+            Case "C" : CompStarCounter += 1 : XmlFileWriter.SaveElement("CompStar-" & CompStarCounter.ToString)
+            Case "R" : RefStarCounter += 1 : XmlFileWriter.SaveElement("RefStar-" & RefStarCounter.ToString)
             ' Every check star gets the same name, CheckStar-1, and the counters are not touched.
-            Case "Chk" : la.SaveElement("CheckStar-1")
+            Case "Chk" : XmlFileWriter.SaveElement("CheckStar-1")
             ' An unknown usage writes nothing for this star and leaves both counters unchanged.
             Case Else : Exit Sub
         End Select
-        la.SaveAttribute("Origin", mCompStar.PCS.Source.ToString)
-        la.SaveAttribute("Id", mCompStar.PCS.Id)
-        la.SaveAttribute("Label", mCompStar.PCS.Label)
+        XmlFileWriter.SaveAttribute("Origin", mCompStar.PCS.Source.ToString)
+        XmlFileWriter.SaveAttribute("Id", mCompStar.PCS.Id)
+        XmlFileWriter.SaveAttribute("Label", mCompStar.PCS.Label)
         ' A star position of exactly 0.0 falls back to the catalog entry's position, so a star
         ' that really lies at RA 0 or DE 0 takes the PCS value.
         If mCompStar.RAd = 0.0 Then
-            la.SaveAttribute("RA", mCompStar.PCS.RAd)
+            XmlFileWriter.SaveAttribute("RA", mCompStar.PCS.RAd)
         Else
-            la.SaveAttribute("RA", mCompStar.RAd)
+            XmlFileWriter.SaveAttribute("RA", mCompStar.RAd)
         End If
         If mCompStar.DEd = 0.0 Then
-            la.SaveAttribute("DEC", mCompStar.PCS.DEd)
+            XmlFileWriter.SaveAttribute("DEC", mCompStar.PCS.DEd)
         Else
-            la.SaveAttribute("DEC", mCompStar.DEd)
+            XmlFileWriter.SaveAttribute("DEC", mCompStar.DEd)
         End If
         ' A magnitude of exactly 0.0 counts as absent. That band's value, error and calc
         ' attributes are all left out, even if the star's true magnitude is 0.
         If mCompStar.PCS.BigUmag <> 0.0 Then
-            la.SaveAttribute("U", FormatDoubleWithPrecision(mCompStar.PCS.BigUmag, 4))
-            la.SaveAttribute("Uerr", FormatDoubleWithPrecision(mCompStar.PCS.BigU_sig, 4))
-            la.SaveAttribute("Ucalc", mCompStar.PCS.BigUcalc)
+            XmlFileWriter.SaveAttribute("U", FormatDoubleWithPrecision(mCompStar.PCS.BigUmag, 4))
+            XmlFileWriter.SaveAttribute("Uerr", FormatDoubleWithPrecision(mCompStar.PCS.BigU_sig, 4))
+            XmlFileWriter.SaveAttribute("Ucalc", mCompStar.PCS.BigUcalc)
         End If
         If mCompStar.PCS.Bmag <> 0.0 Then
-            la.SaveAttribute("B", FormatDoubleWithPrecision(mCompStar.PCS.Bmag, 4))
-            la.SaveAttribute("Berr", FormatDoubleWithPrecision(mCompStar.PCS.B_sig, 4))
-            la.SaveAttribute("Bcalc", mCompStar.PCS.Bcalc)
+            XmlFileWriter.SaveAttribute("B", FormatDoubleWithPrecision(mCompStar.PCS.Bmag, 4))
+            XmlFileWriter.SaveAttribute("Berr", FormatDoubleWithPrecision(mCompStar.PCS.B_sig, 4))
+            XmlFileWriter.SaveAttribute("Bcalc", mCompStar.PCS.Bcalc)
         End If
         If mCompStar.PCS.Vmag <> 0.0 Then
-            la.SaveAttribute("V", FormatDoubleWithPrecision(mCompStar.PCS.Vmag, 4))
-            la.SaveAttribute("Verr", FormatDoubleWithPrecision(mCompStar.PCS.V_sig, 4))
-            la.SaveAttribute("Vcalc", mCompStar.PCS.Vcalc)
+            XmlFileWriter.SaveAttribute("V", FormatDoubleWithPrecision(mCompStar.PCS.Vmag, 4))
+            XmlFileWriter.SaveAttribute("Verr", FormatDoubleWithPrecision(mCompStar.PCS.V_sig, 4))
+            XmlFileWriter.SaveAttribute("Vcalc", mCompStar.PCS.Vcalc)
         End If
         If mCompStar.PCS.BigRmag <> 0.0 Then
             If IsVSXStar Then
-                la.SaveAttribute("Rc", FormatDoubleWithPrecision(mCompStar.PCS.BigRmag, 4))
-                la.SaveAttribute("Rcerr", FormatDoubleWithPrecision(mCompStar.PCS.BigR_sig, 4))
-                la.SaveAttribute("Rcalc", mCompStar.PCS.BigRcalc)
+                XmlFileWriter.SaveAttribute("Rc", FormatDoubleWithPrecision(mCompStar.PCS.BigRmag, 4))
+                XmlFileWriter.SaveAttribute("Rcerr", FormatDoubleWithPrecision(mCompStar.PCS.BigR_sig, 4))
+                XmlFileWriter.SaveAttribute("Rcalc", mCompStar.PCS.BigRcalc)
             Else
-                la.SaveAttribute("R", FormatDoubleWithPrecision(mCompStar.PCS.BigRmag, 4))
-                la.SaveAttribute("Rerr", FormatDoubleWithPrecision(mCompStar.PCS.BigR_sig, 4))
-                la.SaveAttribute("Rcalc", mCompStar.PCS.BigRcalc)
+                XmlFileWriter.SaveAttribute("R", FormatDoubleWithPrecision(mCompStar.PCS.BigRmag, 4))
+                XmlFileWriter.SaveAttribute("Rerr", FormatDoubleWithPrecision(mCompStar.PCS.BigR_sig, 4))
+                XmlFileWriter.SaveAttribute("Rcalc", mCompStar.PCS.BigRcalc)
             End If
         End If
         If mCompStar.PCS.BigImag <> 0.0 Then
             If IsVSXStar Then
-                la.SaveAttribute("Ic", FormatDoubleWithPrecision(mCompStar.PCS.BigImag, 4))
-                la.SaveAttribute("Icerr", FormatDoubleWithPrecision(mCompStar.PCS.BigI_sig, 4))
-                la.SaveAttribute("Icalc", mCompStar.PCS.BigIcalc)
+                XmlFileWriter.SaveAttribute("Ic", FormatDoubleWithPrecision(mCompStar.PCS.BigImag, 4))
+                XmlFileWriter.SaveAttribute("Icerr", FormatDoubleWithPrecision(mCompStar.PCS.BigI_sig, 4))
+                XmlFileWriter.SaveAttribute("Icalc", mCompStar.PCS.BigIcalc)
             Else
-                la.SaveAttribute("I", FormatDoubleWithPrecision(mCompStar.PCS.BigImag, 4))
-                la.SaveAttribute("Ierr", FormatDoubleWithPrecision(mCompStar.PCS.BigI_sig, 4))
-                la.SaveAttribute("Icalc", mCompStar.PCS.BigIcalc)
+                XmlFileWriter.SaveAttribute("I", FormatDoubleWithPrecision(mCompStar.PCS.BigImag, 4))
+                XmlFileWriter.SaveAttribute("Ierr", FormatDoubleWithPrecision(mCompStar.PCS.BigI_sig, 4))
+                XmlFileWriter.SaveAttribute("Icalc", mCompStar.PCS.BigIcalc)
             End If
         End If
         If mCompStar.PCS.umag <> 0.0 Then
-            la.SaveAttribute("SU", FormatDoubleWithPrecision(mCompStar.PCS.umag, 4))
-            la.SaveAttribute("SUerr", FormatDoubleWithPrecision(mCompStar.PCS.u_sig, 4))
-            la.SaveAttribute("SUcalc", mCompStar.PCS.ucalc)
+            XmlFileWriter.SaveAttribute("SU", FormatDoubleWithPrecision(mCompStar.PCS.umag, 4))
+            XmlFileWriter.SaveAttribute("SUerr", FormatDoubleWithPrecision(mCompStar.PCS.u_sig, 4))
+            XmlFileWriter.SaveAttribute("SUcalc", mCompStar.PCS.ucalc)
         End If
         If mCompStar.PCS.gmag <> 0.0 Then
-            la.SaveAttribute("SG", FormatDoubleWithPrecision(mCompStar.PCS.gmag, 4))
-            la.SaveAttribute("SGerr", FormatDoubleWithPrecision(mCompStar.PCS.g_sig, 4))
-            la.SaveAttribute("SGcalc", mCompStar.PCS.gcalc)
+            XmlFileWriter.SaveAttribute("SG", FormatDoubleWithPrecision(mCompStar.PCS.gmag, 4))
+            XmlFileWriter.SaveAttribute("SGerr", FormatDoubleWithPrecision(mCompStar.PCS.g_sig, 4))
+            XmlFileWriter.SaveAttribute("SGcalc", mCompStar.PCS.gcalc)
         End If
         If mCompStar.PCS.rmag <> 0.0 Then
-            la.SaveAttribute("SR", FormatDoubleWithPrecision(mCompStar.PCS.rmag, 4))
-            la.SaveAttribute("SRerr", FormatDoubleWithPrecision(mCompStar.PCS.r_sig, 4))
-            la.SaveAttribute("SRcalc", mCompStar.PCS.rcalc)
+            XmlFileWriter.SaveAttribute("SR", FormatDoubleWithPrecision(mCompStar.PCS.rmag, 4))
+            XmlFileWriter.SaveAttribute("SRerr", FormatDoubleWithPrecision(mCompStar.PCS.r_sig, 4))
+            XmlFileWriter.SaveAttribute("SRcalc", mCompStar.PCS.rcalc)
         End If
         If mCompStar.PCS.imag <> 0.0 Then
-            la.SaveAttribute("SI", FormatDoubleWithPrecision(mCompStar.PCS.imag, 4))
-            la.SaveAttribute("SIerr", FormatDoubleWithPrecision(mCompStar.PCS.i_sig, 4))
-            la.SaveAttribute("SIcalc", mCompStar.PCS.icalc)
+            XmlFileWriter.SaveAttribute("SI", FormatDoubleWithPrecision(mCompStar.PCS.imag, 4))
+            XmlFileWriter.SaveAttribute("SIerr", FormatDoubleWithPrecision(mCompStar.PCS.i_sig, 4))
+            XmlFileWriter.SaveAttribute("SIcalc", mCompStar.PCS.icalc)
         End If
         If mCompStar.PCS.zmag <> 0.0 Then
-            la.SaveAttribute("SZ", FormatDoubleWithPrecision(mCompStar.PCS.zmag, 4))
-            la.SaveAttribute("SZerr", FormatDoubleWithPrecision(mCompStar.PCS.z_sig, 4))
-            la.SaveAttribute("SZcalc", mCompStar.PCS.zcalc)
+            XmlFileWriter.SaveAttribute("SZ", FormatDoubleWithPrecision(mCompStar.PCS.zmag, 4))
+            XmlFileWriter.SaveAttribute("SZerr", FormatDoubleWithPrecision(mCompStar.PCS.z_sig, 4))
+            XmlFileWriter.SaveAttribute("SZcalc", mCompStar.PCS.zcalc)
         End If
         ' H, J and K are written without a calc attribute.
         If mCompStar.PCS.Hmag <> 0.0 Then
-            la.SaveAttribute("H", FormatDoubleWithPrecision(mCompStar.PCS.Hmag, 4))
-            la.SaveAttribute("Herr", FormatDoubleWithPrecision(mCompStar.PCS.H_sig, 4))
+            XmlFileWriter.SaveAttribute("H", FormatDoubleWithPrecision(mCompStar.PCS.Hmag, 4))
+            XmlFileWriter.SaveAttribute("Herr", FormatDoubleWithPrecision(mCompStar.PCS.H_sig, 4))
         End If
         If mCompStar.PCS.Jmag <> 0.0 Then
-            la.SaveAttribute("J", FormatDoubleWithPrecision(mCompStar.PCS.Jmag, 4))
-            la.SaveAttribute("Jerr", FormatDoubleWithPrecision(mCompStar.PCS.J_sig, 4))
+            XmlFileWriter.SaveAttribute("J", FormatDoubleWithPrecision(mCompStar.PCS.Jmag, 4))
+            XmlFileWriter.SaveAttribute("Jerr", FormatDoubleWithPrecision(mCompStar.PCS.J_sig, 4))
         End If
         If mCompStar.PCS.Kmag <> 0.0 Then
-            la.SaveAttribute("K", FormatDoubleWithPrecision(mCompStar.PCS.Kmag, 4))
-            la.SaveAttribute("Kerr", FormatDoubleWithPrecision(mCompStar.PCS.K_sig, 4))
+            XmlFileWriter.SaveAttribute("K", FormatDoubleWithPrecision(mCompStar.PCS.Kmag, 4))
+            XmlFileWriter.SaveAttribute("Kerr", FormatDoubleWithPrecision(mCompStar.PCS.K_sig, 4))
         End If
-        la.SaveAttribute("Disabled", mCompStar.Disabled)
-        la.SaveAttribute("Comment", mCompStar.PCS.Comment)
-        la.StopElement()
+        XmlFileWriter.SaveAttribute("Disabled", mCompStar.Disabled)
+        XmlFileWriter.SaveAttribute("Comment", mCompStar.PCS.Comment)
+        XmlFileWriter.StopElement()
     End Sub
 
     Private Sub WriteOnePCS(mStar As PhotometricCatalogBase.PCS, Usage As String)
         On Error Resume Next
         ComputeMissingMagnitudes(mStar)
         Select Case Usage
-            Case "C" : CompStarCounter += 1 : la.SaveElement("CompStar-" & CompStarCounter.ToString)
-            Case "R" : RefStarCounter += 1 : la.SaveElement("RefStar-" & RefStarCounter.ToString)
-            Case "Chk" : la.SaveElement("CheckStar-1")
+            Case "C" : CompStarCounter += 1 : XmlFileWriter.SaveElement("CompStar-" & CompStarCounter.ToString)
+            Case "R" : RefStarCounter += 1 : XmlFileWriter.SaveElement("RefStar-" & RefStarCounter.ToString)
+            Case "Chk" : XmlFileWriter.SaveElement("CheckStar-1")
             Case Else : Exit Sub
         End Select
-        la.SaveAttribute("Origin", mStar.Source.ToString)
-        la.SaveAttribute("Id", mStar.Id)
+        XmlFileWriter.SaveAttribute("Origin", mStar.Source.ToString)
+        XmlFileWriter.SaveAttribute("Id", mStar.Id)
         If IsSomething(mStar.Label) = True Then
-            la.SaveAttribute("Label", mStar.Label)
+            XmlFileWriter.SaveAttribute("Label", mStar.Label)
         End If
-        la.SaveAttribute("RA", mStar.RAd)
-        la.SaveAttribute("DEC", mStar.DEd)
+        XmlFileWriter.SaveAttribute("RA", mStar.RAd)
+        XmlFileWriter.SaveAttribute("DEC", mStar.DEd)
 
         If mStar.BigUmag <> 0.0 Then
-            la.SaveAttribute("U", FormatDoubleWithPrecision(mStar.BigUmag, 4))
-            la.SaveAttribute("Uerr", FormatDoubleWithPrecision(mStar.BigU_sig, 4))
-            la.SaveAttribute("Ucalc", mStar.BigUcalc)
+            XmlFileWriter.SaveAttribute("U", FormatDoubleWithPrecision(mStar.BigUmag, 4))
+            XmlFileWriter.SaveAttribute("Uerr", FormatDoubleWithPrecision(mStar.BigU_sig, 4))
+            XmlFileWriter.SaveAttribute("Ucalc", mStar.BigUcalc)
         End If
         If mStar.Bmag <> 0.0 Then
-            la.SaveAttribute("B", FormatDoubleWithPrecision(mStar.Bmag, 4))
-            la.SaveAttribute("Berr", FormatDoubleWithPrecision(mStar.B_sig, 4))
-            la.SaveAttribute("Bcalc", mStar.Bcalc)
+            XmlFileWriter.SaveAttribute("B", FormatDoubleWithPrecision(mStar.Bmag, 4))
+            XmlFileWriter.SaveAttribute("Berr", FormatDoubleWithPrecision(mStar.B_sig, 4))
+            XmlFileWriter.SaveAttribute("Bcalc", mStar.Bcalc)
         End If
         If mStar.Vmag <> 0.0 Then
-            la.SaveAttribute("V", FormatDoubleWithPrecision(mStar.Vmag, 4))
-            la.SaveAttribute("Verr", FormatDoubleWithPrecision(mStar.V_sig, 4))
-            la.SaveAttribute("Vcalc", mStar.Vcalc)
+            XmlFileWriter.SaveAttribute("V", FormatDoubleWithPrecision(mStar.Vmag, 4))
+            XmlFileWriter.SaveAttribute("Verr", FormatDoubleWithPrecision(mStar.V_sig, 4))
+            XmlFileWriter.SaveAttribute("Vcalc", mStar.Vcalc)
         End If
         If mStar.BigRmag <> 0.0 Then
-            la.SaveAttribute("R", FormatDoubleWithPrecision(mStar.BigRmag, 4))
-            la.SaveAttribute("Rerr", FormatDoubleWithPrecision(mStar.BigR_sig, 4))
-            la.SaveAttribute("Rcalc", mStar.BigRcalc)
+            XmlFileWriter.SaveAttribute("R", FormatDoubleWithPrecision(mStar.BigRmag, 4))
+            XmlFileWriter.SaveAttribute("Rerr", FormatDoubleWithPrecision(mStar.BigR_sig, 4))
+            XmlFileWriter.SaveAttribute("Rcalc", mStar.BigRcalc)
         End If
         If mStar.BigImag <> 0.0 Then
-            la.SaveAttribute("I", FormatDoubleWithPrecision(mStar.BigImag, 4))
-            la.SaveAttribute("Ierr", FormatDoubleWithPrecision(mStar.BigI_sig, 4))
-            la.SaveAttribute("Icalc", mStar.BigIcalc)
+            XmlFileWriter.SaveAttribute("I", FormatDoubleWithPrecision(mStar.BigImag, 4))
+            XmlFileWriter.SaveAttribute("Ierr", FormatDoubleWithPrecision(mStar.BigI_sig, 4))
+            XmlFileWriter.SaveAttribute("Icalc", mStar.BigIcalc)
         End If
         If mStar.umag <> 0.0 Then
-            la.SaveAttribute("SU", FormatDoubleWithPrecision(mStar.umag, 4))
-            la.SaveAttribute("SUerr", FormatDoubleWithPrecision(mStar.u_sig, 4))
-            la.SaveAttribute("SUcalc", mStar.ucalc)
+            XmlFileWriter.SaveAttribute("SU", FormatDoubleWithPrecision(mStar.umag, 4))
+            XmlFileWriter.SaveAttribute("SUerr", FormatDoubleWithPrecision(mStar.u_sig, 4))
+            XmlFileWriter.SaveAttribute("SUcalc", mStar.ucalc)
         End If
         If mStar.gmag <> 0.0 Then
-            la.SaveAttribute("SG", FormatDoubleWithPrecision(mStar.gmag, 4))
-            la.SaveAttribute("SGerr", FormatDoubleWithPrecision(mStar.g_sig, 4))
-            la.SaveAttribute("SGcalc", mStar.gcalc)
+            XmlFileWriter.SaveAttribute("SG", FormatDoubleWithPrecision(mStar.gmag, 4))
+            XmlFileWriter.SaveAttribute("SGerr", FormatDoubleWithPrecision(mStar.g_sig, 4))
+            XmlFileWriter.SaveAttribute("SGcalc", mStar.gcalc)
         End If
         If mStar.rmag <> 0.0 Then
-            la.SaveAttribute("SR", FormatDoubleWithPrecision(mStar.rmag, 4))
-            la.SaveAttribute("SRerr", FormatDoubleWithPrecision(mStar.r_sig, 4))
-            la.SaveAttribute("SRcalc", mStar.rcalc)
+            XmlFileWriter.SaveAttribute("SR", FormatDoubleWithPrecision(mStar.rmag, 4))
+            XmlFileWriter.SaveAttribute("SRerr", FormatDoubleWithPrecision(mStar.r_sig, 4))
+            XmlFileWriter.SaveAttribute("SRcalc", mStar.rcalc)
         End If
         If mStar.imag <> 0.0 Then
-            la.SaveAttribute("SI", FormatDoubleWithPrecision(mStar.imag, 4))
-            la.SaveAttribute("SIerr", FormatDoubleWithPrecision(mStar.i_sig, 4))
-            la.SaveAttribute("SIcalc", mStar.icalc)
+            XmlFileWriter.SaveAttribute("SI", FormatDoubleWithPrecision(mStar.imag, 4))
+            XmlFileWriter.SaveAttribute("SIerr", FormatDoubleWithPrecision(mStar.i_sig, 4))
+            XmlFileWriter.SaveAttribute("SIcalc", mStar.icalc)
         End If
         If mStar.zmag <> 0.0 Then
-            la.SaveAttribute("SZ", FormatDoubleWithPrecision(mStar.zmag, 4))
-            la.SaveAttribute("SZerr", FormatDoubleWithPrecision(mStar.z_sig, 4))
-            la.SaveAttribute("SZcalc", mStar.zcalc)
+            XmlFileWriter.SaveAttribute("SZ", FormatDoubleWithPrecision(mStar.zmag, 4))
+            XmlFileWriter.SaveAttribute("SZerr", FormatDoubleWithPrecision(mStar.z_sig, 4))
+            XmlFileWriter.SaveAttribute("SZcalc", mStar.zcalc)
         End If
         If mStar.Hmag <> 0.0 Then
-            la.SaveAttribute("H", FormatDoubleWithPrecision(mStar.Hmag, 4))
-            la.SaveAttribute("Herr", FormatDoubleWithPrecision(mStar.H_sig, 4))
+            XmlFileWriter.SaveAttribute("H", FormatDoubleWithPrecision(mStar.Hmag, 4))
+            XmlFileWriter.SaveAttribute("Herr", FormatDoubleWithPrecision(mStar.H_sig, 4))
         End If
         If mStar.Jmag <> 0.0 Then
-            la.SaveAttribute("J", FormatDoubleWithPrecision(mStar.Jmag, 4))
-            la.SaveAttribute("Jerr", FormatDoubleWithPrecision(mStar.J_sig, 4))
+            XmlFileWriter.SaveAttribute("J", FormatDoubleWithPrecision(mStar.Jmag, 4))
+            XmlFileWriter.SaveAttribute("Jerr", FormatDoubleWithPrecision(mStar.J_sig, 4))
         End If
         If mStar.Kmag <> 0.0 Then
-            la.SaveAttribute("K", FormatDoubleWithPrecision(mStar.Kmag, 4))
-            la.SaveAttribute("Kerr", FormatDoubleWithPrecision(mStar.K_sig, 4))
+            XmlFileWriter.SaveAttribute("K", FormatDoubleWithPrecision(mStar.Kmag, 4))
+            XmlFileWriter.SaveAttribute("Kerr", FormatDoubleWithPrecision(mStar.K_sig, 4))
         End If
-        la.SaveAttribute("Comment", mStar.Comment)
-        la.StopElement()
+        XmlFileWriter.SaveAttribute("Comment", mStar.Comment)
+        XmlFileWriter.StopElement()
     End Sub
 
 End Class
