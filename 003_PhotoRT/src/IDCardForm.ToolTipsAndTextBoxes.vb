@@ -191,8 +191,8 @@ Partial Public Class IDCardForm
             Dim BigUmag As Double = GetAAVSOmagForBand(CompStar, "U")
             Dim Bmag As Double = GetAAVSOmagForBand(CompStar, "B")
             Dim Vmag As Double = GetAAVSOmagForBand(CompStar, "V")
-            Dim ImEx1mag As Double = GetAAVSOmagForBand(CompStar, "Rc")
-            Dim ImEx2mag As Double = GetAAVSOmagForBand(CompStar, "Ic")
+            Dim BigRmag As Double = GetAAVSOmagForBand(CompStar, "Rc")
+            Dim BigImag As Double = GetAAVSOmagForBand(CompStar, "Ic")
             Dim umag As Double = GetAAVSOmagForBand(CompStar, "SU")
             Dim gmag As Double = GetAAVSOmagForBand(CompStar, "SG")
             Dim rmag As Double = GetAAVSOmagForBand(CompStar, "SR")
@@ -203,18 +203,18 @@ Partial Public Class IDCardForm
                 NAME1 = AddLine(NAME1, "B-V", ReplaceNaNWithDashes(AddTrailingZeroesFrac(Math.Round(Bmag - Vmag, Precision0), Precision0)))
                 NAME1 = AddLine(NAME1, "B", ReplaceNaNWithDashes(AddTrailingZeroesFrac(Bmag, Precision0)))
                 NAME1 = AddLine(NAME1, "V", ReplaceNaNWithDashes(AddTrailingZeroesFrac(Vmag, Precision0)))
-                If ((ImEx1mag <> 0D) AndAlso (Not Double.IsNaN(ImEx1mag)) AndAlso (Not HugeValue(ImEx1mag))) Then
-                    NAME1 = AddLine(NAME1, "R", ReplaceNaNWithDashes(AddTrailingZeroesFrac(ImEx1mag, Precision0)))
+                If ((BigRmag <> 0D) AndAlso (Not Double.IsNaN(BigRmag)) AndAlso (Not HugeValue(BigRmag))) Then
+                    NAME1 = AddLine(NAME1, "R", ReplaceNaNWithDashes(AddTrailingZeroesFrac(BigRmag, Precision0)))
                 End If
-                If ((ImEx2mag <> 0D) AndAlso (Not Double.IsNaN(ImEx2mag)) AndAlso (Not HugeValue(ImEx2mag))) Then
-                    NAME1 = AddLine(NAME1, "I", ReplaceNaNWithDashes(AddTrailingZeroesFrac(ImEx2mag, Precision0)))
+                If ((BigImag <> 0D) AndAlso (Not Double.IsNaN(BigImag)) AndAlso (Not HugeValue(BigImag))) Then
+                    NAME1 = AddLine(NAME1, "I", ReplaceNaNWithDashes(AddTrailingZeroesFrac(BigImag, Precision0)))
                 End If
             Else
                 Dim BigUmagerr As Double = GetAAVSOmagErrForBand(CompStar, "U")
                 Dim Bmagerr As Double = GetAAVSOmagErrForBand(CompStar, "B")
                 Dim Vmagerr As Double = GetAAVSOmagErrForBand(CompStar, "V")
-                Dim ImEx1magerr As Double = GetAAVSOmagErrForBand(CompStar, "Rc")
-                Dim ImEx2magerr As Double = GetAAVSOmagErrForBand(CompStar, "Ic")
+                Dim BigRmagerr As Double = GetAAVSOmagErrForBand(CompStar, "Rc")
+                Dim BigImagerr As Double = GetAAVSOmagErrForBand(CompStar, "Ic")
                 Dim umagerr As Double = GetAAVSOmagErrForBand(CompStar, "SU")
                 Dim gmagerr As Double = GetAAVSOmagErrForBand(CompStar, "SG")
                 Dim rmagerr As Double = GetAAVSOmagErrForBand(CompStar, "SR")
@@ -231,11 +231,11 @@ Partial Public Class IDCardForm
                 If (HugeValue(Vmagerr)) Then
                     Vmagerr = Double.NaN
                 End If
-                If (HugeValue(ImEx1magerr)) Then
-                    ImEx1magerr = Double.NaN
+                If (HugeValue(BigRmagerr)) Then
+                    BigRmagerr = Double.NaN
                 End If
-                If (HugeValue(ImEx2magerr)) Then
-                    ImEx2magerr = Double.NaN
+                If (HugeValue(BigImagerr)) Then
+                    BigImagerr = Double.NaN
                 End If
                 If (HugeValue(umagerr)) Then
                     umagerr = Double.NaN
@@ -268,11 +268,11 @@ Partial Public Class IDCardForm
                 End If
                 NAME1 = AddLine(NAME1, "B", BuildOneCell(Bmag, Bmagerr))
                 NAME1 = AddLine(NAME1, "V", BuildOneCell(Vmag, Vmagerr))
-                If ((ImEx1mag <> 0D) AndAlso (Not (Double.IsNaN(ImEx1mag)))) Then
-                    NAME1 = AddLine(NAME1, "R", BuildOneCell(ImEx1mag, ImEx1magerr))
+                If ((BigRmag <> 0D) AndAlso (Not (Double.IsNaN(BigRmag)))) Then
+                    NAME1 = AddLine(NAME1, "R", BuildOneCell(BigRmag, BigRmagerr))
                 End If
-                If ((ImEx2mag <> 0D) AndAlso (Not (Double.IsNaN(ImEx2mag)))) Then
-                    NAME1 = AddLine(NAME1, "I", BuildOneCell(ImEx2mag, ImEx2magerr))
+                If ((BigImag <> 0D) AndAlso (Not (Double.IsNaN(BigImag)))) Then
+                    NAME1 = AddLine(NAME1, "I", BuildOneCell(BigImag, BigImagerr))
                 End If
                 If ((umag <> 0D) AndAlso (Not (Double.IsNaN(umag)))) Then
                     NAME1 = AddLine(NAME1, "u", BuildOneCell(umag, umagerr))
