@@ -193,7 +193,7 @@ Public Class AAVSOCompStarSelectorForm
                 .EditMode = DataGridViewEditMode.EditOnEnter
                 .RowHeadersVisible = False
                 .RowsDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-                .RowTemplate.Height = SY(18)
+                .RowTemplate.Height = SY(DGVRowHeight)
                 .SelectionMode = DataGridViewSelectionMode.FullRowSelect
 
                 .ColumnHeadersVisible = True

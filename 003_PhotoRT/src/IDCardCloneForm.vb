@@ -197,7 +197,7 @@ Public Class IDCardCloneForm
                 .MultiSelect = mTrue
                 .RowHeadersVisible = mFalse
                 .RowsDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-                .RowTemplate.Height = SY(18)
+                .RowTemplate.Height = SY(DGVRowHeight)
                 .SelectionMode = DataGridViewSelectionMode.FullRowSelect
                 .ColumnHeadersVisible = mTrue
                 .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize

@@ -238,7 +238,7 @@ Public Class IDCardFOVForm
                 .EditMode = DataGridViewEditMode.EditOnEnter
                 .RowHeadersVisible = False
                 .RowsDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-                .RowTemplate.Height = SY(18)
+                .RowTemplate.Height = SY(DGVRowHeight)
                 .SelectionMode = DataGridViewSelectionMode.FullRowSelect
                 .ColumnHeadersVisible = True
                 .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
