@@ -229,15 +229,15 @@ Partial Public Class FitsFile
   ''' Returns Nothing while mFastBitMap has not been built.
   ''' </summary>
   Public Function fBitMap() As Bitmap
-    Dim frmg As Bitmap
+    Dim FastBitmapImage As Bitmap
 
     Try
-      frmg = mFastBitMap.BaseBitmap
+      FastBitmapImage = mFastBitMap.BaseBitmap
     Catch ex As Exception
-      frmg = Nothing
+      FastBitmapImage = Nothing
     End Try
 
-    Return frmg
+    Return FastBitmapImage
   End Function
 
   ''' <summary>
@@ -292,15 +292,15 @@ Validate3naxes:
           Dim FullFileDirectory As String = IO.Path.GetDirectoryName(FileName)
           Dim FullFileLeft As String = IO.Path.GetFileNameWithoutExtension(FileName)
           Dim FullFileExtension As String = IO.Path.GetExtension(FileName)
-          Dim OutoutfileFullName As String = FullFileDirectory + "\" + FullFileLeft + ".3fit"
+          Dim OutputFileFullName As String = FullFileDirectory + "\" + FullFileLeft + ".3fit"
           ' Any earlier .3fit with the same base name is replaced. FitsFile3naxes converts from
           ' this copy, and the original name is passed alongside.
-          If IO.File.Exists(OutoutfileFullName) Then IO.File.Delete(OutoutfileFullName)
-          IO.File.Copy(mFileName, OutoutfileFullName)
+          If IO.File.Exists(OutputFileFullName) Then IO.File.Delete(OutputFileFullName)
+          IO.File.Copy(mFileName, OutputFileFullName)
           Wait(1.1, False)
-          Dim My3naxesFile As FitsFile3naxes = New FitsFile3naxes(OutoutfileFullName, FileName)
-          Dim resdiz As Boolean = My3naxesFile.ConvertFile()
-          If resdiz = False Then
+          Dim My3naxesFile As FitsFile3naxes = New FitsFile3naxes(OutputFileFullName, FileName)
+          Dim Converted As Boolean = My3naxesFile.ConvertFile()
+          If Converted = False Then
             WaitCursor(False)
             ErrorMessage = "Cannot load file: " + mFileName
             Exit Function
@@ -505,8 +505,8 @@ Validate3naxes:
 
       'Convert inches to mm if required
       If GetKeyValue("FOCALLEN") <> "" Then
-        Dim pk As String = GetKeyComment("FOCALLEN") '1000   /[inches] Focal Length (inches)
-        If pk.ToUpper.Contains("INCH") Then
+        Dim FocalLengthComment As String = GetKeyComment("FOCALLEN") '1000   /[inches] Focal Length (inches)
+        If FocalLengthComment.ToUpper.Contains("INCH") Then
           Dim focn As Double = GetKeyValue("FOCALLEN") * 25.4
           UpdateKeyValue("FOCALLEN", focn.ToString, "FOCALLEN converted to mm. Modified by Phoranso")
           FitsModified = True
@@ -1531,39 +1531,39 @@ Validate3naxes:
   ''' </summary>
   Public Function RAd(ByRef RAdValue As Double) As Boolean
     Try
-      Dim poraDeg As Boolean = False
-      Dim Srac As String = GetKeyValue("OBJCTRA")
-      If IsNothing(Srac) OrElse Srac = "" OrElse Srac = "00 00 00" Then
-        Srac = GetKeyValue("RA")
-        If IsNothing(Srac) OrElse Srac = "" Then
-          Srac = GetKeyValue("CRVAL1")
-          If IsNothing(Srac) OrElse Srac = "" Then
-            Srac = GetKeyValue("RA_OBJ")
-            If IsNothing(Srac) OrElse Srac = "" Then
+      Dim ValueInHours As Boolean = False
+      Dim KeyValue As String = GetKeyValue("OBJCTRA")
+      If IsNothing(KeyValue) OrElse KeyValue = "" OrElse KeyValue = "00 00 00" Then
+        KeyValue = GetKeyValue("RA")
+        If IsNothing(KeyValue) OrElse KeyValue = "" Then
+          KeyValue = GetKeyValue("CRVAL1")
+          If IsNothing(KeyValue) OrElse KeyValue = "" Then
+            KeyValue = GetKeyValue("RA_OBJ")
+            If IsNothing(KeyValue) OrElse KeyValue = "" Then
               Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": RA information missing in Fitsfile", Nothing)
               Return False
             End If
-            poraDeg = True
+            ValueInHours = True
           End If
         End If
       End If
 
-      If Left(Srac, 1) = "'" Then
+      If Left(KeyValue, 1) = "'" Then
         'Hour format
-        Srac = StringRemoveFirstChar(StringRemoveLastChar(Srac))
+        KeyValue = StringRemoveFirstChar(StringRemoveLastChar(KeyValue))
       End If
 
-      Srac = Replace(Srac, ",", ".")
-      Srac = Replace(Srac, ":", " ")
+      KeyValue = Replace(KeyValue, ",", ".")
+      KeyValue = Replace(KeyValue, ":", " ")
 
-      If Srac.Contains(" ") Then
+      If KeyValue.Contains(" ") Then
         'RA format
-        RAdValue = ConvertSpaceDelimitedRAtoDegrees(Srac)
+        RAdValue = ConvertSpaceDelimitedRAtoDegrees(KeyValue)
       Else
         'DEGREE format
-        RAdValue = CType(Srac, Double)
+        RAdValue = CType(KeyValue, Double)
       End If
-      If poraDeg Then RAdValue *= 15
+      If ValueInHours Then RAdValue *= 15
       Return True
 
     Catch ex As Exception
@@ -1577,14 +1577,14 @@ Validate3naxes:
   ''' </summary>
   Public Function DEd(ByRef DEdValue As Double) As Boolean
     Try
-      Dim Srac As String = GetKeyValue("OBJCTDEC")
-      If IsNothing(Srac) OrElse Srac = "" OrElse Srac = "+00 00 00" Then
-        Srac = GetKeyValue("DEC")
-        If IsNothing(Srac) OrElse Srac = "" Then
-          Srac = GetKeyValue("CRVAL2")
-          If IsNothing(Srac) OrElse Srac = "" Then
-            Srac = GetKeyValue("DEC_OBJ")
-            If IsNothing(Srac) OrElse Srac = "" Then
+      Dim KeyValue As String = GetKeyValue("OBJCTDEC")
+      If IsNothing(KeyValue) OrElse KeyValue = "" OrElse KeyValue = "+00 00 00" Then
+        KeyValue = GetKeyValue("DEC")
+        If IsNothing(KeyValue) OrElse KeyValue = "" Then
+          KeyValue = GetKeyValue("CRVAL2")
+          If IsNothing(KeyValue) OrElse KeyValue = "" Then
+            KeyValue = GetKeyValue("DEC_OBJ")
+            If IsNothing(KeyValue) OrElse KeyValue = "" Then
               Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": Dec information missing in Fitsfile", Nothing)
               Return False
             End If
@@ -1592,19 +1592,19 @@ Validate3naxes:
         End If
       End If
 
-      If Left(Srac, 1) = "'" Then
+      If Left(KeyValue, 1) = "'" Then
         'Degree format
-        Srac = StringRemoveFirstChar(StringRemoveLastChar(Srac))
+        KeyValue = StringRemoveFirstChar(StringRemoveLastChar(KeyValue))
       End If
 
-      Srac = Replace(Srac, ",", ".")
-      Srac = Replace(Srac, ":", " ")
-      If Srac.Contains(" ") Then
+      KeyValue = Replace(KeyValue, ",", ".")
+      KeyValue = Replace(KeyValue, ":", " ")
+      If KeyValue.Contains(" ") Then
         'DEC format
-        DEdValue = ConvertSpaceDelimitedDECtoDegrees(Srac)
+        DEdValue = ConvertSpaceDelimitedDECtoDegrees(KeyValue)
       Else
         'DEGREE format
-        DEdValue = CType(Srac, Double)
+        DEdValue = CType(KeyValue, Double)
       End If
       Return True
 
@@ -1618,12 +1618,12 @@ Validate3naxes:
 
   Public Function NAXIS1(ByRef NAXIS1Value As Integer) As Boolean
     Try
-      Dim Srac As String = GetKeyValue("NAXIS1")
-      If IsNothing(Srac) OrElse Srac = "" Then
+      Dim KeyValue As String = GetKeyValue("NAXIS1")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": NAXIS1 information missing in Fitsfile", Nothing)
         Return False
       End If
-      NAXIS1Value = CType(Srac, Integer)
+      NAXIS1Value = CType(KeyValue, Integer)
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - NAXIS1 exception - " + ex.Message, Nothing)
@@ -1633,12 +1633,12 @@ Validate3naxes:
 
   Public Function NAXIS2(ByRef NAXIS2Value As Integer) As Boolean
     Try
-      Dim Srac As String = GetKeyValue("NAXIS2")
-      If IsNothing(Srac) OrElse Srac = "" Then
+      Dim KeyValue As String = GetKeyValue("NAXIS2")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": NAXIS2 information missing in Fitsfile", Nothing)
         Return False
       End If
-      NAXIS2Value = CType(Srac, Integer)
+      NAXIS2Value = CType(KeyValue, Integer)
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - NAXIS2 exception - " + ex.Message, Nothing)
@@ -1715,9 +1715,9 @@ Validate3naxes:
       If IsNothing(pcrota1) OrElse pcrota1 = "" Then
         Dim num As Double = CType(GetKeyValue("CD1_2"), Double)
         Dim den As Double = CType(GetKeyValue("CD1_1"), Double)
-        Dim radana As Double = Math.Atan2(num, den)
-        Dim degreesana As Double = radana * (180 / Math.PI)
-        CROTA1 = 180.0 - degreesana
+        Dim AngleRad As Double = Math.Atan2(num, den)
+        Dim AngleDeg As Double = AngleRad * (180 / Math.PI)
+        CROTA1 = 180.0 - AngleDeg
       Else
         CROTA1 = CType(pcrota1, Double)
       End If
