@@ -17,7 +17,7 @@ Public Class AstapSolver
         Return "ASTAP"
     End Function
 
-    Public Overrides Function Connect(Optional foo As Boolean = True) As Boolean
+    Public Overrides Function Connect(Optional DeleteResultsFile As Boolean = True) As Boolean
         Return True
     End Function
 
@@ -118,7 +118,7 @@ Public Class AstapSolver
                 ' The solver works on the original path, not on the temp copy. -extract2 with the
                 ' SNR threshold makes it write a star .csv beside the image.
                 Arguments_astap2 = " -f " + """" + FitsFilePath + """" + " -extract2 " + PM.MainLevel.SNRforStarDetection.ToString(System.Globalization.CultureInfo.InvariantCulture) + " "
-                Dim FolderKiller As New LowLevelProcessKiller
+                Dim ProcessKiller As New LowLevelProcessKiller
                 Dim TimeoutLoopTimer As New LoopTimer
 
                 ' The timer starts before the process, so launch time counts against MaxSolveTime.
@@ -148,7 +148,7 @@ Public Class AstapSolver
                 ' Timeout is tested before abort. A timed-out solver may have half-updated the
                 ' image, so the original is copied back over it.
                 If TimeoutLoopTimer.TimerActive = False Then
-                    FolderKiller.KillProcessById(SolvingProcess.Id)
+                    ProcessKiller.KillProcessById(SolvingProcess.Id)
                     EnableAbortButton(False)
                     PhotoRT.BlindSolveIsRunning = False
                     IO.File.Copy(TempFitsFilePath, FitsFilePath, True)
@@ -160,7 +160,7 @@ Public Class AstapSolver
 
                 If Base.IsSomething(ParentFitsFile.ParentIDCardForm) Then
                     If ParentFitsFile.ParentIDCardForm.AbortButtonClicked = True Then
-                        FolderKiller.KillProcessById(SolvingProcess.Id)
+                        ProcessKiller.KillProcessById(SolvingProcess.Id)
                         IO.File.Copy(TempFitsFilePath, FitsFilePath, True)
                         TimeoutLoopTimer.TimerStop()
                         EnableAbortButton(False)

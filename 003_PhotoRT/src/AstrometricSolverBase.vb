@@ -114,7 +114,7 @@ Public MustInherit Class AstrometricSolverBase
     Public Overridable Function SupportsBlindSolving() As Boolean
         Return False
     End Function
-    Public Overridable Function Connect(Optional foo As Boolean = True) As Boolean
+    Public Overridable Function Connect(Optional DeleteResultsFile As Boolean = True) As Boolean
         Return False
     End Function
     Public Sub EnableAbortButton(Status As Boolean)
@@ -172,16 +172,16 @@ Public MustInherit Class AstrometricSolverBase
             ' Dispose ThreadLocal to release resources
             threadLocalWCS.Dispose()
 
-            Dim foo1 As Boolean
-            ' Photometry modes not listed here leave foo1 False, so the method returns False.
+            Dim Succeeded As Boolean
+            ' Photometry modes not listed here leave Succeeded False, so the method returns False.
             Select Case ParentFitsFile.PhotometryMode
                 Case ePhotometryMode.SingleFile
-                    foo1 = True
+                    Succeeded = True
                 Case ePhotometryMode.MultiFile, ePhotometryMode.DiscoverVariables
-                    foo1 = ParentFitsFile.BuildListOfMatchedStars(PM)
+                    Succeeded = ParentFitsFile.BuildListOfMatchedStars(PM)
             End Select
 
-            Return foo1 AndAlso ParentFitsFile.ListOfExtractedStars.Count > 0
+            Return Succeeded AndAlso ParentFitsFile.ListOfExtractedStars.Count > 0
 
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "Computation of extracted stars coordinates failed", Nothing)
@@ -206,14 +206,14 @@ Public MustInherit Class AstrometricSolverBase
                     Exit For
                 End If
             Next
-            Dim foo1 As Boolean
+            Dim Succeeded As Boolean
             Select Case ParentFitsFile.PhotometryMode
                 Case ePhotometryMode.SingleFile
-                    foo1 = ParentFitsFile.BuildListOfMatchedStars(PM)
+                    Succeeded = ParentFitsFile.BuildListOfMatchedStars(PM)
                 Case Else
-                    foo1 = True
+                    Succeeded = True
             End Select
-            Return foo1 AndAlso ParentFitsFile.ListOfExtractedStars.Count > 0
+            Return Succeeded AndAlso ParentFitsFile.ListOfExtractedStars.Count > 0
         Catch ex As Exception
             Logger.Log(Logger.LogType.ErrorM, "Computation of extracted stars coordinates failed", Nothing)
             Return False

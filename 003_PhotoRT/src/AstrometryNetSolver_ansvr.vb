@@ -33,7 +33,7 @@ Public Class AstrometryNetSolver_ansvr
         Return True
     End Function
 
-    Public Overrides Function Connect(Optional foo As Boolean = True) As Boolean
+    Public Overrides Function Connect(Optional DeleteResultsFile As Boolean = True) As Boolean
         Try
             ' Paths are resolved only on the first call, from the per-user local application data
             ' folder; every call checks that the server's bash is there.

@@ -26,8 +26,8 @@ Public Class PinPoint32bitSolver
     ''' </summary>
     Public Sub New(mPM As PersistentMemory)
         MyBase.New(mPM)
-        Dim foo As New FitsFile(True) With {.FileName = PhotoRT.DocumentsFolder & "\foo.txt"}
-        MyBase.SetFitsFile(foo)
+        Dim PlaceholderFitsFile As New FitsFile(True) With {.FileName = PhotoRT.DocumentsFolder & "\foo.txt"}
+        MyBase.SetFitsFile(PlaceholderFitsFile)
         PM = mPM
     End Sub
 

@@ -27,7 +27,7 @@ Public Class PinPoint64bitSolver
         Return PP_PlateSolver.EngineVersion
     End Function
 
-    Public Overrides Function Connect(Optional foo As Boolean = True) As Boolean
+    Public Overrides Function Connect(Optional DeleteResultsFile As Boolean = True) As Boolean
         Try
             ' The COM object is created once per instance and reused. Reading EngineVersion proves
             ' it works; if that throws, IsConnected stays False and the next call retries.
@@ -159,8 +159,8 @@ Public Class PinPoint64bitSolver
                 ' Prepare to run a background process
                 Dim start_info As New ProcessStartInfo
                 ' Set the process start information.
-                Dim strAppplicationFolder As String = System.AppDomain.CurrentDomain.BaseDirectory
-                start_info.FileName = strAppplicationFolder + "PhoransoPP64AllSky.exe"
+                Dim ApplicationFolder As String = System.AppDomain.CurrentDomain.BaseDirectory
+                start_info.FileName = ApplicationFolder + "PhoransoPP64AllSky.exe"
                 ' The arguments are positional: "SolveAllSky", image path, memory folder, RA
                 ' hours, Dec degrees, catalog path, image scale, max solve time, max stars, SNR
                 ' and catalog max magnitude. They must stay in the order PhoransoPP64AllSky.exe

@@ -33,7 +33,7 @@ Public Class PlateSolve3Solver
     ''' Checks only the file on disk: it exists, ends in .exe, its name starts with PlateSolve3,
     ''' and it starts with "MZ". The program is never launched.
     ''' </summary>
-    Public Overrides Function Connect(Optional foo As Boolean = True) As Boolean
+    Public Overrides Function Connect(Optional DeleteResultsFile As Boolean = True) As Boolean
         Try
 
             ' Verify the file exists

@@ -29,7 +29,7 @@ Public Class WCSAutoSolver
         Return True
     End Function
 
-    Public Overrides Function Connect(Optional ByVal foo As Boolean = True) As Boolean
+    Public Overrides Function Connect(Optional ByVal DeleteResultsFile As Boolean = True) As Boolean
         Return True
     End Function
 
