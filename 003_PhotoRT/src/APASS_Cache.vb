@@ -42,8 +42,7 @@ Public Class APASS_Cache
                 DebugLogger.DebugLog_Add(GMN("RetrieveAPASS10data"), "cache file found")
                 Using cacheFileStream As New FileStream(cacheFile, FileMode.Open)
                     Dim xmlSerializer As New XmlSerializer(GetType(List(Of APASS_DR10.DR10Star)))
-                    Dim deserializedList As List(Of APASS_DR10.DR10Star) = DirectCast(xmlSerializer.Deserialize(cacheFileStream), List(Of APASS_DR10.DR10Star))
-                    Return deserializedList
+                    Return DirectCast(xmlSerializer.Deserialize(cacheFileStream), List(Of APASS_DR10.DR10Star))
                 End Using
             End If
 
@@ -296,8 +295,7 @@ Public Class APASS_Cache
         Dim myBase64 As String = Convert.ToBase64String(ByteArray)
         ' "/" is a path separator and "+" and "=" are awkward in filenames, so they are mapped to
         ' "_" and "-" or removed.
-        Dim FixedMybase64 As String = myBase64.Replace("/", "_").Replace("+", "-").Replace("=", "")
-        Return FixedMybase64
+        Return myBase64.Replace("/", "_").Replace("+", "-").Replace("=", "")
     End Function
 
     Private Function DecodeFromFilename(filename As String) As Tuple(Of Double, Double, Double, Double)

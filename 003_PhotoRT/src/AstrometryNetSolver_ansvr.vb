@@ -758,8 +758,7 @@ Public Class AstrometryNetSolver_ansvr
     Public Function RemoveFolderFromPath(ByVal filePath As String, ByVal folderName As String) As String
         Dim directoryPart As String = Path.GetDirectoryName(filePath)
         Dim newDirectory As String = directoryPart.Replace(folderName, String.Empty)
-        Dim newPath As String = Path.Combine(newDirectory, Path.GetFileName(filePath))
-        Return newPath
+        Return Path.Combine(newDirectory, Path.GetFileName(filePath))
     End Function
 
     ''' <summary>

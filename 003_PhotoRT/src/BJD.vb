@@ -132,8 +132,7 @@ Public Class BJD
         End If
         ' Example: JD 2451545.0 gives JL 2451545, FR 0.5, D 1, m 1 and y 2000, which is 1 January
         ' 2000 at 12:00.
-        Dim ddate As Date = Date.FromOADate(DateSerial(y, m, D).ToOADate + FR)
-        Return ddate
+        Return Date.FromOADate(DateSerial(y, m, D).ToOADate + FR)
     End Function
 
     '''<summary>Returns the number of leap second offsets between UTC and TAI between 1972 (when leap seconds were introduced) and the year 2020. The table holds the number of leap seconds inserted in every year.</summary>

@@ -2344,8 +2344,7 @@ Validate3naxes:
         ParentIDCardForm.ReportProgress("Extracting stars...")
       End If
 
-      Dim BrStars As Boolean = RunPExtractorProcess(FileName, 1.5, 1.5, False)
-      Return BrStars
+      Return RunPExtractorProcess(FileName, 1.5, 1.5, False)
     Catch ex As Exception
       Return False
     End Try
@@ -2461,8 +2460,7 @@ Validate3naxes:
 
   Public Function ComputeRaDecOfExtractedStars(PM As PersistentMemory) As Boolean
     'Default behavior
-    Dim Success As Boolean = Solver.ComputeRaDecOfExtractedStars(PM)
-    Return Success
+    Return Solver.ComputeRaDecOfExtractedStars(PM)
   End Function
 
   ''' <summary>
