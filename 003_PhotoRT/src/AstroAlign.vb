@@ -254,7 +254,7 @@ Public Class AstroAlign
         ' never more than the other matches available. For example, 4 matches give 3, 2 give
         ' 1, and 30 give 24 capped to 10. It counts matches other than the Ransac seed.
         Dim totalInvariants As Integer = matches.Count,
-            minMatches As Double = Math.Min(totalInvariants - 1, CInt(Base.Max(1, Base.Min(10, CInt(totalInvariants * MIN_MATCHES_FRACTION))))),
+            minMatches As Double = Math.Min(totalInvariants - 1, Base.Max(1, Base.Min(10, CInt(totalInvariants * MIN_MATCHES_FRACTION)))),
             bestInlierIdxs As List(Of Integer) = Nothing,
             bestTrans As AffineTransform
 
@@ -320,7 +320,7 @@ Public Class AstroAlign
                 ToArray()
 
             ' Use best fitting pts to fit polynomial
-            Dim numBestFitCPs As Integer = CInt(Base.Max(6, CInt(sortedSrc.Length * MIN_MATCHES_FRACTION))),
+            Dim numBestFitCPs As Integer = Base.Max(6, CInt(sortedSrc.Length * MIN_MATCHES_FRACTION)),
                 bestSrc As New List(Of StarPoint),
                 bestTgt As New List(Of StarPoint)
             For i As Integer = 0 To numBestFitCPs - 1
@@ -524,7 +524,7 @@ Public Class AstroAlign
         Dim numRows As Integer = img.GetLength(0),
             numCols As Integer = img.GetLength(1),
             totalPixels As Long = CLng(numRows) * numCols,
-            nBins As Integer = CInt(Base.Min(65536, Base.Max(1024, CInt(Math.Sqrt(totalPixels)))))
+            nBins As Integer = Base.Min(65536, Base.Max(1024, CInt(Math.Sqrt(totalPixels))))
 
         Dim globalMin As Double = Double.MaxValue, globalMax As Double = Double.MinValue
         Dim sync As New Object()
@@ -1138,7 +1138,7 @@ Public Class AstroAlign
     End Function
 
     Private Shared Function Clamp(v As Integer, lo As Integer, hi As Integer) As Integer
-        Return CInt(Base.Max(lo, Base.Min(hi, v)))
+        Return Base.Max(lo, Base.Min(hi, v))
     End Function
 
 #End Region
