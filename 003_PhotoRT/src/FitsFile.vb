@@ -1684,23 +1684,23 @@ Validate3naxes:
 
   End Function
 
-  Public Function TR2_i(ByRef TR1 As Double()) As Boolean
-    ReDim TR1(0 To 14)
-    TR1(0) = CType(GetKeyValue("TR2_0"), Double)
-    TR1(1) = CType(GetKeyValue("TR2_1"), Double)
-    TR1(2) = CType(GetKeyValue("TR2_2"), Double)
-    TR1(3) = CType(GetKeyValue("TR2_3"), Double)
-    TR1(4) = CType(GetKeyValue("TR2_4"), Double)
-    TR1(5) = CType(GetKeyValue("TR2_5"), Double)
-    TR1(6) = CType(GetKeyValue("TR2_6"), Double)
-    TR1(7) = CType(GetKeyValue("TR2_7"), Double)
-    TR1(8) = CType(GetKeyValue("TR2_8"), Double)
-    TR1(9) = CType(GetKeyValue("TR2_9"), Double)
-    TR1(10) = CType(GetKeyValue("TR2_10"), Double)
-    TR1(11) = CType(GetKeyValue("TR2_11"), Double)
-    TR1(12) = CType(GetKeyValue("TR2_12"), Double)
-    TR1(13) = CType(GetKeyValue("TR2_13"), Double)
-    TR1(14) = CType(GetKeyValue("TR2_14"), Double)
+  Public Function TR2_i(ByRef TR2 As Double()) As Boolean
+    ReDim TR2(0 To 14)
+    TR2(0) = CType(GetKeyValue("TR2_0"), Double)
+    TR2(1) = CType(GetKeyValue("TR2_1"), Double)
+    TR2(2) = CType(GetKeyValue("TR2_2"), Double)
+    TR2(3) = CType(GetKeyValue("TR2_3"), Double)
+    TR2(4) = CType(GetKeyValue("TR2_4"), Double)
+    TR2(5) = CType(GetKeyValue("TR2_5"), Double)
+    TR2(6) = CType(GetKeyValue("TR2_6"), Double)
+    TR2(7) = CType(GetKeyValue("TR2_7"), Double)
+    TR2(8) = CType(GetKeyValue("TR2_8"), Double)
+    TR2(9) = CType(GetKeyValue("TR2_9"), Double)
+    TR2(10) = CType(GetKeyValue("TR2_10"), Double)
+    TR2(11) = CType(GetKeyValue("TR2_11"), Double)
+    TR2(12) = CType(GetKeyValue("TR2_12"), Double)
+    TR2(13) = CType(GetKeyValue("TR2_13"), Double)
+    TR2(14) = CType(GetKeyValue("TR2_14"), Double)
 
   End Function
 
