@@ -1786,15 +1786,15 @@ Validate3naxes:
 
   Public Function ImageType(ByRef mType As String) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("IMAGETYP")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
-        ttyp = GetKeyValue("IMGTYPE")
-        If IsNothing(ttyp) OrElse ttyp = "" Then
+      Dim KeyValue As String = GetKeyValue("IMAGETYP")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
+        KeyValue = GetKeyValue("IMGTYPE")
+        If IsNothing(KeyValue) OrElse KeyValue = "" Then
           Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": Image type information missing in FitsFile", Nothing)
           Return False
         End If
       End If
-      mType = ttyp.Split(CType(" ", Char()))(0) 'remove spaces (FRAME = 'Light Frame')
+      mType = KeyValue.Split(CType(" ", Char()))(0) 'remove spaces (FRAME = 'Light Frame')
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - ImageType exception - " + ex.Message, Nothing)
@@ -1804,16 +1804,16 @@ Validate3naxes:
 
   Public Function Temperature(ByRef mTemp As Double) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("CCD-TEMP")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
-        ttyp = GetKeyValue("SET-TEMP")
-        If IsNothing(ttyp) Then
+      Dim KeyValue As String = GetKeyValue("CCD-TEMP")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
+        KeyValue = GetKeyValue("SET-TEMP")
+        If IsNothing(KeyValue) Then
           Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": Temperature information missing in FitsFile", Nothing)
           Return False
         End If
       End If
-      ttyp = Replace(ttyp, ",", ".")
-      mTemp = CType(ttyp, Double)
+      KeyValue = Replace(KeyValue, ",", ".")
+      mTemp = CType(KeyValue, Double)
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - Temperature exception - " + ex.Message, Nothing)
@@ -1837,12 +1837,12 @@ Validate3naxes:
 
   Public Function XBinning(ByRef XBin As Integer) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("XBINNING")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
+      Dim KeyValue As String = GetKeyValue("XBINNING")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": XBinning information missing in FitsFile", Nothing)
         Return False
       End If
-      XBin = CType(ttyp, Integer)
+      XBin = CType(KeyValue, Integer)
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - XBinning exception - " + ex.Message, Nothing)
@@ -1852,12 +1852,12 @@ Validate3naxes:
 
   Public Function YBinning(ByRef YBin As Integer) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("YBINNING")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
+      Dim KeyValue As String = GetKeyValue("YBINNING")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": YBinning information missing in FitsFile", Nothing)
         Return False
       End If
-      YBin = CType(ttyp, Integer)
+      YBin = CType(KeyValue, Integer)
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - YBinning exception - " + ex.Message, Nothing)
@@ -1895,16 +1895,16 @@ Validate3naxes:
 
   Public Function Exposure(ByRef ExpValue As Double) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("EXPTIME")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
-        ttyp = GetKeyValue("EXPOSURE")
-        If IsNothing(ttyp) OrElse ttyp = "" Then
+      Dim KeyValue As String = GetKeyValue("EXPTIME")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
+        KeyValue = GetKeyValue("EXPOSURE")
+        If IsNothing(KeyValue) OrElse KeyValue = "" Then
           Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": Exposure information missing in FitsFile", Nothing)
           Return False
         End If
       End If
-      ttyp = Replace(ttyp, ",", ".")
-      ExpValue = CType(ttyp, Double)
+      KeyValue = Replace(KeyValue, ",", ".")
+      ExpValue = CType(KeyValue, Double)
       Return True
     Catch ex As Exception
       Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": FitsFile - Exposure exception - " + ex.Message, Nothing)
@@ -1914,12 +1914,12 @@ Validate3naxes:
 
   Public Function Pedestal(ByRef PedestalValue As Integer) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("PEDESTAL")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
+      Dim KeyValue As String = GetKeyValue("PEDESTAL")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": Pedestal information missing in FitsFile", Nothing)
         Return False
       Else
-        PedestalValue = CType(ttyp, Integer)
+        PedestalValue = CType(KeyValue, Integer)
         Return True
       End If
     Catch ex As Exception
@@ -2019,15 +2019,15 @@ Validate3naxes:
 
   Public Function ScopeDiameter(ByRef DiamValue As Double) As Boolean
     Try
-      Dim ttyp As String = GetKeyValue("APTDIA")
-      If IsNothing(ttyp) OrElse ttyp = "" Then
+      Dim KeyValue As String = GetKeyValue("APTDIA")
+      If IsNothing(KeyValue) OrElse KeyValue = "" Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": APTDIA information missing in FitsFile", Nothing)
         Return False
       End If
-      ttyp = Replace(ttyp, ",", ".")
+      KeyValue = Replace(KeyValue, ",", ".")
       ' APTDIA is read in millimetres and returned in metres, e.g. 200 gives 0.2. Zero counts as
       ' missing.
-      DiamValue = CType(ttyp, Double) / 1000
+      DiamValue = CType(KeyValue, Double) / 1000
       If DiamValue = 0.0 Then
         Logger.Log(Logger.LogType.ErrorM, ExtractFileNameFromPath(FileName) + ": APTDIA information missing in FitsFile", Nothing)
         Return False
