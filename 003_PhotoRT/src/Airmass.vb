@@ -151,8 +151,8 @@ Public Class Airmass
             Dim SqT = T * T
             Dim Temp = 102.93735 + 1.71946 * T + 0.00046 * SqT
             Temp = Temp * Math.PI / 180.0
-            Dim TemRA As Double = RAdeg * Math.PI / 180.0
-            Dim TemDE As Double = DEdeg * Math.PI / 180.0
+            Dim RArad As Double = RAdeg * Math.PI / 180.0
+            Dim DErad As Double = DEdeg * Math.PI / 180.0
             Dim Lon As Double
 
             ' This sets Eccentricity, which the next lines read.
@@ -163,10 +163,10 @@ Public Class Airmass
             Dim LonRad As Double = Lon * Math.PI / 180.0
             ' 0.0056932 degrees is about 20.5 arcseconds. Dividing by cos(dec) makes the result
             ' very large near the poles.
-            AberationDeltaRadeg = -0.0056932 * (Math.Cos(TemRA) * Math.Cos(LonRad) * Math.Cos(EpsilonRad) + Math.Sin(TemRA) * Math.Sin(LonRad)) / Math.Cos(TemDE)
-            AberationDeltaRadeg = AberationDeltaRadeg + Eccentricity * 0.0056932 * (Math.Cos(TemRA) * Math.Cos(Temp) * Math.Cos(EpsilonRad) + Math.Sin(TemRA) * Math.Sin(Temp)) / Math.Cos(TemDE)
-            AberationDeltaDecdeg = -0.0056932 * (Math.Cos(LonRad) * Math.Cos(EpsilonRad) * (Math.Tan(EpsilonRad) * Math.Cos(TemDE) - Math.Sin(TemRA) * Math.Sin(TemDE)) + Math.Cos(TemRA) * Math.Sin(TemDE) * Math.Sin(LonRad))
-            AberationDeltaDecdeg = AberationDeltaDecdeg + Eccentricity * 0.0056932 * (Math.Cos(Temp) * Math.Cos(EpsilonRad) * (Math.Tan(EpsilonRad) * Math.Cos(TemDE) - Math.Sin(TemRA) * Math.Sin(TemDE)) + Math.Cos(TemRA) * Math.Sin(TemDE) * Math.Sin(Temp))
+            AberationDeltaRadeg = -0.0056932 * (Math.Cos(RArad) * Math.Cos(LonRad) * Math.Cos(EpsilonRad) + Math.Sin(RArad) * Math.Sin(LonRad)) / Math.Cos(DErad)
+            AberationDeltaRadeg = AberationDeltaRadeg + Eccentricity * 0.0056932 * (Math.Cos(RArad) * Math.Cos(Temp) * Math.Cos(EpsilonRad) + Math.Sin(RArad) * Math.Sin(Temp)) / Math.Cos(DErad)
+            AberationDeltaDecdeg = -0.0056932 * (Math.Cos(LonRad) * Math.Cos(EpsilonRad) * (Math.Tan(EpsilonRad) * Math.Cos(DErad) - Math.Sin(RArad) * Math.Sin(DErad)) + Math.Cos(RArad) * Math.Sin(DErad) * Math.Sin(LonRad))
+            AberationDeltaDecdeg = AberationDeltaDecdeg + Eccentricity * 0.0056932 * (Math.Cos(Temp) * Math.Cos(EpsilonRad) * (Math.Tan(EpsilonRad) * Math.Cos(DErad) - Math.Sin(RArad) * Math.Sin(DErad)) + Math.Cos(RArad) * Math.Sin(DErad) * Math.Sin(Temp))
             Return True
 
         Catch ex As Exception

@@ -53,12 +53,12 @@ Public Class WcsLibClient
 
         Try
 
-            Dim intSize As Integer = System.Runtime.InteropServices.Marshal.SizeOf(GetType(Double))
+            Dim doubleSize As Integer = System.Runtime.InteropServices.Marshal.SizeOf(GetType(Double))
 
-            wcs.crpix = Marshal.AllocHGlobal(crpix.Length * intSize)
+            wcs.crpix = Marshal.AllocHGlobal(crpix.Length * doubleSize)
             Marshal.Copy(crpix, 0, wcs.crpix, crpix.Length)
 
-            wcs.crval = Marshal.AllocHGlobal(crval.Length * intSize)
+            wcs.crval = Marshal.AllocHGlobal(crval.Length * doubleSize)
             Marshal.Copy(crval, 0, wcs.crval, crval.Length)
 
             wcs.cd = Marshal.AllocHGlobal(4 * Marshal.SizeOf(GetType(Double)))
