@@ -344,7 +344,7 @@ Public Class WCSAutoSolver
                 PixelXYtoRADecDegrees(ExtractedStar.X, ExtractedStar.Y, ExtractedStar.RAd, ExtractedStar.DEd)
                 ExtractedStar.HFD = -1 'not computed currently
                 ' The SNR is clamped to Int32.MaxValue because CInt would overflow above it.
-                ExtractedStar.snr = If(ObjectCataloguer.Signal_to_Noise_SNR(i) <= 2147483647.0, CInt(ObjectCataloguer.Signal_to_Noise_SNR(i)), Int32.MaxValue)
+                ExtractedStar.snr = If(ObjectCataloguer.Signal_to_Noise_SNR(i) <= Int32.MaxValue, CInt(ObjectCataloguer.Signal_to_Noise_SNR(i)), Int32.MaxValue)
                 ExtractedStar.flux = CLng(ObjectCataloguer.Centroids_Volume(i))
                 ExtractedStar.FWHM = -1 'not computed currently
                 ParentFitsFile.ListOfExtractedStars.Add(ExtractedStar)
