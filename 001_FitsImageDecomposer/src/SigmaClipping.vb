@@ -98,8 +98,8 @@ Public Module SigmaClipping
             Return QuickSelect(arr, N \ 2)
         Else
             ' For even N, the Median is the average of the two middle values.
-            Dim lowerMed As Double = QuickSelect(CType(arr.Clone(), Double()), N \ 2)
-            Dim upperMed As Double = QuickSelect(CType(arr.Clone(), Double()), N \ 2 - 1)
+            Dim upperMed As Double = QuickSelect(CType(arr.Clone(), Double()), N \ 2)
+            Dim lowerMed As Double = QuickSelect(CType(arr.Clone(), Double()), N \ 2 - 1)
 
             Return (lowerMed + upperMed) / 2.0
         End If
