@@ -512,14 +512,13 @@ Public Module FitsImageDecomposition
             ' hold its lock, so one fill takes a whole component and a pixel joins at most one
             ' component.
             If _fluxMatrix(row, col) > _BgMetrics.LocalBgMetrics(row, col)(2) Then
-                ' From here on, minCol and maxCol hold row indices and minRow and maxRow hold
-                ' column indices. They feed the BoundingBox below in the same (top, left, bottom,
-                ' right) order used for the region boxes.
-                Dim minCol As Integer = row
-                Dim maxCol As Integer = row
+                ' The bounds feed the BoundingBox below in the same (top, left, bottom, right)
+                ' order used for the region boxes.
+                Dim minRow As Integer = row
+                Dim maxRow As Integer = row
 
-                Dim minRow As Integer = col
-                Dim maxRow As Integer = col
+                Dim minCol As Integer = col
+                Dim maxCol As Integer = col
 
                 Dim connectPixels As New List(Of FluxPixel)
                 Dim queue As New Queue(Of FluxPixel)
@@ -537,10 +536,10 @@ Public Module FitsImageDecomposition
                         Dim currentRow As Integer = current.Row
                         Dim currentCol As Integer = current.Col
 
-                        If currentRow < minCol Then minCol = currentRow
-                        If currentRow > maxCol Then maxCol = currentRow
-                        If currentCol < minRow Then minRow = currentCol
-                        If currentCol > maxRow Then maxRow = currentCol
+                        If currentRow < minRow Then minRow = currentRow
+                        If currentRow > maxRow Then maxRow = currentRow
+                        If currentCol < minCol Then minCol = currentCol
+                        If currentCol > maxCol Then maxCol = currentCol
 
                         ' Explore 8 neighbors
                         For dr As Integer = -1 To 1
@@ -559,10 +558,10 @@ Public Module FitsImageDecomposition
                                         queue.Enqueue(New FluxPixel(nRow, nCol, _fluxMatrix(nRow, nCol)))
 
                                         ' Expand bounding box right away as well
-                                        If nRow < minCol Then minCol = nRow
-                                        If nRow > maxCol Then maxCol = nRow
-                                        If nCol < minRow Then minRow = nCol
-                                        If nCol > maxRow Then maxRow = nCol
+                                        If nRow < minRow Then minRow = nRow
+                                        If nRow > maxRow Then maxRow = nRow
+                                        If nCol < minCol Then minCol = nCol
+                                        If nCol > maxCol Then maxCol = nCol
                                     End If
                                 End If
                             Next
@@ -572,10 +571,10 @@ Public Module FitsImageDecomposition
 
                 ' A component spanning one step or less on either axis (at most 2 pixels wide or
                 ' tall) is dropped with no centroids. For example, a 2x10 streak is rejected.
-                If maxRow - minRow <= 1 Or maxCol - minCol <= 1 Then
+                If maxCol - minCol <= 1 Or maxRow - minRow <= 1 Then
                     Return centroids
                 End If
-                Dim localBbox As New BoundingBox(minCol, minRow, maxCol, maxRow)
+                Dim localBbox As New BoundingBox(minRow, minCol, maxRow, maxCol)
 
 
 
