@@ -455,8 +455,8 @@ Public Module FitsImageDecomposition
             If centerFluxGammaFilter > 1 Then centerFluxGammaFilter = 1
 
             Dim trimmedPeaks As New List(Of FluxPixel)
-            ' Find global max flux in region
-            Dim localGlobalMaxFlux As Double = 0
+            ' Find max flux in the area
+            Dim areaMaxFlux As Double = 0
             For Each fPeak As FluxPixel In _BgMetrics.AllFluxPeaks
                 ' The tests are strict, so peaks lying on the box edges are excluded. For the
                 ' whole image that drops every peak in the first and last row and column.
@@ -465,8 +465,8 @@ Public Module FitsImageDecomposition
                         fPeak.Col > bbox.Left AndAlso
                             fPeak.Col < bbox.Right Then
                     trimmedPeaks.Add(fPeak)
-                    If fPeak.Value > localGlobalMaxFlux Then
-                        localGlobalMaxFlux = fPeak.Value
+                    If fPeak.Value > areaMaxFlux Then
+                        areaMaxFlux = fPeak.Value
                     End If
                 End If
             Next
@@ -482,10 +482,10 @@ Public Module FitsImageDecomposition
             If ((centerFluxGammaFilter >= 0) And (centerFluxGammaFilter < 1)) Then
                 ' Both logs need positive inputs. Math.Log10 returns negative infinity for 0 (as
                 ' when no peak lies in the area) and NaN for negative values.
-                Dim logRegionalMaxFlux As Double = Math.Log10(_BgMetrics.GlobalBackgroundThreshold)
-                Dim logGlobalImgMaxFlux As Double = Math.Log10(localGlobalMaxFlux)
+                Dim logGlobalThreshold As Double = Math.Log10(_BgMetrics.GlobalBackgroundThreshold)
+                Dim logAreaMaxFlux As Double = Math.Log10(areaMaxFlux)
 
-                Dim logcenterFluxFilter As Double = logRegionalMaxFlux + (((logGlobalImgMaxFlux - logRegionalMaxFlux) * (1 - centerFluxGammaFilter)))
+                Dim logcenterFluxFilter As Double = logGlobalThreshold + (((logAreaMaxFlux - logGlobalThreshold) * (1 - centerFluxGammaFilter)))
                 localMinThreshold = 10 ^ logcenterFluxFilter
             End If
             Return GetConnectedComponents(trimmedPeaks.ToArray(), CDbl(localMinThreshold), shapeCriteria)
