@@ -488,7 +488,7 @@ Public Module FitsImageDecomposition
                 Dim logcenterFluxFilter As Double = logGlobalThreshold + (((logAreaMaxFlux - logGlobalThreshold) * (1 - centerFluxGammaFilter)))
                 localMinThreshold = 10 ^ logcenterFluxFilter
             End If
-            Return GetConnectedComponents(trimmedPeaks.ToArray(), CDbl(localMinThreshold), shapeCriteria)
+            Return GetConnectedComponents(trimmedPeaks.ToArray(), localMinThreshold, shapeCriteria)
 
         End Function
 
