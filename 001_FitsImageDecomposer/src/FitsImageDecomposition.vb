@@ -18,7 +18,7 @@ Public Module FitsImageDecomposition
             _fluxMatrix = fluxMatrix
 
             ' This call fills _BgMetrics itself. BgMetrics is only valid after it returns.
-            Dim bgMetrics As BackgroundMetrics = EstimateGlobalBackgroundMetrics(sigmaThreshold:=sigmaTreshold)
+            EstimateGlobalBackgroundMetrics(sigmaThreshold:=sigmaTreshold)
 
         End Sub
 
@@ -52,7 +52,6 @@ Public Module FitsImageDecomposition
 
             Dim totalRows As Integer = _fluxMatrix.GetLength(0)
             Dim totalCols As Integer = _fluxMatrix.GetLength(1)
-            Dim maxDimension = Math.Max(totalRows, totalCols)
 
             _BgMetrics = New BackgroundMetrics With {
                         .Rows = totalRows,
@@ -97,7 +96,6 @@ Public Module FitsImageDecomposition
             Dim localStdDevs As New System.Collections.Concurrent.ConcurrentBag(Of Double)
             Dim regionMetrics As New System.Collections.Concurrent.ConcurrentBag(Of BackgroundRegionMetrics)
             Dim fluxPeaks As New System.Collections.Concurrent.ConcurrentBag(Of FluxPixel)
-            Dim allLocalMedians As New System.Collections.Concurrent.ConcurrentBag(Of Double)
 
             Dim globalMinFlux As New FluxPixel(0, 0, Double.MaxValue)
             Dim globalMaxFlux As New FluxPixel(0, 0, Double.MinValue)

@@ -191,7 +191,6 @@ Public Module ObjectDetectionStructures
                 Return 0.0
             End If
 
-            Dim sigA = Math.Sqrt(netFlux)
             ' Newberry noise term. The 1 + 1/areaRatio factor adds the error of the background
             ' estimate itself. For example, netFlux 10000, 25 aperture pixels, sigmaB 10, 100
             ' annulus pixels and gADU 1 give areaRatio 4 and denom sqrt(1 + 0.3125) ≈ 1.146, so

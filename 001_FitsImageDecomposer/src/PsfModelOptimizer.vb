@@ -186,9 +186,7 @@ Friend Module PsfModelOptimizer
             Dim y() = ForwardSubstitution(lower, b)
 
             ' Backward substitution to solve Ux = y
-            Dim x() = BackwardSubstitution(upper, y)
-
-            Return x
+            Return BackwardSubstitution(upper, y)
 
         End Function
 
