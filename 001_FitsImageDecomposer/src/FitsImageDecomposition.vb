@@ -92,7 +92,7 @@ Public Module FitsImageDecomposition
             Next
             _BgMetrics.FastLocalBgMapPerRegion = New Double(regions.Count - 1, 2) {}
 
-            Dim localBacgroundMeans As New System.Collections.Concurrent.ConcurrentBag(Of Double)
+            Dim localBackgroundMedians As New System.Collections.Concurrent.ConcurrentBag(Of Double)
             Dim localStdDevs As New System.Collections.Concurrent.ConcurrentBag(Of Double)
             Dim regionMetrics As New System.Collections.Concurrent.ConcurrentBag(Of BackgroundRegionMetrics)
             Dim fluxPeaks As New System.Collections.Concurrent.ConcurrentBag(Of FluxPixel)
@@ -125,7 +125,7 @@ Public Module FitsImageDecomposition
 
                                                    HistogramIQRClipping(region, localMin, localMax, maxIterations, sigmaThreshold, localMedian, localSigma)
 
-                                                   localBacgroundMeans.Add(localMedian)
+                                                   localBackgroundMedians.Add(localMedian)
                                                    localStdDevs.Add(localSigma)
 
                                                    region.LocalBackground = localMedian
@@ -200,13 +200,13 @@ Public Module FitsImageDecomposition
             _BgMetrics.Regions = regionMetrics.ToArray()
             _BgMetrics.AllFluxPeaks = fluxPeaks.ToArray()
 
-            If localBacgroundMeans.Count = 0 Then
+            If localBackgroundMedians.Count = 0 Then
                 _BgMetrics.GlobalBackground = 0
             Else
                 ' The global background is the plain mean of the per-region medians, and the
                 ' global sigma the mean of the per-region sigmas. Neither is a median over all
                 ' pixels.
-                _BgMetrics.GlobalBackground = localBacgroundMeans.Average()
+                _BgMetrics.GlobalBackground = localBackgroundMedians.Average()
             End If
             If localStdDevs.Count = 0 Then
                 _BgMetrics.GlobalSigma = 0
@@ -620,7 +620,7 @@ Public Module FitsImageDecomposition
             For Each candidateCentroid In centroids
                 Dim cm As New CentroidMetadata(Nothing, Nothing)
                 cm.CentroidRef = candidateCentroid
-                cm.FluxEsimator = Me
+                cm.FluxEstimator = Me
                 cm.FluxCutouts = GetObjectOriginalFluxCutout(candidateCentroid)
                 ' When a component is split, the shape uses this candidate's assigned pixels;
                 ' otherwise every pixel of the connected component. This candidate's box sizes the

@@ -90,12 +90,12 @@ Public Module ObjectDetectionStructures
             ' estimator the placeholder metadata from above is returned with default ShapeMetrics
             ' and FluxCutouts.
             If Metadata IsNot Nothing AndAlso
-                    Metadata.FluxEsimator IsNot Nothing AndAlso
+                    Metadata.FluxEstimator IsNot Nothing AndAlso
                     Not Metadata.IsCached Then
                 ' Cutouts must be produced before shape metrics, because the shape pass reads the
                 ' background-subtracted cutout.
-                Metadata.FluxCutouts = Metadata.FluxEsimator.PreprocessObjectFluxSamples(Me)
-                Metadata.ShapeMetrics = Metadata.FluxEsimator.ComputePreciseShapeMetrics(Metadata.FluxCutouts)
+                Metadata.FluxCutouts = Metadata.FluxEstimator.PreprocessObjectFluxSamples(Me)
+                Metadata.ShapeMetrics = Metadata.FluxEstimator.ComputePreciseShapeMetrics(Metadata.FluxCutouts)
                 Metadata.IsCached = True
                 ' Update refined centroid on this object
                 Me.Metadata = Metadata
@@ -139,7 +139,7 @@ Public Module ObjectDetectionStructures
         ''' <summary>
         ''' GetFlux computes cutouts and shape metrics only while this is set.
         ''' </summary>
-        Friend Property FluxEsimator As FitsImageDecomposition.FitsImageEstimator
+        Friend Property FluxEstimator As FitsImageDecomposition.FitsImageEstimator
         ''' <summary>
         ''' True when ShapeMetrics and FluxCutouts have been computed.
         ''' </summary>
@@ -150,7 +150,7 @@ Public Module ObjectDetectionStructures
         Public Sub New(shapeMetrics As ShapeMetrics, objectFluxSamples As FluxCutouts)
             Me.ShapeMetrics = shapeMetrics
             Me.FluxCutouts = objectFluxSamples
-            Me.FluxEsimator = Nothing
+            Me.FluxEstimator = Nothing
             Me.IsCached = False
         End Sub
 
