@@ -41,7 +41,7 @@ Friend Module MoffatFilter
             Dim alpha As Double = parameters(3)
             Dim beta As Double = parameters(4)
             Dim theta As Double = parameters(5)
-            Dim offset As Double = parameters(6)
+            Dim exponent As Double = parameters(6)
 
             Dim cosTheta As Double = Math.Cos(theta)
             Dim sinTheta As Double = Math.Sin(theta)
@@ -61,7 +61,7 @@ Friend Module MoffatFilter
                     Dim rotY As Double = (-distX * sinTheta) + (distY * cosTheta)
 
                     ' Compute Moffat model value
-                    Dim modelValue As Double = amplitude * (1 + ((rotX / alpha) ^ 2) + ((rotY / beta) ^ 2)) ^ (-offset)
+                    Dim modelValue As Double = amplitude * (1 + ((rotX / alpha) ^ 2) + ((rotY / beta) ^ 2)) ^ (-exponent)
 
                     ' Residual
                     Dim index = y * nCols + x
