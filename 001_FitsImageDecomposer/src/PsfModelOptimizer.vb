@@ -13,7 +13,7 @@ Friend Module PsfModelOptimizer
         Private ReadOnly tolerance As Double
         Private lambda As Double
         Private ReadOnly lambdaFactor As Double
-        Private maxSemiAxisFactor As Double
+        Private maxSemiAxis As Double
 
         Public Sub New(initialParameters() As Double,
                            residualFunc As Func(Of Double(), Double()),
@@ -29,7 +29,7 @@ Friend Module PsfModelOptimizer
             Me.lambdaFactor = lambdaFactor
 
             ' Axis cap = larger initial axis + 2; initial axes 1.5 and 3 give a cap of 5.
-            maxSemiAxisFactor = Math.Max(Me.parameters(3), Me.parameters(4)) + 2
+            maxSemiAxis = Math.Max(Me.parameters(3), Me.parameters(4)) + 2
 
         End Sub
 
@@ -71,8 +71,8 @@ Friend Module PsfModelOptimizer
 
                     ' Clamping happens after acceptance, so the residuals and cost stored below
                     ' are recomputed for the clamped parameters.
-                    If updatedParams(3) > maxSemiAxisFactor Then updatedParams(3) = maxSemiAxisFactor
-                    If updatedParams(4) > maxSemiAxisFactor Then updatedParams(4) = maxSemiAxisFactor
+                    If updatedParams(3) > maxSemiAxis Then updatedParams(3) = maxSemiAxis
+                    If updatedParams(4) > maxSemiAxis Then updatedParams(4) = maxSemiAxis
 
 
                     parameters = updatedParams
@@ -143,8 +143,8 @@ Friend Module PsfModelOptimizer
             ' The penalty reads the stored parameters field, not the candidate whose residuals are
             ' passed, so it reflects the last accepted axes. An axis of 7 against a cap of 5 adds
             ' 5 * 2² = 20.
-            If parameters(3) > maxSemiAxisFactor Then cost += 5 * Math.Pow(parameters(3) - maxSemiAxisFactor, 2)
-            If parameters(4) > maxSemiAxisFactor Then cost += 5 * Math.Pow(parameters(4) - maxSemiAxisFactor, 2)
+            If parameters(3) > maxSemiAxis Then cost += 5 * Math.Pow(parameters(3) - maxSemiAxis, 2)
+            If parameters(4) > maxSemiAxis Then cost += 5 * Math.Pow(parameters(4) - maxSemiAxis, 2)
 
             Return cost
 
