@@ -855,16 +855,16 @@ Public Module FitsImageDecomposition
             ' blob edge.
             _annulus.RawPixels = GetAnnulusPixels(blob, localBgMetrics(2), 2, 7)
             ' Assume GetAnnulusPixels returns ALL pixels that satisfy the annulus criteria.
-            Dim Counted As New List(Of Double)(_annulus.RawPixels.Length)
+            Dim annulusValues As New List(Of Double)(_annulus.RawPixels.Length)
 
             For Each pix In _annulus.RawPixels
-                Counted.Add(pix.Value)
+                annulusValues.Add(pix.Value)
             Next
 
-            _annulus.MedianFlux = SigmaClipping.ComputeMedian(Counted)
+            _annulus.MedianFlux = SigmaClipping.ComputeMedian(annulusValues)
 
             ' Compute the MAD for the pixel values and scale it to approximate sigma.
-            Dim madVal As Double = SigmaClipping.ComputeMAD(Counted, _annulus.MedianFlux)
+            Dim madVal As Double = SigmaClipping.ComputeMAD(annulusValues, _annulus.MedianFlux)
             ' For normally distributed data, sigma is about 1.4826 times the MAD. Example: a MAD
             ' of 10 gives about 14.8.
             _annulus.Sigma = madVal * 1.4826
