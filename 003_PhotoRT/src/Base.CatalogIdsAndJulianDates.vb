@@ -82,8 +82,7 @@ Partial Public Module Base
             Dim k As Integer = DetermineKUsingZScore(fwhmList, 2) ' Z-Score threshold of 2
 
             ' Step 3: Calculate the median excluding extremes
-            Dim MedianWithoutExtremes As Double = CalculateMedianExcludingExtremes(fwhmList, k)
-            Return MedianWithoutExtremes
+            Return CalculateMedianExcludingExtremes(fwhmList, k)
         Catch ex As Exception
             Return -1
         End Try
@@ -806,11 +805,9 @@ Partial Public Module Base
         ' the number of seconds could conceivably come out to be 59.9999999, which would
         ' be rounded off by CInt() to 60. The next two lines prevent this occurrence.
         If TotalSeconds = 60 Then
-            Dim TmpDate As New DateTime(Year, Month, Day, Hour, Minutes, 0)
-            Return TmpDate.AddMinutes(1)
+            Return New DateTime(Year, Month, Day, Hour, Minutes, 0).AddMinutes(1)
         Else
-            Dim TmpDate As New DateTime(Year, Month, Day, Hour, Minutes, TotalSeconds)
-            Return TmpDate
+            Return New DateTime(Year, Month, Day, Hour, Minutes, TotalSeconds)
         End If
 
     End Function

@@ -105,9 +105,7 @@ Partial Public Module Base
 		Dim XMLserializer As New XmlSerializer(GetType(List(Of ImageCalibration.MasterImageItem)))
 
 		' An empty or malformed string makes Deserialize throw InvalidOperationException.
-		Dim loadedList As List(Of ImageCalibration.MasterImageItem) = CType(XMLserializer.Deserialize(New StringReader(data)), List(Of ImageCalibration.MasterImageItem))
-
-		Return loadedList
+		Return CType(XMLserializer.Deserialize(New StringReader(data)), List(Of ImageCalibration.MasterImageItem))
 	End Function
 
 	Public Function SerializeListOfEphemerisObjectsToXMLString(myList As List(Of PersistentMemory.EphemObject)) As String
@@ -124,9 +122,7 @@ Partial Public Module Base
 
 		Dim XMLserializer As New XmlSerializer(GetType(List(Of PersistentMemory.EphemObject)))
 
-		Dim loadedList As List(Of PersistentMemory.EphemObject) = CType(XMLserializer.Deserialize(New StringReader(data)), List(Of PersistentMemory.EphemObject))
-
-		Return loadedList
+		Return CType(XMLserializer.Deserialize(New StringReader(data)), List(Of PersistentMemory.EphemObject))
 	End Function
 
 	Public Function SerializeArrayToXMLString(ByVal TheArray As Object) As String

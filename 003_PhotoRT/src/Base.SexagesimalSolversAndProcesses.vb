@@ -296,8 +296,7 @@ Partial Public Module Base
         Dim pattern As String = " {2,}" ' This pattern matches two or more spaces
         Dim replacement As String = " " ' Replace with a single space
 
-        Dim result As String = System.Text.RegularExpressions.Regex.Replace(MyStr, pattern, replacement)
-        Return result
+        Return System.Text.RegularExpressions.Regex.Replace(MyStr, pattern, replacement)
     End Function
 
     Public Function ConvertSeparatorNameToValue(SepName As String) As String
@@ -535,8 +534,7 @@ Partial Public Module Base
         Try
             ' Get the directory and file paths
             Dim MyFolder As String = System.IO.Path.GetDirectoryName(FitsFilePath)
-            Dim Temp1 As String = System.IO.Path.GetFileNameWithoutExtension(FitsFilePath)
-            Dim exsFileName As String = Temp1 & ".exs"
+            Dim exsFileName As String = System.IO.Path.GetFileNameWithoutExtension(FitsFilePath) & ".exs"
             ' Output first goes to this fixed temporary name in the FITS folder. It is renamed to
             ' <name>.exs only after exit code 0, so a failed run leaves any existing .exs
             ' untouched.
@@ -620,8 +618,7 @@ Partial Public Module Base
         ' GetProcessesByName expects the name without ".exe", so the extension is stripped first.
         If System.IO.Path.GetExtension(AppName) <> "" Then
             ' User has passed file name with extension. Remove extension before testing for process running
-            Dim FileNameNoExt As String = System.IO.Path.GetFileNameWithoutExtension(AppName)
-            AppName = FileNameNoExt
+            AppName = System.IO.Path.GetFileNameWithoutExtension(AppName)
         End If
         Dim MyProc() As Process = System.Diagnostics.Process.GetProcessesByName(AppName)
         Return MyProc.Length > 0
@@ -779,8 +776,7 @@ Partial Public Module Base
             Dim V As String = Pchk.Version()
             ' The last two characters are removed before "Python" is stripped. "None" is returned
             ' only when an exception occurs.
-            Dim V1 As String = ReplaceInStr(StringRemoveLastChar(StringRemoveLastChar(V)), "Python", "")
-            Return V1
+            Return ReplaceInStr(StringRemoveLastChar(StringRemoveLastChar(V)), "Python", "")
         Catch ex As System.Exception
             Return "None"
         End Try
@@ -789,8 +785,7 @@ Partial Public Module Base
     Public Function IsRunningOnMac() As Boolean
         Try
             Dim checker As New VirtualizationChecker()
-            Dim result As Boolean = checker.IsRunningInMacVirtualMachine()
-            Return result
+            Return checker.IsRunningInMacVirtualMachine()
         Catch ex As System.Exception
             Return False
         End Try

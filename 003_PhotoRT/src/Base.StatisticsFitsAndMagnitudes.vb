@@ -573,8 +573,7 @@ Partial Public Module Base
             Sub(x)
                 For y = 0 To height - 1
                     Dim value = data(x, y)
-                    Dim normalized = (value - actualMin) * scale + intMin
-                    normalizedData(x, y) = normalized
+                    normalizedData(x, y) = (value - actualMin) * scale + intMin
                 Next
             End Sub)
 

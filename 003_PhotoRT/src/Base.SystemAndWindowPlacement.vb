@@ -75,8 +75,7 @@ Partial Public Module Base
 
     Public Function RandomString() As String
         ' Format "N" gives 32 hex digits without hyphens.
-        Dim TempS As String = Guid.NewGuid.ToString("N")
-        Return TempS
+        Return Guid.NewGuid.ToString("N")
     End Function
 
     Public Sub Swap(ByRef x As Object, ByRef y As Object)

@@ -147,8 +147,7 @@ Module DebugLogger ' can be used to write debug messages to log file. just add D
             Using antiv = New System.Management.ManagementObjectSearcher("root\SecurityCenter2", "SELECT * FROM AntiVirusProduct")
                 Using results = antiv.Get()
                     For Each instance As System.Management.ManagementObject In results
-                        Dim avstr As String = instance("displayname") + " " + instance("productState").ToString
-                        Return avstr
+                        Return instance("displayname") + " " + instance("productState").ToString
                     Next
                 End Using
             End Using

@@ -230,8 +230,7 @@ Partial Public Class PhotoRT
             ' The active MDI child must be an IDCardForm. Any other child type, or no child at
             ' all, raises an exception that the Catch below absorbs, so the menu then does
             ' nothing.
-            Dim Temp As IDCardForm = CType(ActiveMdiChild, IDCardForm)
-            Temp.ShowFOVform()
+            CType(ActiveMdiChild, IDCardForm).ShowFOVform()
 
         Catch ex As Exception
             e2 = ex
