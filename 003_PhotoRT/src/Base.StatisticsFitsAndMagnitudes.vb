@@ -51,11 +51,11 @@ Partial Public Module Base
         ' Average throws.
         Do
             m = data.Average()
-            std = Math.Sqrt(data.Average(Function(v As Double) CDbl(v - m) ^ 2))
+            std = Math.Sqrt(data.Average(Function(v As Double) (v - m) ^ 2))
 
             '   filter by sigma
-            Dim minValue As Double = CDbl(m - sigma * std)
-            Dim maxValue As Double = CDbl(m + sigma * std)
+            Dim minValue As Double = m - sigma * std
+            Dim maxValue As Double = m + sigma * std
             data = data.Where(Function(v) v <= maxValue AndAlso v >= minValue).ToList()
 
             '   loop stopping condition: no more values to filter

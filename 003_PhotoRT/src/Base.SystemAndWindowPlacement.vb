@@ -236,7 +236,7 @@ Partial Public Module Base
     ''' </summary>
     Public Function ConvertPhoransoProductVersionToAutoUpdaterVersion() As String
         Dim CurrentVersionPhoranso As String = AddTrailingZeroesFrac(PhotoRT.PhoransoProductVersion, 3)
-        ConvertPhoransoProductVersionToAutoUpdaterVersion = CStr(Left(CurrentVersionPhoranso, 1)) + "." + CStr(Mid(CurrentVersionPhoranso, 3, 1)) + "." + CStr(Mid(CurrentVersionPhoranso, 4, 1)) + "." + CStr(Mid(CurrentVersionPhoranso, 5, 1))
+        ConvertPhoransoProductVersionToAutoUpdaterVersion = Left(CurrentVersionPhoranso, 1) + "." + Mid(CurrentVersionPhoranso, 3, 1) + "." + Mid(CurrentVersionPhoranso, 4, 1) + "." + Mid(CurrentVersionPhoranso, 5, 1)
     End Function
 #End Region
 

@@ -569,14 +569,14 @@ Partial Public Class PhotoRT
             Dim checkBox As New CheckBox()
             checkBox.Text = "Do not show this warning again"
             checkBox.AutoSize = True
-            checkBox.Location = New Point(10, CInt(linkLabel.Bottom + 10))
+            checkBox.Location = New Point(10, linkLabel.Bottom + 10)
             mForm.Controls.Add(checkBox)
 
             ' Add the OK button to close the form
             Dim okButton As New Button()
             okButton.Text = "OK"
             okButton.DialogResult = DialogResult.OK
-            okButton.Location = New Point(CInt(formWidth / 2), CInt(checkBox.Bottom + 10)) ' Center the button horizontally
+            okButton.Location = New Point(CInt(formWidth / 2), checkBox.Bottom + 10) ' Center the button horizontally
             mForm.Controls.Add(okButton)
 
             ' Show the form as a modal dialog
