@@ -707,7 +707,7 @@ Partial Public Module Base
         Dim x, y As Double
 
         'HD/AA Chpt 6, p36: days since Jan 1, 2000, 12:00 
-        mTime = jd - 2451545.0
+        mTime = jd - JD2000
 
         ' get the mean anomaly for the sun:
         'HD/AA Chpt 27, p164: geometric mean anomaly

@@ -507,9 +507,9 @@ Partial Public Module Base
             Case 16
                 Return min >= 0 AndAlso max <= 65535
             Case 32
-                Return min >= -2147483648 AndAlso max <= 2147483647
+                Return min >= Integer.MinValue AndAlso max <= Integer.MaxValue
             Case 64
-                Return min >= Long.MinValue AndAlso max <= 9223372036854775807
+                Return min >= Long.MinValue AndAlso max <= Long.MaxValue
             Case Else
                 Return True ' For floats, assume OK unless known range is crazy
         End Select

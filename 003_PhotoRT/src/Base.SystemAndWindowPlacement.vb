@@ -640,7 +640,7 @@ Partial Public Module Base
 #Region "Scroll a RichtextBox to the Bottom"
     Sub ScrollToBottom(ByVal MyRichTextBox As RichTextBox)
         ' Reading Handle creates the control's window if it does not exist yet.
-        SendMessage(MyRichTextBox.Handle, WM_VSCROLL, CType(7, IntPtr), IntPtr.Zero)
+        SendMessage(MyRichTextBox.Handle, WM_VSCROLL, CType(SB_PAGEBOTTOM, IntPtr), IntPtr.Zero)
     End Sub
 #End Region
 
