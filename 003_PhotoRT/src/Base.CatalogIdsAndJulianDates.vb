@@ -156,17 +156,17 @@ Partial Public Module Base
         Y = Y - 1
 
         ' Convert pixel offsets to arcseconds
-        Dim xArcsec As Double = (X - X0)
-        ' These still hold pixel offsets despite their names; the pixel scale is applied through
+        Dim xPixels As Double = (X - X0)
+        ' These hold pixel offsets; the pixel scale is applied through
         ' scaleDeg below.
-        Dim yArcsec As Double = (Y - Y0)
+        Dim yPixels As Double = (Y - Y0)
 
         ' Convert arcsec offsets to degrees
         Dim scaleDeg = scaleArcsec / 3600
         ' Rotates the pixel offsets by thetaDeg and scales them to degrees. Example: theta 0, 1.5
         ' arcsec per pixel and X - X0 = 100 give deltaRA = 150 arcsec = 0.041667 degrees.
-        Dim deltaRA As Double = scaleDeg * (xArcsec * Math.Cos(thetaDeg * Math.PI / 180) - yArcsec * Math.Sin(thetaDeg * Math.PI / 180))
-        Dim deltaDec As Double = scaleDeg * (xArcsec * Math.Sin(thetaDeg * Math.PI / 180) + yArcsec * Math.Cos(thetaDeg * Math.PI / 180))
+        Dim deltaRA As Double = scaleDeg * (xPixels * Math.Cos(thetaDeg * Math.PI / 180) - yPixels * Math.Sin(thetaDeg * Math.PI / 180))
+        Dim deltaDec As Double = scaleDeg * (xPixels * Math.Sin(thetaDeg * Math.PI / 180) + yPixels * Math.Cos(thetaDeg * Math.PI / 180))
 
         ' Convert RA and Dec to radians
         Dim deltaRAR As Double = deltaRA * Math.PI / 180

@@ -124,16 +124,16 @@ Partial Public Module Base
         Dim MaxNumberOfTics As Integer = 10
         Dim ticDelta As Double = 0.0
         Dim FixedAxisStart As Double = 0.0
-        Dim delta As Double = 0.0
-        OptimizedAxisValue(AxisMin, AxisMax, MaxNumberOfTics, ticDelta, FixedAxisStart, delta)
+        Dim nbrDecimals As Double = 0.0
+        OptimizedAxisValue(AxisMin, AxisMax, MaxNumberOfTics, ticDelta, FixedAxisStart, nbrDecimals)
         Dim FirstTick As Double
-        RoundValueToExactDecimals(FixedAxisStart, delta, FirstTick)
+        RoundValueToExactDecimals(FixedAxisStart, nbrDecimals, FirstTick)
         AxisMin = FixedAxisStart
         ' Each tick is rounded again so repeated addition cannot drift, as with 0.1 + 0.2. AxisMax
         ' becomes the first tick at or above the old maximum. For example 0..7.3 ends at 8.
         Do While FirstTick < AxisMax
             FirstTick += ticDelta
-            RoundValueToExactDecimals(FirstTick, delta, FirstTick)
+            RoundValueToExactDecimals(FirstTick, nbrDecimals, FirstTick)
         Loop
         AxisMax = FirstTick
     End Sub

@@ -209,29 +209,29 @@ Partial Public Module Base
     End Function
 
     Public Function SexagesimalToDecimal(sexagesimalString As String) As Double
-        Dim Ssxg As String = sexagesimalString
+        Dim sexagesimal As String = sexagesimalString
 
         Dim signMultiplier As Double = 1.0
         ' Remove leading and trailing spaces
-        Ssxg = Ssxg.Trim()
+        sexagesimal = sexagesimal.Trim()
 
         ' Determine the sign of the degree part (if present)
-        If Ssxg.StartsWith("-") Then
+        If sexagesimal.StartsWith("-") Then
             signMultiplier = -1.0
-            Ssxg = Ssxg.Substring(1)
-        ElseIf Ssxg.StartsWith("+") Then
-            Ssxg = Ssxg.Substring(1)
+            sexagesimal = sexagesimal.Substring(1)
+        ElseIf sexagesimal.StartsWith("+") Then
+            sexagesimal = sexagesimal.Substring(1)
         End If
 
         ' Replace non-numeric characters with 'space' and split the string
-        Ssxg = Ssxg.Replace("h", " ").Replace("°", " ").Replace("m", " ").Replace("'", " ").Replace("s", " ").Replace("""", " ")
+        sexagesimal = sexagesimal.Replace("h", " ").Replace("°", " ").Replace("m", " ").Replace("'", " ").Replace("s", " ").Replace("""", " ")
         ' This second pass also catches typographic primes and backticks that the chained Replace
         ' above does not cover.
         Dim patterns() As String = {"h", "°", "m", "'", "’", "`", "′", "s", """", "″"}
         For Each pattern In patterns
-            Ssxg = Ssxg.Replace(pattern, " ")
+            sexagesimal = sexagesimal.Replace(pattern, " ")
         Next
-        Dim parts() As String = Ssxg.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
+        Dim parts() As String = sexagesimal.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
 
         ' Ensure we have at least two parts (if there are more than three, the extra parts are ignored)
         If parts.Length < 2 Then
@@ -772,8 +772,8 @@ Partial Public Module Base
     ''' <returns></returns>
     Public Function PythonVersionInstalled() As String
         Try
-            Dim Pchk As New MyFITS.PythonCheck()
-            Dim V As String = Pchk.Version()
+            Dim checker As New MyFITS.PythonCheck()
+            Dim V As String = checker.Version()
             ' The last two characters are removed before "Python" is stripped. "None" is returned
             ' only when an exception occurs.
             Return ReplaceInStr(StringRemoveLastChar(StringRemoveLastChar(V)), "Python", "")

@@ -184,10 +184,10 @@ Partial Public Module Base
     Public Function IsStarInFOV(ByVal starRA As Double, ByVal starDEC As Double, ByVal fovCenterRA As Double, ByVal fovCenterDEC As Double, ByVal fovWidth As Double, ByVal fovHeight As Double, ByVal rollAngle As Double) As Boolean
         ' fovWidth & fovHeight are in arcminutes
 
-        Dim fovWidthArcmins As Double = DegreesToRadians(fovWidth / 60)
+        Dim fovWidthRadians As Double = DegreesToRadians(fovWidth / 60)
         ' The width is converted from arcminutes to degrees to radians, so the bounds compare in
         ' radians with the offsets below.
-        Dim fovHeightArcmins As Double = DegreesToRadians(fovHeight / 60)
+        Dim fovHeightRadians As Double = DegreesToRadians(fovHeight / 60)
         Dim starRARadians As Double = DegreesToRadians(starRA)
         Dim starDECRadians As Double = DegreesToRadians(starDEC)
         Dim fovCenterRARadians As Double = DegreesToRadians(fovCenterRA)
@@ -202,8 +202,8 @@ Partial Public Module Base
         Dim yLocal As Double = deltaRA * Math.Sin(rollAngleRadians) + deltaDEC * Math.Cos(rollAngleRadians)
 
         ' Check if the local coordinates are within the FOV bounds
-        Dim isWithinWidth As Boolean = (Math.Abs(xLocal) <= (fovWidthArcmins / 2))
-        Dim isWithinHeight As Boolean = (Math.Abs(yLocal) <= (fovHeightArcmins / 2))
+        Dim isWithinWidth As Boolean = (Math.Abs(xLocal) <= (fovWidthRadians / 2))
+        Dim isWithinHeight As Boolean = (Math.Abs(yLocal) <= (fovHeightRadians / 2))
 
         Return isWithinWidth AndAlso isWithinHeight
     End Function
@@ -447,14 +447,14 @@ Partial Public Module Base
 
             ' True when every pixel lies within 0..2; such images are written as 32-bit float
             ' unless a BITPIX is forced.
-            Dim ImageContainsNegVals As Boolean = ParentFitsImage.Max <= 2 AndAlso ParentFitsImage.Min >= 0
+            Dim ImageWithinZeroToTwo As Boolean = ParentFitsImage.Max <= 2 AndAlso ParentFitsImage.Min >= 0
 
             ' The order of precedence is: a forced non-zero BITPIX, then float for 0..2 data, then
             ' the original BITPIX if the data fits, then float, unless PreserveFitsFileSize keeps
             ' the integer type and rescales below.
             If IsSomething(mForcedBitpix) AndAlso mForcedBitpix <> 0 Then
                 mBitpix = mForcedBitpix
-            ElseIf ImageContainsNegVals Then
+            ElseIf ImageWithinZeroToTwo Then
                 mBitpix = -32
             Else
                 If DataFitsInRange(ParentFitsImage.Min, ParentFitsImage.Max, originalBitpix) Then
@@ -762,11 +762,11 @@ Partial Public Module Base
     Public Function EnsemblePhotometry(mIDCard As IDCard) As Boolean
         '   Need at least 2 very good non-variable comparison stars ("A..." See logbook)
         If mIDCard.ListOfRefStars.Count <= 1 Then Return False
-        Dim cpt_cmpstar As Integer = 0
+        Dim usableCompStars As Integer = 0
 
         For Each cmpstar In mIDCard.ListOfRefStars
-            If Not cmpstar.Disabled AndAlso IsSomething(cmpstar.ApertureResults) AndAlso cmpstar.ApertureResults.Count >= 1 Then cpt_cmpstar += 1
-            If cpt_cmpstar >= 2 Then Return True
+            If Not cmpstar.Disabled AndAlso IsSomething(cmpstar.ApertureResults) AndAlso cmpstar.ApertureResults.Count >= 1 Then usableCompStars += 1
+            If usableCompStars >= 2 Then Return True
         Next
         Return False
     End Function
@@ -929,44 +929,44 @@ Partial Public Module Base
     ''' <param name="UserSpecifiedFilterName"></param>
     ''' <returns></returns>
     Public Function FilterMapping(PM As PersistentMemory, UserSpecifiedFilterName As String) As String
-        Dim arr As String = PM.PhotometryForm.FilterMapping_Clear
+        Dim mappingSetting As String = PM.PhotometryForm.FilterMapping_Clear
         ' Each setting is a comma-separated list, trimmed and upper-cased. Groups are tested in a
         ' fixed order, so a name listed under two filters maps to the earlier one. The user's name
         ' is upper-cased but not trimmed, and an unmatched name gives "Unknown".
-        Dim arrFirstAPASSstring As String() = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "Clear"
+        Dim filterNames As String() = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "Clear"
 
-        arr = PM.PhotometryForm.FilterMapping_B
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "B"
+        mappingSetting = PM.PhotometryForm.FilterMapping_B
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "B"
 
-        arr = PM.PhotometryForm.FilterMapping_V
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "V"
+        mappingSetting = PM.PhotometryForm.FilterMapping_V
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "V"
 
-        arr = PM.PhotometryForm.FilterMapping_R
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "R"
+        mappingSetting = PM.PhotometryForm.FilterMapping_R
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "R"
 
-        arr = PM.PhotometryForm.FilterMapping_I
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "I"
+        mappingSetting = PM.PhotometryForm.FilterMapping_I
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "I"
 
-        arr = PM.PhotometryForm.FilterMapping_SG
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SG"
+        mappingSetting = PM.PhotometryForm.FilterMapping_SG
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SG"
 
-        arr = PM.PhotometryForm.FilterMapping_SR
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SR"
+        mappingSetting = PM.PhotometryForm.FilterMapping_SR
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SR"
 
-        arr = PM.PhotometryForm.FilterMapping_SI
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SI"
+        mappingSetting = PM.PhotometryForm.FilterMapping_SI
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SI"
 
-        arr = PM.PhotometryForm.FilterMapping_SZ
-        arrFirstAPASSstring = arr.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
-        If arrFirstAPASSstring.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SZ"
+        mappingSetting = PM.PhotometryForm.FilterMapping_SZ
+        filterNames = mappingSetting.Split(","c).Select(Function(value As String) value.Trim().ToUpper()).ToArray()
+        If filterNames.Contains(UserSpecifiedFilterName.ToUpper) Then Return "SZ"
 
         Return "Unknown"
     End Function

@@ -283,7 +283,7 @@ Partial Public Module Base
             ' The fixed file name in the temp folder means two calls must not overlap. Errors are
             ' swallowed.
             File.Delete(Path.GetTempPath & "Foo.rtf")
-        Catch exit_sub As Exception
+        Catch ex As Exception
             Exit Sub
         End Try
     End Sub
@@ -419,16 +419,16 @@ Partial Public Module Base
             Dim objSearcher As New ManagementObjectSearcher("SELECT * FROM Win32_Processor")
             ' Get the result collection
             Dim objItems As ManagementObjectCollection = objSearcher.Get
-            Dim NbrGHz As UInt32
+            Dim TotalMHz As UInt32
             ' Iterate through the collection
             For Each objItem As ManagementObject In objItems
                 ' MaxClockSpeed is reported in MHz, so 3600 MHz with 8 cores gives 28800. With
                 ' several processors, only the last one in the collection is kept.
-                Dim NbrGHzTemp As UInt32 = CType(objItem("MaxClockSpeed"), UInt32)
+                Dim ClockMHz As UInt32 = CType(objItem("MaxClockSpeed"), UInt32)
                 Dim NbrCoresTemp As UInt32 = CType(objItem("NumberOfCores"), UInt32)
-                NbrGHz = NbrGHzTemp * NbrCoresTemp
+                TotalMHz = ClockMHz * NbrCoresTemp
             Next objItem
-            Return NbrGHz
+            Return TotalMHz
         Catch ex As Exception
             Return -1
         End Try
@@ -594,8 +594,8 @@ Partial Public Module Base
         Dim ScreenHeight As Integer = My.Computer.Screen.Bounds.Size.Height
         Dim NewChildPosX, NewChildPosY As Integer
         ' Store the frequency of invocations of a form for placements
-        Static kl As New Dictionary(Of eWindowPlacementMethod, Integer) From {{eWindowPlacementMethod.cTopLeftPlacement, 0}, {eWindowPlacementMethod.cTopRightPlacement, 0}, {eWindowPlacementMethod.cCenteredPlacement, 0}}
-        Dim IsFirstTime = (kl(PlacementMethod) = 0)
+        Static placementCounts As New Dictionary(Of eWindowPlacementMethod, Integer) From {{eWindowPlacementMethod.cTopLeftPlacement, 0}, {eWindowPlacementMethod.cTopRightPlacement, 0}, {eWindowPlacementMethod.cCenteredPlacement, 0}}
+        Dim IsFirstTime = (placementCounts(PlacementMethod) = 0)
 
         Select Case PlacementMethod
             Case eWindowPlacementMethod.cTopLeftPlacement
@@ -619,8 +619,8 @@ Partial Public Module Base
         ' Each later call with the same method shifts the window by 30 pixels per earlier call.
         ' For example, the third centered window lands 60, 60 from the centered spot.
         If Not IsFirstTime Then
-            NewChildPosX = NewChildPosX + (kl(PlacementMethod) * 30)
-            NewChildPosY = NewChildPosY + (kl(PlacementMethod) * 30)
+            NewChildPosX = NewChildPosX + (placementCounts(PlacementMethod) * 30)
+            NewChildPosY = NewChildPosY + (placementCounts(PlacementMethod) * 30)
         End If
 
         ' This clamp comes after the cascade shift and only checks the right and bottom edges of
@@ -628,7 +628,7 @@ Partial Public Module Base
         If NewChildPosX + ChildForm.Width > ScreenWidth Then NewChildPosX = ScreenWidth - ChildForm.Width
         If NewChildPosY + ChildForm.Height > ScreenHeight Then NewChildPosY = ScreenHeight - ChildForm.Height
 
-        kl(PlacementMethod) += 1
+        placementCounts(PlacementMethod) += 1
 
         ChildForm.StartPosition = FormStartPosition.Manual
         ChildForm.Top = NewChildPosY

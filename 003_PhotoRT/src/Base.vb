@@ -589,17 +589,17 @@ Partial Public Module Base
     ''' </summary>
     Public Function LongestRepeatingSequence(ByVal s As String) As String
         ' returns the longest 'common' character sequence appearing in string s
-        Dim Lr As String = ""
+        Dim longest As String = ""
         Dim n As Integer = s.Length
         For i As Integer = 0 To n - 1
             For j As Integer = i + 1 To n - 1
                 Dim temp As String = LongestRepeatingSequenceInt(s.Substring(i, n - i), s.Substring(j, n - j))
-                If temp.Length > Lr.Length Then
-                    Lr = temp
+                If temp.Length > longest.Length Then
+                    longest = temp
                 End If
             Next
         Next
-        Return Lr
+        Return longest
     End Function
 
     Private Function LongestRepeatingSequenceInt(ByVal s As String, ByVal t As String) As String

@@ -49,8 +49,8 @@ Public Class CheckBoxColoredSquare
         End If
 
         ' The border is drawn after every state so it always sits on top of the fill.
-        Dim BorderSize As New Rectangle(0, 0, ControlSize - 1, ControlSize - 1)
-        ControlPaint.DrawBorder(pevent.Graphics, BorderSize, Color.Black, ButtonBorderStyle.Solid) ' THIS LINE DRAWS THE BORDER
+        Dim BorderRect As New Rectangle(0, 0, ControlSize - 1, ControlSize - 1)
+        ControlPaint.DrawBorder(pevent.Graphics, BorderRect, Color.Black, ButtonBorderStyle.Solid) ' THIS LINE DRAWS THE BORDER
         BackBrush.Dispose()
 
     End Sub
@@ -92,16 +92,16 @@ Public Class ToolStripCheckBoxColoredSquare
 
     Protected Overrides Sub OnSubscribeControlEvents(control As Control)
         MyBase.OnSubscribeControlEvents(control)
-        Dim str1 As CheckBox = CType(control, CheckBox)
+        Dim hostedCheckBox As CheckBox = CType(control, CheckBox)
         ' Relays CheckedChanged with the host item as sender, so subscribers receive the ToolStrip
         ' item, not the inner checkbox.
-        AddHandler str1.CheckedChanged, New EventHandler(AddressOf Me.CheckedChangedHandler)
+        AddHandler hostedCheckBox.CheckedChanged, New EventHandler(AddressOf Me.CheckedChangedHandler)
     End Sub
 
     Protected Overrides Sub OnUnsubscribeControlEvents(control As Control)
         MyBase.OnUnsubscribeControlEvents(control)
-        Dim str1 As CheckBox = CType(control, CheckBox)
-        RemoveHandler str1.CheckedChanged, New EventHandler(AddressOf Me.CheckedChangedHandler)
+        Dim hostedCheckBox As CheckBox = CType(control, CheckBox)
+        RemoveHandler hostedCheckBox.CheckedChanged, New EventHandler(AddressOf Me.CheckedChangedHandler)
     End Sub
 
     Public Event CheckedChanged As EventHandler

@@ -597,15 +597,15 @@ Partial Public Class PhotoRT
 
             '   look everywhere starting from UCAC4 reference folder for the folders "u4b" (reference catalog) and at least one "u4ixxx" (density files) folder 
             Dim directories As New List(Of String)(Directory.EnumerateDirectories(PM.MainLevel.UCAC4ReferencePath, "*", SearchOption.AllDirectories))
-            Dim AllPresent1 As Boolean = False
-            Dim AllPresent2 As Boolean = False
+            Dim u4bFolderFound As Boolean = False
+            Dim u4iFolderFound As Boolean = False
             For Each folder As String In directories
-                If folder.Contains("u4b") Then AllPresent1 = True
-                If folder.Contains("u4i") Then AllPresent2 = True
+                If folder.Contains("u4b") Then u4bFolderFound = True
+                If folder.Contains("u4i") Then u4iFolderFound = True
             Next
             ' Both a "u4b" and a "u4i" folder are required; a reference folder with no subfolders
             ' returns False.
-            Return AllPresent1 AndAlso AllPresent2
+            Return u4bFolderFound AndAlso u4iFolderFound
         Catch ex As Exception
             Return False
         End Try

@@ -484,7 +484,7 @@ Partial Public Class PhotoRT
     End Sub
 
     Private Sub SaveFITSFileAsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SaveFITSFileAsToolStripMenuItem.Click
-        Dim Is16Bits As Integer
+        Dim OriginalBitpix As Integer
         Dim idcf As IDCardForm
 
         Try
@@ -531,7 +531,7 @@ Partial Public Class PhotoRT
                 '20170203 - LATEST OPEN FILE LOGIC
                 PM.MainLevel.LatestOpenFile = dialog.FileName
                 PM.MainLevel.LatestOpenPath = IO.Path.GetDirectoryName(dialog.FileName)
-                Is16Bits = CType(idcf.FitsFile.MyFitsImage.Header.GetKeyValue("BITPIX"), Integer)
+                OriginalBitpix = CType(idcf.FitsFile.MyFitsImage.Header.GetKeyValue("BITPIX"), Integer)
                 Call FitsImage_WriteImage(PM, idcf.FitsFile.MyFitsImage, 0, dialog.FileName)
                 idcf.Text = dialog.FileName
                 My.Settings.LastFilterIndex = dialog.FilterIndex
