@@ -109,10 +109,10 @@ Public Class Zogy
         Dim dFreq(,) As Complex = New Complex(fW - 1, fH - 1) {}
         For i As Integer = 0 To fW - 1
             For j As Integer = 0 To fH - 1
-                Dim numer As Complex = scienceFreq(i, j) * prFreq(i, j) * CDbl(Fr) - referenceFreq(i, j) * pnFreq(i, j) * CDbl(Fn)
+                Dim numer As Complex = scienceFreq(i, j) * prFreq(i, j) * Fr - referenceFreq(i, j) * pnFreq(i, j) * Fn
                 ' This repeats the floor above, so sqrtDenom is never below 1e-15.
                 Dim sqrtDenom As Double = Math.Sqrt(Max(denom(i, j), 1.0E-30))
-                dFreq(i, j) = numer / CDbl(sqrtDenom)
+                dFreq(i, j) = numer / sqrtDenom
             Next
         Next
         ' The inputs and both PSFs are real, so the spectrum is conjugate-symmetric. The imaginary
@@ -129,7 +129,7 @@ Public Class Zogy
                 Dim sqrtDenom As Double = Math.Sqrt(Max(denom(i, j), 1.0E-30))
                 ' Both PSFs sum to 1, so their transforms are 1 at frequency (0,0). That makes
                 ' Pd_hat(0,0) exactly 1, so Pd sums to 1 over the padded grid.
-                pdFreq(i, j) = (Fn * Fr) * pnFreq(i, j) * prFreq(i, j) / (CDbl(Fd) * CDbl(sqrtDenom))
+                pdFreq(i, j) = (Fn * Fr) * pnFreq(i, j) * prFreq(i, j) / (Fd * sqrtDenom)
             Next
         Next
         Dim PdImage(,) As Double = CropToSize(RealPart(IFFT2D(pdFreq, fW, fH)), W, H)
@@ -138,14 +138,14 @@ Public Class Zogy
         Dim sFreq(,) As Complex = New Complex(fW - 1, fH - 1) {}
         For i As Integer = 0 To fW - 1
             For j As Integer = 0 To fH - 1
-                Dim num As Complex = scienceFreq(i, j) * prFreq(i, j) * CDbl(Fr) _
-            - referenceFreq(i, j) * pnFreq(i, j) * CDbl(Fn)
+                Dim num As Complex = scienceFreq(i, j) * prFreq(i, j) * Fr _
+            - referenceFreq(i, j) * pnFreq(i, j) * Fn
                 ' Conjugating this product makes S a correlation with the combined PSF. It then
                 ' peaks at a source's position instead of shifting it.
                 Dim prPhysical As Complex = (Fn * Fr) * pnFreq(i, j) * prFreq(i, j)
                 ' The full denom is used here, not its root. This equals D_hat·conj(Fd·Pd_hat), so
                 ' S is D correlated with Pd and then scaled by Fd.
-                sFreq(i, j) = num * Complex.Conjugate(prPhysical) / CDbl(denom(i, j))
+                sFreq(i, j) = num * Complex.Conjugate(prPhysical) / denom(i, j)
             Next
         Next
         Dim SImage(,) As Double = CropToSize(RealPart(IFFT2D(sFreq, fW, fH)), W, H)
