@@ -21,9 +21,7 @@ Public Class Flatness
             ' Compute the centroid and second moments within the aperture
             Dim centroidAndMoments = CalculateCentroidAndSecondMoments(centerX, centerY, CInt(r1))
             Dim secondMoments = centroidAndMoments.Item2
-            Dim aspectRatio = CalculateEccentricity(secondMoments)
-
-            Return aspectRatio
+            Return CalculateEccentricity(secondMoments)
 
         Catch ex As Exception
             Return -1
@@ -42,9 +40,7 @@ Public Class Flatness
         Dim lamda2 As Single = 0.5F * (Qxx + Qyy - CSng(Math.Sqrt((Qxx - Qyy) ^ 2 + 4 * Qxy ^ 2)))
 
         ' Eccentricity (0 for a circle, approaching 1 for a line)
-        Dim Eccentricity As Single = CSng(Math.Sqrt(1 - (lamda2 / lamda1)))
-
-        Return Eccentricity
+        Return CSng(Math.Sqrt(1 - (lamda2 / lamda1)))
     End Function
 
 
@@ -59,9 +55,7 @@ Public Class Flatness
         Dim lamda2 As Single = CSng(Math.Sqrt(2 * (Qxx + Qyy - Math.Sqrt((Qxx - Qyy) ^ 2 + 4 * Qxy ^ 2))))
 
         ' Calculate the aspect ratio
-        Dim ellipticity As Single = lamda1 / lamda2
-
-        Return ellipticity
+        Return lamda1 / lamda2
     End Function
 
     Private Function CalculateCentroidAndSecondMoments(x0 As Integer, y0 As Integer, r1 As Integer) As (Point, (Single, Single, Single))
