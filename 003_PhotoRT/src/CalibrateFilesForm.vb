@@ -654,8 +654,8 @@ Public Class CalibrateFilesForm
             ' On a clash one random suffix from 1 to 9999 is added, such as "_4711"; the resulting
             ' name is not checked again.
             If System.IO.File.Exists(MasterFilePath & "\" & MasterFileNameNoExtension & MasterFileExtension) Then
-                Dim Randy As New Random
-                Dim rnduniq As Integer = Randy.Next(1, 10000)
+                Dim RandomGenerator As New Random
+                Dim rnduniq As Integer = RandomGenerator.Next(1, 10000)
                 MasterFileNameNoExtension &= "_" & rnduniq.ToString
             End If
             MasterFileName = MasterFilePath & "\" & MasterFileNameNoExtension & MasterFileExtension
