@@ -175,11 +175,11 @@ Partial Public Class ImageMathForm
             ' Registration aligns every image to image 0 with bilinear resampling. It runs after
             ' derotation, which also rotates each image against image 0.
             If Stack_CB.Checked = True Then MathImages.Register(0, "bilinear", True, False)
-            Dim HistoryCountFactor As Integer = 1
+            Dim ExposureFactor As Integer = 1
             Select Case MathMethod_CB.SelectedItem
                 Case "Sum"
                     MyFITSImage.SetImage(MathImages.Sum(True, False).Image, True, True)
-                    HistoryCountFactor = MyFiles.Count
+                    ExposureFactor = MyFiles.Count
                 Case "Mean"
                     MyFITSImage.SetImage(MathImages.Mean(True, False).Image, True, False)
                 Case "Median"
@@ -218,7 +218,7 @@ Partial Public Class ImageMathForm
                 ' Only Sum multiplies the exposure, by the file count, e.g. 4 frames of 30 s give
                 ' 120 s. The base value is always the first file's EXPOSURE, not the averaged
                 ' ImagesExposure.
-                SourceExposure *= HistoryCountFactor
+                SourceExposure *= ExposureFactor
                 MyFITSImage.Header.SetKey("EXPOSURE", SourceExposure.ToString, True, -1)
             End If
             ' FILTER, like EXPOSURE, comes from the first file only.

@@ -28,9 +28,9 @@ Partial Public Class ImageMathForm
             ' Abort is checked between stages, and any abort returns "" instead of a path.
             If AdvancedFolder_Aborted Then Return ""
 
-            Dim [Is] As New MyFITS.FITSImageSet
+            Dim MathImages As New MyFITS.FITSImageSet
 
-            [Is].Load(FileNames, Nothing, True, True)
+            MathImages.Load(FileNames, Nothing, True, True)
 
             ' The name is destination\combined
             ' name_[Stacked]Image_operator[_Normalized]_counter.fit. With counter 7 and Mean, it
@@ -71,7 +71,7 @@ Partial Public Class ImageMathForm
                 FileName = FileName & "_Normalized_" & ToPaddedString(AdvancedFolder_FileCounter) & ".fit"
                 ' Normalize the image to their Mean or Median
                 For i As Integer = 0 To FileNames.Count - 1
-                    Dim Img As MyFITS.FITSImage = [Is].Item(i)
+                    Dim Img As MyFITS.FITSImage = MathImages.Item(i)
                     Select Case AdvancedFolder_MathOperator_CB.SelectedItem
                         Case "Mean"
                             Img.SetImage(Img / Img.Mean, True, True)
@@ -85,7 +85,7 @@ Partial Public Class ImageMathForm
 
             If AdvancedFolder_RemoveHotPixels_CB.Checked Then
                 For i As Integer = 0 To FileNames.Count - 1
-                    Dim Img As MyFITS.FITSImage = [Is].Item(i)
+                    Dim Img As MyFITS.FITSImage = MathImages.Item(i)
                     Dim Pixels(Img.Image.GetLength(0) - 1, Img.Image.GetLength(1) - 1) As Double
 
                     ' Array.Copy walks both 2-D arrays in row-major order. This needs Pixels to
@@ -138,94 +138,94 @@ Partial Public Class ImageMathForm
 
             If AdvancedFolder_Stack_CB.Checked AndAlso AdvancedFolder_Derotate_CB.Checked Then
                 ' derotate
-                Dim Fi As MyFITS.FITSImage = [Is].Item(0)
+                Dim BaseImage As MyFITS.FITSImage = MathImages.Item(0)
                 ' Each image from index 1 on is rotated to match image 0. A failed rotation is
                 ' only reported, and that image still goes into the combination unrotated.
                 For i As Integer = 1 To FileNames.Count - 1
-                    Dim FJ As MyFITS.FITSImage = [Is].Item(i)
-                    Dim RotatedImage(,) As Double = ImageRotation.RotateFitsImage(Fi, FJ)
+                    Dim MovingImage As MyFITS.FITSImage = MathImages.Item(i)
+                    Dim RotatedImage(,) As Double = ImageRotation.RotateFitsImage(BaseImage, MovingImage)
                     If IsSomething(RotatedImage) Then
-                        [Is].Item(i).SetImage(RotatedImage, True, True)
+                        MathImages.Item(i).SetImage(RotatedImage, True, True)
                     Else
-                        PhotoRT.WriteStatus(Me, "Failed to derotate " & FJ.FileName, False, 3)
-                        Logger.Log(Logger.LogType.ErrorM, "Failed to derotate " & FJ.FileName, Nothing)
+                        PhotoRT.WriteStatus(Me, "Failed to derotate " & MovingImage.FileName, False, 3)
+                        Logger.Log(Logger.LogType.ErrorM, "Failed to derotate " & MovingImage.FileName, Nothing)
                     End If
                 Next
             End If
 
             Base.WaitCursor(True)
 
-            Dim Img_mean_combined As New MyFITS.FITSImage(FileName, True)
+            Dim CombinedImage As New MyFITS.FITSImage(FileName, True)
 
             If AdvancedFolder_Stack_CB.Checked Then
                 ' Registration to image 0 runs after derotation, so rotation is removed before
                 ' images are aligned.
-                [Is].Register(0, "bilinear", True, False)
+                MathImages.Register(0, "bilinear", True, False)
                 Base.Wait(0.1, False)
                 If AdvancedFolder_Aborted Then Return ""
             End If
 
-            Dim ImageHasBeenNormalized As Integer = 1
+            Dim ExposureFactor As Integer = 1
             Select Case AdvancedFolder_MathOperator_CB.SelectedItem
                 Case "Sum"
-                    Img_mean_combined.SetImage([Is].Sum(True, False).Image, True, True)
-                    ImageHasBeenNormalized = FileNames.Count
+                    CombinedImage.SetImage(MathImages.Sum(True, False).Image, True, True)
+                    ExposureFactor = FileNames.Count
                 Case "Mean"
-                    Img_mean_combined.SetImage([Is].Mean(True, False).Image, True, True)
+                    CombinedImage.SetImage(MathImages.Mean(True, False).Image, True, True)
                 Case "Median"
-                    Img_mean_combined.SetImage([Is].Median(True, False, Nothing).Image, True, True)
+                    CombinedImage.SetImage(MathImages.Median(True, False, Nothing).Image, True, True)
                 Case "Sigma Mean"
                     ' A non-numeric sigma text makes CDbl throw. The catch below then returns ""
                     ' and nothing is written.
-                    Img_mean_combined.SetImage([Is].MeanClipped(True, CDbl(AdvancedFolder_SigmaValue_TB.Text), False).Image, True, True)
+                    CombinedImage.SetImage(MathImages.MeanClipped(True, CDbl(AdvancedFolder_SigmaValue_TB.Text), False).Image, True, True)
             End Select
 
             Base.Wait(0.1, False)
             If AdvancedFolder_Aborted Then Return ""
 
             ' Keys set after gathering overwrite gathered values of the same name.
-            [Is].GatherHeaders(Img_mean_combined)
-            Img_mean_combined.Header.SetKey("PHOTOMSW", "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion(), True, -1)
+            MathImages.GatherHeaders(CombinedImage)
+            CombinedImage.Header.SetKey("PHOTOMSW", "Phoranso " & ConvertPhoransoProductVersionToAutoUpdaterVersion(), True, -1)
             If AdvancedFolder_Stack_CB.Checked Then
-                Img_mean_combined.Header.AddKey("HISTORY", " ", AdvancedFolder_MathOperator_CB.SelectedItem + " of " + FileNames.Count.ToString + " stacked images", -1)
+                CombinedImage.Header.AddKey("HISTORY", " ", AdvancedFolder_MathOperator_CB.SelectedItem + " of " + FileNames.Count.ToString + " stacked images", -1)
             Else
-                Img_mean_combined.Header.AddKey("HISTORY", " ", AdvancedFolder_MathOperator_CB.SelectedItem + " of " + FileNames.Count.ToString + " images", -1)
+                CombinedImage.Header.AddKey("HISTORY", " ", AdvancedFolder_MathOperator_CB.SelectedItem + " of " + FileNames.Count.ToString + " images", -1)
             End If
             ' JD stays 0 when no file gave a start time, and then JD and DATE-OBS are left out. A
             ' failed date conversion still keeps the JD key.
             If JD > 0 Then
-                Img_mean_combined.Header.SetKey("JD", JD.ToString, True, -1)
+                CombinedImage.Header.SetKey("JD", JD.ToString, True, -1)
                 Try
-                    Img_mean_combined.Header.SetKey("DATE-OBS", Base.DateFromJD(JD).ToString("yyyy-MM-ddTHH:mm:ss.fff"), True, -1)
+                    CombinedImage.Header.SetKey("DATE-OBS", Base.DateFromJD(JD).ToString("yyyy-MM-ddTHH:mm:ss.fff"), True, -1)
                 Catch ex As Exception
 
                 End Try
             End If
-            Img_mean_combined.Header.SetKey("OBJCTRA", RAh, True, -1)
-            Img_mean_combined.Header.SetKey("OBJCTDEC", DecD, True, -1)
+            CombinedImage.Header.SetKey("OBJCTRA", RAh, True, -1)
+            CombinedImage.Header.SetKey("OBJCTDEC", DecD, True, -1)
 
             Dim fitsfile1 As New FitsFile(False)
             Dim ErrMessage As String
             ' FileNames must hold at least one entry. Index 0 is the reference for derotation,
             ' registration and the copied keywords.
             fitsfile1.LoadFile(FileNames(0), False, ErrMessage, True, False)
-            CopyEssentialKeywords(fitsfile1.MyFitsImage, Img_mean_combined, False)          ' transfer needed keywords to new file
+            CopyEssentialKeywords(fitsfile1.MyFitsImage, CombinedImage, False)          ' transfer needed keywords to new file
             Dim ExposureTime As Double
             If fitsfile1.Exposure(ExposureTime) Then
                 ' Sum writes the first file's exposure times the file count (10 files of 30 s give
                 ' EXPOSURE 300). Every other operator keeps the first file's exposure unchanged.
                 ' The averaged Exposure above is not what gets written here.
-                ExposureTime *= ImageHasBeenNormalized
-                Img_mean_combined.Header.SetKey("EXPOSURE", ExposureTime.ToString, True, -1)
+                ExposureTime *= ExposureFactor
+                CombinedImage.Header.SetKey("EXPOSURE", ExposureTime.ToString, True, -1)
             End If
             Dim Filter As String
             If fitsfile1.Filter(Filter) Then
-                Img_mean_combined.Header.SetKey("FILTER", Filter, True, -1)
+                CombinedImage.Header.SetKey("FILTER", Filter, True, -1)
             End If
             fitsfile1.Dispose()
             fitsfile1 = Nothing
 
-            Base.FitsImage_WriteImage(PhotoRT.PM, Img_mean_combined, 0, FileName)
+            Base.FitsImage_WriteImage(PhotoRT.PM, CombinedImage, 0, FileName)
             Base.Wait(0.1, False)
             Base.WaitCursor(False)
 

@@ -40,17 +40,17 @@ Partial Public Class ImageMathForm
                     FName = PhotoRT.TempDocumentsFolder & "\Math_HotPixelsRemoved.fit"
                     Dim ImageWidth As Integer = FITSfile.Image.GetLength(0)
                     Dim ImageHeight As Integer = FITSfile.Image.GetLength(1)
-                    Dim Magxx(ImageWidth - 1, ImageHeight - 1) As Double
+                    Dim Pixels(ImageWidth - 1, ImageHeight - 1) As Double
                     Dim MaxBackgroundValue As Double = FITSfile.Mean
                     If MaxBackgroundValue = 0 Then MaxBackgroundValue = 1000
                     FITSoutfile = New FITSImage("foo.fts", False)
                     ' Array.Copy treats both two-dimensional arrays as one flat sequence. Because
-                    ' Magxx has the same dimensions as the source, each pixel lands at the same
+                    ' Pixels has the same dimensions as the source, each pixel lands at the same
                     ' index.
-                    Array.Copy(FITSfile.Image, Magxx, FITSfile.Image.Length)
+                    Array.Copy(FITSfile.Image, Pixels, FITSfile.Image.Length)
                     FITSoutfile.Header = FITSfile.Header
-                    Magxx = HotPixelRemover.RemoveHotPixels(Magxx)
-                    FITSoutfile.SetImage(Magxx, True, False)
+                    Pixels = HotPixelRemover.RemoveHotPixels(Pixels)
+                    FITSoutfile.SetImage(Pixels, True, False)
             End Select
 
             ' This runs after the Select, so every branch's result gets the source header.
@@ -141,23 +141,23 @@ Partial Public Class ImageMathForm
             ImagesOpt.Exposure(Expo)
             WaitCursor(True)
             Dim FITSoutfile As FITSImage
-            Dim FNAme As String, PostOp As String
+            Dim FName As String, PostOp As String
             Select Case Images_MathOperator_CB.SelectedItem
                 Case "+"
-                    FNAme = PhotoRT.TempDocumentsFolder & "\Math_Add.fit"
-                    FITSoutfile = New FITSImage(FNAme, FITSfile1 + FITSfile2)
+                    FName = PhotoRT.TempDocumentsFolder & "\Math_Add.fit"
+                    FITSoutfile = New FITSImage(FName, FITSfile1 + FITSfile2)
                     PostOp = "Sum"
                 Case "-"
-                    FNAme = PhotoRT.TempDocumentsFolder & "\Math_Subtract.fit"
-                    FITSoutfile = New FITSImage(FNAme, FITSfile1 - FITSfile2)
+                    FName = PhotoRT.TempDocumentsFolder & "\Math_Subtract.fit"
+                    FITSoutfile = New FITSImage(FName, FITSfile1 - FITSfile2)
                     PostOp = "Difference"
                 Case "*"
-                    FNAme = PhotoRT.TempDocumentsFolder & "\Math_Multiply.fit"
-                    FITSoutfile = New FITSImage(FNAme, FITSfile1 * FITSfile2)
+                    FName = PhotoRT.TempDocumentsFolder & "\Math_Multiply.fit"
+                    FITSoutfile = New FITSImage(FName, FITSfile1 * FITSfile2)
                     PostOp = "Multiplication"
                 Case "/"
-                    FNAme = PhotoRT.TempDocumentsFolder & "\Math_Divide.fit"
-                    FITSoutfile = New FITSImage(FNAme, FITSfile1 / FITSfile2)
+                    FName = PhotoRT.TempDocumentsFolder & "\Math_Divide.fit"
+                    FITSoutfile = New FITSImage(FName, FITSfile1 / FITSfile2)
                     PostOp = "Division"
             End Select
             Dim FITSImageSet As New FITSImageSet
@@ -180,7 +180,7 @@ Partial Public Class ImageMathForm
             If JDstart <> 0.0R Then FITSoutfile.Header.SetKey("JD", JDstart.ToString, True) : FITSoutfile.Header.SetKey("DATE-OBS", DateFromJD(JDstart).ToString("yyyy-MM-ddTHH:mm:ss.fff"), True)
             ' Exposures of 0.0001 or less leave EXPOSURE and EXPTIME as they are.
             If Expo > 0.0001 Then FITSoutfile.Header.SetKey("EXPOSURE", Expo.ToString, True) : FITSoutfile.Header.SetKey("EXPTIME", Expo.ToString, True)
-            FitsImage_WriteImage(PhotoRT.PM, FITSoutfile, , FNAme)
+            FitsImage_WriteImage(PhotoRT.PM, FITSoutfile, , FName)
             PhotoRT.OpenFITSimage(FITSoutfile.FullFileName)
             WaitCursor(False)
         Catch ex As Exception
