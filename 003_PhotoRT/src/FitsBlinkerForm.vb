@@ -478,7 +478,7 @@ Public Class FitsBlinkerForm
 
         ' Parallel thread-safe local histograms
         Dim lockObj = New Object()
-        Dim globalHistListo As New List(Of Long())
+        Dim localHistograms As New List(Of Long())
         ' Each task takes every ProcessorCount-th row and fills its own histogram, so no lock is
         ' needed per pixel. The lock is only taken to add the finished histogram to the list.
         Parallel.For(0, Environment.ProcessorCount, Sub(threadIndex As Integer)
@@ -494,13 +494,13 @@ Public Class FitsBlinkerForm
                                                             Next
                                                         Next
                                                         SyncLock lockObj
-                                                            globalHistListo.Add(localCounts)
+                                                            localHistograms.Add(localCounts)
                                                         End SyncLock
                                                     End Sub)
 
         ' Combine local histograms
         Dim finalCounts(bins - 1) As Long
-        For Each local In globalHistListo
+        For Each local In localHistograms
             For i = 0 To bins - 1
                 finalCounts(i) += local(i)
             Next
