@@ -41,10 +41,10 @@ Public Class DetectTransients
         ' reference header as the output grid. Renaming one without the other loses the alignment
         ' to the reference.
         Dim fullTempHead As String = Path.Combine(workingFolder, tempHead)
-        Dim scienceFileNameWithouExt As String = Path.GetFileNameWithoutExtension(scienceFitsPath)
+        Dim scienceFileNameWithoutExt As String = Path.GetFileNameWithoutExtension(scienceFitsPath)
         Dim scienceExt As String = Path.GetExtension(scienceFitsPath)
         ' For example, "m31.fits" becomes "m31_warped.fits" in the same folder.
-        Dim warpedOutput As String = Path.Combine(workingFolder, scienceFileNameWithouExt & "_warped" & scienceExt)
+        Dim warpedOutput As String = Path.Combine(workingFolder, scienceFileNameWithoutExt & "_warped" & scienceExt)
 
         ' Clean up if re-running
 
