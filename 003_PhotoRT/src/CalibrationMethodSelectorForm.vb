@@ -120,7 +120,7 @@ Public Class CalibrationMethodSelectorForm
         ' Saves the flag and restores it rather than clearing it, so a call made from Initialize
         ' leaves it True until Initialize finishes. While it is True, the change handlers ignore
         ' the events raised below and write nothing back.
-        Dim AL As Boolean = FormIsLoading
+        Dim RestoreFormLoadingState As Boolean = FormIsLoading
         FormIsLoading = True
 
         ' The stored custom method is used directly as the item index, so the list items must stay
@@ -133,7 +133,7 @@ Public Class CalibrationMethodSelectorForm
             Case PersistentMemory.eCalibrationMethod.cCustom : CustomCalibration_RB.Checked = True
         End Select
 
-        FormIsLoading = AL
+        FormIsLoading = RestoreFormLoadingState
     End Sub
 
     Private Sub UpdateVisibleCalibrationMethodSelectorForms()
