@@ -358,8 +358,7 @@ Public Class CalibrateFilesForm
 
             ' With an empty list Rows(0) throws, and the Catch leaves the grid without a current
             ' cell.
-            Dim dgvc As DataGridViewCell = DGV.Rows(0).Cells(0)
-            DGV.CurrentCell = dgvc
+            DGV.CurrentCell = DGV.Rows(0).Cells(0)
         Catch ex As Exception
         End Try
     End Sub
@@ -422,14 +421,11 @@ Public Class CalibrateFilesForm
                 Next mRowCount
                 ' RowSelected keeps the row of the last data-row click, 0 before any.
                 If RowSelected = 0 Then
-                    Dim dgvc As DataGridViewCell = DGV.Rows(1).Cells(0)
-                    DGV.CurrentCell = dgvc
+                    DGV.CurrentCell = DGV.Rows(1).Cells(0)
                 Else
-                    Dim dgvc As DataGridViewCell = DGV.Rows(0).Cells(0)
-                    DGV.CurrentCell = dgvc
+                    DGV.CurrentCell = DGV.Rows(0).Cells(0)
                 End If
-                Dim dgvc2 As DataGridViewCell = DGV.Rows(RowSelected).Cells(0)
-                DGV.CurrentCell = dgvc2
+                DGV.CurrentCell = DGV.Rows(RowSelected).Cells(0)
             End If
         Catch ex As Exception
         End Try
@@ -655,8 +651,7 @@ Public Class CalibrateFilesForm
             ' name is not checked again.
             If System.IO.File.Exists(MasterFilePath & "\" & MasterFileNameNoExtension & MasterFileExtension) Then
                 Dim RandomGenerator As New Random
-                Dim rnduniq As Integer = RandomGenerator.Next(1, 10000)
-                MasterFileNameNoExtension &= "_" & rnduniq.ToString
+                MasterFileNameNoExtension &= "_" & RandomGenerator.Next(1, 10000).ToString
             End If
             MasterFileName = MasterFilePath & "\" & MasterFileNameNoExtension & MasterFileExtension
             If MasterFlat_RB.Checked Then
