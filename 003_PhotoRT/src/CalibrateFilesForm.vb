@@ -1012,11 +1012,11 @@ Public Class CalibrateFilesForm
     Private Sub BGW_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles mBGW.ProgressChanged
         Try
             Select Case e.ProgressPercentage
-                Case 1
+                Case Recipient.Status2_TB
                     PhotoRT.WriteStatus(Me, CStr(e.UserState), False, 2)
-                Case 2
+                Case Recipient.Status2Append_TB
                     PhotoRT.WriteStatusAppend(Me, CStr(e.UserState), False, 2)
-                Case 3
+                Case Recipient.ProgressBar_PB
                     Dim part As String = Strings.Left(CStr(e.UserState), 4)
                     Select Case part
                         Case "Init"
@@ -1028,7 +1028,7 @@ Public Class CalibrateFilesForm
                         Case "Fini"
                             FinishProgressBar()
                     End Select
-                Case 4
+                Case Recipient.ShowLogFileButton
                     ShowLogFile_Btn.Enabled = True
 
             End Select
