@@ -286,10 +286,10 @@ Public Module DiffCheck
         sb.AppendLine(FrameLine("REF", res.Ref))
         sb.AppendLine(FrameLine("SCI", res.Sci))
         If res.FramesTrailed Then
-            Dim verd As New List(Of String)
-            If res.Ref.Trailed Then verd.Add("REF")
-            If res.Sci.Trailed Then verd.Add("SCI")
-            sb.AppendLine("  -> TRAILED: " & String.Join(" & ", verd) &
+            Dim trailedFrames As New List(Of String)
+            If res.Ref.Trailed Then trailedFrames.Add("REF")
+            If res.Sci.Trailed Then trailedFrames.Add("SCI")
+            sb.AppendLine("  -> TRAILED: " & String.Join(" & ", trailedFrames) &
                           " (median elong >= " & elongTrailThresh.ToString("0.00", Globalization.CultureInfo.InvariantCulture) & ")")
         Else
             sb.AppendLine("  -> both frames round")
