@@ -221,10 +221,10 @@ Public Class FitsBlinkerForm
                 Dim referenceStars = AstroAlign.ParseSExtractorCatalog(referenceCatalog)
                 Dim scienceStars = AstroAlign.ParseSExtractorCatalog(scienceCatalog)
                 Dim transformResult As AstroAlign.FindTransformResult = AstroAlign.FindTransform(scienceStars, referenceStars, 50, FineAlignment_CB.Checked)
-                Dim _rawAligned2 As Double(,) = AstroAlign.ApplyTransform(transformResult, _raw1, _raw2, False)
+                Dim rawAligned2 As Double(,) = AstroAlign.ApplyTransform(transformResult, _raw1, _raw2, False)
                 ' Load the aligned image
                 AlignedFits.LoadFile(txtPath2.Text, False, operationErrorText, True, False)
-                AlignedFits.MyFitsImage.SetImage(_rawAligned2, True, False)
+                AlignedFits.MyFitsImage.SetImage(rawAligned2, True, False)
                 _raw2 = AlignedFits.MyFitsImage.Image
                 _min1 = ReferenceFits.MyFitsImage.Min
                 _max1 = ReferenceFits.MyFitsImage.Max
@@ -236,8 +236,8 @@ Public Class FitsBlinkerForm
                     Dim alignedName As String = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(txtPath2.Text), System.IO.Path.GetFileNameWithoutExtension(txtPath2.Text) & "_aligned" & System.IO.Path.GetExtension(txtPath2.Text))
                     ' Fill pixels are replaced only in the copy that is written to disk. The image
                     ' shown on screen keeps them.
-                    Dim _rawAligned As Double(,) = AstroAlign.ReplaceFillPixels(AlignedFits.MyFitsImage.Image)
-                    AlignedFits.MyFitsImage.SetImage(_rawAligned, True, False)
+                    Dim rawAligned As Double(,) = AstroAlign.ReplaceFillPixels(AlignedFits.MyFitsImage.Image)
+                    AlignedFits.MyFitsImage.SetImage(rawAligned, True, False)
                     ' Written with BITPIX -32, which the FITS standard defines as 32-bit IEEE
                     ' floating point.
                     FitsImage_WriteImage(PhotoRT.PM, AlignedFits.MyFitsImage, -32, alignedName)
