@@ -942,7 +942,7 @@ Public Class CalibrateFilesForm
     ''' Handles Leave, not TextChanged, so the name is checked once editing ends. An invalid name
     ''' empties both name boxes, and Calibrate_Btn_Click then refuses to start.
     ''' </summary>
-    Private Sub CalibrationGroupName_TB_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CalibrationGroupName_TB.Leave
+    Private Sub CalibrationGroupName_TB_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles CalibrationGroupName_TB.Leave
         If FormIsLoading Then Return
         If Not Base.IsValidFileName(CalibrationGroupFolder & "\" & CalibrationGroupName_TB.Text, False) Then
             CalibrationGroupName_TB.Text = ""

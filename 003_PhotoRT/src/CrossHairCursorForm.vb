@@ -103,7 +103,7 @@ Public Class CrossHairCursorForm
     ''' Runs when focus leaves the box, not on every keystroke. Text that is not valid is cleared
     ''' rather than kept.
     ''' </summary>
-    Private Sub RA_TB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RA_TB.Leave
+    Private Sub RA_TB_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles RA_TB.Leave
         Try
             If Base.IsValidHMSString(RA_TB.Text) Then
                 RA_TB.Text = Base.PrettyPrintRA(RA_TB.Text, True, 2)
@@ -113,7 +113,7 @@ Public Class CrossHairCursorForm
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub Dec_TB_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles Dec_TB.Leave
+    Private Sub Dec_TB_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles Dec_TB.Leave
         Try
             If Base.IsValidDMSString(Dec_TB.Text) Then
                 Dec_TB.Text = Base.PrettyPrintDeg(Dec_TB.Text, True, 2)

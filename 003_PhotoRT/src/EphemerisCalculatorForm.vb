@@ -237,7 +237,7 @@ Public Class EphemerisCalculatorForm
     ''' Runs on Leave. Text that is not numeric, or not accepted by IsValidJD, is cleared so
     ''' Calculate exits early.
     ''' </summary>
-    Private Sub Epoch_TextChanged(sender As Object, e As EventArgs) Handles Epoch_TB.Leave
+    Private Sub Epoch_TB_Leave(sender As Object, e As EventArgs) Handles Epoch_TB.Leave
         If FormIsLoading = True Then Exit Sub
         If Not IsNumeric(Epoch_TB.Text) Then Epoch_TB.Text = ""
         Try : If Not IsValidJD(CDbl(Epoch_TB.Text)) Then Epoch_TB.Text = ""
@@ -249,11 +249,11 @@ Public Class EphemerisCalculatorForm
     Private Sub E_MouseDown(sender As Object, e As EventArgs) Handles E_TB.MouseDown
         Me.BringToFront()
     End Sub
-    Private Sub E_TextChanged(sender As Object, e As EventArgs) Handles E_TB.Leave
+    Private Sub E_TB_Leave(sender As Object, e As EventArgs) Handles E_TB.Leave
         If FormIsLoading = True Then Exit Sub
         If Not IsNumeric(E_TB.Text) Then E_TB.Text = ""
     End Sub
-    Private Sub StarName_TB_TextChanged(sender As Object, e As EventArgs) Handles StarName_TB.Leave
+    Private Sub StarName_TB_Leave(sender As Object, e As EventArgs) Handles StarName_TB.Leave
     End Sub
     Private Sub StarName_TB_MouseDown(sender As Object, e As EventArgs) Handles StarName_TB.MouseDown
         Me.BringToFront()
@@ -263,7 +263,7 @@ Public Class EphemerisCalculatorForm
         Me.BringToFront()
     End Sub
 
-    Private Sub E2_TextChanged(sender As Object, e As EventArgs) Handles E2_TB.Leave
+    Private Sub E2_TB_Leave(sender As Object, e As EventArgs) Handles E2_TB.Leave
         If FormIsLoading = True Then Exit Sub
         ' A non-numeric quadratic term falls back to 0 rather than blank.
         If Not IsNumeric(E2_TB.Text) Then E2_TB.Text = "0"

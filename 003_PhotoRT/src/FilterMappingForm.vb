@@ -90,57 +90,57 @@ Public Class FilterMappingForm
 	''' Despite the name, this runs on LostFocus, so the value is stored and saved once when the
 	''' user leaves the box, not on every keystroke. The other text box handlers work the same way.
 	''' </summary>
-	Private Sub FilterMapping_Clear_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_Clear_TB.LostFocus
+	Private Sub FilterMapping_Clear_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_Clear_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_Clear = FilterMapping_Clear_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_U_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_U_TB.LostFocus
+	Private Sub FilterMapping_U_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_U_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_U = FilterMapping_U_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_B_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_B_TB.LostFocus
+	Private Sub FilterMapping_B_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_B_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_B = FilterMapping_B_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_V_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_V_TB.LostFocus
+	Private Sub FilterMapping_V_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_V_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_V = FilterMapping_V_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_R_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_R_TB.LostFocus
+	Private Sub FilterMapping_R_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_R_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_R = FilterMapping_R_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_I_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_I_TB.LostFocus
+	Private Sub FilterMapping_I_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_I_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_I = FilterMapping_I_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_SU_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_SU_TB.LostFocus
+	Private Sub FilterMapping_SU_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_SU_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_SU = FilterMapping_SU_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_SG_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_SG_TB.LostFocus
+	Private Sub FilterMapping_SG_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_SG_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_SG = FilterMapping_SG_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_SR_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_SR_TB.LostFocus
+	Private Sub FilterMapping_SR_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_SR_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_SR = FilterMapping_SR_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_SI_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_SI_TB.LostFocus
+	Private Sub FilterMapping_SI_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_SI_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_SI = FilterMapping_SI_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub
 
-	Private Sub FilterMapping_SZ_TB_TextChanged(sender As Object, e As EventArgs) Handles FilterMapping_SZ_TB.LostFocus
+	Private Sub FilterMapping_SZ_TB_LostFocus(sender As Object, e As EventArgs) Handles FilterMapping_SZ_TB.LostFocus
 		PhotoRT.PM.PhotometryForm.FilterMapping_SZ = FilterMapping_SZ_TB.Text
 		PhotoRT.PM.WriteMemoryToFile(False)
 	End Sub

@@ -10,7 +10,7 @@ Partial Public Class GlobalSettingsForm
     ''' text to 0.6. The stored gain keeps its earlier value until the box is left again holding a
     ''' valid number.
     ''' </summary>
-    Private Sub Settings_EGAIN_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_EGAIN_TB.Leave
+    Private Sub Settings_EGAIN_TB_Leave(sender As Object, e As EventArgs) Handles Settings_EGAIN_TB.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsNumeric(Settings_EGAIN_TB.Text) Then
             Settings_EGAIN_TB.Text = "0.6"
@@ -22,13 +22,13 @@ Partial Public Class GlobalSettingsForm
         End If
     End Sub
 
-    Private Sub Settings_FILTER_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_FILTER_TB.Leave
+    Private Sub Settings_FILTER_TB_Leave(sender As Object, e As EventArgs) Handles Settings_FILTER_TB.Leave
         If Not FormLoaded Then Exit Sub
         My.Forms.PhotoRT.PM.MainLevel.Filter = Settings_FILTER_TB.Text
         My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_BAYERPAT_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_BAYERPAT_TB.Leave
+    Private Sub Settings_BAYERPAT_TB_Leave(sender As Object, e As EventArgs) Handles Settings_BAYERPAT_TB.Leave
         If Not FormLoaded Then Exit Sub
         My.Forms.PhotoRT.PM.MainLevel.BayerPat = Settings_BAYERPAT_TB.Text
         My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
@@ -164,7 +164,7 @@ Partial Public Class GlobalSettingsForm
         Settings_EnableBlindSolving_CB.Visible = Not Settings_NotSupported_Lbl.Visible
     End Sub
 
-    Private Sub Settings_ASTAPexe_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_ASTAPexe_TB.Leave
+    Private Sub Settings_ASTAPexe_TB_Leave(sender As Object, e As EventArgs) Handles Settings_ASTAPexe_TB.Leave
         If Not FormLoaded Then Exit Sub
         If My.Forms.PhotoRT.PM.MainLevel.SelectedSolverIndex = 4 Then
             My.Forms.PhotoRT.PM.MainLevel.PlateSolve3installPath = Settings_ASTAPexe_TB.Text
@@ -333,7 +333,7 @@ Partial Public Class GlobalSettingsForm
         Settings_CatalogMaxMag.Enabled = IsEnabled
     End Sub
 
-    Private Sub Settings_MaxNbrStars_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_MaxNbrStars_TB.Leave
+    Private Sub Settings_MaxNbrStars_TB_Leave(sender As Object, e As EventArgs) Handles Settings_MaxNbrStars_TB.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsNumeric(Settings_MaxNbrStars_TB.Text) Then
             Settings_MaxNbrStars_TB.Text = "500"
@@ -347,7 +347,7 @@ Partial Public Class GlobalSettingsForm
         My.Forms.PhotoRT.PM.MainLevel.MaxNbrStars = CInt(Settings_MaxNbrStars_TB.Text)
     End Sub
 
-    Private Sub Settings_CatalogMaxMag_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_CatalogMaxMag.Leave
+    Private Sub Settings_CatalogMaxMag_Leave(sender As Object, e As EventArgs) Handles Settings_CatalogMaxMag.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsNumeric(Settings_CatalogMaxMag.Text) Then
             Settings_CatalogMaxMag.Text = "20"
@@ -359,7 +359,7 @@ Partial Public Class GlobalSettingsForm
         If CInt(Settings_CatalogMaxMag.Text) < 10 Then Settings_CatalogMaxMag.Text = "10"
         My.Forms.PhotoRT.PM.MainLevel.CatalogMaxMag = CDbl(Settings_CatalogMaxMag.Text)
     End Sub
-    Private Sub Settings_SNR_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_SNR_TB.Leave
+    Private Sub Settings_SNR_TB_Leave(sender As Object, e As EventArgs) Handles Settings_SNR_TB.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsNumeric(Settings_SNR_TB.Text) Then
             Settings_SNR_TB.Text = "2"
@@ -371,7 +371,7 @@ Partial Public Class GlobalSettingsForm
         If CDbl(Settings_SNR_TB.Text) < 0.1 Then Settings_SNR_TB.Text = "0.1"
         My.Forms.PhotoRT.PM.MainLevel.SNRforStarDetection = CDbl(Settings_SNR_TB.Text)
     End Sub
-    Private Sub Settings_SolveTime_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_SolveTime_TB.Leave
+    Private Sub Settings_SolveTime_TB_Leave(sender As Object, e As EventArgs) Handles Settings_SolveTime_TB.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsNumeric(Settings_SolveTime_TB.Text) Then
             Settings_SolveTime_TB.Text = "5"
@@ -461,31 +461,31 @@ Alus:
         ' Whitespace-only counts as empty and is shown as 0.0.
         If EC_FO_U_TB.Text.Trim() = "" Then
             EC_FO_U_TB.Text = "0.0"
-            AddHandler EC_FO_U_TB.Leave, AddressOf EC_FO_U_TB_TextChanged
+            AddHandler EC_FO_U_TB.Leave, AddressOf EC_FO_U_TB_Leave
         End If
 
         EC_FO_B_TB.Text = My.Forms.PhotoRT.PM.CorrectionCoef.EC_FO_B
         If EC_FO_B_TB.Text.Trim() = "" Then
             EC_FO_B_TB.Text = "0.0"
-            AddHandler EC_FO_B_TB.Leave, AddressOf EC_FO_B_TB_TextChanged
+            AddHandler EC_FO_B_TB.Leave, AddressOf EC_FO_B_TB_Leave
         End If
 
         EC_FO_V_TB.Text = My.Forms.PhotoRT.PM.CorrectionCoef.EC_FO_V
         If EC_FO_V_TB.Text.Trim() = "" Then
             EC_FO_V_TB.Text = "0.0"
-            AddHandler EC_FO_V_TB.Leave, AddressOf EC_FO_V_TB_TextChanged
+            AddHandler EC_FO_V_TB.Leave, AddressOf EC_FO_V_TB_Leave
         End If
 
         EC_FO_R_TB.Text = My.Forms.PhotoRT.PM.CorrectionCoef.EC_FO_R
         If EC_FO_R_TB.Text.Trim() = "" Then
             EC_FO_R_TB.Text = "0.0"
-            AddHandler EC_FO_R_TB.Leave, AddressOf EC_FO_R_TB_TextChanged
+            AddHandler EC_FO_R_TB.Leave, AddressOf EC_FO_R_TB_Leave
         End If
 
         EC_FO_I_TB.Text = My.Forms.PhotoRT.PM.CorrectionCoef.EC_FO_I
         If EC_FO_I_TB.Text.Trim() = "" Then
             EC_FO_I_TB.Text = "0.0"
-            AddHandler EC_FO_I_TB.Leave, AddressOf EC_FO_I_TB_TextChanged
+            AddHandler EC_FO_I_TB.Leave, AddressOf EC_FO_I_TB_Leave
         End If
 
     End Sub
@@ -494,7 +494,7 @@ Alus:
     ''' Has no FormLoaded check. Unparsable text resets to 0.0 without storing, so the model keeps
     ''' its previous coefficient. Valid text is rewritten in normalised form and saved.
     ''' </summary>
-    Private Sub EC_FO_U_TB_TextChanged(sender As Object, e As EventArgs) Handles EC_FO_U_TB.Leave
+    Private Sub EC_FO_U_TB_Leave(sender As Object, e As EventArgs) Handles EC_FO_U_TB.Leave
         Dim Val As Double
         If Double.TryParse(sender.Text, Val) Then
             EC_FO_U_TB.Text = Val.ToString
@@ -505,7 +505,7 @@ Alus:
         End If
     End Sub
 
-    Private Sub EC_FO_B_TB_TextChanged(sender As Object, e As EventArgs) Handles EC_FO_B_TB.Leave
+    Private Sub EC_FO_B_TB_Leave(sender As Object, e As EventArgs) Handles EC_FO_B_TB.Leave
         Dim Val As Double
         If Double.TryParse(sender.Text, Val) Then
             EC_FO_B_TB.Text = Val.ToString
@@ -516,7 +516,7 @@ Alus:
         End If
     End Sub
 
-    Private Sub EC_FO_V_TB_TextChanged(sender As Object, e As EventArgs) Handles EC_FO_V_TB.Leave
+    Private Sub EC_FO_V_TB_Leave(sender As Object, e As EventArgs) Handles EC_FO_V_TB.Leave
         Dim Val As Double
         If Double.TryParse(sender.Text, Val) Then
             EC_FO_V_TB.Text = Val.ToString
@@ -527,7 +527,7 @@ Alus:
         End If
     End Sub
 
-    Private Sub EC_FO_R_TB_TextChanged(sender As Object, e As EventArgs) Handles EC_FO_R_TB.Leave
+    Private Sub EC_FO_R_TB_Leave(sender As Object, e As EventArgs) Handles EC_FO_R_TB.Leave
         Dim Val As Double
         If Double.TryParse(sender.Text, Val) Then
             EC_FO_R_TB.Text = Val.ToString
@@ -538,7 +538,7 @@ Alus:
         End If
     End Sub
 
-    Private Sub EC_FO_I_TB_TextChanged(sender As Object, e As EventArgs) Handles EC_FO_I_TB.Leave
+    Private Sub EC_FO_I_TB_Leave(sender As Object, e As EventArgs) Handles EC_FO_I_TB.Leave
         Dim Val As Double
         If Double.TryParse(sender.Text, Val) Then
             EC_FO_I_TB.Text = Val.ToString
@@ -715,7 +715,7 @@ Alus:
         My.Forms.PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_OptimizeFWHM_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_OptimizeFWHM_TB.Leave
+    Private Sub Settings_OptimizeFWHM_TB_Leave(sender As Object, e As EventArgs) Handles Settings_OptimizeFWHM_TB.Leave
         If Not FormLoaded Then Exit Sub
         ' Non-numeric text is shown as the 100-star default but not saved.
         If Not IsNumeric(Settings_OptimizeFWHM_TB.Text) Then

@@ -183,7 +183,7 @@ Partial Public Class GlobalSettingsForm
         Settings_BlindSolving_GB.Width = Me.Width - SX(330)
     End Sub
 
-    Private Sub Settings_ArcSecPerPixel_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_ArcSecPerPixel_TB.Leave
+    Private Sub Settings_ArcSecPerPixel_TB_Leave(sender As Object, e As EventArgs) Handles Settings_ArcSecPerPixel_TB.Leave
         If Not FormLoaded Then Exit Sub
         ' Non-numeric text is replaced by 0.4 but not saved, so the stored scale keeps its
         ' previous value.
@@ -200,25 +200,25 @@ Partial Public Class GlobalSettingsForm
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_ObserverName_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_ObserverName_TB.Leave
+    Private Sub Settings_ObserverName_TB_Leave(sender As Object, e As EventArgs) Handles Settings_ObserverName_TB.Leave
         If Not FormLoaded Then Exit Sub
         PhotoRT.PM.MainLevel.ObserverName = Settings_ObserverName_TB.Text
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_Notes_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_Notes_TB.Leave
+    Private Sub Settings_Notes_TB_Leave(sender As Object, e As EventArgs) Handles Settings_Notes_TB.Leave
         If Not FormLoaded Then Exit Sub
         PhotoRT.PM.MainLevel.Notes = Settings_Notes_TB.Text
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_AAVSOObsCode_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_AAVSOobsCode_TB.Leave
+    Private Sub Settings_AAVSOobsCode_TB_Leave(sender As Object, e As EventArgs) Handles Settings_AAVSOobsCode_TB.Leave
         If Not FormLoaded Then Exit Sub
         PhotoRT.PM.MainLevel.AAVSOObsCode = Settings_AAVSOobsCode_TB.Text
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_Latitude_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_Latitude_TB.Leave
+    Private Sub Settings_Latitude_TB_Leave(sender As Object, e As EventArgs) Handles Settings_Latitude_TB.Leave
         If Not FormLoaded Then Exit Sub
         ' Unlike the numeric fields, an invalid entry is replaced by the default position and that
         ' default is then saved.
@@ -231,7 +231,7 @@ Partial Public Class GlobalSettingsForm
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_Longitude_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_Longitude_TB.Leave
+    Private Sub Settings_Longitude_TB_Leave(sender As Object, e As EventArgs) Handles Settings_Longitude_TB.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsValidDMSString(Settings_Longitude_TB.Text) Then
             Settings_Longitude_TB.Text = "5 06 00.1"
@@ -242,7 +242,7 @@ Partial Public Class GlobalSettingsForm
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_Elevation_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_Elevation_TB.Leave
+    Private Sub Settings_Elevation_TB_Leave(sender As Object, e As EventArgs) Handles Settings_Elevation_TB.Leave
         If Not FormLoaded Then Exit Sub
         ' Non-numeric text is shown as 0 but not saved, so the stored elevation is unchanged.
         If Not IsNumeric(Settings_Elevation_TB.Text) Then
@@ -255,7 +255,7 @@ Partial Public Class GlobalSettingsForm
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_BSCALE_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_BSCALE_TB.Leave
+    Private Sub Settings_BSCALE_TB_Leave(sender As Object, e As EventArgs) Handles Settings_BSCALE_TB.Leave
         If Not FormLoaded Then Exit Sub
         If Not IsNumeric(Settings_BSCALE_TB.Text) Then
             Settings_BSCALE_TB.Text = "1"
@@ -272,7 +272,7 @@ Partial Public Class GlobalSettingsForm
         PhotoRT.PM.WriteMemoryToFile(False)
     End Sub
 
-    Private Sub Settings_BZERO_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_BZERO_TB.Leave
+    Private Sub Settings_BZERO_TB_Leave(sender As Object, e As EventArgs) Handles Settings_BZERO_TB.Leave
         If Not FormLoaded Then Exit Sub
         ' Any numeric offset, including zero or negative, is accepted. Non-numeric text resets the
         ' field to 0 without saving.

@@ -488,55 +488,55 @@ Public Class HeaderEditorForm
   ''' Despite its name, this handler runs on Leave, not on each keystroke. The keyword is
   ''' upper-cased there, and ModifyFitsHeaderKeyword upper-cases it again anyway.
   ''' </summary>
-  Private Sub Keyword1_TB_TextChanged(sender As Object, e As EventArgs) Handles Keyword1_TB.Leave
+  Private Sub Keyword1_TB_Leave(sender As Object, e As EventArgs) Handles Keyword1_TB.Leave
     Keyword1_TB.Text = Keyword1_TB.Text.ToUpper
     PhotoRT.PM.HeaderEditor.Keyword1 = Keyword1_TB.Text
   End Sub
-  Private Sub Keyword2_TB_TextChanged(sender As Object, e As EventArgs) Handles Keyword2_TB.Leave
+  Private Sub Keyword2_TB_Leave(sender As Object, e As EventArgs) Handles Keyword2_TB.Leave
     Keyword2_TB.Text = Keyword2_TB.Text.ToUpper
     PhotoRT.PM.HeaderEditor.Keyword2 = Keyword2_TB.Text
   End Sub
-  Private Sub Keyword3_TB_TextChanged(sender As Object, e As EventArgs) Handles Keyword3_TB.Leave
+  Private Sub Keyword3_TB_Leave(sender As Object, e As EventArgs) Handles Keyword3_TB.Leave
     Keyword3_TB.Text = Keyword3_TB.Text.ToUpper
     PhotoRT.PM.HeaderEditor.Keyword3 = Keyword3_TB.Text
   End Sub
-  Private Sub Keyword4_TB_TextChanged(sender As Object, e As EventArgs) Handles Keyword4_TB.Leave
+  Private Sub Keyword4_TB_Leave(sender As Object, e As EventArgs) Handles Keyword4_TB.Leave
     Keyword4_TB.Text = Keyword4_TB.Text.ToUpper
     PhotoRT.PM.HeaderEditor.Keyword4 = Keyword4_TB.Text
   End Sub
-  Private Sub Keyword5_TB_TextChanged(sender As Object, e As EventArgs) Handles Keyword5_TB.Leave
+  Private Sub Keyword5_TB_Leave(sender As Object, e As EventArgs) Handles Keyword5_TB.Leave
     Keyword5_TB.Text = Keyword5_TB.Text.ToUpper
     PhotoRT.PM.HeaderEditor.Keyword5 = Keyword5_TB.Text
   End Sub
 
-  Private Sub KeywordValue1_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordValue1_TB.Leave
+  Private Sub KeywordValue1_TB_Leave(sender As Object, e As EventArgs) Handles KeywordValue1_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordValue1 = KeywordValue1_TB.Text
   End Sub
-  Private Sub KeywordValue2_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordValue2_TB.Leave
+  Private Sub KeywordValue2_TB_Leave(sender As Object, e As EventArgs) Handles KeywordValue2_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordValue2 = KeywordValue2_TB.Text
   End Sub
-  Private Sub KeywordValue3_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordValue3_TB.Leave
+  Private Sub KeywordValue3_TB_Leave(sender As Object, e As EventArgs) Handles KeywordValue3_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordValue3 = KeywordValue3_TB.Text
   End Sub
-  Private Sub KeywordValue4_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordValue4_TB.Leave
+  Private Sub KeywordValue4_TB_Leave(sender As Object, e As EventArgs) Handles KeywordValue4_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordValue4 = KeywordValue4_TB.Text
   End Sub
-  Private Sub KeywordValue5_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordValue5_TB.Leave
+  Private Sub KeywordValue5_TB_Leave(sender As Object, e As EventArgs) Handles KeywordValue5_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordValue5 = KeywordValue5_TB.Text
   End Sub
-  Private Sub KeywordComment1_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordComment1_TB.Leave
+  Private Sub KeywordComment1_TB_Leave(sender As Object, e As EventArgs) Handles KeywordComment1_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordComment1 = KeywordComment1_TB.Text
   End Sub
-  Private Sub KeywordComment2_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordComment2_TB.Leave
+  Private Sub KeywordComment2_TB_Leave(sender As Object, e As EventArgs) Handles KeywordComment2_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordComment2 = KeywordComment2_TB.Text
   End Sub
-  Private Sub KeywordComment3_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordComment3_TB.Leave
+  Private Sub KeywordComment3_TB_Leave(sender As Object, e As EventArgs) Handles KeywordComment3_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordComment3 = KeywordComment3_TB.Text
   End Sub
-  Private Sub KeywordComment4_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordComment4_TB.Leave
+  Private Sub KeywordComment4_TB_Leave(sender As Object, e As EventArgs) Handles KeywordComment4_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordComment4 = KeywordComment4_TB.Text
   End Sub
-  Private Sub KeywordComment5_TB_TextChanged(sender As Object, e As EventArgs) Handles KeywordComment5_TB.Leave
+  Private Sub KeywordComment5_TB_Leave(sender As Object, e As EventArgs) Handles KeywordComment5_TB.Leave
     PhotoRT.PM.HeaderEditor.KeywordComment5 = KeywordComment5_TB.Text
   End Sub
 

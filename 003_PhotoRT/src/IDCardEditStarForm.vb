@@ -387,7 +387,7 @@ Public Class IDCardEditStarForm
     ''' These handlers are bound to Leave, not TextChanged. An edit reaches StarDescriptor only when
     ''' focus leaves its box.
     ''' </summary>
-    Private Sub RefStarsU_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsU_TB.Leave
+    Private Sub RefStarsU_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsU_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -402,7 +402,7 @@ Public Class IDCardEditStarForm
         Catch ex As Exception
         End Try
     End Sub
-    Private Sub RefStarsB_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsB_TB.Leave
+    Private Sub RefStarsB_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsB_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -423,7 +423,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsV_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsV_TB.Leave
+    Private Sub RefStarsV_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsV_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -442,7 +442,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsR_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsR_TB.Leave
+    Private Sub RefStarsR_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsR_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -456,7 +456,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsI_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsI_TB.Leave
+    Private Sub RefStarsI_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsI_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -470,7 +470,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsSU_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsSU_TB.Leave
+    Private Sub RefStarsSU_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsSU_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -484,7 +484,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsSG_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsSG_TB.Leave
+    Private Sub RefStarsSG_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsSG_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -498,7 +498,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsSR_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsSR_TB.Leave
+    Private Sub RefStarsSR_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsSR_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -512,7 +512,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsSI_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsSI_TB.Leave
+    Private Sub RefStarsSI_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsSI_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -526,7 +526,7 @@ Public Class IDCardEditStarForm
         End Try
     End Sub
 
-    Private Sub RefStarsSZ_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsSZ_TB.Leave
+    Private Sub RefStarsSZ_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsSZ_TB.Leave
         Dim Mag As Double
         Dim MagError As Double
         Try
@@ -542,7 +542,7 @@ Public Class IDCardEditStarForm
     ''' <summary>
     ''' The comment is stored on Leave, like the magnitudes.
     ''' </summary>
-    Private Sub RefStarsComment_TB_TextChanged(sender As Object, e As EventArgs) Handles RefStarsComment_TB.Leave
+    Private Sub RefStarsComment_TB_Leave(sender As Object, e As EventArgs) Handles RefStarsComment_TB.Leave
         StarDescriptor.Comment = RefStarsComment_TB.Text
     End Sub
 

@@ -504,7 +504,7 @@ Partial Public Class IDCardForm
     ''' incomplete. The step completes only when the name is non-empty and both RA and Dec are
     ''' valid.
     ''' </summary>
-    Private Sub StarName_TB_TextChanged(sender As Object, e As EventArgs) Handles StarName_TB.Leave
+    Private Sub StarName_TB_Leave(sender As Object, e As EventArgs) Handles StarName_TB.Leave
 
         If (StarName_TB.Text <> "") AndAlso IsValidHMSString(RA_TB.Text) AndAlso (IsValidDMSString(DEC_TB.Text)) Then
             FormStatus = eFormStatus.StarIdentificationCompleted
@@ -519,7 +519,7 @@ Partial Public Class IDCardForm
     ''' "0.4"), resets the field to "30" but does not update the stored FOV. Negative values are
     ''' stored as their absolute value.
     ''' </summary>
-    Private Sub AAVSOChartFOV_TB_TextChanged(sender As Object, e As EventArgs) Handles AAVSOChartFOV_TB.Leave
+    Private Sub AAVSOChartFOV_TB_Leave(sender As Object, e As EventArgs) Handles AAVSOChartFOV_TB.Leave
         If (AAVSOChartFOV_TB.Text <> "") Then
             If (IsNumeric(AAVSOChartFOV_TB.Text)) AndAlso CInt(AAVSOChartFOV_TB.Text) <> 0 Then
                 PhotoRT.PM.IDCard.AAVSOChartFOV = Math.Abs(CDbl(AAVSOChartFOV_TB.Text))
@@ -616,7 +616,7 @@ Partial Public Class IDCardForm
         End If
     End Sub
 
-    Private Sub TargetStarBmV_TB_TextChanged(sender As Object, e As EventArgs) Handles TargetStarBmV_TB.Leave
+    Private Sub TargetStarBmV_TB_Leave(sender As Object, e As EventArgs) Handles TargetStarBmV_TB.Leave
         ' A non-numeric B-V is replaced by "0" when focus leaves the field.
         If Not IsNumeric(TargetStarBmV_TB.Text) Then TargetStarBmV_TB.Text = "0"
     End Sub

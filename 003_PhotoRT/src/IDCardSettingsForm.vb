@@ -148,7 +148,7 @@ Public Class IDCardSettingsForm
     ''' Bound to Leave, not TextChanged, so the entry is checked and saved only when focus leaves
     ''' the box. Changing Text inside this handler does not re-run it.
     ''' </summary>
-    Private Sub Settings_DSSsizeArcmin_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_DSSsizeArcmin_TB.Leave
+    Private Sub Settings_DSSsizeArcmin_TB_Leave(sender As Object, e As EventArgs) Handles Settings_DSSsizeArcmin_TB.Leave
 
         If Not FormLoaded Then Exit Sub
 
@@ -166,7 +166,7 @@ Public Class IDCardSettingsForm
 
     End Sub
 
-    Private Sub Settings_DSSsizePixels_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_DSSsizePixels_TB.Leave
+    Private Sub Settings_DSSsizePixels_TB_Leave(sender As Object, e As EventArgs) Handles Settings_DSSsizePixels_TB.Leave
 
         If Not FormLoaded Then Exit Sub
 
@@ -182,7 +182,7 @@ Public Class IDCardSettingsForm
 
     End Sub
 
-    Private Sub Settings_VSXMaxMag_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_VSXMaxMag_TB.Leave
+    Private Sub Settings_VSXMaxMag_TB_Leave(sender As Object, e As EventArgs) Handles Settings_VSXMaxMag_TB.Leave
 
         If Not FormLoaded Then Exit Sub
 
@@ -200,7 +200,7 @@ Public Class IDCardSettingsForm
 
     End Sub
 
-    Private Sub Settings_BestCompStarsUpperMagLimit_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_BestCompStarsUpperMagLimit_TB.Leave
+    Private Sub Settings_BestCompStarsUpperMagLimit_TB_Leave(sender As Object, e As EventArgs) Handles Settings_BestCompStarsUpperMagLimit_TB.Leave
 
         If Not FormLoaded Then Exit Sub
 
@@ -216,7 +216,7 @@ Public Class IDCardSettingsForm
 
     End Sub
 
-    Private Sub Settings_BestCompStarsLowerMagLimit_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_BestCompStarsLowerMagLimit_TB.Leave
+    Private Sub Settings_BestCompStarsLowerMagLimit_TB_Leave(sender As Object, e As EventArgs) Handles Settings_BestCompStarsLowerMagLimit_TB.Leave
         If Not FormLoaded Then Exit Sub
 
         If Not IsNumeric(Settings_BestCompStarsLowerMagLimit_TB.Text) Then

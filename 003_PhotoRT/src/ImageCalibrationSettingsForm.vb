@@ -71,7 +71,7 @@ Public Class ImageCalibrationSettingsForm
     ''' Runs on Leave, not on each keystroke, so a value is checked and saved once per edit; -1 is
     ''' numeric and is stored like any other value.
     ''' </summary>
-    Private Sub TemperatureTolerance_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_TemperatureTolerance_TB.Leave
+    Private Sub Settings_TemperatureTolerance_TB_Leave(sender As Object, e As EventArgs) Handles Settings_TemperatureTolerance_TB.Leave
 
         ' Non-numeric or empty text resets the box to the designer default, without changing or
         ' saving the stored setting.
@@ -84,7 +84,7 @@ Public Class ImageCalibrationSettingsForm
 
     End Sub
 
-    Private Sub Settings_ExposureDifference_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_ExposureTolerance_TB.Leave
+    Private Sub Settings_ExposureTolerance_TB_Leave(sender As Object, e As EventArgs) Handles Settings_ExposureTolerance_TB.Leave
 
         ' Same rule as the temperature box, with 2 as the reset value.
         If Not IsNumeric(Settings_ExposureTolerance_TB.Text) Then

@@ -455,7 +455,7 @@ Partial Public Class ImageMathForm
         PhotoRT.PM.Calibration.BinningOperator = BinningMethod_CB.SelectedIndex
     End Sub
 
-    Private Sub SigmaValue_TB_TextChanged(sender As Object, e As EventArgs) Handles SigmaValue_TB.Leave
+    Private Sub SigmaValue_TB_Leave(sender As Object, e As EventArgs) Handles SigmaValue_TB.Leave
 
         Try
             ' Runs on Leave. Non-numeric text is reset to 3.0 before it is stored, so the stored
@@ -515,7 +515,7 @@ Partial Public Class ImageMathForm
 
     End Sub
 
-    Private Sub AdvancedFolder_SigmaValue_TB_TextChanged(sender As Object, e As EventArgs) Handles AdvancedFolder_SigmaValue_TB.Leave
+    Private Sub AdvancedFolder_SigmaValue_TB_Leave(sender As Object, e As EventArgs) Handles AdvancedFolder_SigmaValue_TB.Leave
 
         Try
             ' Non-numeric input falls back to 3.0 here. ProcessFiles reads the text box directly,

@@ -21,7 +21,7 @@ Partial Public Class ImageMathForm
         If AdvancedFolder_Derotate_CB.Checked Then AdvancedFolder_Stack_CB.Checked = True
     End Sub
 
-    Private Sub AdvancedFolder_CombinedFileName_TB_TextChanged(sender As Object, e As EventArgs) Handles AdvancedFolder_CombinedFileName_TB.Leave
+    Private Sub AdvancedFolder_CombinedFileName_TB_Leave(sender As Object, e As EventArgs) Handles AdvancedFolder_CombinedFileName_TB.Leave
         Try
             ' Runs on Leave, not per keystroke. An invalid name is cleared, so only a valid name
             ' or an empty one is stored.

@@ -186,7 +186,7 @@ Partial Public Class ImageMathForm
     ''' <summary>
     ''' Runs on Leave, so the close routine's ActiveControl reset also triggers it.
     ''' </summary>
-    Private Sub Image_Value_TB_TextChanged(sender As Object, e As EventArgs) Handles Image_Scalar_TB.Leave
+    Private Sub Image_Scalar_TB_Leave(sender As Object, e As EventArgs) Handles Image_Scalar_TB.Leave
         Try
             ' Non-numeric input such as "abc" is replaced by 1 before being stored.
             If Not IsNumeric(Image_Scalar_TB.Text) Then Image_Scalar_TB.Text = 1

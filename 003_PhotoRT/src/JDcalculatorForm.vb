@@ -205,7 +205,7 @@ Public Class JDcalculatorForm
     ''' This runs on Leave, not on every keystroke. A non-numeric or out-of-range year is replaced
     ''' by the current UT year rather than rejected.
     ''' </summary>
-    Private Sub Year_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Year_TB.Leave
+    Private Sub Year_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Year_TB.Leave
         If Not IsNumeric(Year_TB.Text) Then
             Year_TB.Text = DateTime.Now.ToUniversalTime.Year
         ElseIf (CDbl(Year_TB.Text)) < 0 Then
@@ -215,7 +215,7 @@ Public Class JDcalculatorForm
         End If
     End Sub
 
-    Private Sub Month_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Month_TB.Leave
+    Private Sub Month_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Month_TB.Leave
         If Not IsNumeric(Month_TB.Text) Then
             Month_TB.Text = DateTime.Now.ToUniversalTime.Month
         ElseIf CDbl(Month_TB.Text) < 1 Then
@@ -228,7 +228,7 @@ Public Class JDcalculatorForm
     ''' <summary>
     ''' The day is parsed with CDbl so a fractional entry such as 15.75 passes in day-fraction mode.
     ''' </summary>
-    Private Sub Day_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Day_TB.Leave
+    Private Sub Day_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Day_TB.Leave
         If Not IsNumeric(Day_TB.Text) Then
             Day_TB.Text = DateTime.Now.ToUniversalTime.Day
         ElseIf CDbl(Day_TB.Text) < 1.0 Then
@@ -238,7 +238,7 @@ Public Class JDcalculatorForm
         End If
     End Sub
 
-    Private Sub Hour_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Hour_TB.Leave
+    Private Sub Hour_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Hour_TB.Leave
         If Not IsNumeric(Hour_TB.Text) Then
             Hour_TB.Text = DateTime.Now.ToUniversalTime.Hour
         ElseIf CDbl(Hour_TB.Text) < 0 Then
@@ -248,7 +248,7 @@ Public Class JDcalculatorForm
         End If
     End Sub
 
-    Private Sub Min_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Min_TB.Leave
+    Private Sub Min_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Min_TB.Leave
         If Not IsNumeric(Min_TB.Text) Then
             Min_TB.Text = DateTime.Now.ToUniversalTime.Minute
         ElseIf CDbl(Min_TB.Text) < 0 Then
@@ -261,7 +261,7 @@ Public Class JDcalculatorForm
     ''' <summary>
     ''' Seconds are parsed with CDbl, so fractional seconds within 0 to 60 are kept.
     ''' </summary>
-    Private Sub Sec_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Sec_TB.Leave
+    Private Sub Sec_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Sec_TB.Leave
         If Not IsNumeric(Sec_TB.Text) Then
             Sec_TB.Text = DateTime.Now.ToUniversalTime.Second
         ElseIf CDbl(Sec_TB.Text) < 0.0 Then
@@ -275,7 +275,7 @@ Public Class JDcalculatorForm
     ''' A non-numeric or out-of-range entry falls back to the current JD. The box is then rewritten
     ''' with the rounded value actually kept in InternalJD.
     ''' </summary>
-    Private Sub JD_TB_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles JD_TB.Leave
+    Private Sub JD_TB_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles JD_TB.Leave
         If Not IsNumeric(JD_TB.Text) Then
             InternalJD = JDNow() 'initial JD is right now
         ElseIf (CDbl(JD_TB.Text) < (1721055.5)) Then

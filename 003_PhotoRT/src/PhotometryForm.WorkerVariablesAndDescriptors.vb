@@ -472,7 +472,7 @@ Partial Public Class PhotometryForm
     ''' This runs on Leave, not on every keystroke. An invalid name puts the default back in the box
     ''' and leaves the stored subfolder as it was.
     ''' </summary>
-    Private Sub CalibratedFilesFolder_TB_TextChanged(sender As Object, e As EventArgs) Handles CalibratedFilesFolder_TB.Leave
+    Private Sub CalibratedFilesFolder_TB_Leave(sender As Object, e As EventArgs) Handles CalibratedFilesFolder_TB.Leave
         If IsValidFileName(CalibratedFilesFolder_TB.Text, False) Then
             PhotoRT.PM.Calibration.CalibratedImagesSubfolder = CalibratedFilesFolder_TB.Text
         Else
@@ -485,7 +485,7 @@ Partial Public Class PhotometryForm
     ''' This runs on Leave. An invalid name restores the default text, and the stored value is left
     ''' unchanged.
     ''' </summary>
-    Private Sub MasterFilesFolder_TB_TextChanged(sender As Object, e As EventArgs) Handles MasterFilesFolder_TB.Leave
+    Private Sub MasterFilesFolder_TB_Leave(sender As Object, e As EventArgs) Handles MasterFilesFolder_TB.Leave
         If IsValidFileName(MasterFilesFolder_TB.Text, False) Then
             PhotoRT.PM.Calibration.MasterFilesSubfolder = MasterFilesFolder_TB.Text
         Else
@@ -497,7 +497,7 @@ Partial Public Class PhotometryForm
     ''' This runs on Leave. An invalid name restores the default text, and the stored value is left
     ''' unchanged.
     ''' </summary>
-    Private Sub ReportsFolder_TB_TextChanged(sender As Object, e As EventArgs) Handles ReportsFolder_TB.Leave
+    Private Sub ReportsFolder_TB_Leave(sender As Object, e As EventArgs) Handles ReportsFolder_TB.Leave
         If IsValidFileName(ReportsFolder_TB.Text, False) Then
             PhotoRT.PM.PhotometryForm.ReportsSubfolder = ReportsFolder_TB.Text
         Else

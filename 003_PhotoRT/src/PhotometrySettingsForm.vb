@@ -510,7 +510,7 @@ Public Class PhotometrySettingsForm
     ''' This handler runs on Leave, not on each keystroke, so partial input is not reset while
     ''' typing.
     ''' </summary>
-    Private Sub Settings_Pedestal_TB_TextChanged(sender As System.Object, e As System.EventArgs) Handles Settings_Pedestal_TB.Leave
+    Private Sub Settings_Pedestal_TB_Leave(sender As System.Object, e As System.EventArgs) Handles Settings_Pedestal_TB.Leave
         If Not FormLoaded Then Exit Sub
 
         ' Non-numeric text, or a number beyond the Integer range, shows "0" but leaves the model's

@@ -292,12 +292,12 @@ Public Class RaDeForm
     ''' <summary>
     ''' This is wired to Leave, not TextChanged, so the value is committed only when focus moves.
     ''' </summary>
-    Private Sub StarName_TB_TextChanged(sender As Object, e As EventArgs) Handles StarName_TB.Leave
+    Private Sub StarName_TB_Leave(sender As Object, e As EventArgs) Handles StarName_TB.Leave
         If OKoperationOngoing AndAlso IsFOVform Then Exit Sub
         PhotoRT.PM.IDCard.RaDePosition_StarName = StarName_TB.Text.Trim
     End Sub
 
-    Private Sub FOVwidth_TB_TextChanged(sender As Object, e As EventArgs) Handles FOVwidth_TB.Leave
+    Private Sub FOVwidth_TB_Leave(sender As Object, e As EventArgs) Handles FOVwidth_TB.Leave
         If OKoperationOngoing AndAlso IsFOVform Then Exit Sub
         ' A non-numeric entry falls back to 30 arcmin, so width is never left empty once the box
         ' loses focus.
@@ -305,13 +305,13 @@ Public Class RaDeForm
         PhotoRT.PM.IDCard.RaDePosition_FOVwidth = FOVwidth_TB.Text.Trim
     End Sub
 
-    Private Sub FOVheight_TB_TextChanged(sender As Object, e As EventArgs) Handles FOVheight_TB.Leave
+    Private Sub FOVheight_TB_Leave(sender As Object, e As EventArgs) Handles FOVheight_TB.Leave
         If OKoperationOngoing AndAlso IsFOVform Then Exit Sub
         If Not IsNumeric(FOVheight_TB.Text) Then FOVheight_TB.Text = "30"
         PhotoRT.PM.IDCard.RaDePosition_FOVheight = FOVheight_TB.Text.Trim
     End Sub
 
-    Private Sub FOVroll_TB_TextChanged(sender As Object, e As EventArgs) Handles FOVroll_TB.Leave
+    Private Sub FOVroll_TB_Leave(sender As Object, e As EventArgs) Handles FOVroll_TB.Leave
         If OKoperationOngoing AndAlso IsFOVform Then Exit Sub
         ' Roll is in degrees and falls back to 0.
         If Not IsNumeric(FOVroll_TB.Text) Then FOVroll_TB.Text = "0"

@@ -206,7 +206,7 @@ Public Class ReportsSettingsForm
     ''' Out-of-range input is clamped in the box only, for example "1.4" becomes "1.0", but nothing
     ''' is stored until the box is left again holding a value from 0 to 1.
     ''' </summary>
-    Private Sub Settings_RejectFlatness_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_RejectFlatness_TB.Leave
+    Private Sub Settings_RejectFlatness_TB_Leave(sender As Object, e As EventArgs) Handles Settings_RejectFlatness_TB.Leave
         If Not Me.FormLoaded Then Exit Sub
         If Not IsNumeric(Me.Settings_RejectFlatness_TB.Text) Then
             Me.Settings_RejectFlatness_TB.Text = "1.0"
@@ -223,7 +223,7 @@ Public Class ReportsSettingsForm
     ''' There is no upper bound here; negative or non-numeric input resets the box to 65535 without
     ''' storing it.
     ''' </summary>
-    Private Sub Settings_RejectADU_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_RejectADU_TB.Leave
+    Private Sub Settings_RejectADU_TB_Leave(sender As Object, e As EventArgs) Handles Settings_RejectADU_TB.Leave
         If Not Me.FormLoaded Then Exit Sub
         If Not IsNumeric(Me.Settings_RejectADU_TB.Text) Then
             Me.Settings_RejectADU_TB.Text = "65535"
@@ -237,7 +237,7 @@ Public Class ReportsSettingsForm
     ''' <summary>
     ''' Accepts 0 to 1000; anything else resets the box to 3 without storing it.
     ''' </summary>
-    Private Sub Settings_RejectSNR_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_RejectSNR_TB.Leave
+    Private Sub Settings_RejectSNR_TB_Leave(sender As Object, e As EventArgs) Handles Settings_RejectSNR_TB.Leave
         If Not Me.FormLoaded Then Exit Sub
         If Not IsNumeric(Me.Settings_RejectSNR_TB.Text) Then
             Me.Settings_RejectSNR_TB.Text = "3"
@@ -250,7 +250,7 @@ Public Class ReportsSettingsForm
             PhotoRT.PM.WriteMemoryToFile(False)
         End If
     End Sub
-    Private Sub Settings_AAVSOComment_TB_TextChanged(sender As Object, e As EventArgs) Handles Settings_AAVSOComment_TB.Leave
+    Private Sub Settings_AAVSOComment_TB_Leave(sender As Object, e As EventArgs) Handles Settings_AAVSOComment_TB.Leave
         If Not Me.FormLoaded Then Exit Sub
         ' Each '#' is stored as a space; the box itself still shows the text as typed.
         PhotoRT.PM.MainLevel.AAVSOComment = Base.ReplaceInStr(Me.Settings_AAVSOComment_TB.Text, "#", " ")

@@ -253,15 +253,15 @@ Public Class ObsWinPropertiesForm
     ''' <summary>
     ''' Despite the name, this runs on MouseDown.
     ''' </summary>
-    Private Sub Legend_XAxis_TB_TextChanged(sender As Object, e As EventArgs) Handles Legend_XAxis_TB.MouseDown
+    Private Sub Legend_XAxis_TB_MouseDown(sender As Object, e As EventArgs) Handles Legend_XAxis_TB.MouseDown
         Me.BringToFront()
     End Sub
 
-    Private Sub Legend_YAxis_TB_TextChanged(sender As Object, e As EventArgs) Handles Legend_YAxis_TB.MouseDown
+    Private Sub Legend_YAxis_TB_MouseDown(sender As Object, e As EventArgs) Handles Legend_YAxis_TB.MouseDown
         Me.BringToFront()
     End Sub
 
-    Private Sub Legend_Title_TB_TextChanged(sender As Object, e As EventArgs) Handles Legend_Title_TB.MouseDown
+    Private Sub Legend_Title_TB_MouseDown(sender As Object, e As EventArgs) Handles Legend_Title_TB.MouseDown
         Me.BringToFront()
     End Sub
 #End Region
@@ -305,7 +305,7 @@ Public Class ObsWinPropertiesForm
     ''' Although named TextChanged, this runs on Leave. Non-numeric text is replaced with the value
     ''' currently used by the parent, picked by the same zoom or overshoot rule as Initialize_Axes.
     ''' </summary>
-    Private Sub XAxisScale_Min_TB_TextChanged(sender As Object, e As EventArgs) Handles XAxisScale_Min_TB.Leave
+    Private Sub XAxisScale_Min_TB_Leave(sender As Object, e As EventArgs) Handles XAxisScale_Min_TB.Leave
         If Not IsNumeric(XAxisScale_Min_TB.Text) Then
             If ParentObsWinForm.ParentObsWin.ZoomMode Then
                 XAxisScale_Min_TB.Text = AddTrailingZeroesFrac(Math.Round(ParentObsWinForm.ParentObsWin.XAxisMinZoomValue, PhotoRT.PM.MainLevel.TimeSignificantDigits), PhotoRT.PM.MainLevel.TimeSignificantDigits)
@@ -316,7 +316,7 @@ Public Class ObsWinPropertiesForm
         End If
     End Sub
 
-    Private Sub XAxisScale_Max_TB_TextChanged(sender As Object, e As EventArgs) Handles XAxisScale_Max_TB.Leave
+    Private Sub XAxisScale_Max_TB_Leave(sender As Object, e As EventArgs) Handles XAxisScale_Max_TB.Leave
         If Not IsNumeric(XAxisScale_Max_TB.Text) Then
             If ParentObsWinForm.ParentObsWin.ZoomMode Then
                 XAxisScale_Max_TB.Text = AddTrailingZeroesFrac(Math.Round(ParentObsWinForm.ParentObsWin.XAxisMaxZoomValue, PhotoRT.PM.MainLevel.TimeSignificantDigits), PhotoRT.PM.MainLevel.TimeSignificantDigits)
@@ -327,7 +327,7 @@ Public Class ObsWinPropertiesForm
         End If
     End Sub
 
-    Private Sub YAxisScale_Min_TB_TextChanged(sender As Object, e As EventArgs) Handles YAxisScale_Min_TB.Leave
+    Private Sub YAxisScale_Min_TB_Leave(sender As Object, e As EventArgs) Handles YAxisScale_Min_TB.Leave
         If Not IsNumeric(YAxisScale_Min_TB.Text) Then
             If ParentObsWinForm.ParentObsWin.ZoomMode Then
                 YAxisScale_Min_TB.Text = AddTrailingZeroesFrac(Math.Round(ParentObsWinForm.ParentObsWin.YAxisMinZoomValue, PhotoRT.PM.MainLevel.BrightnessSignificantDigits), PhotoRT.PM.MainLevel.BrightnessSignificantDigits)
@@ -338,7 +338,7 @@ Public Class ObsWinPropertiesForm
         End If
     End Sub
 
-    Private Sub YAxisScale_Max_TB_TextChanged(sender As Object, e As EventArgs) Handles YAxisScale_Max_TB.Leave
+    Private Sub YAxisScale_Max_TB_Leave(sender As Object, e As EventArgs) Handles YAxisScale_Max_TB.Leave
         If Not IsNumeric(YAxisScale_Max_TB.Text) Then
             If ParentObsWinForm.ParentObsWin.ZoomMode Then
                 YAxisScale_Max_TB.Text = AddTrailingZeroesFrac(Math.Round(ParentObsWinForm.ParentObsWin.YAxisMaxZoomValue, PhotoRT.PM.MainLevel.BrightnessSignificantDigits), PhotoRT.PM.MainLevel.BrightnessSignificantDigits)

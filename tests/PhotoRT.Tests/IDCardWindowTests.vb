@@ -183,7 +183,7 @@ Public Class IDCardWindowTests
             Handler(Card, "CompStar_Edit_PB_Click")
             Dim Editor As IDCardEditStarForm = Application.OpenForms.OfType(Of IDCardEditStarForm).Single
             Editor.RefStarsV_TB.Text = "12.45 (0.02)"
-            Handler(Editor, "RefStarsV_TB_TextChanged")
+            Handler(Editor, "RefStarsV_TB_Leave")
             Handler(Editor, "Apply_Btn_Click")
             Assert.True(Editor.IsDisposed)
             Application.DoEvents()
@@ -273,11 +273,11 @@ Public Class IDCardWindowTests
         Dim Settings As IDCardSettingsForm = Main.mIDCardSettingsForm
         ' A DSS field above 30 arcmin falls back to 20 (as its box is left); one below 5 becomes 5.
         Settings.Settings_DSSsizeArcmin_TB.Text = "45"
-        Handler(Settings, "Settings_DSSsizeArcmin_TB_TextChanged")
+        Handler(Settings, "Settings_DSSsizeArcmin_TB_Leave")
         Assert.Equal("20", Settings.Settings_DSSsizeArcmin_TB.Text)
         Assert.Equal(20, Main.PM.MainLevel.DSSsizeArcmin)
         Settings.Settings_DSSsizeArcmin_TB.Text = "3"
-        Handler(Settings, "Settings_DSSsizeArcmin_TB_TextChanged")
+        Handler(Settings, "Settings_DSSsizeArcmin_TB_Leave")
         Assert.Equal(5, Main.PM.MainLevel.DSSsizeArcmin)
         Settings.Close()
         Application.DoEvents()
@@ -290,11 +290,11 @@ Public Class IDCardWindowTests
         Dim Settings As IDCardSettingsForm = Main.mIDCardSettingsForm
         ' Sizes typed with many digits are above the limits like any other: set back, and kept.
         Settings.Settings_DSSsizeArcmin_TB.Text = "99999999999"
-        Handler(Settings, "Settings_DSSsizeArcmin_TB_TextChanged")
+        Handler(Settings, "Settings_DSSsizeArcmin_TB_Leave")
         Assert.Equal("20", Settings.Settings_DSSsizeArcmin_TB.Text)
         Assert.Equal(20, Main.PM.MainLevel.DSSsizeArcmin)
         Settings.Settings_DSSsizePixels_TB.Text = "99999999999"
-        Handler(Settings, "Settings_DSSsizePixels_TB_TextChanged")
+        Handler(Settings, "Settings_DSSsizePixels_TB_Leave")
         Assert.Equal("1200", Settings.Settings_DSSsizePixels_TB.Text)
         Assert.Equal(1200, Main.PM.MainLevel.DSSsizePixels)
         Settings.Close()

@@ -368,7 +368,7 @@ Public Class SolvingTests
                                Handler(Manager, "sortDistanceFromItem_Click")
                                Dim Location = CType(Manager.GetType().GetField("mLocationForm", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Manager), RaDeForm)
                                Location.StarName_TB.Text = Typed
-                               Handler(Location, "StarName_TB_TextChanged")     'its Leave, as the click on OK takes the focus
+                               Handler(Location, "StarName_TB_Leave")     'its Leave, as the click on OK takes the focus
                                Using Answer As New ModalAnswerer
                                    Handler(Location, "OK_Btn_Click")
                                    Assert.Empty(Answer.Said)
