@@ -239,7 +239,7 @@ Public Class CalibrateFilesForm
                 .EditMode = DataGridViewEditMode.EditOnEnter
                 .RowHeadersVisible = False ' hides the leftmost column
                 .RowsDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-                .RowTemplate.Height = Base.SY(18)
+                .RowTemplate.Height = Base.SY(DGVRowHeight)
                 .SelectionMode = DataGridViewSelectionMode.FullRowSelect
                 .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
                 .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize

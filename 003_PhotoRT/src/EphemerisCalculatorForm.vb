@@ -74,7 +74,7 @@ Public Class EphemerisCalculatorForm
             AddHandler Me.DGV.CurrentCellDirtyStateChanged, AddressOf Me.DGV_CellDirtyChanged
             With DGV : .AllowUserToAddRows = False : .AllowUserToDeleteRows = False : .AllowUserToResizeColumns = True : .AllowUserToResizeRows = False : .AllowUserToOrderColumns = False
                 .MultiSelect = False : .EditMode = DataGridViewEditMode.EditOnEnter : .RowHeadersVisible = False : .RowsDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
-                .RowTemplate.Height = SY(18) : .SelectionMode = DataGridViewSelectionMode.CellSelect : .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
+                .RowTemplate.Height = SY(DGVRowHeight) : .SelectionMode = DataGridViewSelectionMode.CellSelect : .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
                 .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize : .ColumnHeadersDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter
             End With : DGV.Columns.Clear()
             Dim C1 As DataGridViewTextBoxCell = New DataGridViewTextBoxCell : Dim T1 As DataGridViewColumn = New DataGridViewColumn

@@ -128,7 +128,7 @@ Public Class FitsHeaderForm
                 .EditMode = DataGridViewEditMode.EditOnEnter
                 .RowHeadersVisible = False
                 .RowsDefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleLeft
-                .RowTemplate.Height = SY(18)
+                .RowTemplate.Height = SY(DGVRowHeight)
                 .SelectionMode = DataGridViewSelectionMode.FullRowSelect
                 .AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.Fill
                 .ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
