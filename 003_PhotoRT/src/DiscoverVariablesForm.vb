@@ -264,9 +264,9 @@ Public Class DiscoverVariablesForm
 
     Private Sub DiscoverBGW_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles mDiscoverBGW.ProgressChanged
         Select Case e.ProgressPercentage
-            Case 1 : PhotoRT.WriteStatus(Me, e.UserState, False, 1)
-            Case 2 : PhotoRT.WriteStatusAppend(Me, e.UserState, False, 1)
-            Case 9 : mDiscoverVariables.AddMeasurement(e.UserState)
+            Case PhotometryForm.PhotometryRecipient.Status_TB : PhotoRT.WriteStatus(Me, e.UserState, False, 1)
+            Case PhotometryForm.PhotometryRecipient.StatusAppend_TB : PhotoRT.WriteStatusAppend(Me, e.UserState, False, 1)
+            Case PhotometryForm.PhotometryRecipient.DVBroker : mDiscoverVariables.AddMeasurement(e.UserState)
         End Select
     End Sub
 
