@@ -137,6 +137,8 @@ Friend NotInheritable Class ModalAnswerer
     ''' </summary>
     Public Answer As String
     Private Answered As Form
+    Private FileDialogShown As Form
+    Private FileDialogTicks As Integer
 
     Public Sub New()
         Ticker.Start()
@@ -159,6 +161,12 @@ Friend NotInheritable Class ModalAnswerer
                 Said.Add(CStr(Field(F, "msgbox_text")))
                 F.DialogResult = DialogResult.OK
             ElseIf TypeOf Field(F, "owner") Is FileDialog Then
+                ' Mono's file dialog makes thumbnails of the folder's images on a thread of its own,
+                ' and its Save or Open clicked while that thread runs can deadlock: the dialog is
+                ' answered after half a second, as a user would at the earliest.
+                If F IsNot FileDialogShown Then FileDialogShown = F : FileDialogTicks = 0
+                FileDialogTicks += 1
+                If FileDialogTicks < 5 Then Continue For
                 Dim D As Object = Field(F, "owner")
                 CType(Field(D, "fileNameComboBox"), ComboBox).Text = FileName
                 CType(Field(D, "openSaveButton"), Button).PerformClick()
