@@ -38,6 +38,16 @@ Public Class FitsImageEstimatorTests
             Assert.InRange(metadata.FluxCutouts.CalculateNetFlux(), 0.95 * totalFlux, 1.02 * totalFlux)
             Assert.InRange(metadata.ShapeMetrics.Roundness, 0.8, 1.0)
         Next
+
+        ' The image is wider than tall: columns 100 to 119, past the last row, have tiles of their
+        ' own, and a background raised by 300 there is their background, not a star.
+        Dim wide = SyntheticImage(stars)
+        For r = 0 To 99
+            For c = 100 To 119
+                wide(r, c) += 300
+            Next
+        Next
+        Assert.Equal(2, New FitsImageEstimator(wide, 3.0).GetObjectCentroids().Count)
     End Sub
 
     <Fact>
