@@ -74,9 +74,10 @@ Public Class IDCardStatsForm
             If StatisticsParams.FOVCalcPossible Then
                 TeleFocalLengthMm_TB.Text = Math.Round(StatisticsParams.TeleFocalLengthMm, 1)
                 ' Setting Text fires the TextChanged handlers, which parse the shown text back
-                ' into StatisticsParams. With 0 decimals a 3.76 µm pixel shows as "4x4", and 4 is
-                ' what the next Recalculate uses.
-                CamPixelSizeMicron_TB.Text = (Math.Round(StatisticsParams.CamPixelSizeMicron_X, 0)).ToString & "x" & (Math.Round(StatisticsParams.CamPixelSizeMicron_Y, 0)).ToString
+                ' into StatisticsParams. The size is shown unrounded, with the dot that handler
+                ' reads, so a 3.76 µm pixel shows as "3.76x3.76" and 3.76 is what the next
+                ' Recalculate uses.
+                CamPixelSizeMicron_TB.Text = StatisticsParams.CamPixelSizeMicron_X.ToString(Globalization.CultureInfo.InvariantCulture) & "x" & StatisticsParams.CamPixelSizeMicron_Y.ToString(Globalization.CultureInfo.InvariantCulture)
                 ImageWidthPixels_TB.Text = Convert.ToInt32(Math.Round(CDec(StatisticsParams.ImageWidthPixels), 0))
                 ImageHeightPixels_TB.Text = Convert.ToInt32(Math.Round(CDec(StatisticsParams.ImageHeightPixels), 0))
                 ' The "XxY" format must match what Binning_TB_TextChanged accepts, or the binning

@@ -303,9 +303,9 @@ Public Class IDCardWindowTests
 
     ' Opens a 20x10 8-bit image whose header holds its telescope (the FOCALLEN card given) and camera,
     ' and its Image statistics window; returns the image's window.
-    Private Function OpenImageStatistics(FileName As String, FocalLengthCard As String) As IDCardForm
+    Private Function OpenImageStatistics(FileName As String, FocalLengthCard As String, Optional PixelSize As String = "5.0") As IDCardForm
         Dim Cards As String() = {"SIMPLE  =                    T", "BITPIX  =                    8", "NAXIS   =                    2", "NAXIS1  =                   20", "NAXIS2  =                   10",
-                                 FocalLengthCard, "XPIXSZ  =                  5.0", "YPIXSZ  =                  5.0", "XBINNING=                    1", "YBINNING=                    1", "END"}
+                                 FocalLengthCard, "XPIXSZ  = " & PixelSize.PadLeft(20), "YPIXSZ  = " & PixelSize.PadLeft(20), "XBINNING=                    1", "YBINNING=                    1", "END"}
         FileName = Path.Combine(Folder, FileName)
         File.WriteAllBytes(FileName, Text.Encoding.ASCII.GetBytes(String.Concat(Cards.Select(Function(c) c.PadRight(80))).PadRight(2880)).Concat(Enumerable.Range(0, 2880).Select(Function(i) CByte(i Mod 100))).ToArray)
         Main.OpenFITSimage(FileName)
@@ -325,6 +325,16 @@ Public Class IDCardWindowTests
         Stats.Close()
         Application.DoEvents()
         Assert.False(Viewer.IDCardStatsFormVisible)
+        ' A 3.76 micron pixel keeps its decimals through the shown text: 0.78"/pixel at 1000 mm, 1.55 at
+        ' 500 mm after Recalculate (a pixel read back as 4 micron gives 1.65).
+        Stats = OpenImageStatistics("stats376.fits", "FOCALLEN=                 1000", "3.76").IDCardStatsForm
+        Assert.Equal("3.76x3.76", Stats.CamPixelSizeMicron_TB.Text)
+        Assert.Equal("0.78x0.78", Stats.PixelScale_TB.Text)
+        Stats.TeleFocalLengthMm_TB.Text = "500"
+        Stats.Recalculate_Btn.PerformClick()
+        Assert.Equal("1.55x1.55", Stats.PixelScale_TB.Text)
+        Stats.Close()
+        Application.DoEvents()
     End Sub
 
     <Fact>
