@@ -196,11 +196,12 @@ Public Class AAVSOReportConcatenator
 
         ' Opened before the Try, so a failure to open either file reaches the caller.
         Dim AAVSOStreamReader As StreamReader = My.Computer.FileSystem.OpenTextFileReader(AAVSOFile)
-        ' True opens the combined file for append, so its content from an earlier run is kept and
-        ' extended.
+        ' In folder mode the combined file is opened for append, so its content from an earlier run,
+        ' whose report files were deleted, is kept and extended. In root-folder mode the report files
+        ' stay and are all read again, so the first one merged starts the combined file anew.
         Dim ConcatStreamWriter As StreamWriter = Nothing
         Try
-            ConcatStreamWriter = My.Computer.FileSystem.OpenTextFileWriter(ConcatFile, True)
+            ConcatStreamWriter = My.Computer.FileSystem.OpenTextFileWriter(ConcatFile, Not (RootFolderBased AndAlso FirstTime))
         Catch
             AAVSOStreamReader.Close()
             Throw

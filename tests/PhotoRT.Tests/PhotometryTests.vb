@@ -328,13 +328,16 @@ Public Class PhotometryTests
         Directory.CreateDirectory(Path.Combine(Root, "n2"))
         File.WriteAllText(Path.Combine(Root, "n1", "SYN VAR AAVSO report.txt"), Header & "SYN VAR,2460371.40035,12.006,0.007,V,NO,STD,ENSEMBLE,na,000-100004,12.510,1.200,na,X0000,na" & vbLf)
         File.WriteAllText(Path.Combine(Root, "n2", "SYN VAR AAVSO report.txt"), Header & "SYN VAR,2460372.40035,12.302,0.008,V,NO,STD,ENSEMBLE,na,000-100004,12.497,1.200,na,X0000,na" & vbLf)
-        Using Answerer As New ModalAnswerer
-            ' Tools > AAVSO Reports concatenator...: the root folder, then OK.
-            ClickMenu(Main, "AAVSOReportsConcatenatorToolStripMenuItem_Click")
-            Main.mAAVSOReportsConcatenator.ScienceImagesFolder_TB.Text = Root
-            Main.mAAVSOReportsConcatenator.OK_Btn.PerformClick()
-            Assert.Single(Answerer.Said, Function(m) m.StartsWith("2 AAVSO reports concatenated"))
-        End Using
+        ' Run twice over the same tree: the second run writes the combined file anew, adding nothing to it.
+        For Run = 1 To 2
+            Using Answerer As New ModalAnswerer
+                ' Tools > AAVSO Reports concatenator...: the root folder, then OK.
+                ClickMenu(Main, "AAVSOReportsConcatenatorToolStripMenuItem_Click")
+                Main.mAAVSOReportsConcatenator.ScienceImagesFolder_TB.Text = Root
+                Main.mAAVSOReportsConcatenator.OK_Btn.PerformClick()
+                Assert.Single(Answerer.Said, Function(m) m.StartsWith("2 AAVSO reports concatenated"))
+            End Using
+        Next
         Dim Joined = File.ReadAllLines(Path.Combine(Root, "AavsoConcatenatedReport.txt"))
         ' One header (one #NAME line), then both observations.
         Assert.True(Global.PhotoRT.Base.IsAAVSOReportFile(Path.Combine(Root, "AavsoConcatenatedReport.txt")))
