@@ -181,8 +181,8 @@ Public Class PhotometryFormSelectorForm
             For Each item In ListBox1.SelectedItems
                 Dim isFwhmVariant = False
 
-                ' Gap and annulus must be whole numbers for an entry to count as the FWHM form.
-                Dim regexMatchingPattern = "^[^\(]+ \(\d+(\.\d+)?xFWHM - \d+ - \d+\)$"
+                ' Gap and annulus may hold decimals, as the settings' half-pixel steps write them.
+                Dim regexMatchingPattern = "^[^\(]+ \(\d+(\.\d+)?xFWHM - \d+(\.\d+)? - \d+(\.\d+)?\)$"
                 If Regex.IsMatch(item.ToString(), regexMatchingPattern) Then
                     targetName = item.ToString.Substring(0, item.IndexOf("(")).Trim
                     ' -1 marks an aperture that is derived from the FWHM factor rather than given

@@ -276,30 +276,44 @@ Public Class PhotometryTests
         Dim Params As New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}
         ' A 6 pixel aperture, wider than the FWHM factor plus the gap.
         Dim Aperture = Main.PM.MainLevel.ApertureRings_Aperture, Out = Console.Out, Said As New StringWriter
+        Dim Gap = Main.PM.MainLevel.ApertureRings_Gap, Factor = Main.PM.MainLevel.StarApertureFWHMfactor
+        Dim ByPixels = Main.PM.MainLevel.StarAperturePix_RBChecked, ByFWHM = Main.PM.MainLevel.StarApertureFWHM_RBChecked
         Main.PM.MainLevel.ApertureRings_Aperture = 6
         Try
             Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
             ' A second run over the night takes every frame from the first run's memory.
             Console.SetOut(Said)
             Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
+            Console.SetOut(Out)
+            ' A third run with an aperture of 1.5 FWHM and a gap of 2.5 pixels, a half-pixel step of the settings.
+            With Main.PM.MainLevel
+                .StarAperturePix_RBChecked = False : .StarApertureFWHM_RBChecked = True : .StarApertureFWHMfactor = 1.5 : .ApertureRings_Gap = 2.5
+            End With
+            Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(Params))
         Finally
             Console.SetOut(Out)
-            Main.PM.MainLevel.ApertureRings_Aperture = Aperture
+            With Main.PM.MainLevel
+                .ApertureRings_Aperture = Aperture : .ApertureRings_Gap = Gap : .StarApertureFWHMfactor = Factor
+                .StarAperturePix_RBChecked = ByPixels : .StarApertureFWHM_RBChecked = ByFWHM
+            End With
         End Try
         Assert.Equal(VarMags.Length, Said.ToString.Split(CChar(vbLf)).Count(Function(l) l.Contains("photometry succeeded (from memory)")))
         Main.BatchMode = False
-        Using Answerer As New ModalAnswerer
-            ' Tools > Plot Light curves from Memory...: the run's memory file, then the selector's OK.
-            Answerer.FileName = Directory.GetFiles(Path.Combine(Night, "Memory"), "*.prt").Single
-            ClickMenu(Main, "PlotStoredLightCurvesToolStripMenuItem_Click")
-            Dim Selector = Application.OpenForms.OfType(Of Global.PhotoRT.PhotometryFormSelectorForm).Single
-            Selector.SelectAll_Btn.PerformClick()
-            Selector.OK_Btn.PerformClick()
-            Dim Curve = Application.OpenForms.OfType(Of Global.PhotoRT.ObsWindowForm).Single(Function(f) f.Text.StartsWith("Light curve of " & TargetName))
-            Dim VSet = CType(GetType(Global.PhotoRT.ObsWindow).GetField("TargetStarObsSetV", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Curve.ParentObsWin), Global.PhotoRT.ObsSet)
-            AssertFollowsSetMagnitudes(VSet.obs.Select(Function(o) {o.jd.ToString(Globalization.CultureInfo.InvariantCulture), o.mag.ToString(Globalization.CultureInfo.InvariantCulture)}), False)
-            Curve.Close()
-        End Using
+        For Each Rings In {" (6 - ", " (1.5xFWHM - 2.5 - "}
+            Using Answerer As New ModalAnswerer
+                ' Tools > Plot Light curves from Memory...: the memory file of that aperture's run, then the selector's OK.
+                Answerer.FileName = Directory.GetFiles(Path.Combine(Night, "Memory"), "*.prt").Single(Function(f) Path.GetFileName(f).Contains("_Af1.5_G2.5_") = Rings.Contains("FWHM"))
+                ClickMenu(Main, "PlotStoredLightCurvesToolStripMenuItem_Click")
+                Dim Selector = Application.OpenForms.OfType(Of Global.PhotoRT.PhotometryFormSelectorForm).Single
+                Selector.SelectAll_Btn.PerformClick()
+                Selector.OK_Btn.PerformClick()
+                Dim Curve = Application.OpenForms.OfType(Of Global.PhotoRT.ObsWindowForm).Single(Function(f) f.Text.StartsWith("Light curve of " & TargetName & Rings))
+                Dim VSet = CType(GetType(Global.PhotoRT.ObsWindow).GetField("TargetStarObsSetV", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(Curve.ParentObsWin), Global.PhotoRT.ObsSet)
+                AssertFollowsSetMagnitudes(VSet.obs.Select(Function(o) {o.jd.ToString(Globalization.CultureInfo.InvariantCulture), o.mag.ToString(Globalization.CultureInfo.InvariantCulture)}), False)
+                Curve.Close()
+                Selector.Cancel_Btn.PerformClick()
+            End Using
+        Next
     End Sub
 
     <Fact>
