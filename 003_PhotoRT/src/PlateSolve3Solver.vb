@@ -256,8 +256,8 @@ Public Class PlateSolve3Solver
             End Try
 
             DebugLogger.DebugLog_Add(GMN("RunPlateSolve3BatchScript"), "Entering ReadResult")
-            ' ReadResult returns True when the output file is missing and when it parses, and
-            ' False only when the first line is not "true" or reading throws.
+            ' ReadResult returns True only when the output file gives the solved centre; a
+            ' missing file, a first line other than "true" or a read error give False.
             Dim success As Boolean = ReadResult(outputFilePath)
             DebugLogger.DebugLog_Add(GMN("RunPlateSolve3BatchScript"), "ReadResult : " & success.ToString)
 
@@ -511,7 +511,7 @@ Public Class PlateSolve3Solver
 
             End If
             ParentFitsFile.PS3result = result
-            Return True
+            Return result.Success
 
         Catch ex As Exception
 

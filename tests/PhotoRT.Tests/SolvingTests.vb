@@ -214,16 +214,17 @@ Public Class SolvingTests
 
     ''' <summary>
     ''' Opens Image in an image window on the program's settings and clicks Item of its right-click menu, as a
-    ''' user does; no message box may show. Returns the window's file once the window is closed again.
+    ''' user does; no message box may show, unless Said is given to take the messages shown. Returns the window's
+    ''' file once the window is closed again.
     ''' </summary>
-    Private Shared Function SolveInImageWindow(Image As String, Item As String) As FitsFile
+    Private Shared Function SolveInImageWindow(Image As String, Item As String, Optional Said As List(Of String) = Nothing) As FitsFile
         Dim Card As New IDCardForm
         Try
             Card.Initialize(False, False)
             Assert.True(Card.LoadFitsImage(Image, DefaultInstance.PM))
             Using Answer As New ModalAnswerer
                 Card.PopUpMenuItemHandler(New ToolStripMenuItem(Item))
-                Assert.Empty(Answer.Said)
+                If Said Is Nothing Then Assert.Empty(Answer.Said) Else Said.AddRange(Answer.Said)
             End Using
             Return Card.FitsFile
         Finally
@@ -291,6 +292,19 @@ Public Class SolvingTests
         Assert.Equal(CenterDec, ff.PS3result.DecSolved_deg, 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
         AssertHeaderCentre(ff)
+
+        ' A PlateSolve3 that exits without writing its result file (here ASTAP's stand-in under PlateSolve3's name,
+        ' which does not take PlateSolve3's command line): the solve is said to fail, and the image is not marked solved.
+        Dim Other = NewFitsFile(NewFolder(), stars).FileName
+        PM.MainLevel.PlateSolve3installPath = Path.Combine(Path.GetDirectoryName(Other), "PlateSolve3.exe")
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "astap.exe"), PM.MainLevel.PlateSolve3installPath)
+        Dim Said As New List(Of String)
+        SolveInImageWindow(Other, "Solve image", Said)
+        Assert.Equal(1, Said.Count)
+        Assert.StartsWith("Solving of FITS file failed", Said(0))
+        Dim OnDisk As New FitsFile(False) With {.PM = PM}
+        Assert.True(OnDisk.LoadFile(Other))
+        Assert.NotEqual("T", OnDisk.GetKeyValue("PLTSOLVD"))
     End Sub
 
     <Fact>
