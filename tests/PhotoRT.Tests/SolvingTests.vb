@@ -165,6 +165,21 @@ Public Class SolvingTests
         Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
         AssertStarsAtCatalogPositions(ff, stars)
+
+        ' With distortion terms in the header (a second-order term on each axis besides the plain linear ones),
+        ' each star's pixel goes to the sky and back to the same pixel.
+        Dim Terms As New Dictionary(Of String, String) From {{"TR1_1", "1"}, {"TR1_3", "4"}, {"TR2_2", "1"}, {"TR2_3", "4"}}
+        For i = 0 To 14
+            For Each Key In {"TR1_" & i, "TR2_" & i}
+                ff.UpdateKeyValue(Key, If(Terms.ContainsKey(Key), Terms(Key), "0"), "")
+            Next
+        Next
+        For Each st In stars
+            Dim ra, dec, x, y As Double
+            ff.Solver.PixelXYtoRADecDegrees(st(2), st(3), ra, dec)
+            ff.Solver.RADecDegreesToPixelXY(ra, dec, x, y)
+            Assert.InRange(Math.Abs(x - st(2)) + Math.Abs(y - st(3)), 0, 0.1)
+        Next
     End Sub
 
     ''' <summary>

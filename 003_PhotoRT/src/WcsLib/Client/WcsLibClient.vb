@@ -131,7 +131,9 @@ Public Class WcsLibClient
                 Dim fuv As Double = 0.0
                 Dim guv As Double = 0.0
 
-                CalculateDistortionPolynomials(fitsData, solvedPoint, uu, vv, fuv, guv, NAXIS1, NAXIS2, tr1, tr2)
+                ' The helper takes pixel positions, as the inverse passes them, so uu and vv go back
+                ' to pixels.
+                CalculateDistortionPolynomials(fitsData, solvedPoint, fitsData.CRPIX1 + uu * NAXIS1, fitsData.CRPIX2 + vv * NAXIS2, fuv, guv, NAXIS1, NAXIS2, tr1, tr2)
 
                 u = u + fuv
                 v = v + guv
