@@ -264,6 +264,15 @@ Public Class SolvingTests
         AssertHeaderCentre(ff)
         AssertStarsAtCatalogPositions(ff, stars)
         Assert.True(File.Exists(Path.Combine(folder, "observations.csv")))
+        ' The WCS library's pixel-to-sky resolve, with its optional arguments left as they are, gives each star's
+        ' catalogue position too.
+        Dim H = ff.WCS_header
+        Dim Header As New WcsLib.Client.FitsHeaderData With {.CRPIX1 = H.CRPIX1, .CRPIX2 = H.CRPIX2, .CRVAL1 = H.CRVAL1, .CRVAL2 = H.CRVAL2,
+            .CD1_1 = H.CD1_1, .CD1_2 = H.CD1_2, .CD2_1 = H.CD2_1, .CD2_2 = H.CD2_2, .CTYPE1 = "RA---TAN", .CTYPE2 = "DEC--TAN"}
+        For Each st In stars
+            Dim Sky = WcsLib.Client.WcsLibClient.ResolvePoint(WcsLib.Client.TransformationMode.Pixel2Sky, Header, New WcsLib.Client.WcsPoint(st(2), st(3)))
+            Assert.InRange(Base.AngularSeparation(Sky.coord1, Sky.coord2, st(0), st(1)) * 3600, 0, 2)
+        Next
     End Sub
 
     <Fact>

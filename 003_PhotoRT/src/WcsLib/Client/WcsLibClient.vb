@@ -147,8 +147,7 @@ Public Class WcsLibClient
     End Function
 
     ''' <summary>
-    ''' When an axis size is not positive, this returns a new default WcsPoint rather than a NaN
-    ''' point.
+    ''' When an axis size is not positive, the point comes back unchanged.
     ''' </summary>
     Public Shared Function HandleDistortionInverse(fitsData As FitsHeaderData, distortedPoint As WcsPoint, NAXIS1 As Integer, NAXIS2 As Integer, tr1() As Double, tr2() As Double) As WcsPoint
 
@@ -165,7 +164,7 @@ Public Class WcsLibClient
             point.coord2 = v * NAXIS2 + fitsData.CRPIX2 - guv * NAXIS2
             Return point
         Else
-            Return New WcsPoint()
+            Return distortedPoint
         End If
 
     End Function
