@@ -76,6 +76,14 @@ namespace MPFitLib
                 }
                 var JtJ = J.TransposeThisAndMultiply(J);
                 var g = J.TransposeThisAndMultiply(Vector<double>.Build.DenseOfArray(fvec));
+                // a parameter at a limit that the step would push past it is held there this iteration (pegged)
+                for (int k = 0; k < n; k++)
+                {
+                    int j = free[k];
+                    if ((xall[j] >= hi[j] && g[k] < 0) || (xall[j] <= lo[j] && g[k] > 0))
+                    { for (int i = 0; i < m; i++) J[i, k] = 0; g[k] = 0; }
+                }
+                JtJ = J.TransposeThisAndMultiply(J);
                 bool improved = false;
                 while (!improved)
                 {
