@@ -794,13 +794,14 @@ Public Class OptimalStarApertureSelectorForm
                 Dim prevX As Double = xValues(indexYval - 1)
                 ' For example, with prev (2.00, 60), current (2.05, 45) and half max 50: alpha =
                 ' 5/15 = 1/3, giving 2.05 − 0.05/3 ≈ 2.033. This is the radius of the half-maximum
-                ' crossing, labelled FWHM.
-                Dim FWHM As Double = currentX - (currentX - prevX) * alpha
+                ' crossing, where the lines are drawn; the full width shown as FWHM is twice it.
+                Dim HalfMaxRadius As Double = currentX - (currentX - prevX) * alpha
+                Dim FWHM As Double = 2 * HalfMaxRadius
 
                 StarProfileplot.Plot.Add.HorizontalLine(halfMaxY, color:=ScottPlot.Colors.Orange, pattern:=ScottPlot.LinePattern.Solid)
-                StarProfileplot.Plot.Add.VerticalLine(FWHM, color:=ScottPlot.Colors.Orange, pattern:=ScottPlot.LinePattern.Solid)
+                StarProfileplot.Plot.Add.VerticalLine(HalfMaxRadius, color:=ScottPlot.Colors.Orange, pattern:=ScottPlot.LinePattern.Solid)
                 Dim FWHMstring As String = $"{FWHM:F1}"
-                StarProfileplot.Plot.Add.Text(FWHMstring, x:=FWHM + 0.1, y:=Accord.Math.Matrix.Max(yValues) * 0.1)
+                StarProfileplot.Plot.Add.Text(FWHMstring, x:=HalfMaxRadius + 0.1, y:=Accord.Math.Matrix.Max(yValues) * 0.1)
                 StarProfileplot.Plot.Add.VerticalLine(OptimalSNRradius, color:=ScottPlot.Colors.Purple, pattern:=ScottPlot.LinePattern.Solid)
                 Dim SNRstring As String = $"{OptimalSNRradius:F1}"
                 StarProfileplot.Plot.Add.Text(SNRstring, x:=OptimalSNRradius + 0.1, y:=Accord.Math.Matrix.Max(yValues))
@@ -819,7 +820,7 @@ Public Class OptimalStarApertureSelectorForm
                         .LineWidth = 2,
                         .MarkerShape = ScottPlot.MarkerShape.Cross
                         })
-                ' For example, 4.5 / 2.0 is shown as "= 2.2x FWHM". The white line makes this
+                ' For example, 4.5 / 4.0 is shown as "= 1.1x FWHM". The white line makes this
                 ' legend row read as text only.
                 Dim ratio As Double = OptimalSNRradius / FWHM
                 StarProfileplot.Plot.Legend.ManualItems.Add(

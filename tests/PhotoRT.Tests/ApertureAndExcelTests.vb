@@ -113,6 +113,13 @@ Public Class ApertureAndExcelTests
             ' The centroid (FITS pixels) is the star's, not the clicked pixel.
             Dim XY = ClickForCentroid(Card, At, At)
             Assert.All(XY, Sub(v) Assert.InRange(v, 199.5, 200.5))
+            ' The star profile's legend: "FWHM @ w", the full width of the star (a Gaussian of the field's Sigma:
+            ' 2.355 x Sigma, about 4.2 pixels), and "= q x FWHM", the optimal radius over that width.
+            Dim Legend = CType(CObj(Finder.StarProfilePanel.Controls(0)).Plot.Legend.ManualItems, IEnumerable).Cast(Of Object).Select(Function(i) CStr(i.LabelText)).ToList
+            Dim FWHM = Double.Parse(Legend.Single(Function(l) l.StartsWith("FWHM @ ")).Substring(7))
+            Assert.InRange(FWHM, 2 * Sigma, 2.8 * Sigma)
+            Dim Optimal = Double.Parse(Legend.Single(Function(l) l.StartsWith("Optimal SNR radius @ ")).Substring(21))
+            Assert.InRange(Double.Parse(Legend.Single(Function(l) l.StartsWith("= ")).Split(" "c)(1).TrimEnd("x"c)), Optimal / FWHM - 0.15, Optimal / FWHM + 0.15)
             Finder.Close()
         Finally
             Card.Close()
