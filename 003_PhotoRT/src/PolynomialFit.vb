@@ -125,12 +125,12 @@ Public Class PolynomialFit
             dist2 = Base.Min(dist2, Math.Abs(Extx2 - searchend))
             ' A search on a side with no turning point runs to an end, so the candidate farther
             ' from the ends is kept. On [0, 10], Extx1 = 9.9999 and Extx2 = 4.2 give dist1 <
-            ' dist2, so Extx2 is used and labelled "Maximum". Ties keep Extx1.
+            ' dist2, so Extx2 is used and labelled "Minimum". Ties keep Extx1.
             If dist1 < dist2 Then
-                MinMax = "Maximum"
+                MinMax = "Minimum"
                 Extx = Extx2
             Else
-                MinMax = "Minimum"
+                MinMax = "Maximum"
                 Extx = Extx1
             End If
             Exty = GetVal(Coeff, Extx)
