@@ -1048,13 +1048,13 @@ Public Class FitsColorConverter
                                                 Dim targetY As Integer = y + offsetY
 
                                                 ' Check if the pixel is a red, green (G1), green (G2), or blue pixel based on the Bayer pattern
-                                                Dim isRedPixel As Boolean = (targetX Mod 2 = 1) AndAlso (targetY Mod 2 = 1)
+                                                Dim isRedPixel As Boolean = (targetX Mod 2 = 1) AndAlso (targetY Mod 2 = 0)
                                                 Dim isGreen1Pixel As Boolean = (targetX Mod 2 = 0) AndAlso (targetY Mod 2 = 0)
-                                                Dim isGreen2Pixel As Boolean = (targetX Mod 2 = 0) AndAlso (targetY Mod 2 = 1)
-                                                Dim isBluePixel As Boolean = (targetX Mod 2 = 1) AndAlso (targetY Mod 2 = 0)
+                                                Dim isGreen2Pixel As Boolean = (targetX Mod 2 = 1) AndAlso (targetY Mod 2 = 1)
+                                                Dim isBluePixel As Boolean = (targetX Mod 2 = 0) AndAlso (targetY Mod 2 = 1)
 
-                                                If isRedPixel OrElse isGreen1Pixel Then
-                                                    ' Red pixel
+                                                If isGreen1Pixel OrElse isGreen2Pixel Then
+                                                    ' Green pixel (G1 or G2)
                                                     Dim pv As Double = pixelValue / 2.0
                                                     For gy = 0 To 1
                                                         For gx = 0 To 1
@@ -1071,8 +1071,8 @@ Public Class FitsColorConverter
                                                             End SyncLock
                                                         Next
                                                     Next
-                                                ElseIf isGreen2Pixel Then
-                                                    ' Green pixel (G2)
+                                                ElseIf isRedPixel Then
+                                                    ' Red pixel
                                                     For gy = 0 To 1
                                                         For gx = 0 To 1
                                                             Dim gx2 = x + gx

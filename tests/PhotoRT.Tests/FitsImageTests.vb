@@ -322,6 +322,15 @@ Public Class FitsImageTests
         Assert.All(Channels, Sub(c) Assert.Equal({20, 15}, {c.Width, c.Height}))
         Assert.Equal({9000.0, 2100.0, 1000.0}, Channels.Select(Function(c) c.Image(4, 5)).ToArray)
         Assert.Equal({4000.0, 2100.0, 1000.0}, Channels.Select(Function(c) c.Image(0, 0)).ToArray)
+
+        ' The two full-size methods give each plane its own colour: at the red site (8, 10) its red, the greens' mean
+        ' and the blue about it.
+        For Each Method In {"Bilinear Demosaicing", "Bayer Spreading"}
+            Assert.True(New FitsColorConverter(Source, New ProgressBar).SplitColorFitsFile(R, G, B, Method, Log))
+            Channels = {R, G, B}.Select(Function(d) Load(Directory.GetFiles(d).Single).MyFitsImage).ToArray
+            Assert.All(Channels, Sub(c) Assert.Equal({40, 30}, {c.Width, c.Height}))
+            Assert.Equal({9000.0, 2100.0, 1000.0}, Channels.Select(Function(c) c.Image(8, 10)).ToArray)
+        Next
     End Sub
 
 End Class
