@@ -300,8 +300,8 @@ Public Class FitsHeaderForm
         End If
     End Sub
     ''' <summary>
-    ''' Every left click on the grid re-applies the captured selection and copies it to the
-    ''' clipboard.
+    ''' Every left click on the grid re-applies the captured selection. Copying is left to the
+    ''' right-click menu and Ctrl+C.
     ''' </summary>
     Private Sub CopyToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DGV.Click
         selectedRowsBeforeRightClick.Clear()
@@ -314,8 +314,6 @@ Public Class FitsHeaderForm
         For Each rowToSelect As DataGridViewRow In selectedRowsBeforeRightClick
             rowToSelect.Selected = True
         Next
-
-        CopySelectedRowsToClipboard()
     End Sub
     'Copy option from keyboard
     Private Sub DataGridView1_KeyDown(sender As Object, e As KeyEventArgs) Handles DGV.KeyDown

@@ -208,6 +208,22 @@ Public Class FitsImageTests
         Assert.Equal("J. O'Brien", Rows("OBSERVER").Trim("'"c).Replace("''", "'").Trim)
         Assert.Equal("120", Rows("EXPTIME"))
         Assert.False(Rows.ContainsKey("FILTER"))
+
+        ' A click on a row selects it and leaves the clipboard as it was; the right-click menu's Copy and Ctrl+C copy it.
+        Dim Row As DataGridViewRow = Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells(0).Value).Trim = "OBSERVER")
+        Dim Cell As Rectangle = Grid.GetCellDisplayRectangle(1, Row.Index, False)
+        Dim LeftClick As New MouseEventArgs(MouseButtons.Left, 1, Cell.X + 5, Cell.Y + Cell.Height \ 2, 0)
+        Clipboard.SetText("kept")
+        For Each Raise In {"OnMouseDown", "OnClick", "OnMouseUp"}
+            GetType(DataGridView).GetMethod(Raise, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {LeftClick})
+        Next
+        Assert.Equal({Row.Index}, Grid.SelectedRows.Cast(Of DataGridViewRow).Select(Function(r) r.Index).ToArray)
+        Assert.Equal("kept", Clipboard.GetText())
+        Grid.ContextMenuStrip.Items(0).PerformClick()
+        Assert.StartsWith("OBSERVER", Clipboard.GetText().TrimStart())
+        Clipboard.SetText("kept")
+        GetType(DataGridView).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Grid, {New KeyEventArgs(Keys.Control Or Keys.C)})
+        Assert.StartsWith("OBSERVER", Clipboard.GetText().TrimStart())
     End Sub
 
     <Fact>
