@@ -463,12 +463,15 @@ Validate3naxes:
 
       Dim JDmid As Double
       Dim tDateOBS As String = GetKeyValue("DATE-OBS")
-      ' A DATE-OBS without a "T" has no time part and is replaced. The new value is the
-      ' mid-exposure instant, not the start.
+      ' A DATE-OBS without a "T" has no time part and is replaced. The new value is the start of
+      ' the exposure, as JDStartExp reads DATE-OBS: half the exposure before the mid-exposure
+      ' instant (the mid instant itself when the header gives no exposure).
       If IsNothing(tDateOBS) OrElse tDateOBS = "" OrElse Not tDateOBS.Contains("T") Then
         If Not IsDSSimage(FileName) Then
           If JDMidExp(JDmid) Then
-            UpdateKeyValue("DATE-OBS", DateFromJD(JDmid).ToString("yyyy-MM-ddTHH:mm:ss.fff"), "Mid exposure time. Modified by Phoranso")
+            Dim Exp As Double
+            Exposure(Exp)
+            UpdateKeyValue("DATE-OBS", DateFromJD(JDmid - ((Exp / 2) / 60 / 60 / 24)).ToString("yyyy-MM-ddTHH:mm:ss.fff"), "Start exposure time. Modified by Phoranso")
             FitsModified = True
           Else
             ErrorMessage = "Mandatory FITS keywords missing to retrieve image mid exposure time"

@@ -153,6 +153,15 @@ Public Class SolvingTests
     Public Sub PinPoint32SolvesStarFieldThroughItsHelper()
         Dim stars As List(Of Double()) = Nothing
         Dim ff = NewFitsFile(NewFolder(), stars)
+        ' The frame's date as some cameras write it: the day in DATE-OBS, the start time in TIME-OBS.
+        Dim FileName As String = ff.FileName, err As String = ""
+        Dim Header As String = Text.Encoding.ASCII.GetString(File.ReadAllBytes(FileName), 0, 2880)
+        Header = Header.Replace("DATE-OBS= '2024-01-10T21:00:00.000'".PadRight(80), "DATE-OBS= '2024-01-10'".PadRight(80) & "TIME-OBS= '21:00:00'".PadRight(80)).Substring(0, 2880)
+        Using W As New FileStream(FileName, FileMode.Open)
+            W.Write(Text.Encoding.ASCII.GetBytes(Header), 0, 2880)
+        End Using
+        ff = New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(ff.LoadFile(FileName, False, err), err)
         ff.PM.MainLevel.SelectedSolverIndex = 1     'PinPoint 32-bit: its helper PhoransoPP32.exe (stubs/PinPoint) beside the program
         HelperBesideProgram("PhoransoPP32.exe")
 
@@ -165,6 +174,13 @@ Public Class SolvingTests
         Assert.Equal(CenterDec, ff.Solver.CenterDEd(), 2)
         Assert.Equal(ScaleArcSec, ff.Solver.XPixelSizeArcSec, 1)
         AssertStarsAtCatalogPositions(ff, stars)
+        ' The check before the solve wrote the date and start time into DATE-OBS: the exposure starts at 21:00:00
+        ' and its middle is 30 s later.
+        Dim JDStart, JDMid As Double
+        Assert.Equal("2024-01-10T21:00:00.000", ff.GetKeyValue("DATE-OBS").Trim("'"c, " "c))
+        Assert.True(ff.JDStartExp(JDStart) AndAlso ff.JDMidExp(JDMid))
+        Assert.Equal(Base.DateToJD(New DateTime(2024, 1, 10, 21, 0, 0)), JDStart, 6)
+        Assert.Equal(JDStart + 30 / 86400, JDMid, 6)
 
         ' With distortion terms in the header (a second-order term on each axis besides the plain linear ones),
         ' each star's pixel goes to the sky and back to the same pixel.
