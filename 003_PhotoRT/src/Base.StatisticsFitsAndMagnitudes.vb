@@ -313,7 +313,8 @@ Partial Public Module Base
                 threadLocalHistograms.Add(localHist)
             End SyncLock
 
-            Parallel.For(0, width,
+            ' Each partition bins only its own share of the columns, so every pixel is counted once.
+            Parallel.For(t * width \ Environment.ProcessorCount, (t + 1) * width \ Environment.ProcessorCount,
                 Sub(x As Integer)
                     For y As Integer = 0 To height - 1
                         Dim val = img(x, y)
