@@ -325,7 +325,8 @@ Partial Public Module Base
                         ' 0..binCount-1. CInt rounds to the nearest bin rather than truncating.
                         If binIndex < 0 Then binIndex = 0 Else If binIndex >= binCount Then binIndex = binCount - 1
 
-                        localHist(binIndex) += 1
+                        ' The columns of one partition run on several threads, so each count is added atomically.
+                        Interlocked.Increment(localHist(binIndex))
                     Next
                 End Sub)
         End Sub)
