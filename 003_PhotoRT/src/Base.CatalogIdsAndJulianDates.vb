@@ -690,8 +690,9 @@ Partial Public Module Base
     End Function
 
     ''' <summary>
-    ''' alfa and delta go straight into Cos, Sin and Tan, so they are read as radians. The factor
-    ''' 0.0057755 days is about 499 s, the light time across one astronomical unit.
+    ''' alfa and delta are degrees, as the angles of the sun below are; each is turned into radians
+    ''' before Cos, Sin and Tan. The factor 0.0057755 days is about 499 s, the light time across one
+    ''' astronomical unit.
     ''' </summary>
     Public Function helio_correction(jd As Double,
                                         alfa As Double, delta As Double) As Double
@@ -711,19 +712,19 @@ Partial Public Module Base
 
         ' get the mean anomaly for the sun:
         'HD/AA Chpt 27, p164: geometric mean anomaly
-        m0 = 357.528 + 0.9856003 * mTime
+        m0 = (357.528 + 0.9856003 * mTime) * PI / 180
 
         'HD/AA Chpt 27, p164: geometric mean longitude
         l_sun = 280.466 + 0.9856474 * mTime
 
         ' HD/AA Chpt 23, p152: true longitude of the sun
-        theta = l_sun + 1.915 * Sin(m0) + 0.02 * Sin(2.0 * m0)
+        theta = (l_sun + 1.915 * Sin(m0) + 0.02 * Sin(2.0 * m0)) * PI / 180
 
         ' HD/AA Chpt 22, p152: distance of the sun
         delta_t = 1.00014 - 0.01671 * Cos(m0) - 0.00014 * Cos(2.0 * m0)
 
         ' HD/AA Chpt 6, p36: obliquity of the ecliptic
-        epsilon = 23.446
+        epsilon = 23.446 * PI / 180
 
         ' Now compute x,y of Earth's motion 
         ' in parametric form.
@@ -731,6 +732,8 @@ Partial Public Module Base
         y = delta_t * Cos(epsilon) * Sin(theta)
 
         ' Compute correction 
+        alfa *= PI / 180
+        delta *= PI / 180
         Return -0.0057755 * (Cos(delta) * Cos(alfa) * x + (Cos(delta) * Sin(alfa) + Tan(epsilon) * Sin(delta)) * y)
 
     End Function

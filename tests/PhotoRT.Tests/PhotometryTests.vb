@@ -271,6 +271,29 @@ Public Class PhotometryTests
     End Sub
 
     <Fact>
+    Public Sub ReportsInHJDGiveTheHeliocentricTimeOfEachFrame()
+        Dim Night = PrepareField(Root)
+        Main.PM.MainLevel.TimeJD = False : Main.PM.MainLevel.TimeHJD = True
+        Try
+            Using Answerer As New ModalAnswerer
+                Assert.True(New Global.PhotoRT.CommandLineInterpreter().Photometry(New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}))
+            End Using
+        Finally
+            ' The next field's settings are written from these.
+            Main.PM.MainLevel.TimeJD = True : Main.PM.MainLevel.TimeHJD = False
+        End Try
+        ' The variable (RA 150, Dec +30) stands near opposition at the end of February 2024: its
+        ' light reaches the Earth 0.00514 d (7.4 min) before the Sun, so HJD = JD + 0.00514.
+        Dim Csv = File.ReadAllLines(Directory.GetFiles(Night, "*.csv", SearchOption.AllDirectories).Single)
+        Dim Column = Csv(0).Split(","c).ToList.IndexOf("HJD MidExp")
+        Assert.NotEmpty(Csv.Skip(1))
+        For Each Row In Csv.Skip(1).Select(Function(l) l.Split(","c))
+            Dim MidExp = 2460371.4 + (CInt(Row(0).Substring(5, 2)) - 1) * 0.01 + 30 / 86400.0
+            Assert.InRange(Double.Parse(Row(Column), Globalization.CultureInfo.InvariantCulture) - MidExp, 0.00504, 0.00524)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub PlotLightCurvesFromMemoryShowsTheVariable()
         Dim Night = PrepareField(Root)
         Dim Params As New Specialized.NameValueCollection From {{"-SF", Night}, {"-CM", "False"}, {"-V", "False"}}
