@@ -716,8 +716,9 @@ Partial Module Base
     Public Function SIMBAD_GetCoords(StarName As String, ByRef RAdegrees As Double, ByRef DECdegrees As Double) As Boolean
         Try
             WaitCursor(True)
-            ' Spaces become "+", which the query string reads as spaces.
-            Dim formalName As String = ReplaceInStr(StarName.ToUpper, " ", "+")  ' wget "http://simbad.u-strasbg.fr/simbad/sim-id?Ident=PNF+13660&NbIdent=1&Radius=2&Radius.unit=arcmin&submit=submit+id" -O - 
+            ' The name is URL-encoded: spaces become %20 and a "+" of the name %2B, which the query
+            ' string would otherwise read as a space.
+            Dim formalName As String = Uri.EscapeDataString(StarName.ToUpper)  ' wget "http://simbad.u-strasbg.fr/simbad/sim-id?Ident=PNF+13660&NbIdent=1&Radius=2&Radius.unit=arcmin&submit=submit+id" -O - 
             Dim url As New Uri("http://simbad.u-strasbg.fr/simbad/sim-id?Ident=" & formalName & "&NbIdent=1&Radius=2&Radius.unit=arcmin&submit=submit+id")
             Dim client = New WebClient()
 

@@ -430,6 +430,36 @@ Public Class IDCardTests
     End Sub
 
     <Fact>
+    Public Sub SIMBADLookup_OfANameWithAPlusSign_GivesItsCoordinates()
+        ' A stand-in for SIMBAD, reached as the web proxy of the program's client: it knows one
+        ' star and reads the query as a web server does, a "+" as a space.
+        Dim Proxy As New TcpListener(IPAddress.Loopback, 0)
+        Proxy.Start()
+        Dim Served = Task.Run(Sub()
+                                  Using Client = Proxy.AcceptTcpClient(), Stream = Client.GetStream()
+                                      Dim Reader As New StreamReader(Stream)
+                                      Dim Ident As String = Reader.ReadLine().Split({"Ident="}, StringSplitOptions.None)(1).Split("&"c)(0)
+                                      While Reader.ReadLine() <> "" : End While
+                                      Dim Body As String = If(Uri.UnescapeDataString(Ident.Replace("+", " ")) = "BD+42 3338",
+                                          "ICRS coord. <TD NOWRAP><TT>" & vbLf & "20 01 30.0 +42 10 00" & vbLf & "</TT>", "No known catalog could be found")
+                                      Dim Reply = Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf & "Content-Type: text/html" & vbCrLf & "Content-Length: " & Body.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf & Body)
+                                      Stream.Write(Reply, 0, Reply.Length)
+                                  End Using
+                              End Sub)
+        Dim Before As IWebProxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:" & CType(Proxy.LocalEndpoint, IPEndPoint).Port, True)
+        Try
+            Dim RAd, DEd As Double
+            Assert.True(Base.SIMBAD_GetCoords("BD+42 3338", RAd, DEd))
+            Assert.Equal(300.375, RAd, 5)
+            Assert.Equal(42 + 10 / 60, DEd, 5)
+        Finally
+            WebRequest.DefaultWebProxy = Before
+            Proxy.Stop()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AAVSOChart_OfAnUnknownTarget_IsReportedNotFound()
         Dim ErrorMessage As String = ""
         Dim Chart As New List(Of FitsFile.PhoransoStar)
