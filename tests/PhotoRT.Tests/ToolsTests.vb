@@ -91,11 +91,19 @@ Friend Module ProgramWindows
         End Using
     End Function
 
+    Private LastFreePort As Integer
+    ''' <summary>
+    ''' A port free now and other than the one given last: two calls in a row (a test's VSX and VSP
+    ''' stand-ins) may be given the same free port by the system.
+    ''' </summary>
     Public Function FreePort() As Integer
-        Dim L As New TcpListener(IPAddress.Loopback, 0)
-        L.Start()
-        FreePort = CType(L.LocalEndpoint, IPEndPoint).Port
-        L.Stop()
+        Do
+            Dim L As New TcpListener(IPAddress.Loopback, 0)
+            L.Start()
+            FreePort = CType(L.LocalEndpoint, IPEndPoint).Port
+            L.Stop()
+        Loop While FreePort = LastFreePort
+        LastFreePort = FreePort
     End Function
 
     ''' <summary>Starts stubs/Name/serve.sh on Port with Root and waits until it answers.</summary>
