@@ -74,7 +74,6 @@ namespace MPFitLib
                     int s = eval(xt, fh); if (s < 0) return s;
                     for (int i = 0; i < m; i++) J[i, k] = (fh[i] - fvec[i]) / h;
                 }
-                var JtJ = J.TransposeThisAndMultiply(J);
                 var g = J.TransposeThisAndMultiply(Vector<double>.Build.DenseOfArray(fvec));
                 // a parameter at a limit that the step would push past it is held there this iteration (pegged)
                 for (int k = 0; k < n; k++)
@@ -83,7 +82,7 @@ namespace MPFitLib
                     if ((xall[j] >= hi[j] && g[k] < 0) || (xall[j] <= lo[j] && g[k] > 0))
                     { for (int i = 0; i < m; i++) J[i, k] = 0; g[k] = 0; }
                 }
-                JtJ = J.TransposeThisAndMultiply(J);
+                var JtJ = J.TransposeThisAndMultiply(J);
                 bool improved = false;
                 while (!improved)
                 {
