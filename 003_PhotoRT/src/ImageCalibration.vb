@@ -307,7 +307,7 @@ Public Class ImageCalibration
             If BGWSupplied Then
                 ' A user abort is recognised only by this phrase in the exception text. Any
                 ' exception whose message lacks it is reported as a failure. In batch mode, errors
-                ' that reach this Catch are not reported at all.
+                ' that reach this Catch go on to the caller.
                 If ex2.Message.Contains("aborted by user") Then
                     ParentCalibrateFilesForm.BgwReportProgress(CalibrateFilesForm.Recipient.Status2_TB, "Images calibration aborted by user")
                     Logger.Log(Logger.LogType.ProgressM, "Images calibration aborted by user", Nothing)
@@ -317,6 +317,8 @@ Public Class ImageCalibration
                     Logger.Log(Logger.LogType.WriteToFile, "", Nothing)
                     ParentCalibrateFilesForm.BgwReportProgress(CalibrateFilesForm.Recipient.Status2_TB, "Images calibration failed: " & ex2.Message)
                 End If
+            Else
+                Throw
             End If
         End Try
 

@@ -123,6 +123,12 @@ Public Class ImageProcessingTests
         Dim Calibrated As New FITSImage(Path.Combine(Raw, "Calibrated", "light1.fit"))
         Assert.Equal(400, Calibrated.Image(2, 3), 2)
         Assert.Equal(400, Calibrated.Image(12, 3), 2)
+
+        ' A calibration group that is not there: the command fails and says why.
+        Output = RunCommandLine("CF", "-SF", Raw, "-CG", "NoSuchGroup", "-CD", "Standard")
+        Assert.Contains("ERROR: ", Output)
+        Assert.Contains("NoSuchGroup", Output)
+        Assert.DoesNotContain("Calibrate files command completed", Output)
     End Sub
 End Class
 
