@@ -1187,6 +1187,8 @@ Public Class FitsColorConverter
                                                 End Sub)
                     Else
                         File.AppendAllText(SplitLogFile, "Unsupported file format in color FITS file: " + mColorFitsFilePath + vbCrLf)
+                        SplitMinor_PB.Hide()
+                        Return False
                     End If
                     UpdateProgressBar()
                     ' Rest of the code for saving the individual channel images...

@@ -315,6 +315,12 @@ Public Class FitsImageTests
             Peaks.Add(Channel.MyFitsImage.Image(10, 12))
         Next
         Assert.Equal({6000.0, 3000.0, 1500.0}, Peaks.ToArray)
+
+        ' Four planes are not an RGB file: it fails, is logged and gives no channel files.
+        Dim Rgba As String = WriteStarField("rgba.fits", Planes:=4)
+        Assert.False(New FitsColorConverter(Rgba, New ProgressBar).SplitColorFitsFile(R, G, B, "Bayer Binning", Path.Combine(Folder, "SplitLogFile.txt")))
+        Assert.Contains("Unsupported file format in color FITS file: " & Rgba, File.ReadAllText(Path.Combine(Folder, "SplitLogFile.txt")))
+        Assert.All({R, G, B}, Sub(d) Assert.Single(Directory.GetFiles(d)))
     End Sub
 
     <Fact>
