@@ -110,6 +110,7 @@ Public Class FitsColorConverter
                 Return SplitBayerPatternColorImage(TRfilePath, TGfilePath, TBfilePath, BayerExtractorMethod, SplitLogFile)
             End If
         Catch ex As Exception
+            If IsSomething(mTrueColorFitsImage) Then mTrueColorFitsImage.Close()
             Return False
         End Try
     End Function
@@ -1147,6 +1148,7 @@ Public Class FitsColorConverter
 
                 ' Read the image data
                 colorFitsImageData = mTrueColorFitsImageHDU.Kernel
+                mColorFits.Close()
                 UpdateProgressBar()
 
                 ' Iterate over channels and store the values in the channel arrays

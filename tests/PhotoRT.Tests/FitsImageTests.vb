@@ -315,6 +315,13 @@ Public Class FitsImageTests
             Peaks.Add(Channel.MyFitsImage.Image(10, 12))
         Next
         Assert.Equal({6000.0, 3000.0, 1500.0}, Peaks.ToArray)
+        ' The split file is closed: it can be written again (as the header editor does).
+        File.Open(Source, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
+        ' So is a file cut short, whose reading fails.
+        Dim Cut As String = Path.Combine(Folder, "cut.fits")
+        File.WriteAllBytes(Cut, File.ReadAllBytes(Source).Take(4000).ToArray)
+        Assert.False(New FitsColorConverter(Cut, New ProgressBar).SplitColorFitsFile(R, G, B, "Bayer Binning", Path.Combine(Folder, "SplitLogFile.txt")))
+        File.Open(Cut, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose()
 
         ' Four planes are not an RGB file: it fails, is logged and gives no channel files.
         Dim Rgba As String = WriteStarField("rgba.fits", Planes:=4)
