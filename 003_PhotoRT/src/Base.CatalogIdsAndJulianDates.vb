@@ -847,7 +847,7 @@ Partial Public Module Base
                     Return False
             End Select
             Dim dt As DateTime
-            DateTime.TryParseExact(ISODate, "yyyy-MM-dd\THH:mm:ss.fff", CultureInfo.InvariantCulture, DateTimeStyles.None, dt)
+            If Not DateTime.TryParseExact(ISODate, "yyyy-MM-dd\THH:mm:ss.fff", CultureInfo.InvariantCulture, DateTimeStyles.None, dt) Then Return False
             ConvDate = dt
             Return True
         Catch ex As Exception

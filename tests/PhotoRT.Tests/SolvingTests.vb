@@ -181,6 +181,20 @@ Public Class SolvingTests
         Assert.True(ff.JDStartExp(JDStart) AndAlso ff.JDMidExp(JDMid))
         Assert.Equal(Base.DateToJD(New DateTime(2024, 1, 10, 21, 0, 0)), JDStart, 6)
         Assert.Equal(JDStart + 30 / 86400, JDMid, 6)
+        ' A frame whose DATE-OBS has the day first: its exposure times are not known, and the solve writes no JD of
+        ' the year 1 into its header.
+        Dim Other = NewFitsFile(NewFolder(), stars).FileName
+        Header = Text.Encoding.ASCII.GetString(File.ReadAllBytes(Other), 0, 2880).Replace("DATE-OBS= '2024-01-10T21:00:00.000'", "DATE-OBS= '10-01-2024T21:00:00'    ")
+        Using W As New FileStream(Other, FileMode.Open)
+            W.Write(Text.Encoding.ASCII.GetBytes(Header), 0, 2880)
+        End Using
+        Dim Odd As New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(Odd.LoadFile(Other, False, err), err)
+        Assert.True(Odd.Solve(Nothing), Odd.SolveError)
+        Assert.False(Odd.JDStartExp(JDStart) OrElse Odd.JDMidExp(JDMid))
+        Dim OnDisk As New FitsFile(False) With {.PM = ff.PM}
+        Assert.True(OnDisk.LoadFile(Other))
+        Assert.Null(OnDisk.GetKeyValue("JD"))
 
         ' With distortion terms in the header (a second-order term on each axis besides the plain linear ones),
         ' each star's pixel goes to the sky and back to the same pixel.
