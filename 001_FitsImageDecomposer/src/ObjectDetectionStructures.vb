@@ -83,7 +83,7 @@ Public Module ObjectDetectionStructures
             End If
 
             If Metadata Is Nothing Then
-                Metadata = New CentroidMetadata(New ShapeMetrics(), New FluxCutouts())
+                Metadata = New CentroidMetadata(New ShapeMetrics(), New FluxCutouts()) With {.CentroidRef = Me}
             End If
 
             ' Work runs only when an estimator is attached and nothing is cached yet. Without an

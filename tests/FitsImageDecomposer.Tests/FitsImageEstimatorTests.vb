@@ -48,6 +48,21 @@ Public Class FitsImageEstimatorTests
             Next
         Next
         Assert.Equal(2, New FitsImageEstimator(wide, 3.0).GetObjectCentroids().Count)
+
+        ' A centroid made by a caller, whose cutout and annulus the caller fills in: net flux 10000
+        ' over 25 aperture pixels, 100 annulus pixels of sigma 10, give Newberry's SNR of about 87.3.
+        Dim made As New ObjectDetectionStructures.ObjectCentroid(2, 2, {100.0, 10.0}, New ObjectDetectionStructures.FluxPixel(2, 2, 500), New ObjectDetectionStructures.BoundingBox(0, 0, 4, 4))
+        made.Annulus = New ObjectDetectionStructures.CentroidAnnulus With {.RawPixels = New ObjectDetectionStructures.FluxPixel(99) {}, .Sigma = 10}
+        Dim madeMetadata = made.GetFlux()
+        madeMetadata.FluxCutouts = New ObjectDetectionStructures.FluxCutouts With {
+            .BgSubtractedFlux = New Double(4, 4) {}, .SignificanceMask = New Boolean(4, 4) {}}
+        For r = 0 To 4
+            For c = 0 To 4
+                madeMetadata.FluxCutouts.BgSubtractedFlux(r, c) = 400
+                madeMetadata.FluxCutouts.SignificanceMask(r, c) = True
+            Next
+        Next
+        Assert.InRange(madeMetadata.CalculateSNRNewberry(), 87.2, 87.4)
     End Sub
 
     <Fact>
