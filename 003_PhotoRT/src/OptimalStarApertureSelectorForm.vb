@@ -223,10 +223,13 @@ Public Class OptimalStarApertureSelectorForm
                                                                                    ParentFitsFile.Contrast,
                                                                                    myImage.Min, myImage.Max)
 
-            mMasterBitmap = MyFITS.MyBitMap.FITSImageToBmp(myImage, 0, 0, Not ParentFitsFile.NegativeImage, limits,
+            ' The earlier scaled bitmap is only used to crop from, and the full-size one only to scale.
+            mMasterBitmap?.Dispose()
+            Using fullBitmap As Bitmap = MyFITS.MyBitMap.FITSImageToBmp(myImage, 0, 0, Not ParentFitsFile.NegativeImage, limits,
                                                                                                               True)
-            'Scale the image using zoomFactor:
-            mMasterBitmap = New Bitmap(mMasterBitmap, New Size(CInt(w * ScaleFactor), CInt(h * ScaleFactor)))
+                'Scale the image using zoomFactor:
+                mMasterBitmap = New Bitmap(fullBitmap, New Size(CInt(w * ScaleFactor), CInt(h * ScaleFactor)))
+            End Using
 
             'Get centre position of cropped/scaled bitmap:
             Dim targetPicCentreX As Double = ParentFitsFile.HeaderWidth / 2 * ScaleFactor
@@ -264,7 +267,10 @@ Public Class OptimalStarApertureSelectorForm
                 End Using
             End If
 
+            ' The bitmap shown until now is released once the new one has taken its place.
+            Dim shownBitmap As Image = Image_PB.Image
             Image_PB.Image = mCroppedBitmap
+            shownBitmap?.Dispose()
             Application.DoEvents()
         Catch ex As Exception
         End Try

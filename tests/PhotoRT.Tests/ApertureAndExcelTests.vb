@@ -120,6 +120,14 @@ Public Class ApertureAndExcelTests
             Assert.InRange(FWHM, 2 * Sigma, 2.8 * Sigma)
             Dim Optimal = Double.Parse(Legend.Single(Function(l) l.StartsWith("Optimal SNR radius @ ")).Substring(21))
             Assert.InRange(Double.Parse(Legend.Single(Function(l) l.StartsWith("= ")).Split(" "c)(1).TrimEnd("x"c)), Optimal / FWHM - 0.15, Optimal / FWHM + 0.15)
+            ' A second click measures anew: the cutout shown until then and the zoomed image it was cut
+            ' from are released (a released bitmap has no size), and the new cutout shows.
+            Dim Shown = Finder.Image_PB.Image
+            Dim Zoomed = CType(GetType(Global.PhotoRT.OptimalStarApertureSelectorForm).GetField("mMasterBitmap", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Finder), Bitmap)
+            ClickForCentroid(Card, At, At)
+            Assert.Throws(Of ArgumentException)(Function() Shown.Width)
+            Assert.Throws(Of ArgumentException)(Function() Zoomed.Width)
+            Assert.Equal(Finder.Image_PB.Width, Finder.Image_PB.Image.Width)
             Finder.Close()
         Finally
             Card.Close()
