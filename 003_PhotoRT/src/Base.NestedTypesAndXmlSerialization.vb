@@ -216,11 +216,10 @@ Partial Public Module Base
 	''' Async (non-blocking) pause in seconds
 	''' </summary>
 	''' <param name="seconds"></param>
-	Public Async Sub WaitAsync(ByVal seconds As Double)
-		' As an Async Sub this returns to the caller at this Await, so the caller is not paused
-		' and cannot catch errors from the delay.
+	Public Async Function WaitAsync(ByVal seconds As Double) As Task
+		' The caller pauses by awaiting the returned task, which also carries errors from the delay.
 		Await WaitAsyncInt(seconds)
-	End Sub
+	End Function
 
 
 #Region "Initialize and validate some user variables"
