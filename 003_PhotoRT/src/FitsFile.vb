@@ -2877,7 +2877,6 @@ Validate3naxes:
 
         ' Each thread gets its own fitter, so no fitter is shared between tasks.
         Dim threadLocalFWHM As New ThreadLocal(Of FWHMfitter)(Function() New FWHMfitter(Me))
-        Dim initLock As Boolean = False
 
         If IsSomething(ParentIDCardForm) Then
           ParentIDCardForm.ReportProgress("Calc FWHM of " + ListOfExtractedStars.Count.ToString + " stars")
@@ -2885,6 +2884,8 @@ Validate3naxes:
 
         Parallel.For(0, ListOfExtractedStars.Count, Sub(i)
                                                       Dim estar As PhoransoStar = ListOfExtractedStars(i)
+                                                      ' Each iteration has its own flag: the iterations run at once.
+                                                      Dim initLock As Boolean
                                                       'Check if FWHM referred to current star has to be calculated (current star is in the FWHMSubList)
                                                       If PM.MainLevel.OptimizeFWHM Then
                                                         initLock = FWHMsubList.Any(Function(item) EqualityComparer(Of PhoransoStar).Default.Equals(item, estar))
