@@ -2433,7 +2433,7 @@ Validate3naxes:
         WCS_header.CRPIX1 = convWCSsolver.WCS_header.CRPIX1
         WCS_header.CRPIX2 = convWCSsolver.WCS_header.CRPIX2
         WCS_header.CTYPE1 = "RA---TAN"
-        WCS_header.CTYPE2 = "RA---TAN"
+        WCS_header.CTYPE2 = "DEC--TAN"
         ' The reference sky position comes from the image header, not from WCSAutoSolver.
         WCS_header.CRVAL1 = CType(MyFitsImage.Header.GetKeyValue("CRVAL1"), Double)
         WCS_header.CRVAL2 = CType(MyFitsImage.Header.GetKeyValue("CRVAL2"), Double)
