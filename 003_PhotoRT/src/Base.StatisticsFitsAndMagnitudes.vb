@@ -495,6 +495,7 @@ Partial Public Module Base
                 ParentFitsImage.WriteImage(typecode, True)
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 

@@ -85,6 +85,14 @@ Public Class FitsImageTests
         Assert.Equal("TEST FIELD", Again.GetKeyValue("OBJECT"))
         Assert.Equal(60, CDbl(Again.GetKeyValue("EXPTIME")))
         Assert.Equal("2024-03-01T22:10:00", Again.GetKeyValue("DATE-OBS"))
+
+        ' A place where no file can be written (a read-only system folder): the user is told so, and
+        ' the window keeps the name of the file it was last saved to.
+        Using Answer As New ModalAnswerer With {.FileName = "/proc/saved16.fits"}
+            ClickMenu(Main, "SaveFITSFileAsToolStripMenuItem_Click")
+            Assert.Contains(Answer.Said, Function(s) s.StartsWith("The FITS file could not be saved"))
+        End Using
+        Assert.Equal(Saved, Viewer.Text)
     End Sub
 
     <Fact>
