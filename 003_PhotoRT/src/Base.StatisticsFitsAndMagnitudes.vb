@@ -874,7 +874,7 @@ Partial Public Module Base
             '   SZ = SR - 1.72 * (R - I) + 0.41
             R = V - 1.09 * (SR - SI) - 0.22
             I = R - 1.0 * (SR - SI) - 0.21
-            SZ = R - 1.72 * (R - I) + 0.41
+            SZ = SR - 1.72 * (R - I) + 0.41
             CalculateR_I_SZ_from_V_SR_SI = True
         End If
     End Function

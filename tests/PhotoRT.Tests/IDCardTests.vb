@@ -214,6 +214,27 @@ Public Class IDCardTests
         Assert.Equal("edited", Edited.Comment)
         Assert.Equal({"000-BCP-303", "000-BCP-304"}, Edited.ListOfCompStars.Select(Function(s) s.ID).ToArray)
         Assert.Equal("000-BCP-302", Edited.CheckStar.ID)
+
+        ' A comparison star of the APASS catalogue with V, r and i, saved with the transformation
+        ' "Calculate APASS R I z' mags" (Variable ID card settings): R = V - 1.09 (r - i) - 0.22,
+        ' I = R - (r - i) - 0.21, and z = r - 1.72 (R - I) + 0.41.
+        Dim Apass As New FitsFile.PhoransoStar With {.RAd = 325.7, .DEd = 43.59}
+        Apass.PCS.Id = "APASS 325.70000+43.59000" : Apass.PCS.Source = PhotometricCatalogBase.CatalogSource.APASS_DR10
+        Apass.PCS.RAd = 325.7 : Apass.PCS.DEd = 43.59
+        Apass.PCS.Vmag = 12.0 : Apass.PCS.rmag = 11.9 : Apass.PCS.imag = 11.6
+        Writer.ListOfCompStars.Add(Apass)
+        Dim Transformation As Integer = Main.PM.MainLevel.SelectedMagTrans
+        Main.PM.MainLevel.SelectedMagTrans = 4
+        Try
+            Assert.True(Writer.SaveIDCard(False))
+        Finally
+            Main.PM.MainLevel.SelectedMagTrans = Transformation
+        End Try
+        Dim Transformed As APR.PhotometricStar = IDCardReaderFast.ReadIDCardFromCustomXmlFile_XmlReader(CardFile).ListOfCompStars.Last
+        Assert.Equal("APASS 325.70000+43.59000", Transformed.ID)
+        Assert.Equal(11.453, Transformed.R, 3)
+        Assert.Equal(10.943, Transformed.I, 3)
+        Assert.Equal(11.433, Transformed.SZ, 3)
     End Sub
 
     ''' <summary>Answers the folder windows the program opens with Folder, from a timer ticking in their message loop.</summary>
