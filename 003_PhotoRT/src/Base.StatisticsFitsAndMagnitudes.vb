@@ -194,8 +194,9 @@ Partial Public Module Base
         Dim fovCenterDECRadians As Double = DegreesToRadians(fovCenterDEC)
         Dim rollAngleRadians As Double = DegreesToRadians(rollAngle)
 
-        ' Transform R.A. and Declination to local FOV coordinates
-        Dim deltaRA As Double = starRARadians - fovCenterRARadians
+        ' Transform R.A. and Declination to local FOV coordinates. The R.A. offset is taken the short
+        ' way round 0/360 and scaled by cos(Dec), so it is an arc of sky as the Dec offset is.
+        Dim deltaRA As Double = Math.IEEERemainder(starRARadians - fovCenterRARadians, 2 * Math.PI) * Math.Cos(starDECRadians)
         Dim deltaDEC As Double = starDECRadians - fovCenterDECRadians
 
         Dim xLocal As Double = deltaRA * Math.Cos(rollAngleRadians) - deltaDEC * Math.Sin(rollAngleRadians)

@@ -67,6 +67,10 @@ Public Class IDCardTests
         WriteCard("MGR Beta", 30, 10, Main.IDCardsFolder)
         WriteCard("MGR Alpha", 20, 10, Main.IDCardsFolder)
         WriteCard("MGR Gamma", 10, 10, Main.IDCardsFolder)
+        ' Two cards near the celestial pole, beside RA 0: 0.6 degrees of RA there are 6.3' of sky,
+        ' 3.1 degrees 32'.
+        WriteCard("FLD Polar In", 0.5, 80, Main.IDCardsFolder)
+        WriteCard("FLD Polar Out", 3.0, 80, Main.IDCardsFolder)
         Main.CurrentDataBaseName = "Master"
         Dim Manager As New NewIDCardManagerForm
         Try
@@ -113,6 +117,15 @@ Public Class IDCardTests
             MenuItem(Menus.Items, "Filter ID Cards", "Clear all filters").PerformClick()
             Assert.Equal({"MGR Alpha", "MGR Gamma"}, Shown())
             Assert.False(CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Single(Function(c) c.TargetName = "MGR Alpha").Active)
+
+            ' Filter > In Field Of View, a field of 30' x 30' centred at RA 359.9, Dec +80, keeps the
+            ' cards whose targets lie in it.
+            MenuItem(Menus.Items, "Filter ID Cards", "In Field Of View...").PerformClick()
+            Dim Field As RaDeForm = CType(Member(Manager, "mLocationForm"), RaDeForm)
+            Field.StarName_TB.Text = "359.9;80"
+            Field.FOVwidth_TB.Text = "30" : Field.FOVheight_TB.Text = "30" : Field.FOVroll_TB.Text = "0"
+            Field.OK_Btn.PerformClick()
+            Assert.Equal({"FLD Polar In"}, CType(Member(Manager, "bs"), BindingSource).Cast(Of IDCard).Select(Function(c) c.TargetName).Where(Function(n) n.StartsWith("FLD")).ToArray)
         Finally
             Manager.Close()
         End Try
