@@ -681,10 +681,11 @@ Partial Public Module Base
         Parallel.For(0, lhs_img.Width, Sub(func_x)
                                            For func_y As Integer = 0 To lhs_img.Height - 1
                                                Dim value As Double = lhs_img.Image(func_x, func_y)
-                                               ' Every pixel is shifted by Min whatever its sign,
-                                               ' so a positive Min moves the image down too.
-                                               ' Example: Min 100 turns 150 into 50.
-                                               newimg(func_x, func_y) = If(value - lhs_img.Min >= 0, value - lhs_img.Min, 0)
+                                               ' Pixels are shifted up by a negative Min only, so
+                                               ' with Min 0 or above they keep their values (a NaN
+                                               ' pixel gives 0 either way). Example: Min -100 turns
+                                               ' 150 into 250.
+                                               newimg(func_x, func_y) = If(value - Math.Min(lhs_img.Min, 0) >= 0, value - Math.Min(lhs_img.Min, 0), 0)
                                            Next
                                        End Sub)
         Return newimg
