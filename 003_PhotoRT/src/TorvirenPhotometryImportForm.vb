@@ -434,8 +434,9 @@ Retry:
                             ' CatalogName ends as the origin of the last non-AAVSO star handled.
                             ' The check star is handled last.
                             .CatalogName = RefStar.Origin
-                            Dim mRefStar As PhotometricCatalogBase.PCS = New PhotometricCatalogBase.PCS
-                            success = FillIDStar_ATLAS(mRefStar, RefStar)
+                            Dim mRefStar As FitsFile.PhoransoStar = New FitsFile.PhoransoStar
+                            success = FillIDStar_ATLAS(mRefStar.PCS, RefStar)
+                            .ListOfRefStars.Add(mRefStar)
                         ElseIf RefStar.Origin = "APASS DR10" Then
                             .CatalogName = RefStar.Origin
                             Dim mRefStar As FitsFile.PhoransoStar = New FitsFile.PhoransoStar
@@ -456,8 +457,9 @@ Retry:
                             .ListOfCompStars.Add(mCompStarTemp)
                         ElseIf CompStar.Origin = "ATLAS" Then
                             .CatalogName = CompStar.Origin
-                            Dim mCompStarTemp As PhotometricCatalogBase.PCS = New PhotometricCatalogBase.PCS
-                            success = success AndAlso FillIDStar_ATLAS(mCompStarTemp, CompStar)
+                            Dim mCompStarTemp As FitsFile.PhoransoStar = New FitsFile.PhoransoStar
+                            success = success AndAlso FillIDStar_ATLAS(mCompStarTemp.PCS, CompStar)
+                            .ListOfCompStars.Add(mCompStarTemp)
                         ElseIf CompStar.Origin = "APASS DR10" Then
                             .CatalogName = CompStar.Origin
                             Dim mCompStarTemp As FitsFile.PhoransoStar = New FitsFile.PhoransoStar
@@ -477,8 +479,9 @@ Retry:
                         .ListOfCheckStars.Add(mCompStarTemp)
                     ElseIf mCheckStar.Origin = "ATLAS" Then
                         .CatalogName = mCheckStar.Origin
-                        Dim mCompStarTemp As PhotometricCatalogBase.PCS = New PhotometricCatalogBase.PCS
-                        success = success AndAlso FillIDStar_ATLAS(mCompStarTemp, mCheckStar)
+                        Dim mCompStarTemp As FitsFile.PhoransoStar = New FitsFile.PhoransoStar
+                        success = success AndAlso FillIDStar_ATLAS(mCompStarTemp.PCS, mCheckStar)
+                        .ListOfCheckStars.Add(mCompStarTemp)
                     ElseIf mCheckStar.Origin = "APASS DR10" Then
                         .CatalogName = mCheckStar.Origin
                         Dim mCompStarTemp As FitsFile.PhoransoStar = New FitsFile.PhoransoStar
@@ -590,7 +593,7 @@ Retry:
             End Try
         End Function
         ''' <summary>
-        ''' ATLAS stars fill a bare PCS record, which holds the coordinates itself.
+        ''' ATLAS stars fill the star's PCS record, which holds the coordinates itself.
         ''' </summary>
         Private Function FillIDStar_ATLAS(ByRef mIDStar As PhotometricCatalogBase.PCS, ByVal LPStar As LPCompStar) As Boolean
             Try

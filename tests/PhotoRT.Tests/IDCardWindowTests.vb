@@ -66,6 +66,33 @@ Public Class IDCardWindowTests
         Assert.Equal(325.67833, Card.TargetStar.RAd, 3)
     End Sub
 
+    <Fact>
+    Public Sub TorvirenImport_OfATLASStars_PutsThemInTheCard()
+        ' The reference, check and comparison stars of the sequence are ATLAS stars (no AAVSO label).
+        File.Delete(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
+        Main.mIDCardsMemory.InitializeIDCardsMemory()
+        Dim Usage As String() = {"R", "CK", "C", "", "", "", "", "", "", ""}
+        Dim Target As String = "Target#SS Cyg#SS Cyg#000-BCP-220#X1#x#21 42 42.8#+43 35 09.9" & String.Concat(Enumerable.Repeat("#", 10)) & "#" & String.Join("#", Usage) & "#"
+        Dim Comp As Func(Of String, String, String) =
+            Function(Name, Ra) $"Comparison#{Name}##{Ra}#+43 34 30.0#12.5#12.0#11.9#11.6##c####13.0#12.2#11.8#11.7"
+        Dim SeqFile As String = Path.Combine(Folder, "atlas.txt")
+        File.WriteAllLines(SeqFile, {Target, Comp("ATLAS J325.66667+43.57500", "21 42 40.0"), Comp("ATLAS J325.70833+43.57500", "21 42 50.0"), Comp("ATLAS J325.62500+43.57500", "21 42 30.0")})
+        Main.PM.LPImportForm.LPExportFilePath = SeqFile
+        ClickMenu(Main, "ImportTorvirenPhotometryStarSequences_TSMI_Click")
+        Dim Form As TorvirenPhotometryImportForm = CType(Member(Main, "mTorvirenPhotometryImportForm"), TorvirenPhotometryImportForm)
+        Using Answer As New ModalAnswerer
+            Handler(Form, "Import_Btn_Click")
+            Assert.Equal("Successfully created 1 new ID Cards", Answer.Said.Single)
+        End Using
+        Dim Card As IDCard = Nothing
+        Assert.True(Main.mIDCardsMemory.IDCardExists("SS Cyg", Card))
+        Assert.Equal("ATLAS J325.66667+43.57500", Card.ListOfRefStars.Single.ID)
+        Assert.Equal(325.66667, Card.ListOfRefStars.Single.RAd, 4)
+        Assert.Equal("ATLAS J325.70833+43.57500", Card.CheckStar.ID)
+        Assert.Equal("ATLAS J325.62500+43.57500", Card.ListOfCompStars.Single.ID)
+        Assert.Equal(12.0, Card.ListOfCompStars.Single.V, 3)
+    End Sub
+
     Private Shared ReadOnly VspServer As String = "http://localhost:" & FreePort()
     Private Shared ReadOnly VsxServer As String = "http://localhost:" & FreePort()
 
