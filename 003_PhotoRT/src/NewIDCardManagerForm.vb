@@ -307,9 +307,6 @@ Partial Public Class NewIDCardManagerForm
 
         ' If no specific list is given, update the bindings for the ID Cards in the manager.
         If IsNothing(IDCardsList) Then
-            ' Duplicate TargetName values make the ToDictionary call below throw, and this method
-            ' has no handler, so the exception reaches the caller after bs has already been
-            ' rebound.
             IDCardsList = mIDCardsInManager
         End If
 
@@ -323,8 +320,9 @@ Partial Public Class NewIDCardManagerForm
         ' Update ID Card Memory with the new ID Cards list
         ' Check if IDCardsInManager has been initialized and has items
         If Base.IsSomething(mIDCardsInManager) Then
-            ' Rebuild the memory dictionary using each card's TargetName as the key
-            PhotoRT.mIDCardsMemory.IDCardDict = mIDCardsInManager.ToDictionary(Function(card) card.TargetName)
+            ' Rebuild the memory dictionary using each card's TargetName as the key. Of two cards
+            ' with one name (e.g. an active one and an inactive one) the first listed is kept.
+            PhotoRT.mIDCardsMemory.IDCardDict = mIDCardsInManager.GroupBy(Function(card) card.TargetName).ToDictionary(Function(g) g.Key, Function(g) g.First())
         End If
 
         '----------------------------------------------------

@@ -187,6 +187,36 @@ Public Class IDCardTests
     End Sub
 
     <Fact>
+    Public Sub Manager_TwoCardsOfOneName_AreListedAndAnEditedCommentIsSavedWithoutAnError()
+        ForgetCards("MGR Twin")
+        Dim Manager As NewIDCardManagerForm = OpenManager()
+        Try
+            ' A new card of MGR Twin is made while a deactivated one of that name stands; Clear all
+            ' filters reads the cards again.
+            WriteCard("MGR Twin", 15, 10, Path.Combine(Main.IDCardsFolder, "Inactives"))
+            WriteCard("MGR Twin", 15, 10, Main.IDCardsFolder)
+            MenuItem(CType(Member(Manager, "MenuStrip1"), MenuStrip).Items, "Filter ID Cards", "Clear all filters").PerformClick()
+            Dim Grid As DataGridView = CType(Member(Manager, "_DGV2"), DataGridView)
+            Dim Twins As DataGridViewRow() = Grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) CType(r.DataBoundItem, IDCard).TargetName = "MGR Twin").ToArray
+            Assert.Equal(2, Twins.Length)
+            ' The active card's comment edited in its cell.
+            Dim Cell As DataGridViewCell = Twins.Single(Function(r) CType(r.DataBoundItem, IDCard).Active).Cells("Comment")
+            Cell.Value = "checked"
+            Using Answer As New ModalAnswerer
+                GetType(NewIDCardManagerForm).GetMethod("DGV2_CellEndEdit", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Manager, {Grid, New DataGridViewCellEventArgs(Cell.ColumnIndex, Cell.RowIndex)})
+                Assert.Empty(Answer.Said)
+            End Using
+            Assert.Contains("<Comment>checked</Comment>", File.ReadAllText(Path.Combine(Main.IDCardsFolder, "MGR Twin.xml")))
+            Dim Card As IDCard = Nothing
+            Assert.True(Main.mIDCardsMemory.IDCardExists("MGR Twin", Card))
+            Assert.True(Card.Active)
+        Finally
+            Manager.Close()
+            ForgetCards("MGR Twin")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub NewCard_FromAAVSOChart_IsSavedAndOpensWithTheSameStars()
         ' The look-up of the New ID card window: the typed name resolves to the chart of its formal name.
         Dim FormalName, Designation, RA, DEC As String
