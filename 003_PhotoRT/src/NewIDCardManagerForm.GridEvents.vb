@@ -500,8 +500,11 @@ Partial Public Class NewIDCardManagerForm
                 Select Case columnName
                     Case "Comment"
                         card.Comment = newValue
-                        ' Save the updated IDCard to the database
-                        UpdateIDCardOnFile(card, False)
+                        ' Save the updated IDCard to the database, and rebind once the grid has ended
+                        ' the edit: rebound inside it, Enter moved on to a row that was gone and the
+                        ' program ended.
+                        UpdateIDCardOnFile(card, True)
+                        BeginInvoke(New MethodInvoker(Sub() UpdateBindings()))
                 End Select
             End If
         Catch ex As Exception

@@ -199,17 +199,32 @@ Public Class IDCardTests
             Dim Grid As DataGridView = CType(Member(Manager, "_DGV2"), DataGridView)
             Dim Twins As DataGridViewRow() = Grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) CType(r.DataBoundItem, IDCard).TargetName = "MGR Twin").ToArray
             Assert.Equal(2, Twins.Length)
-            ' The active card's comment edited in its cell.
-            Dim Cell As DataGridViewCell = Twins.Single(Function(r) CType(r.DataBoundItem, IDCard).Active).Cells("Comment")
-            Cell.Value = "checked"
+            Dim Card As IDCard = Nothing
+            Assert.True(Main.mIDCardsMemory.IDCardExists("MGR Twin", Card))
+            ' The active card's comment edited as a user does: its row clicked, its Comment cell made
+            ' current, F2, the text typed and Enter, which moves down to the inactive card's row.
+            Dim Active As DataGridViewRow = Twins.Single(Function(r) CType(r.DataBoundItem, IDCard).Active)
+            Dim Row As Rectangle = Grid.RectangleToScreen(Grid.GetRowDisplayRectangle(Active.Index, True))
+            Xdo($"mousemove {Row.X + 20} {Row.Y + Row.Height \ 2} click 1")
+            Application.DoEvents()
+            Grid.CurrentCell = Active.Cells("Comment")
             Using Answer As New ModalAnswerer
-                GetType(NewIDCardManagerForm).GetMethod("DGV2_CellEndEdit", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Manager, {Grid, New DataGridViewCellEventArgs(Cell.ColumnIndex, Cell.RowIndex)})
+                Xdo("key F2")
+                Xdo("type checked")
+                Assert.True(WaitFor(Function() Grid.EditingControl?.Text = "checked", 10))
+                ' Application.DoEvents hands a key to its window without the dialog-key step of the
+                ' program's message loop (Application.Run), where the grid takes Enter, so the Enter
+                ' key's message is put through that step here, as the loop does.
+                Dim EnterKey As Message = Message.Create(Grid.EditingControl.Handle, &H100, New IntPtr(Keys.Enter), IntPtr.Zero)
+                Grid.EditingControl.PreProcessControlMessage(EnterKey)
+                Assert.Equal(Active.Index + 1, Grid.CurrentCell.RowIndex)
+                Application.DoEvents()
                 Assert.Empty(Answer.Said)
             End Using
             Assert.Contains("<Comment>checked</Comment>", File.ReadAllText(Path.Combine(Main.IDCardsFolder, "MGR Twin.xml")))
-            Dim Card As IDCard = Nothing
             Assert.True(Main.mIDCardsMemory.IDCardExists("MGR Twin", Card))
             Assert.True(Card.Active)
+            Assert.Equal("checked", Card.Comment)
         Finally
             Manager.Close()
             ForgetCards("MGR Twin")
