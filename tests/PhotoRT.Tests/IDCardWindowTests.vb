@@ -39,6 +39,7 @@ Public Class IDCardWindowTests
         ' One target record (fields 1-2 names, 3 designation, 4 chart, 6-7 RA/Dec, 18-27 usage of the
         ' comparison lines that follow, 28 comment) and its three comparison records.
         File.Delete(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
+        File.Delete(Path.Combine(Main.IDCardsFolder, "V1 Cyg.xml"))
         Main.mIDCardsMemory.InitializeIDCardsMemory()
         Dim Usage As String() = {"R", "CK", "C", "", "", "", "", "", "", ""}
         Dim Target As String = "Target#SS Cyg#SS Cyg#000-BCP-220#X1#x#21 42 42.8#+43 35 09.9" & String.Concat(Enumerable.Repeat("#", 10)) & "#" & String.Join("#", Usage) & "#this is a comment"
@@ -48,15 +49,23 @@ Public Class IDCardWindowTests
         ' its reference star stays out of the card.
         Dim Dropped As String = Target.Replace(String.Join("#", Usage), "R#########CK")
         Dim SeqFile As String = Path.Combine(Folder, "sequences.txt")
-        File.WriteAllLines(SeqFile, {Dropped, Comp("000-BCP-304", "140", "21 42 40.0", "14.010"), Target, Comp("000-BCP-301", "119", "21 42 47.0", "11.870"), Comp("000-BCP-302", "124", "21 42 30.0", "12.401"), Comp("000-BCP-303", "130", "21 42 36.0", "13.010")})
+        File.WriteAllLines(SeqFile, {Dropped, Comp("000-BCP-304", "140", "21 42 40.0", "14.010"), Target, Comp("000-BCP-301", "119", "21 42 47.0", "11.870"), Comp("000-BCP-302", "124", "21 42 30.0", "12.401"), Comp("000-BCP-303", "130", "21 42 36.0", "13.010"),
+            Target.Replace("SS Cyg", "V1 Cyg"), Comp("ATLAS J325.66667+43.57500", "", "21 42 40.0", "12.0"), Comp("ATLAS J325.70833+43.57500", "", "21 42 50.0", "12.0"), Comp("ATLAS J325.62500+43.57500", "", "21 42 30.0", "12.0")})
         Main.PM.LPImportForm.LPExportFilePath = SeqFile
         ClickMenu(Main, "ImportTorvirenPhotometryStarSequences_TSMI_Click")
         Dim Form As TorvirenPhotometryImportForm = CType(Member(Main, "mTorvirenPhotometryImportForm"), TorvirenPhotometryImportForm)
         Using Answer As New ModalAnswerer
             Handler(Form, "Import_Btn_Click")
-            Assert.Equal("Successfully created 1 new ID Cards", Answer.Said.Single)
+            Assert.Equal("Successfully created 2 new ID Cards", Answer.Said.Single)
         End Using
         Dim Card As IDCard = Nothing
+        ' The second target's reference, check and comparison stars are ATLAS stars (no AAVSO label).
+        Assert.True(Main.mIDCardsMemory.IDCardExists("V1 Cyg", Card))
+        Assert.Equal("ATLAS J325.66667+43.57500", Card.ListOfRefStars.Single.ID)
+        Assert.Equal(325.66667, Card.ListOfRefStars.Single.RAd, 4)
+        Assert.Equal("ATLAS J325.70833+43.57500", Card.CheckStar.ID)
+        Assert.Equal("ATLAS J325.62500+43.57500", Card.ListOfCompStars.Single.ID)
+        Assert.Equal(12.0, Card.ListOfCompStars.Single.V, 3)
         Assert.True(Main.mIDCardsMemory.IDCardExists("SS Cyg", Card))
         Assert.Equal("Imported from TorvirenPhotometry", Card.Comment)
         Assert.Equal("000-BCP-301", Card.ListOfRefStars.Single.ID)
@@ -64,33 +73,6 @@ Public Class IDCardWindowTests
         Assert.Equal(12.401, Card.CheckStar.V, 3)
         Assert.Equal("000-BCP-303", Card.ListOfCompStars.Single.ID)
         Assert.Equal(325.67833, Card.TargetStar.RAd, 3)
-    End Sub
-
-    <Fact>
-    Public Sub TorvirenImport_OfATLASStars_PutsThemInTheCard()
-        ' The reference, check and comparison stars of the sequence are ATLAS stars (no AAVSO label).
-        File.Delete(Path.Combine(Main.IDCardsFolder, "SS Cyg.xml"))
-        Main.mIDCardsMemory.InitializeIDCardsMemory()
-        Dim Usage As String() = {"R", "CK", "C", "", "", "", "", "", "", ""}
-        Dim Target As String = "Target#SS Cyg#SS Cyg#000-BCP-220#X1#x#21 42 42.8#+43 35 09.9" & String.Concat(Enumerable.Repeat("#", 10)) & "#" & String.Join("#", Usage) & "#"
-        Dim Comp As Func(Of String, String, String) =
-            Function(Name, Ra) $"Comparison#{Name}##{Ra}#+43 34 30.0#12.5#12.0#11.9#11.6##c####13.0#12.2#11.8#11.7"
-        Dim SeqFile As String = Path.Combine(Folder, "atlas.txt")
-        File.WriteAllLines(SeqFile, {Target, Comp("ATLAS J325.66667+43.57500", "21 42 40.0"), Comp("ATLAS J325.70833+43.57500", "21 42 50.0"), Comp("ATLAS J325.62500+43.57500", "21 42 30.0")})
-        Main.PM.LPImportForm.LPExportFilePath = SeqFile
-        ClickMenu(Main, "ImportTorvirenPhotometryStarSequences_TSMI_Click")
-        Dim Form As TorvirenPhotometryImportForm = CType(Member(Main, "mTorvirenPhotometryImportForm"), TorvirenPhotometryImportForm)
-        Using Answer As New ModalAnswerer
-            Handler(Form, "Import_Btn_Click")
-            Assert.Equal("Successfully created 1 new ID Cards", Answer.Said.Single)
-        End Using
-        Dim Card As IDCard = Nothing
-        Assert.True(Main.mIDCardsMemory.IDCardExists("SS Cyg", Card))
-        Assert.Equal("ATLAS J325.66667+43.57500", Card.ListOfRefStars.Single.ID)
-        Assert.Equal(325.66667, Card.ListOfRefStars.Single.RAd, 4)
-        Assert.Equal("ATLAS J325.70833+43.57500", Card.CheckStar.ID)
-        Assert.Equal("ATLAS J325.62500+43.57500", Card.ListOfCompStars.Single.ID)
-        Assert.Equal(12.0, Card.ListOfCompStars.Single.V, 3)
     End Sub
 
     Private Shared ReadOnly VspServer As String = "http://localhost:" & FreePort()
